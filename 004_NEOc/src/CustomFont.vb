@@ -1,0 +1,31 @@
+Imports System.Runtime.InteropServices
+Imports System.Drawing.Text
+Module CustomFont
+    Friend fontResource As Byte() = My.Resources.Century_Gothic
+    Friend _pfc As System.Drawing.Text.PrivateFontCollection = Nothing
+
+    Public ReadOnly Property GetInstance(Size As Single, Style As FontStyle) As Drawing.Font
+        Get
+            ' The collection is built on the first request, and every later call makes its Font
+            ' from that same collection.
+            If _pfc Is Nothing Then LoadFont()
+            Return New Drawing.Font(_pfc.Families(0), Size, Style)
+        End Get
+    End Property
+
+
+    Private Sub LoadFont()
+        Try
+            _pfc = New PrivateFontCollection
+            ' AddMemoryFont takes an unmanaged pointer, so the embedded font bytes are copied into
+            ' CoTaskMem first.
+            Dim fontDataPointer As IntPtr = Marshal.AllocCoTaskMem(fontResource.Length)
+            Marshal.Copy(fontResource, 0, fontDataPointer, fontResource.Length)
+            _pfc.AddMemoryFont(fontDataPointer, fontResource.Length)
+            Marshal.FreeCoTaskMem(fontDataPointer)
+
+        Catch ex As Exception
+
+        End Try
+    End Sub
+End Module

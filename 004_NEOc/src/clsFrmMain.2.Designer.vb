@@ -1,0 +1,49 @@
+Partial Class clsFrmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents pnlTopBar As clsDoubleBufferedPanel
+    Friend WithEvents pnlBottomBarMain As clsDoubleBufferedPanel
+    Friend WithEvents pnlMain As clsDoubleBufferedPanel
+    Friend WithEvents pnlTopBarLeft As clsDoubleBufferedPanel
+    Friend WithEvents pnltopBarMiddle As clsDoubleBufferedPanel
+    Friend WithEvents pbxAppIcon As clsDoubleBufferedPictureBox
+    Friend WithEvents lblWindowTitle As Label
+    Friend WithEvents pnlTopBarRight As clsDoubleBufferedPanel
+    Friend WithEvents pnlTopBarRight1 As clsDoubleBufferedPanel
+    Friend WithEvents pbxWindowIcon1 As clsDoubleBufferedPictureBox
+    Friend WithEvents pnlTopBarRight2 As clsDoubleBufferedPanel
+    Friend WithEvents pbxWindowIcon2 As clsDoubleBufferedPictureBox
+    Friend WithEvents pnlTopBarRight3 As clsDoubleBufferedPanel
+    Friend WithEvents pbxWindowIcon3 As clsDoubleBufferedPictureBox
+    Friend WithEvents pnlBottomBarResize As clsDoubleBufferedPanel
+    Friend WithEvents pbxWindowResize As clsDoubleBufferedPictureBox
+    Friend WithEvents pnlContent As clsDoubleBufferedPanel
+    Friend WithEvents mnuPrincipal As MenuStrip
+    Friend WithEvents mnuPrincipalProject As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalProjectNew As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalProjectOpen As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalProjectClose As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents mnuPrincipalProjectSave As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalProjectSaveAs As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As ToolStripSeparator
+    Friend WithEvents mnuPrincipalProjectPrint As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As ToolStripSeparator
+    Friend WithEvents mnuPrincipalProjectExit As ToolStripMenuItem
+    Friend WithEvents scMain As SplitContainer
+    Friend WithEvents mnuPrincipalView As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalViewVAS As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalViewPAS As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As ToolStripSeparator
+    Friend WithEvents mnuPrincipalViewDevices As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalTools As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalToolsImportSystem As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalToolsExportSystem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As ToolStripSeparator
+    Friend WithEvents mnuPrincipalToolsSearchSystemDevices As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalToolsUpdateDevices As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As ToolStripSeparator
+    Friend WithEvents mnuPrincipalToolsPreferences As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalHelp As ToolStripMenuItem
+    Friend WithEvents mnuPrincipalHelpHelp As ToolStripMenuItem
+End Class

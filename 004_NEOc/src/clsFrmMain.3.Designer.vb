@@ -1,0 +1,55 @@
+Partial Class clsFrmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnuPrincipalHelpSupport As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuPrincipalHelpAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrincipalHelpUpdate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lblBottomBarStatus As System.Windows.Forms.Label
+    Friend WithEvents pnlMenuPrincipal As clsDoubleBufferedPanel
+    Friend WithEvents pnlCurrentUser As clsDoubleBufferedPanel
+    Friend WithEvents pbxUser As clsDoubleBufferedPictureBox
+    Friend WithEvents lblUserAndProfile As System.Windows.Forms.Label
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuPrincipalToolsExportEvents As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrincipalToolsImportEvents As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrincipalProjectPrintToFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrincipalToolsExportPreferences As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrincipalToolsImportPreferences As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrincipalToolsUnlinkSystem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator9 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuPrincipalViewHideShowSystemTree As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrincipalViewHideShowSelectionFilters As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents btnGoZones As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnGoEvents As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnHideSystemTree As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnHideSelectionFilters As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents btnSystemDevicesView As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnPAVAview As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnNewPrj As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnOpenPrj As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnSavePrj As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnPrintPrj As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator12 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnDiscover As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator13 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnGoController As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator14 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuPrincipalRecentProjects As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator16 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnGoExtensions As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnGoMicsPA As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnGoMsg As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnGoMicsVA As System.Windows.Forms.ToolStripButton
+    Friend WithEvents mnuPrincipalProjectRestart As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator17 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnUploadAudioFiles As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnGoMics As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnGoPAZC As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator18 As System.Windows.Forms.ToolStripSeparator
+End Class

@@ -1,0 +1,492 @@
+Imports MELDAREL.Device
+Imports MELDAREL.Device.NEO240EN
+
+Partial Module mdlEvents
+    Public Const cEV_REPLACE_BUTTON_VISIBLE As Boolean = False
+    Public Const cEV_PA_DEFAULT_PRIO As Integer = 50
+    Public Const cEV_VA_DEFAULT_PRIO As Integer = 10
+    ''' <summary>
+    ''' Set only when event management starts with the master available. While False, voice-alarm
+    ''' events are excluded from bulk delete and enable, and the condition editor offers only
+    ''' conditions that pass the check.
+    ''' </summary>
+    Private bVAevents As Boolean = False
+    Private _eventFilesDir As String = mdlProjectManagement.DEFAULT_EVENT_CFG_FULLPATH
+
+    Friend Sub hGui_EventsStartEventManagement(isVA As Boolean, waitTxt As String)
+        clsNEOcGUI.pShowWaitDialog(waitTxt, STR_APP_NAME)
+
+        If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.EventManagerActivateSubscription(60)
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.AudioRecordsActivateSubscription(60)
+            bVAevents = isVA
+        End If
+
+        ' The timer starts even when the master is unavailable and no subscription was made.
+        tmrNEOEventsDataRetrieval.Start()
+    End Sub
+
+    Friend Sub hGui_EventsStopEventManagement()
+        If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.EventManagerCancelSubscription()
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.AudioRecordsCancelSubscription()
+        End If
+        ' The timer stops whatever the master's state.
+        tmrNEOEventsDataRetrieval.Stop()
+    End Sub
+
+    Friend Sub hGui_EventsDeleteEvent(ids() As String)
+        On Error Resume Next
+
+        ' If the mutex isn't acquired within the timeout, nothing happens and the user sees
+        ' nothing.
+        If mutexProcessingEvents.WaitOne(cEVENTS_MUTEX_TIMEOUT) = True Then
+            Dim col As Collection
+            Dim dlgRes As DialogResult = DialogResult.No
+            ' These start empty, with Length 0. Each append grows the array by one and writes the
+            ' last slot: Length 0 becomes one element at index 0.
+            Dim idListBasic(-1) As Byte
+            Dim idListVA(-1) As Byte
+            Dim idListOnTimer(-1) As Byte
+            Dim idListEnabled(-1) As Byte
+
+
+            col = fcCheckNeoMasterAvailable()
+            If col("state") = API_RESULT.OK Then
+                Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER)
+
+                ' Exits without a message while a file transfer is sending or the OnDate check
+                ' fails. The mutex is released first because it is held at this point.
+                If (neoMaster.DLLReference.FileTransferStatus.sending = True) Or (neoMaster.DLLReference.OnDate(CType(1234, NEO240EN.NEO_DATA_VERSIONS)) = False) Then
+                    mutexProcessingEvents.ReleaseMutex()
+                    Exit Sub
+                End If
+                If (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) And (neoMaster.DLLReference.Connected = False) Then ' no se puede borrar evento estando offline y sin conexión
+                    mutexProcessingEvents.ReleaseMutex()
+                    clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorControladorSistemaNoConexion, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                    Exit Sub
+                End If
+
+                If Sistema.SysStatus.SysEmg = True Then
+                    mutexProcessingEvents.ReleaseMutex()
+                    clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorOperaciónNoPermitidaEnEMG, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                    Exit Sub
+                End If
+
+                ' In-use is tested before voice-alarm, so an event that is both is reported as in
+                ' use. Voice-alarm events count as deletable when bVAevents is True.
+                For i As Integer = 0 To ids.Length - 1 Step 1
+                    If fbEventInUse(ids(i)) Then
+                        ReDim Preserve idListOnTimer(idListOnTimer.Length)
+                        idListOnTimer(idListOnTimer.Length - 1) = ids(i)
+                    Else
+                        If bVAevents = False And fbEventIsVA(ids(i)) Then
+                            ReDim Preserve idListVA(idListVA.Length)
+                            idListVA(idListVA.Length - 1) = ids(i)
+                        Else
+                            ReDim Preserve idListBasic(idListBasic.Length)
+                            idListBasic(idListBasic.Length - 1) = ids(i)
+                        End If
+                    End If
+                Next
+
+                If (idListBasic.Length + idListEnabled.Length) = 0 Then 'hay eventos en uso que se pretenden borrar
+                    ' An empty selection exits here silently. Only a non-empty selection with
+                    ' nothing deletable gets the warning.
+                    If ids.Length > 0 Then
+                        clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.AvisoEventosNoSePuedenBorrarElementosSeleccionados, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                    End If
+                    mutexProcessingEvents.ReleaseMutex()
+                    Exit Sub
+                ElseIf (idListBasic.Length + idListEnabled.Length) = ids.Length Then
+
+                    If (idListEnabled.Length > 0) And (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) Then
+                        Array.Sort(idListEnabled)
+                        dlgRes = clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.AvisoEventosHabilitados & vbCrLf & (String.Join(", ", idListEnabled)) & vbCrLf & My.Resources.StringResources.AvisoEventosEliminarlos,
+                                                             STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                    Else
+                        dlgRes = DialogResult.Yes
+                    End If
+
+                    If dlgRes = DialogResult.Yes Then
+                        ' Union also drops duplicate ids, so a repeated selection is counted once
+                        ' in the comparison below.
+                        idListBasic = idListBasic.Union(idListEnabled).ToArray()
+                    End If
+
+                    ' When the selection covers as many ids as the controller holds, a single
+                    ' clear-all call replaces the per-event calls.
+                    If idListBasic.Length = neoMaster.DLLReference.NeoConfig.events.eCount Then
+                        col = neoMaster.DLLReference.foSetClearAllEvents()
+                        ' State 1 is success. The list is refreshed only then, but the result is
+                        ' passed to the error dialog either way.
+                        If col("state") = 1 Then
+                            clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+                        End If
+                        pShowErrorDialog(col, "")
+                    Else
+                        Array.Sort(idListBasic)
+                        ' Clears from the highest id down. The first failing clear stops the loop,
+                        ' so the lower ids after it are left in place.
+                        Array.Reverse(idListBasic)
+                        For i As Integer = 0 To idListBasic.Length - 1
+                            col = neoMaster.DLLReference.foSetClearEvent(idListBasic(i))
+                            If col("state") = 1 Then
+                                clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+                            Else
+                                pShowErrorDialog(col, "")
+                                Exit For
+                            End If
+                        Next
+                    End If
+                Else
+                    Dim sError As String = String.Empty
+                    Array.Sort(idListBasic)
+                    Array.Sort(idListEnabled)
+                    Array.Sort(idListOnTimer)
+                    Array.Sort(idListVA)
+
+                    ' Builds one message listing the voice-alarm ids, then the in-use ids, each
+                    ' list sorted ascending.
+                    If idListVA.Length > 0 Then
+                        sError = My.Resources.StringResources.AvisoEventosSonVA & vbCrLf & (String.Join(", ", idListVA))
+                    End If
+
+                    If idListOnTimer.Length > 0 Then
+                        If sError <> String.Empty Then sError &= vbCrLf
+                        sError &= My.Resources.StringResources.AvisoEventosEnUso & vbCrLf & (String.Join(", ", idListOnTimer))
+                    End If
+
+                    If sError <> String.Empty Then
+                        If (idListBasic.Length + idListEnabled.Length) > 0 Then
+                            dlgRes = clsNEOcGUI.foShowYesNoDialog(sError & vbCrLf & My.Resources.StringResources.AvisoEventosEliminarRestantes, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                        Else
+                            clsNEOcGUI.foShowOkDialog(sError & vbCrLf & My.Resources.StringResources.AvisoEventosNoSePuedenBorrarElementosSeleccionados, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                            dlgRes = DialogResult.No
+                        End If
+                    Else
+                        dlgRes = DialogResult.Yes
+                    End If
+
+                    ' The remaining events are deleted only if the user accepts the warning, or if
+                    ' there was nothing to warn about.
+                    If dlgRes = DialogResult.Yes Then
+
+                        If (idListEnabled.Length > 0) And (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) Then
+                            dlgRes = clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.AvisoEventosHabilitados & vbCrLf & (String.Join(", ", idListEnabled)) & vbCrLf & My.Resources.StringResources.AvisoEventosEliminarlos,
+                                                                  STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                        Else
+                            dlgRes = DialogResult.Yes
+                        End If
+
+                        If dlgRes = DialogResult.Yes Then
+                            idListBasic = idListBasic.Union(idListEnabled).ToArray()
+                        End If
+
+                        If idListBasic.Length = neoMaster.DLLReference.NeoConfig.events.eCount Then
+                            col = neoMaster.DLLReference.foSetClearAllEvents()
+                            If col("state") = 1 Then
+                                clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+                            End If
+                            pShowErrorDialog(col, "")
+                        Else
+                            Array.Sort(idListBasic)
+                            Array.Reverse(idListBasic)
+                            ' As above, deletion runs from the highest id down and stops at the
+                            ' first failure.
+                            For i As Integer = 0 To idListBasic.Length - 1
+                                col = neoMaster.DLLReference.foSetClearEvent(idListBasic(i))
+                                If col("state") = 1 Then
+                                    clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+                                Else
+                                    pShowErrorDialog(col, "")
+                                    Exit For
+                                End If
+                            Next
+                        End If
+                    End If
+                End If
+            End If
+            mutexProcessingEvents.ReleaseMutex()
+        End If
+    End Sub
+
+    Friend Sub hGui_EventsEnableEvent(id As String, state As Boolean)
+        Dim col As Collection
+
+        If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
+            ' Nothing, an empty string or "0" all mean that no event is selected. CByte below
+            ' throws for text that isn't a number from 0 to 255.
+            If id Is Nothing Then id = "0" : Exit Sub
+            If id = String.Empty Then id = "0" : Exit Sub
+            If id = "0" Then Exit Sub
+            col = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.foSetEventEnable(state, CByte(id))
+            ' The refresh is requested before the result is checked, so the list reloads even when
+            ' the call fails.
+            clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+            mdlMain.pShowErrorDialog(col, "")
+        End If
+    End Sub
+
+    Friend Sub hGui_EventsEnableEvents(ids As String(), state As Boolean)
+        On Error Resume Next
+
+        If mutexProcessingEvents.WaitOne(cEVENTS_MUTEX_TIMEOUT) = True Then
+            Dim col As Collection
+            Dim idListBasic(-1) As Byte
+            Dim idListVA(-1) As Byte
+            Dim idListOnTimer(-1) As Byte
+            Dim dlgRes As DialogResult = DialogResult.Yes
+            Dim sError As String = String.Empty
+
+            col = fcCheckNeoMasterAvailable()
+            If col("state") = API_RESULT.OK Then
+                Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER)
+
+                If (neoMaster.DLLReference.FileTransferStatus.sending = True) Or (neoMaster.DLLReference.OnDate(CType(1234, NEO240EN.NEO_DATA_VERSIONS)) = False) Then
+                    mutexProcessingEvents.ReleaseMutex()
+                    Exit Sub
+                End If
+                If (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) And (neoMaster.DLLReference.Connected = False) Then
+                    mutexProcessingEvents.ReleaseMutex()
+                    clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorControladorSistemaNoConexion, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                    Exit Sub
+                End If
+
+                If Sistema.SysStatus.SysEmg = True Then
+                    mutexProcessingEvents.ReleaseMutex()
+                    clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorOperaciónNoPermitidaEnEMG, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                    Exit Sub
+                End If
+
+                For i As Integer = 0 To ids.Length - 1 Step 1
+                    ' Here the voice-alarm test comes first. Of the remaining events, enabled ones
+                    ' go to idListOnTimer and disabled ones to idListBasic.
+                    If (bVAevents = False) And (fbEventIsVA(ids(i))) Then
+                        ReDim Preserve idListVA(idListVA.Length)
+                        idListVA(idListVA.Length - 1) = ids(i)
+                    Else
+                        If fbEventEnabled(ids(i)) Then
+                            ReDim Preserve idListOnTimer(idListOnTimer.Length)
+                            idListOnTimer(idListOnTimer.Length - 1) = ids(i)
+                        Else
+                            ReDim Preserve idListBasic(idListBasic.Length)
+                            idListBasic(idListBasic.Length - 1) = ids(i)
+                        End If
+                    End If
+                Next
+
+                Array.Sort(idListVA)
+                Array.Sort(idListBasic)
+                Array.Sort(idListOnTimer)
+
+                ' Voice-alarm events are only listed, never sent. If they were the whole
+                ' selection, dlgRes becomes No and only an OK dialog is shown.
+                If idListVA.Length > 0 Then
+                    sError = My.Resources.StringResources.AvisoEventosSonVA & vbCrLf & (String.Join(", ", idListVA))
+                    If (idListBasic.Length + idListOnTimer.Length) > 0 Then
+                        If state = True Then
+                            sError = sError & vbCrLf & My.Resources.StringResources.AvisoEventosHabilitarRestantes
+                        Else
+                            sError = sError & vbCrLf & My.Resources.StringResources.AvisoEventosDeshabilitarRestantes
+                        End If
+                    Else
+                        sError = sError & vbCrLf & My.Resources.StringResources.AvisoEventosNoSePuedenEditarElementosSeleccionados
+                        dlgRes = DialogResult.No
+                    End If
+                End If
+
+                ' No means there is nothing left to change. Yes with a message means the user is
+                ' asked whether to go on with the rest.
+                If (sError <> String.Empty) And (dlgRes = DialogResult.No) Then
+                    clsNEOcGUI.foShowOkDialog(sError, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                ElseIf (sError <> String.Empty) And (dlgRes = DialogResult.Yes) Then
+                    dlgRes = clsNEOcGUI.foShowYesNoDialog(sError, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                End If
+
+                If dlgRes = DialogResult.Yes Then
+                    ' When enabling and some selected events are disabled, only those are sent. In
+                    ' every other case the currently enabled ones are sent with the requested
+                    ' state.
+                    If (state = True) And (idListBasic.Length > 0) Then
+                        col = neoMaster.DLLReference.foSetEventEnable(state, idListBasic)
+                        clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+                        pShowErrorDialog(col, "")
+                    ElseIf (idListOnTimer.Length > 0) Then
+                        col = neoMaster.DLLReference.foSetEventEnable(state, idListOnTimer)
+                        clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+                        pShowErrorDialog(col, "")
+                    End If
+
+                End If
+            End If
+
+            mutexProcessingEvents.ReleaseMutex()
+        End If
+        Exit Sub
+    End Sub
+
+    Friend Sub hGui_EventsAddEvent(id As String, name As String, desc As String, state As Boolean, priority As String, override As String, stackable As Boolean, timeout As String, isVA As Boolean, isEvac As Boolean, ev As NEO240EN.sT_EVENT)
+        Dim col As Collection
+
+        col = fcCheckNeoMasterAvailable()
+        If col("state") = API_RESULT.OK Then
+            Dim bIsPartialEvent As Boolean = False
+            Dim bEventTimeOutMin As Byte = 0
+            Dim bEventTimeOutSec As Byte = 0
+            Dim splitTo As String() = Nothing
+            Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER)
+
+            name = fsValidateStringForNEO(name)
+            desc = fsValidateStringForNEO(desc)
+
+            If id Is Nothing Then id = "0"
+            If id = String.Empty Then id = "0"
+
+            ' Any override text other than the localized "Completo", Nothing included, makes the
+            ' event partial.
+            If override = My.Resources.StringResources.Completo Then
+                bIsPartialEvent = False
+            Else
+                bIsPartialEvent = True
+            End If
+
+            'codificamos timeout
+            splitTo = timeout.Split(":")
+            If splitTo.Length = 2 Then
+                bEventTimeOutMin = CByte(splitTo(0))
+                bEventTimeOutSec = CByte(splitTo(1))
+            Else
+                clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorFormatoTimeoutIncorrecto, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
+                Exit Sub
+            End If
+
+            ' An evacuation event is always saved as a voice-alarm event.
+            If isEvac Then isVA = True
+
+            ' Id "0", which also covers Nothing or empty, creates a new event. Any other id edits
+            ' that event. The priority must also parse as a Byte.
+            If id <> "0" Then
+                'editamos evento existente
+                col = neoMaster.DLLReference.foSetEditEvent(CByte(id), CByte(priority), ev.cond_in, ev.cond_out, ev.ret, bIsPartialEvent, ev.undoChanges, isVA, isEvac, stackable, ev.repetitions, bEventTimeOutMin, bEventTimeOutSec, ev.actions, name, desc, state)
+                clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+            Else
+                'creamos evento nuevo
+                col = neoMaster.DLLReference.foSetAddEvent(CByte(priority), ev.cond_in, ev.cond_out, ev.ret, bIsPartialEvent, ev.undoChanges, isVA, isEvac, stackable, ev.repetitions, bEventTimeOutMin, bEventTimeOutSec, ev.actions, name, desc, state)
+                clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
+            End If
+            pShowErrorDialog(col, "")
+        End If
+    End Sub
+
+    Friend Sub hGui_EventsEditEventStart(type As String, id As String, name As String, desc As String, state As Boolean, isVA As Boolean, isEvac As Boolean, priority As String, override As String, stackable As Boolean, timeout As String, ev As NEO240EN.sT_EVENT)
+        Dim bId As Byte
+        ' Id 0 stands for an event that doesn't exist yet, and it is passed to the editor as "0".
+        If (id Is Nothing) Or (id = String.Empty) Then
+            bId = 0
+        Else
+            bId = CByte(id)
+        End If
+        ev.id = bId
+
+        ' An event with no actions starts with 1 repetition.
+        If ev.actions Is Nothing Then ev.repetitions = 1
+
+        name = fsValidateStringForNEO(name)
+        desc = fsValidateStringForNEO(desc)
+
+        ev.name = name
+        ev.desc = desc
+        ev.enabled = state
+
+        ev.prio = CByte(priority)
+
+        ' Here only the localized "Parcial" marks the event as partial, and any other text means
+        ' complete.
+        If override = My.Resources.StringResources.Parcial Then
+            ev.partialEvent = True
+        Else
+            ev.partialEvent = False
+        End If
+
+        ev.rememberTrig = stackable
+
+        ' A missing timeout counts as zero. A value without ':' makes the index 1 lookup below
+        ' throw.
+        If timeout Is Nothing Then
+            timeout = "00:00"
+        End If
+        ev.to_min = CByte(timeout.Split(":")(0))
+        ev.to_sec = CByte(timeout.Split(":")(1))
+
+        ev.vaEvent = isVA
+        ev.evacSequence = isEvac
+
+        Select Case type
+            Case My.Resources.StringResources.Condiciones
+                Dim condListValids() As sT_CONDITION
+                Dim condListAreValid() As Boolean
+                Dim idx As Integer = 0
+                Dim res As Boolean = False
+                If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.cInstalled Is Nothing = False Then
+                    For Each cnd As NEO240EN.sT_CONDITION In Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.cInstalled
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.fCheckValidCondition(cnd.expr, bVAevents)
+
+                        ' Outside voice-alarm mode, only conditions that pass the check are
+                        ' listed, and each flag is False (res And False). In voice-alarm mode,
+                        ' every installed condition is listed and its flag is the check result.
+                        If (res = True And bVAevents = False) Or (bVAevents = True) Then
+                            ReDim Preserve condListValids(idx)
+                            ReDim Preserve condListAreValid(idx)
+
+                            condListValids(idx) = cnd
+                            condListAreValid(idx) = (res And bVAevents)
+                            idx += 1
+                        End If
+                    Next
+                End If
+                ' The editor reads this array by position: ret, cond_in, cond_out, conditions,
+                ' flags. The last two stay Nothing when no condition is listed.
+                clsNEOcGUI.frmMain.viewProps.viewEventList.pOpenEventEditor(bId.ToString, type, ev, {ev.ret, ev.cond_in, ev.cond_out, condListValids, condListAreValid})
+
+            Case My.Resources.StringResources.Acciones
+                Dim actValidsEvent() As sT_ACTION
+                Dim actValidsEventAreValid() As Boolean
+                Dim idx As Integer = 0
+                Dim actTypeList() As String
+                Dim actSubtypeList() As String
+                Dim actArgumentsList() As String
+                Dim res As Boolean = False
+
+                If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.aInstalled Is Nothing = False Then
+                    For Each act As sT_ACTION In Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.aInstalled
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.fCheckValidAction(act.id)
+
+                        ' Every installed action is listed whether or not it passes the check. The
+                        ' parallel flag array records the result.
+                        ReDim Preserve actValidsEvent(idx)
+                        ReDim Preserve actValidsEventAreValid(idx)
+                        actValidsEvent(idx) = act
+                        actValidsEventAreValid(idx) = res
+                        idx += 1
+                    Next
+
+                    ' The three text arrays match actValidsEvent in length, so index i describes
+                    ' the same action in all of them.
+                    ReDim actTypeList(actValidsEvent.Length - 1)
+                    ReDim actSubtypeList(actValidsEvent.Length - 1)
+                    ReDim actArgumentsList(actValidsEvent.Length - 1)
+                    For i As Integer = 0 To actTypeList.Length - 1 Step 1
+                        Dim actEvent As Object = NEO240EN.fDecodeAction(actValidsEvent(i))
+                        actTypeList(i) = fsGetActionType(actEvent)
+                        actSubtypeList(i) = fsGetActionSubtype(actEvent)
+                        actArgumentsList(i) = fsGetActionArgument(actEvent)
+                    Next
+                End If
+                ' The editor reads this array by position. The action arrays stay Nothing when no
+                ' actions are installed.
+                clsNEOcGUI.frmMain.viewProps.viewEventList.pOpenEventEditor(bId.ToString, type, ev, {ev.repetitions, ev.undoChanges, ev.actions, actTypeList, actSubtypeList, actArgumentsList, actValidsEvent, actValidsEventAreValid})
+        End Select
+
+    End Sub
+End Module

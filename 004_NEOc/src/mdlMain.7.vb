@@ -1,0 +1,657 @@
+Imports System.Configuration
+Imports System.Threading
+Imports FireBaseClient
+Imports MELDAREL.eCloud.L4ToGrpc
+Imports MELDAREL.Device.NEO240EN
+
+Imports log4net
+Imports Microsoft.VisualBasic.CompilerServices
+
+Partial Module mdlMain
+
+#Region " Declarations "
+
+#End Region
+
+#Region " Errors "
+
+#Region "API Calls"
+
+#End Region
+
+    Friend Function pShowErrorDialog(ByVal err As Collection, Optional ByVal IP As String = "") As DialogResult
+
+        On Error Resume Next
+
+        Dim sErrText As String
+
+        sErrText = fsGetErrorText(err)
+        ' Nothing from fsGetErrorText means no dialog is shown and OK is returned. A given IP is
+        ' prefixed to the text.
+        If sErrText IsNot Nothing Then
+
+            If IP <> "" Then
+                sErrText = IP & " : " & sErrText
+            End If
+
+            pShowErrorDialog = clsNEOcGUI.foShowOkDialog(sErrText, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
+        Else
+            pShowErrorDialog = DialogResult.OK
+        End If
+
+    End Function
+
+#End Region
+
+#Region " Neo "
+
+    Friend Sub pSystemOnDate()
+
+        ' Nothing is flagged while the system is updating. Each flag is set under the mutex its
+        ' consumer uses.
+        If Sistema.SysStatus.SysUpdating Then Exit Sub
+
+        mutexProcessingEvents.WaitOne()
+        neoUpdateEvents = True
+        mutexProcessingEvents.ReleaseMutex()
+
+        mutProcessingZones.WaitOne()
+        neoUpdateZones = True
+        mutProcessingZones.ReleaseMutex()
+
+        neoUpdatePresets = True
+
+        mutProcessingPaMics.WaitOne()
+        neoUpdateZALROVIOMics = True
+        mutProcessingPaMics.ReleaseMutex()
+
+        mutProcessingOther.WaitOne()
+        neoUpdateOther = True
+        mutProcessingOther.ReleaseMutex()
+
+    End Sub
+
+    Friend Sub pCheckZALROVIO(Optional ByVal force As Boolean = False)
+
+        On Error Resume Next
+
+        Static zalrovioCheckRunning As Boolean = False
+
+        If zalrovioCheckRunning Then Exit Sub
+        zalrovioCheckRunning = True
+
+        If force OrElse Sistema.WorkMode = Sys.WorkingMode.Online Then
+
+            Dim res As Collection = fcCheckNeoMasterAvailable()
+
+            If res("state") = API_RESULT.OK Then
+
+                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+                Dim otherNeo As NEO = Nothing
+                Dim activeDev As IEquipment = Nothing
+                Dim otherDev As IEquipment = Nothing
+                Dim changed As Boolean = False
+
+                If activeNeo Is Nothing Then
+                    zalrovioCheckRunning = False
+                    Exit Sub
+                End If
+
+                If Not activeNeo.DLLReference.OnDate(NEO_DATA_VERSIONS.ALL) Then
+                    zalrovioCheckRunning = False
+                    Exit Sub
+                End If
+
+                If activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2 IsNot Nothing Then
+
+                    If activeNeo.IsBackup Then
+                        otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master)
+                    Else
+                        otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+                    End If
+
+                    ' Slots for uninstalled entries stay 0, and addresses run from 1, so IndexOf
+                    ' never matches them. The index found here is used straight back into
+                    ' devicesV2, because both arrays share positions. With duplicate addresses,
+                    ' the first match wins.
+                    Dim activeAddrs(activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2.Length - 1) As Byte
+                    Dim idx As Integer
+
+                    For i As Integer = 0 To activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2.Length - 1
+                        If activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(i).installed Then
+                            activeAddrs(i) = activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(i).addr
+                        End If
+                    Next
+
+                    idx = -1
+
+                    For addr As Byte = 1 To 32
+
+                        ' Any device at this address that belongs to the other controller is
+                        ' dropped, so the project holds only what the active controller reports.
+                        If otherNeo IsNot Nothing Then
+                            otherDev = Sistema.getEquipment(otherNeo.GetZALROVIOKeyByAddress(addr))
+                            If otherDev IsNot Nothing Then
+                                hGui_RemoveEquipment(otherDev.Key, True, False)
+                                changed = True
+                            End If
+                        End If
+
+                        idx = Array.IndexOf(activeAddrs, addr)
+                        activeDev = Sistema.getEquipment(activeNeo.GetZALROVIOKeyByAddress(addr))
+
+                        If activeDev IsNot Nothing Then
+                            If idx >= 0 Then
+                                ' And binds tighter than OrElse, so each line pairs one type code
+                                ' with its class. A code not listed here never forces a
+                                ' replacement. On a mismatch the device is removed and added again
+                                ' with the reported model.
+                                If activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 1 And activeDev.GetType() <> GetType(MPS) OrElse
+                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 7 And activeDev.GetType() <> GetType(MPSplus) OrElse
+                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 2 And activeDev.GetType() <> GetType(FPMic) OrElse
+                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 6 And activeDev.GetType() <> GetType(VAP1DE) Then
+                                    hGui_RemoveEquipment(activeDev.Key, True, False)
+                                    With activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx)
+                                        mdlZalrovioDevices.hGui_ZalrovioDevAdd(addr.ToString(), CType(.type, clsFormZalrovioMicsList.ZalrovioModel), True)
+                                    End With
+                                    changed = True
+                                End If
+                            Else
+                                hGui_RemoveEquipment(activeDev.Key, True, False)
+                                changed = True
+                            End If
+                        ElseIf idx >= 0 Then
+                            ' The device is reported by the controller but is not in the project,
+                            ' so any stale entry at this address is cleared before it is added.
+                            activeNeo.RemoveACSIdeviceByDir(addr)
+                            With activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx)
+                                mdlZalrovioDevices.hGui_ZalrovioDevAdd(addr.ToString(), CType(.type, clsFormZalrovioMicsList.ZalrovioModel), True)
+                            End With
+                            changed = True
+                        End If
+
+                    Next
+
+                End If
+
+                If changed Then pSys2GUIviews()
+
+                activeNeo = Nothing
+                otherNeo = Nothing
+
+            End If
+
+        End If
+
+        zalrovioCheckRunning = False
+
+    End Sub
+
+    Friend Sub pCheckVCC(Optional ByVal force As Boolean = False)
+
+        On Error Resume Next
+
+        Static vccCheckRunning As Boolean = False
+
+        ' A static flag makes the check non-reentrant, so a call that arrives while one is running
+        ' returns at once. Every Exit Sub must clear it first, or the flag stays True and all
+        ' later checks are skipped.
+        If vccCheckRunning Then Exit Sub
+        vccCheckRunning = True
+
+        If force OrElse Sistema.WorkMode = Sys.WorkingMode.Online Then
+
+            Dim res As Collection = fcCheckNeoMasterAvailable()
+
+            If res("state") = API_RESULT.OK Then
+
+                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+                Dim otherNeo As NEO = Nothing
+                Dim activeDev As IEquipment = Nothing
+                Dim otherDev As IEquipment = Nothing
+                Dim changed As Boolean = False
+                Dim found As Boolean = False
+
+                If activeNeo Is Nothing Then
+                    vccCheckRunning = False
+                    Exit Sub
+                End If
+
+                If Not activeNeo.DLLReference.OnDate(NEO_DATA_VERSIONS.ALL) Then
+                    vccCheckRunning = False
+                    Exit Sub
+                End If
+
+                If activeNeo.IsBackup Then
+                    otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master)
+                Else
+                    otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+                End If
+
+                For addr As Integer = 0 To 7
+
+                    If otherNeo IsNot Nothing Then
+                        otherDev = Sistema.getEquipment(otherNeo.GetPAZCKeyByAddress(CByte(addr)))
+                        ' Every device the other controller holds at this address is removed,
+                        ' whatever its vcc list contains.
+                        If otherDev IsNot Nothing Then
+                            With otherNeo.DLLReference.NeoConfig
+                                found = False
+                                If .vcc IsNot Nothing Then
+                                    For i As Integer = 0 To .vcc.Length - 1
+                                        If .vcc(i).addr = addr Then
+                                            found = True
+                                            Exit For
+                                        End If
+                                    Next
+                                End If
+                                otherNeo.RemovePAZCdeviceByAddress(CByte(addr))
+                                hGui_RemoveEquipment(otherDev.Key, True, False)
+                                changed = True
+                            End With
+                        End If
+                    End If
+
+                    activeDev = Sistema.getEquipment(activeNeo.GetPAZCKeyByAddress(CByte(addr)))
+
+                    If activeDev IsNot Nothing Then
+                        With activeNeo.DLLReference.NeoConfig
+                            found = False
+                            If .vcc IsNot Nothing Then
+                                For i As Integer = 0 To .vcc.Length - 1
+                                    If .vcc(i).addr = addr Then
+                                        found = True
+                                        Exit For
+                                    End If
+                                Next
+                            End If
+                            ' A project device at an address missing from the active vcc list is
+                            ' removed. An address that is in the list but not in the project is
+                            ' created with its zone and info.
+                            If Not found Then
+                                hGui_RemoveEquipment(activeDev.Key, True, False)
+                                changed = True
+                            End If
+                        End With
+                    Else
+                        With activeNeo.DLLReference.NeoConfig
+                            If .vcc IsNot Nothing Then
+                                For i As Integer = 0 To .vcc.Length - 1
+                                    If .vcc(i).addr = addr Then
+                                        mdlPAZC.hGui_PAZCconfig(.vcc(i).addr.ToString(), .vcc(i).zoneId.ToString(), .vcc(i).info, True, True, False)
+                                        changed = True
+                                        Exit For
+                                    End If
+                                Next
+                            End If
+                        End With
+                    End If
+
+                Next
+
+                If changed Then pSys2GUIviews()
+
+                activeNeo = Nothing
+
+            End If
+
+        End If
+
+        vccCheckRunning = False
+
+    End Sub
+
+    Friend Sub pCheckFlexNet(Optional ByVal force As Boolean = False)
+
+        On Error Resume Next
+
+        Static flexNetCheckRunning As Boolean = False
+
+        If flexNetCheckRunning Then Exit Sub
+        flexNetCheckRunning = True
+
+        If force Or Sistema.WorkMode = Sys.WorkingMode.Online Then
+
+            Dim res As Collection = fcCheckNeoMasterAvailable()
+
+            If res("state") = API_RESULT.OK Then
+
+                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+                Dim changed As Boolean = False
+                Dim projectCount As Integer = 0
+                Dim deviceCount As Integer = 0
+
+                If activeNeo Is Nothing Then
+                    flexNetCheckRunning = False
+                    Exit Sub
+                End If
+
+                If Not activeNeo.DLLReference.OnDate(NEO_DATA_VERSIONS.ALL) Then
+                    flexNetCheckRunning = False
+                    Exit Sub
+                End If
+
+                projectCount = CInt(Sistema.FlexnetEquipmentCount)
+
+                If activeNeo.DLLReference.NeoConfig.flexnetSlaves IsNot Nothing Then
+                    deviceCount = activeNeo.DLLReference.NeoConfig.flexnetSlaves.Count()
+                End If
+
+                If deviceCount = 0 Then
+                    If projectCount > 0 Then
+                        Sistema.removeEquipmentFromFlexnetId(2)
+                        changed = True
+                    End If
+                Else
+                    ' Slave n-1 maps to flexnet id n+1, so slave 0 is id 2. The walk stops at the
+                    ' first position whose IP or inner model differs. For example, with 3 in the
+                    ' project, 4 reported and the first 2 matching, n ends at 3. Id 4 is removed
+                    ' and slaves 3 and 4 are added.
+                    Dim n As Integer = 1
+                    While n <= projectCount And n <= deviceCount
+                        Dim ext As NEOExtension = Sistema.getEquipmentNEOextensionByFlexnetId(CByte(n + 1))
+                        If ext.IP <> String.Join(".", activeNeo.DLLReference.NeoConfig.flexnetSlaves(n - 1).IP) Or
+                           fsGetInnerModelStringFromModelCode(ext.ModelCode) <> fsGetInnerModelStringFromModelCode(activeNeo.DLLReference.NeoConfig.flexnetSlaves(n - 1).modelCode) Then
+                            Exit While
+                        End If
+                        n += 1
+                    End While
+
+                    If n <= projectCount Then
+                        Sistema.removeEquipmentFromFlexnetId(CByte(n + 1))
+                        changed = True
+                    End If
+
+                    If n <= deviceCount Then
+                        For q As Integer = n To deviceCount
+                            If Sistema.isNeoPlusProject Then
+                                ' In neo-plus projects only device codes 11 to 16 and 18 to 21 are
+                                ' added. Other codes are skipped, yet changed is still set.
+                                Select Case activeNeo.DLLReference.NeoConfig.flexnetSlaves(q - 1).meldarelDeviceCode
+                                    Case 11 To 16
+                                        hGui_AddNewEquipment("neoextension", String.Join(".", activeNeo.DLLReference.NeoConfig.flexnetSlaves(q - 1).IP), fsGetInnerModelStringFromModelCode(activeNeo.DLLReference.NeoConfig.flexnetSlaves(q - 1).modelCode), True)
+                                    Case 18 To 21
+                                        hGui_AddNewEquipment("neoextensionplus", String.Join(".", activeNeo.DLLReference.NeoConfig.flexnetSlaves(q - 1).IP), fsGetInnerModelStringFromModelCode(activeNeo.DLLReference.NeoConfig.flexnetSlaves(q - 1).modelCode), True)
+                                End Select
+                            Else
+                                hGui_AddNewEquipment("neoextension", String.Join(".", activeNeo.DLLReference.NeoConfig.flexnetSlaves(q - 1).IP), fsGetInnerModelStringFromModelCode(activeNeo.DLLReference.NeoConfig.flexnetSlaves(q - 1).modelCode), True)
+                            End If
+                        Next
+                        changed = True
+                    End If
+                End If
+
+                If changed Then pSys2GUIviews()
+
+                activeNeo = Nothing
+
+            End If
+
+        End If
+
+        flexNetCheckRunning = False
+
+    End Sub
+
+    Friend Sub pUpdateMasterBackupConfig()
+
+        Dim Master As NEO
+        Dim Backup As NEO
+
+        ' This only runs offline. With no backup the master is told to leave master/backup mode
+        ' with zero addresses. Otherwise both controllers get the same address pair so they agree.
+        If Sistema Is Nothing Then Exit Sub
+
+        If Sistema.WorkMode = Sys.WorkingMode.Online Then Exit Sub
+
+        Master = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master)
+        Backup = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+
+        If Master Is Nothing Then Exit Sub
+
+        If Backup Is Nothing Then
+            Master.DLLReference.foSetMasterBackupModeConfig(False, "0.0.0.0", "0.0.0.0")
+            Exit Sub
+        End If
+
+        Master.DLLReference.foSetMasterBackupModeConfig(True, Master.IP, Backup.IP)
+        Backup.DLLReference.foSetMasterBackupModeConfig(True, Master.IP, Backup.IP)
+
+    End Sub
+
+    Friend Sub pCheckSysctrlDateTime()
+
+        ' Ask once per connection. The flag is cleared in simulation mode and when no active
+        ' controller exists, so the next connection asks again.
+        Static gcDateAlreadyUpdated As Boolean = False
+
+        Dim activeNeo As NEO
+        Dim dvNeo As Date
+
+        activeNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+        If activeNeo IsNot Nothing Then
+            If Sistema.WorkMode = Sys.WorkingMode.Simu Then
+                gcDateAlreadyUpdated = False
+
+                activeNeo.DLLReference.foSetTimeAutoUpdateEnable(False)
+            Else
+                If gcDateAlreadyUpdated = False Then
+
+                    If activeNeo.DLLReference.foGetDeviceTime(dvNeo, 1000)("state") = NEO_RESULT.OK Then
+
+                        ' The difference is taken in both directions, so a controller clock 60 s
+                        ' or more ahead or behind triggers the prompt.
+                        If Math.Abs(DateDiff(DateInterval.Second, dvNeo, Now)) >= 60 Then
+                            ' While another dialog is shown the prompt is skipped and the flag
+                            ' stays False, so a later call retries.
+                            If clsNEOcGUI.frmDialog.Visible = False Then
+                                Dim dvNeoText As String = vbCrLf & dvNeo.ToShortDateString() & " - " & dvNeo.ToString("HH:mm:ss") & vbCrLf
+                                Dim dvSysctrlText As String = vbCrLf & Now.ToShortDateString() & " - " & Now.ToString("HH:mm:ss") & vbCrLf
+                                If clsNEOcGUI.foShowYesNoDialog(String.Format(My.Resources.StringResources.AvisoCambioFechaHoraNEO,
+                                                            dvNeoText,
+                                                            dvSysctrlText),
+                                                            STR_APP_NAME,
+                                                            clsFrmDialog.Image.Question, "", False, False, "", False) = DialogResult.Yes Then
+                                    activeNeo.DLLReference.foSetTime()
+                                    activeNeo.DLLReference.foSetTimeAutoUpdateEnable(True)
+                                Else
+                                    activeNeo.DLLReference.foSetTimeAutoUpdateEnable(False)
+                                End If
+                                ' Either answer counts. Yes sets the time and enables auto update,
+                                ' No disables it.
+                                gcDateAlreadyUpdated = True
+                            End If
+                        End If
+                    End If
+                End If
+            End If
+        Else
+            gcDateAlreadyUpdated = False
+        End If
+
+    End Sub
+
+    Friend Function fvCheckNeoDescriptions(ByVal desc1 As String, ByVal desc2 As String) As Boolean
+
+        ' Both Nothing are equal, and exactly one Nothing is unequal.
+        If desc1 Is Nothing And desc2 Is Nothing Then Return True
+        If (desc1 Is Nothing And desc2 IsNot Nothing) OrElse (desc1 IsNot Nothing And desc2 Is Nothing) Then Return False
+
+        If desc1 = desc2 Then Return True
+
+        ' The "+", the "NEO " prefix and the localized main and backup words are stripped. After
+        ' that, two descriptions match only when both sit in the same language list, even if they
+        ' are now identical.
+        desc1 = desc1.Replace("+", "")
+        desc2 = desc2.Replace("+", "")
+
+        desc1 = desc1.Replace("NEO ", String.Empty).Trim()
+        desc2 = desc2.Replace("NEO ", String.Empty).Trim()
+
+        desc1 = desc1.Replace(My.Resources.StringResources.Principal, String.Empty).Trim()
+        desc2 = desc2.Replace(My.Resources.StringResources.Principal, String.Empty).Trim()
+
+        desc1 = desc1.Replace(My.Resources.StringResources.EquipoControladorBackup, String.Empty).Trim()
+        desc2 = desc2.Replace(My.Resources.StringResources.EquipoControladorBackup, String.Empty).Trim()
+
+        If NEO_EXTENSION_LANG_DESCRIPTIONS.IndexOf(desc1) >= 0 And NEO_EXTENSION_LANG_DESCRIPTIONS.IndexOf(desc2) >= 0 Then Return True
+        If NEO_CONTROLLER_LANG_DESCRIPTIONS.IndexOf(desc1) >= 0 And NEO_CONTROLLER_LANG_DESCRIPTIONS.IndexOf(desc2) >= 0 Then Return True
+        If NEO_STANDALONE_LANG_DESCRIPTIONS.IndexOf(desc1) >= 0 And NEO_STANDALONE_LANG_DESCRIPTIONS.IndexOf(desc2) >= 0 Then Return True
+
+        Return False
+
+    End Function
+
+    Public Sub pAddRecentPrj(ByVal prj As String)
+
+        ' 9 means not found, so the last slot is the one dropped. For example, adding C to [A, B,
+        ' C, ...] moves B to slot 2 and A to slot 1, then puts C at slot 0. A project already at
+        ' slot 0 leaves the list and the config untouched. RECENT_PRJS needs at least 10 entries.
+        Dim existAt As Integer = 9 'no existe
+
+        For i As Integer = 0 To 9
+            If RECENT_PRJS(i) = prj Then
+                existAt = i
+                Exit For
+            End If
+        Next
+
+        If existAt > 0 Then
+            Dim k As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+            For i As Integer = existAt - 1 To 0 Step -1
+                RECENT_PRJS(i + 1) = RECENT_PRJS(i)
+                ' Setting keys are 1-based, so slot i+1 is stored as RecentPrj(i+2).
+                k.AppSettings.Settings(("RecentPrj" + (i + 2).ToString)).Value = RECENT_PRJS(i + 1)
+            Next
+            RECENT_PRJS(0) = prj
+            k.AppSettings.Settings("RecentPrj1").Value = RECENT_PRJS(0)
+            k.Save(ConfigurationSaveMode.Modified)
+            ConfigurationManager.RefreshSection("appSettings")
+        End If
+
+        clsNEOcGUI.frmMain.pUpdateRecentProjects(RECENT_PRJS)
+
+    End Sub
+
+    Friend Sub pRemoveProjectECloudDeviceLinks()
+
+        Dim ip As String
+
+        If cloudConnActive = False OrElse L4ToGrpcBridge Is Nothing OrElse Sistema Is Nothing Then Exit Sub
+
+        ip = String.Empty
+
+        For Each dev As IEquipment In Sistema.Equipment
+            ip = String.Empty
+            ' Only controllers and extensions have relay streams on the UDP port. Other equipment
+            ' types are skipped.
+            If dev.Type = "neomaster" OrElse dev.Type = "neomasterplus" Then
+                ip = CType(dev, NEO).IP
+            ElseIf dev.Type = "neoextension" OrElse dev.Type = "neoextensionplus" Then
+                ip = CType(dev, NEOExtension).IP
+            End If
+            If ip <> String.Empty Then L4ToGrpcBridge.RemoveUdpDataStream(ip, NEO_DLL_PORT_UDP, False)
+        Next
+
+    End Sub
+
+    Public Sub pInitECloud()
+
+        ' A second init tears down the running session first, so only one status task and one
+        ' bridge exist at a time.
+        If cloudConnActive = True Then pDisableECloud()
+        cloudConnActive = True
+        cloudConnEstablished = False
+        cloudConnLost = False
+        L4ToGrpcBridge = New L4ToGrpcClient
+        cloudCancellationSource = New CancellationTokenSource
+        Task.Run(Sub() thCheckECloudStatus(cloudCancellationSource.Token))
+        ' The old timer is disposed before a new one is made, so only one Tick handler runs. The
+        ' tick is every 1000 ms, on the UI thread.
+        If tmrCheckCloudConnLost IsNot Nothing Then
+            tmrCheckCloudConnLost.Stop()
+            tmrCheckCloudConnLost.Dispose()
+            tmrCheckCloudConnLost = Nothing
+        End If
+        tmrCheckCloudConnLost = New System.Windows.Forms.Timer()
+        tmrCheckCloudConnLost.Interval = 1000
+        AddHandler tmrCheckCloudConnLost.Tick, AddressOf hTmrCheckCloudConnLost
+        tmrCheckCloudConnLost.Start()
+
+    End Sub
+
+    Friend Sub pRememberLastECloudFirebaseUserUid(uid As String)
+
+        ' A null or empty uid keeps the previous value.
+        If String.IsNullOrEmpty(uid) = False Then
+            lastECloudFirebaseUserUid = uid
+        End If
+
+    End Sub
+
+    Friend Sub pRunSyncCloudAccountToMainFormUserUi()
+
+        Try
+            ' Messages are pumped while waiting instead of blocking. If the task resumes on the UI
+            ' thread, a plain Wait would never return. GetResult rethrows the task's failure, and
+            ' the Catch drops it.
+            Dim t As Task = pSyncCloudAccountToMainFormUserUiAsync()
+            While Not t.IsCompleted
+                Application.DoEvents()
+                Thread.Yield()
+            End While
+            t.GetAwaiter().GetResult()
+        Catch ex As Exception
+        End Try
+
+    End Sub
+
+    Friend Function fbFilterUserAuthEntriesForECloudSelector(entries As List(Of UserAuth)) As List(Of UserAuth)
+        If entries Is Nothing Then Return Nothing
+        ' A copy is filtered, so the caller's list is left as it was. Nothing in gives Nothing
+        ' out.
+        Dim result As New List(Of UserAuth)(entries)
+        result.RemoveAll(Function(e) fbIsSystemUserAccountDbEntry(e))
+        Return result
+    End Function
+
+    Public Sub pFinishECloud()
+
+        If cloudConnActive = False Then Exit Sub
+
+        ' The timer stops first, so no tick reacts to the teardown. Cancelling the token then ends
+        ' the status task started in pInitECloud.
+        If tmrCheckCloudConnLost IsNot Nothing Then
+            tmrCheckCloudConnLost.Stop()
+            tmrCheckCloudConnLost.Dispose()
+            tmrCheckCloudConnLost = Nothing
+        End If
+
+        If cloudCancellationSource IsNot Nothing Then
+            cloudCancellationSource.Cancel()
+            cloudCancellationSource.Dispose()
+            cloudCancellationSource = Nothing
+        End If
+
+        ' Finish is awaited on a pool thread so that blocking here with WaitAll cannot deadlock
+        ' against the UI context.
+        If L4ToGrpcBridge Is Nothing = False Then
+
+            'End L4ToGrpc
+            Dim t As Task(Of Boolean) = Task.Run(
+                Async Function() As Task(Of Boolean)
+                    Return Await L4ToGrpcBridge.Finish()
+                End Function
+            )
+
+            Task.WaitAll(t)
+
+            L4ToGrpcBridge = Nothing
+
+        End If
+
+    End Sub
+
+#End Region
+
+End Module

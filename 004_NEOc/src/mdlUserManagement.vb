@@ -1,0 +1,186 @@
+Imports System.Security.Cryptography
+Imports System.Configuration
+
+Module mdlUserManagement
+    '#####################################################
+    ' defines NEOD configuration File Sections
+    '#####################################################
+    Friend Const usersConfigSectionName As String = "Users"
+
+    Friend Sub CreateUsersConfigSection()
+        Try
+            Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+            Dim usersSection As New clsUserConfig
+            If config.Sections(usersConfigSectionName) Is Nothing Then config.Sections.Add(usersConfigSectionName, usersSection)
+            usersSection.SectionInformation.ForceSave = True
+            config.Save(ConfigurationSaveMode.Modified)
+        Catch ex As ConfigurationErrorsException
+        End Try
+    End Sub
+
+    Friend Sub ReadUsersConfigSection()
+        Try
+            Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+            Dim usersSection As clsUserConfig = TryCast(ConfigurationManager.GetSection(usersConfigSectionName), clsUserConfig)
+            If Not usersSection Is Nothing Then
+                For i As Integer = 0 To usersSection.Users.Count - 1
+                Next
+            End If
+        Catch ex As ConfigurationErrorsException
+        End Try
+    End Sub
+
+    Public Sub appUsersInit()
+        '############################################################
+        ' protects the Users Section 
+        '############################################################
+        Try
+            'create the section if first time
+            CreateUsersConfigSection()
+            Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+            Dim usersSection As Object = CType(config.GetSection(usersConfigSectionName), clsUserConfig)
+            If Not usersSection.SectionInformation.IsProtected Then
+                usersSection.SectionInformation.ProtectSection("DataProtectionConfigurationProvider")
+                usersSection.SectionInformation.ForceSave = True
+                config.Save(ConfigurationSaveMode.Full)
+            End If
+        Catch ex As Exception
+        End Try
+
+    End Sub
+
+
+    Public Function appUserExists(ByVal userName As String) As Boolean
+        '############################################################
+        ' determine whether the passed userName exists in the Users 
+        ' Section of the configuration file or is the Administrator
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If (ConfigurationManager.AppSettings("adnm") = userName) Then
+            Return True
+        ElseIf userSectionGroup.Users(userName) IsNot Nothing Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+
+    Public Function appUserGetPassword(ByVal userName As String) As String
+        '############################################################
+        ' get the password stored for this user from the user section
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If userSectionGroup.Users(userName) IsNot Nothing Then
+            Return userSectionGroup.Users(userName).Password
+        Else
+            Return Nothing
+        End If
+    End Function
+
+    Public Function appUserGetSalt(ByVal userName As String) As String
+        '############################################################
+        ' get the salt value stored for this user from the user section
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If (Trim(userName).ToLower() = ConfigurationManager.AppSettings("adnm")) Then
+            Return ConfigurationManager.AppSettings("adslt")
+        ElseIf userSectionGroup.Users(userName) IsNot Nothing Then
+            Return userSectionGroup.Users(userName).Salt
+        Else
+            Return ""
+        End If
+    End Function
+
+    Public Function appUserCreateHashedPassword(ByVal userSalt As String, ByVal userPassword As String) As String
+        '############################################################
+        ' creates the hashed password from the given salt and password
+        '############################################################
+        Dim PWD2 As String = userSalt + Trim(userPassword)
+        Dim encoder As New System.Text.UnicodeEncoding
+        Dim PWD2Bytes() As Byte = encoder.GetBytes(PWD2)
+        Dim sha1Algorithm As New SHA1CryptoServiceProvider
+        Dim PWD2Hashed As String = Convert.ToBase64String(sha1Algorithm.ComputeHash(PWD2Bytes))
+        Return PWD2Hashed
+    End Function
+
+    Public Function appUserGetProfile(ByVal userName As String) As clsUserProfile.appUserProfiles
+        '############################################################
+        ' returns the profile of the user 
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If userSectionGroup.Users(userName) IsNot Nothing Then
+            Return userSectionGroup.Users(userName).Profile
+        Else
+            Return clsUserProfile.appUserProfiles.ManufacturerProfile
+        End If
+    End Function
+
+    Public Sub appUserDelete(ByVal userName As String)
+        '############################################################
+        ' Deletes the User from user Settings Section 
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        userSectionGroup.Users.Remove(userName)
+        config.Save(ConfigurationSaveMode.Modified)
+    End Sub
+
+    Public Sub appUserAdd(ByVal userName As String, ByVal userPass As String, ByVal userProfile As clsUserProfile.appUserProfiles)
+        '############################################################
+        ' add a new user to the user Settings Section 
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        Dim newUser As New clsUserObject(userName, userPass, userProfile)
+        userSectionGroup.Users.Add(newUser)
+        config.Save(ConfigurationSaveMode.Modified)
+    End Sub
+
+    Public Sub appUserEditName(ByVal oldUserName As String, ByVal newUserName As String)
+        '############################################################
+        ' edit the UserName of a Users Setting
+        '############################################################
+        If (oldUserName = newUserName) Then Exit Sub
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If userSectionGroup.Users(oldUserName) IsNot Nothing Then
+            Dim newUser As New clsUserObject
+            newUser.Name = newUserName
+            newUser.Password = userSectionGroup.Users(oldUserName).Password
+            newUser.Salt = userSectionGroup.Users(oldUserName).Salt
+            newUser.Profile = userSectionGroup.Users(oldUserName).Profile
+            userSectionGroup.Users.Remove(oldUserName)
+            userSectionGroup.Users.Add(newUser)
+            config.Save(ConfigurationSaveMode.Modified)
+        End If
+    End Sub
+
+    Public Sub appUserEditPass(ByVal userName As String, ByVal newUserPass As String)
+        '############################################################
+        ' edit the userPass of a Users Setting
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If userSectionGroup.Users(userName) IsNot Nothing AndAlso userSectionGroup.Users(userName).Password <> newUserPass Then
+            userSectionGroup.Users(userName).Password = newUserPass
+            config.Save(ConfigurationSaveMode.Modified)
+        End If
+    End Sub
+
+    Public Sub appUserEditProfile(ByVal userName As String, ByVal newUserProfile As clsUserProfile.appUserProfiles)
+        '############################################################
+        ' edit the user profile
+        '############################################################
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If userSectionGroup.Users(userName) IsNot Nothing AndAlso userSectionGroup.Users(userName).Profile <> newUserProfile Then
+            userSectionGroup.Users(userName).Profile = newUserProfile
+            config.Save(ConfigurationSaveMode.Modified)
+        End If
+    End Sub
+
+End Module
