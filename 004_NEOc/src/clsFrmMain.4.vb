@@ -9,15 +9,6 @@ Partial Public Class clsFrmMain
 
     'Required by the Windows Form Designer
 
-    <System.Runtime.InteropServices.DllImport("User32")> _
-    Private Shared Function SetWindowPos(ByVal hwnd As Integer, _
-                                         ByVal hWndInsertAfter As Integer, _
-                                         ByVal x As Integer, _
-                                         ByVal y As Integer, _
-                                         ByVal cx As Integer, _
-                                         ByVal cy As Integer, _
-                                         ByVal wFlags As Integer) As Integer
-    End Function
 
     ''' <summary>
     ''' Each navigation handler switches the view first, then selects a section in that view. The PA

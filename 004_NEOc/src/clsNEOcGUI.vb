@@ -11,16 +11,6 @@ Partial Public Class clsNEOcGUI
 #End Region 'Private members
 
 #Region "Structures definitions"
-    ''' <summary>
-    ''' Value type with public fields and no checks. path, fullPath and level are only as
-    ''' consistent as the code that fills them, and reading the structure always gives a copy of
-    ''' the current values.
-    ''' </summary>
-    Public Structure sSELECTED_TREE_ITEM
-        Public fullPath As String
-        Public path As String
-        Public level As Integer
-    End Structure
 #End Region    'Structures definitions
 
 #Region "GUI declaration"

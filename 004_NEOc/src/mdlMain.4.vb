@@ -12,9 +12,6 @@ Imports System.Windows.Forms
 
 Partial Module mdlMain
 
-#Region "APP Configuration"
-    Public Property appGUI() As clsNEOcGUI
-#End Region
 
 #Region "Close app and call pExit_final"
     Private Sub hGui_TreeItemSelected(ByVal type As String, ByVal key As String)
