@@ -80,7 +80,7 @@ Public Class FPMic
 
 #End Region
 
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return _id
         End Get

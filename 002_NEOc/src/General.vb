@@ -9,4 +9,11 @@ Public Module General
     ''' </summary>
     Public WithEvents Sistema As Sys
 
+    ''' <summary>
+    ''' Clave nueva y única de equipo: un GUID ("xxxxxxxx-xxxx-xxxx-xxxx-xxxxxxxxxxxx").
+    ''' </summary>
+    Public Function GenerateKey() As String
+        Return Guid.NewGuid().ToString()
+    End Function
+
 End Module

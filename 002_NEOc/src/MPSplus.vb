@@ -100,7 +100,7 @@ Public Class MPSplus
     <JdDescription("Identificador")>
     <Browsable(True)>
     <PropertyOrder(1)>
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return _id
         End Get

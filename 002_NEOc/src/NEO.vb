@@ -462,7 +462,7 @@ Public Class NEO
 #Region "Properties"
     ' *************************************************************************************************
 
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return _id
         End Get

@@ -229,7 +229,7 @@ Public Class NEOExtension
     <JdDescription("Identificador")> _
     <Browsable(True)> _
     <PropertyOrder(1)> _
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return _id
         End Get

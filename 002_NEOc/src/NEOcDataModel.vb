@@ -47,6 +47,10 @@ Public Interface IEquipment
     ''' <returns>Devuelve el modo de funcionamiento original autorizado del equipo</returns>
     Overloads Function GetWorkingMode() As Sys.WorkingMode
     ''' <summary>
+    ''' Número del equipo dentro del Sistema (Sys.getNewEquipmentId).
+    ''' </summary>
+    Property Id As Integer
+    ''' <summary>
     ''' Nombre identificador del Equipo. Se emplea para identificar al equipo de forma única dentro del Sistema de datos físicos en el que se halla.
     ''' </summary>
     ''' <value>Id del equipo</value>

@@ -149,7 +149,7 @@ Public Class NEXO_ZALROVIO
     ''' Obtiene o establece IDentificador único del equipo 
     ''' </summary>
     <Browsable(False)>
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return Me._id
         End Get

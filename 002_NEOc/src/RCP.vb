@@ -174,7 +174,7 @@ Public Class RCP
     <JdDescription("Identificador")>
     <Browsable(True)>
     <PropertyOrder(1)>
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return Me._id
         End Get

@@ -122,6 +122,21 @@ Partial Public Class Sys
         GC.SuppressFinalize(Me)
     End Sub
 
+    ''' <summary>
+    ''' Libera los equipos del sistema (cierra sus conexiones); las llamadas siguientes no hacen
+    ''' nada.
+    ''' </summary>
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        If Not Me._disposed Then
+            Me._disposed = True
+            If disposing AndAlso Me._equipment IsNot Nothing Then
+                For Each equipo As IEquipment In Me._equipment
+                    equipo.Dispose()
+                Next
+            End If
+        End If
+    End Sub
+
     Protected Sub New(info As SerializationInfo, context As StreamingContext)
         Me._equipment = DirectCast(info.GetValue("equipment", GetType(Collection)), Collection)
         Me._keys = DirectCast(info.GetValue("keys", GetType(Collection)), Collection)
@@ -187,10 +202,13 @@ Partial Public Class Sys
 
 #Region "Properties"
 
-    Public ReadOnly Property WorkMode() As WorkingMode
+    Public Property WorkMode() As WorkingMode
         Get
             WorkMode = Me._workMode
         End Get
+        Set(ByVal value As WorkingMode)
+            Me._workMode = value
+        End Set
     End Property
 
     Public ReadOnly Property EquipmentCount As Integer
@@ -940,6 +958,20 @@ Partial Public Class Sys
         End If
     End Function
 
+    ''' <summary>
+    ''' True si ningún equipo del proyecto tiene registrada esa IP.
+    ''' </summary>
+    Public Function fbFreeIP(ByVal ip As String) As Boolean
+        Return String.IsNullOrEmpty(ip) OrElse Not Me._equipmentIPs.Contains(ip)
+    End Function
+
+    ''' <summary>
+    ''' True si ningún equipo del proyecto tiene esa clave.
+    ''' </summary>
+    Public Function fbFreeKey(ByVal key As String) As Boolean
+        Return Me.getEquipment(key) Is Nothing
+    End Function
+
     Public Sub pRaiseOnDate()
         RaiseEvent evSystemOnDate()
     End Sub
@@ -1082,6 +1114,20 @@ Partial Public Class Sys
 
     Public Const MIN_GAIN = -100
     Public Const MAX_GAIN = 0
+
+    ''' <summary>
+    ''' Fuente de audio asignada a una zona (zm.zones().source): 0 ninguna, 1 a 100 las entradas
+    ''' locales y Cobranet/AES67 por su id, y desde 101 las fuentes de sistema. Todo valor desde
+    ''' ZALROVIO_CONTACT_BY_CODE_1 es un contacto ZALROVIO.
+    ''' </summary>
+    Enum ZONE_SOURCE_TYPE
+        NONE = 0
+        EMERGENCY = 101
+        INTERNAL = 102
+        INTERNAL_VA = 103
+        IP = 104
+        ZALROVIO_CONTACT_BY_CODE_1 = 105
+    End Enum
 
 End Class
 

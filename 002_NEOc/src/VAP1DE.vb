@@ -151,7 +151,7 @@ Public Class VAP1DE
     ''' Obtiene o establece IDentificador único del equipo 
     ''' </summary>
     <Browsable(False)>
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return Me._id
         End Get

@@ -147,7 +147,7 @@ Public Class VCC
     ''' Obtiene o establece IDentificador único del equipo 
     ''' </summary>
     <Browsable(False)>
-    Public Property Id As Integer
+    Public Property Id As Integer Implements IEquipment.Id
         Get
             Return Me._id
         End Get

@@ -290,6 +290,15 @@ Partial Class CalendarEditingControl
     End Sub
 
     ''' <summary>
+    ''' Applies the cell's font and colors to the editing control.
+    ''' </summary>
+    Public Sub ApplyCellStyleToEditingControl(ByVal dataGridViewCellStyle As DataGridViewCellStyle) Implements IDataGridViewEditingControl.ApplyCellStyleToEditingControl
+        Me.Font = dataGridViewCellStyle.Font
+        Me.CalendarForeColor = dataGridViewCellStyle.ForeColor
+        Me.CalendarMonthBackground = dataGridViewCellStyle.BackColor
+    End Sub
+
+    ''' <summary>
     ''' Returns the infromation if the editing control's position needs to be changed.
     ''' </summary>
     ''' <returns>Boolean value.</returns>

@@ -4,7 +4,7 @@ Module CustomFont
     Friend fontResource As Byte() = My.Resources.Century_Gothic
     Friend _pfc As System.Drawing.Text.PrivateFontCollection = Nothing
 
-    Public ReadOnly Property GetInstance(Size As Single, Style As FontStyle) As Drawing.Font
+    Public ReadOnly Property GetInstance(Optional Size As Single = 9, Optional Style As FontStyle = FontStyle.Regular) As Drawing.Font
         Get
             ' The collection is built on the first request, and every later call makes its Font
             ' from that same collection.

@@ -5,7 +5,7 @@ Module CustomFontBold
     Friend fontResource As Byte() = My.Resources.Century_Gothic_Bold
     Friend _pfc As System.Drawing.Text.PrivateFontCollection = Nothing
 
-    Public ReadOnly Property GetInstance(Size As Single, Style As FontStyle) As Drawing.Font
+    Public ReadOnly Property GetInstance(Optional Size As Single = 9, Optional Style As FontStyle = FontStyle.Bold) As Drawing.Font
         Get
             ' The bold face has its own collection, separate from CustomFont, and is loaded on the
             ' first request.

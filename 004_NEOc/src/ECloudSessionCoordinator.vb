@@ -81,6 +81,20 @@ Friend NotInheritable Class ECloudSessionCoordinator
         End SyncLock
     End Sub
 
+    ''' <summary>
+    ''' Ends the active session when it belongs to the given Firebase user, before another account
+    ''' of the same login is selected. The session is held in this process, so the credential is
+    ''' not needed to end it.
+    ''' </summary>
+    Friend Shared Function InvalidateSessionForFirebaseUserUidAsync(firebaseUserUid As String, credential As String) As Task
+        Dim db As FireBaseClient.FireBaseRealTimeDataBase
+        SyncLock SyncRoot
+            db = _activeDb
+        End SyncLock
+        If db IsNot Nothing AndAlso String.Equals(db.UserUid, firebaseUserUid, StringComparison.Ordinal) Then Invalidate(db)
+        Return Task.CompletedTask
+    End Function
+
     Private Shared Function Activate(db As FireBaseClient.FireBaseRealTimeDataBase, entry As SessionEntry, requestId As Long) As ECloudSessionStamp
         SyncLock SyncRoot
             ' Checked under the lock so an invalidation between the caller's check and here still

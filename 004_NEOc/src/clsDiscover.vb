@@ -262,7 +262,7 @@ Partial Public Class clsDiscover
             End If
 
             ' For a range, neither the discoverers nor the MELDAREL poll get a single target. The range
-            ' is only checked on MELDAREL poll results.
+            ' is checked on the replies (DataArrival) and on MELDAREL poll results.
             If Not Object.Equals(startingIpAddress, endingIpAddress) Then remoteIp1 = Nothing
 
 

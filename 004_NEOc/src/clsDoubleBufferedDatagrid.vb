@@ -24,6 +24,13 @@ Public Class clsDoubleBufferedDatagrid : Inherits DataGridView
         End Set
     End Property
 
+    ''' <summary>
+    ''' Turns the grid's double buffering on or off.
+    ''' </summary>
+    Public Shadows Sub DoubleBuffered(ByVal value As Boolean)
+        MyBase.DoubleBuffered = value
+    End Sub
+
     Public Property rowAddPresent() As Boolean
         Get
             Return _rowAddPresent

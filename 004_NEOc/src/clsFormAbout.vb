@@ -250,6 +250,13 @@ Implements IDisposable
         End With
     End Sub
 
+    ''' <summary>
+    ''' This class is not a Form, so the designer has nothing to create here: the window and its
+    ''' controls are built in code by New.
+    ''' </summary>
+    Private Sub InitializeComponent()
+    End Sub
+
     ' Reemplazar: esto es para la eventual migracion a .NET
     '
     'Destrucción de clases heredadas

@@ -1,6 +1,5 @@
 Imports NEOc.My.Resources
 Imports NEOc.clsNEOcGUI
-Imports NEOc.clsNEOcBusiness
 Public Class clsFormConditionList
     Implements IDisposable
 

@@ -1,7 +1,4 @@
-Imports Com.Axiomtek.SDK
 
-Imports naGlobal = NEOc.General.Global
-Imports naEvento = NEOc.General.Evento
 
 ''' <summary>
 ''' Panel with the event list below and a one-row new-event grid above. The upper grid stays

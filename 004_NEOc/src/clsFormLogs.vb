@@ -361,7 +361,7 @@ Public Class clsFormLogs
                 If LOGFile.id = id Then
                     Me._frmLogs.dgvShowInfoRowsClear()
                     ' Only the PA log type hides the third data column and stretches the next one.
-                    If LOGFile.logType = LOG.LogType.eLOG_PA_MELDAREL Then
+                    If LOGFile.logType = LOG.LogType.LOG_TYPE_PA Then
                         setLogPAcolumns(True)
                     Else
                         setLogPAcolumns(False)

@@ -137,15 +137,15 @@ Public Class clsFormLogsList
     ''' </summary>
     Public Shared Function pLogTypeToString(l As LOG.LogType) As String
         Dim lout As String = String.Empty
-        If l = LOG.LogType.Emergencia Then
+        If l = LOG.LogType.LOG_TYPE_EMG Then
             lout = My.Resources.StringResources.Emergencia.ToUpper
-        ElseIf LOG.LogType.Fallo = l Then
+        ElseIf LOG.LogType.LOG_TYPE_FLT = l Then
             lout = My.Resources.StringResources.Fallo.ToUpper
-        ElseIf LOG.LogType.Desarmado = l Then
+        ElseIf LOG.LogType.LOG_TYPE_DIS = l Then
             lout = My.Resources.StringResources.Desarmado.ToUpper
-        ElseIf LOG.LogType.Megafonia = l Then
+        ElseIf LOG.LogType.LOG_TYPE_PA = l Then
             lout = My.Resources.StringResources.Megafonia.ToUpper
-        ElseIf LOG.LogType.Dispositivo = l Then
+        ElseIf LOG.LogType.LOG_TYPE_ERR = l Then
             lout = My.Resources.StringResources.Dispositivo.ToUpper
         End If
         Return lout
@@ -156,17 +156,17 @@ Public Class clsFormLogsList
     ''' Emergencia.
     ''' </summary>
     Public Shared Function pStringToLogType(l As String) As LOG.LogType
-        Dim lout As LOG.LogType = LOG.LogType.Emergencia
+        Dim lout As LOG.LogType = LOG.LogType.LOG_TYPE_EMG
         If (String.Equals(l, My.Resources.StringResources.Emergencia.ToUpper)) Then
-            lout = LOG.LogType.Emergencia
+            lout = LOG.LogType.LOG_TYPE_EMG
         ElseIf (String.Equals(l, My.Resources.StringResources.Fallo.ToUpper)) Then
-            lout = LOG.LogType.Fallo
+            lout = LOG.LogType.LOG_TYPE_FLT
         ElseIf (String.Equals(l, My.Resources.StringResources.Desarmado.ToUpper)) Then
-            lout = LOG.LogType.Desarmado
+            lout = LOG.LogType.LOG_TYPE_DIS
         ElseIf (String.Equals(l, My.Resources.StringResources.Megafonia.ToUpper)) Then
-            lout = LOG.LogType.Megafonia
+            lout = LOG.LogType.LOG_TYPE_PA
         ElseIf (String.Equals(l, My.Resources.StringResources.Dispositivo.ToUpper)) Then
-            lout = LOG.LogType.Dispositivo
+            lout = LOG.LogType.LOG_TYPE_ERR
         End If
         Return lout
     End Function
@@ -471,19 +471,19 @@ Public Class clsFormLogsList
                 If String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Emergencia.ToUpper) Then
                     ' The duration cell text is converted to the day count, e.g. "0" gives 0 and
                     ' "14" gives 14.
-                    pOpenLogViewer(LOG.LogType.Emergencia, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_EMG, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
                 ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Fallo.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.Fallo, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_FLT, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
                 ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Desarmado.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.Desarmado, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_DIS, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
                 ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Megafonia.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.Megafonia, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_PA, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
                 ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Dispositivo.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.Dispositivo, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_ERR, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
                 End If
             ElseIf row.Cells(5).Value = My.Resources.StringResources.Descargar Then
                 If String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Dispositivo.ToUpper) Then
-                    Call clsNEOcGUI.raiseRequestLogNumDays(0, LOG.LogType.Dispositivo, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, True, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+                    Call clsNEOcGUI.raiseRequestLogNumDays(0, LOG.LogType.LOG_TYPE_ERR, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, True, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
                 End If
             End If
         End If

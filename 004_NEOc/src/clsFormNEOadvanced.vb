@@ -2,7 +2,6 @@ Option Explicit On
 Option Infer Off
 
 Imports System.ComponentModel
-Imports NEOc.General.LegacyNormalLog
 
 
 Public Class clsFormNEOadvanced
@@ -141,7 +140,7 @@ Public Class clsFormNEOadvanced
         ' Marks the list stale so the next pDataRefreshed removes rows the device no longer
         ' reports.
         _needDataRefresh = True
-        clsNEOcGUI.raiseNeoAdvancedStartRefresh(msg:=My.Resources.StringResources.ActualizandoInfoEquipo)
+        clsNEOcGUI.raiseNeoAdvancedStartRefresh(waitTxt:=My.Resources.StringResources.ActualizandoInfoEquipo)
     End Sub
     Private Sub pRaiseStopRefresh()
         clsNEOcGUI.raiseNeoAdvancedStopRefresh()
@@ -150,7 +149,7 @@ Public Class clsFormNEOadvanced
 
     Private Sub pRequestItemList()
         Call Me.pNeedDataRefresh()
-        clsNEOcGUI.raiseNeoAdvancedStartRefresh(msg:=My.Resources.StringResources.ActualizandoInfoEquipo)
+        clsNEOcGUI.raiseNeoAdvancedStartRefresh(waitTxt:=My.Resources.StringResources.ActualizandoInfoEquipo)
     End Sub
 
     Private Sub DataGridView1_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles frmDatagrid.evDgvShowInfoCellClick     'Controlador de los botones del dgv.

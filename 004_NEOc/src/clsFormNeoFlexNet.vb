@@ -282,9 +282,9 @@ Public Class clsFormNeoFlexNet
 
             End If
 
-            ' In single-unit mode only a NEO that is not a backup keeps the button enabled. An
+            ' Offline only a NEO that is not a backup keeps the button enabled. An
             ' extension disables it.
-            If General.Sistema.WorkMode = Sys.WorkingMode.SingleUnit Then
+            If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 btnEnabled = btnEnabled And isNEO And Not isStandAlone
 
             End If

@@ -1,5 +1,4 @@
 Imports VB = Microsoft.VisualBasic
-Imports NEOc.GUI.clsNEOcGUI
 
 Public Class clsFormNeoScreensaver
     Implements IDisposable

@@ -375,10 +375,10 @@ Public Class clsFormPresetList
         ' The suffix appears only when master/backup is enabled and the target is master or
         ' backup.
         If General.Sistema.MasterBackupEnabled Then
-            If _target = Sys.SYSCTRL_TARGET.CTRL_MASTER Then
+            If _target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                 frmNewPresetsDatagrid.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.ControladorPrincipal
                 frmPresetsDatagrid.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.ControladorPrincipal
-            ElseIf _target = Sys.SYSCTRL_TARGET.CTRL_BACKUP Then
+            ElseIf _target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
                 frmNewPresetsDatagrid.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.ControladorBackup
                 frmPresetsDatagrid.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.ControladorBackup
             End If

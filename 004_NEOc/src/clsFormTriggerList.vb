@@ -893,13 +893,13 @@ Public Class clsFormTriggerList : Implements IDisposable
                     'nivel  + GPIO
 
                     'valores source id
-                    nSources = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.zm.sources.Length
+                    nSources = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.zm.sources.Length
                     ' ReDim with upper bound nSources gives nSources + 1 entries. Entry 0 is "any"
                     ' and entry i is source i - 1 as "id:name", so 2 sources give 3 entries.
                     ReDim values(nSources)
                     values(0) = My.Resources.StringResources.Cualquiera
                     For i As Integer = 1 To values.Length - 1
-                        With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.zm.sources(i - 1)
+                        With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.zm.sources(i - 1)
                             values(i) = .id.ToString & ":" & .name
                         End With
                     Next
@@ -925,10 +925,10 @@ Public Class clsFormTriggerList : Implements IDisposable
                     Dim values() As String
                     'condicion
                     values = {}
-                    If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.events.cInstalled Is Nothing Then
-                        nCond = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.events.cInstalled.Length
+                    If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.events.cInstalled Is Nothing Then
+                        nCond = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.events.cInstalled.Length
                         For i As Integer = 0 To nCond - 1
-                            With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.events.cInstalled(i)
+                            With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.events.cInstalled(i)
                                 ReDim Preserve values(values.Length)
                                 values(values.Length - 1) = .id.ToString & ":" & .name
                             End With
@@ -1085,10 +1085,10 @@ Public Class clsFormTriggerList : Implements IDisposable
                     Dim eventos() As String = {}
                     Dim nevent As Integer
 
-                    If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.events.eInstalled Is Nothing Then
-                        nevent = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.events.eInstalled.Length
+                    If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.events.eInstalled Is Nothing Then
+                        nevent = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.events.eInstalled.Length
                         For i As Integer = 0 To nevent - 1
-                            With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARIO).DLLReference.NeoConfig.events.eInstalled(i)
+                            With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.NeoConfig.events.eInstalled(i)
                                 ReDim Preserve eventos(eventos.Length)
                                 eventos(eventos.Length - 1) = .id.ToString & ":" & .name
                             End With

@@ -3,8 +3,6 @@ Option Strict Off
 Option Infer Off
 
 Imports System.IO
-Imports Utils
-Imports App = Utils.General
 
 Imports NEOc.clsNEOcGUI
 Imports frmDiag = NEOc.clsFrmDialog
@@ -156,9 +154,9 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
             .Height = clsNEOcGUI.cDEFAULT_BUTTON_HEIGHT
 
             .Margin = New Padding(3, 0, 3, 0)
-            .DropDownItems.Add(My.Resources.StringResources.ControladorPrincipal & My.Resources.StringResources.PuntosSuspensivos).Tag = Sys.SYSCTRL_TARGET.MASTER
-            .DropDownItems.Add(My.Resources.StringResources.ControladorBackup & My.Resources.StringResources.PuntosSuspensivos).Tag = Sys.SYSCTRL_TARGET.BACKUP
-            .DropDownItems.Add(My.Resources.StringResources.Ambos & My.Resources.StringResources.PuntosSuspensivos).Tag = Sys.SYSCTRL_TARGET.TARGET_BOTH
+            .DropDownItems.Add(My.Resources.StringResources.ControladorPrincipal & My.Resources.StringResources.PuntosSuspensivos).Tag = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER
+            .DropDownItems.Add(My.Resources.StringResources.ControladorBackup & My.Resources.StringResources.PuntosSuspensivos).Tag = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER
+            .DropDownItems.Add(My.Resources.StringResources.Ambos & My.Resources.StringResources.PuntosSuspensivos).Tag = Sys.SYSCTRL_TARGET.BOTH
 
             AddHandler .DropDownItemClicked, AddressOf pDdbAddFilesClick
             AddHandler .DropDownOpened, AddressOf pDdbAddFilesUpdate
@@ -373,9 +371,9 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
         Dim bAddToDgv As Boolean = True
 
         Dim targetString As String = String.Empty
-        If target = Sys.SYSCTRL_TARGET.MASTER Then
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
             targetString = My.Resources.StringResources.ControladorPrincipal
-        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP Then
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
             targetString = My.Resources.StringResources.ControladorBackup
         Else
             ' Only MASTER and BACKUP get a row. Any other target, including TARGET_BOTH, is
@@ -522,7 +520,7 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
             End If
 
             lastUserPath = Path.GetFullPath(Path.GetDirectoryName(ofd.FileName))
-            clsNEOcGUI.raiseAudioMsgUploadList(ofd.FileNames, Sys.SYSCTRL_TARGET.TARGET_BOTH)
+            clsNEOcGUI.raiseAudioMsgUploadList(ofd.FileNames, Sys.SYSCTRL_TARGET.BOTH)
 
         Else
             clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorControladorSistemaNoEnlazado, STR_APP_NAME, frmDiag.Image.Warning, "", False)
@@ -707,7 +705,7 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
             ' that follows only clears queued entries.
             pClearNotValid()
             pClearNotSent()
-            clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.TARGET_BOTH, False, False, False, True, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
+            clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.BOTH, False, False, False, True, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
         End If
     End Sub
 
@@ -736,15 +734,15 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
                 pClearNotSent(True)
                 ' The four Boolean flags are all False here, so only the listed ids and targets
                 ' are cleared.
-                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.TARGET_BOTH, False, False, False, False, aUIDs, aTargets)
+                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.BOTH, False, False, False, False, aUIDs, aTargets)
             Case My.Resources.StringResources.Completados
                 ' In the calls below, the four Boolean flags select failed, aborted, completed and
                 ' all entries, in that order.
-                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.TARGET_BOTH, False, False, True, False, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
+                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.BOTH, False, False, True, False, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
             Case My.Resources.StringResources.Abortados
-                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.TARGET_BOTH, False, True, False, False, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
+                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.BOTH, False, True, False, False, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
             Case My.Resources.StringResources.Fallidos
-                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.TARGET_BOTH, True, False, False, False, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
+                clsNEOcGUI.raiseAudioMsgClearFromQueue(Sys.SYSCTRL_TARGET.BOTH, True, False, False, False, New UInteger() {}, New Sys.SYSCTRL_TARGET() {})
             Case My.Resources.StringResources.NoEnviados
                 pClearNotSent()
             Case My.Resources.StringResources.NoValidos
@@ -790,7 +788,7 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
     End Sub
 
     Private Sub pDdbAddFilesClick(sender As Object, e As ToolStripItemClickedEventArgs)
-        Dim target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MASTER
+        Dim target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER
         ' The Tag of each drop-down item holds its SYSCTRL_TARGET, which is set when the items are
         ' created.
         target = e.ClickedItem.Tag

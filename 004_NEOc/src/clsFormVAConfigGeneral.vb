@@ -1,4 +1,3 @@
-Imports NEOcDataModel
 ''' <summary>
 ''' Hosts a hidden grid of general voice-alarm settings inside another container. Rows are matched
 ''' by ID, and edits to the value column are reported through clsNEOcGUI.

@@ -258,9 +258,9 @@ Public Class clsFormVaMsgEditor
 
         Select Case _VaId
             Case "ALERT"
-                clsNEOcGUI.raiseAudioMsgSetAsALERT(_newId)
+                clsNEOcGUI.raiseAudioMsgSetAsALERT(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, _newId)
             Case "EVAC"
-                clsNEOcGUI.raiseAudioMsgSetAsEVAC(_newId)
+                clsNEOcGUI.raiseAudioMsgSetAsEVAC(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, _newId)
         End Select
 
     End Sub

@@ -69,7 +69,7 @@ Public Class clsFormVlanEditor
         ' Before the system is initialized only the system scope can be chosen. Afterwards,
         ' onlyOnDevice forces device scope and locks both options; otherwise both are offered with
         ' system preselected.
-        If General.Sistema.WorkMode = Sys.WorkingMode.Uninitialized Then
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
             _frmFlexnetVlanEditor.rbtAplicarSistema.Enabled = True
             _frmFlexnetVlanEditor.rbtAplicarDispositivo.Enabled = False
             _frmFlexnetVlanEditor.rbtAplicarSistema.Checked = True

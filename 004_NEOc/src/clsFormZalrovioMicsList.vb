@@ -884,7 +884,8 @@ Public Class clsFormZalrovioMicsList
             ' With a specific mic chosen, its own bus address is used. If reading the address
             ' fails, 0 is used.
             If General.Sistema.getEquipment(Me._showMicKey).IsZALROVIO() Then
-                Dim mic = General.Sistema.getEquipment(Me._showMicKey)
+                ' Only the ZALROVIO device classes have Address, so it is read late-bound.
+                Dim mic As Object = General.Sistema.getEquipment(Me._showMicKey)
                 Try
                     selectedZalrovioDir = mic.Address
                 Catch ex As Exception
@@ -895,11 +896,11 @@ Public Class clsFormZalrovioMicsList
         ' A new editor is built on every call from the system controller's current ZALROVIO and
         ' ZALROVIONet configuration. The last argument is true when the system controller is not
         ' active.
-        Me.frmZalrovioMicsEditor = New clsFormZalrovioMicsEditor(General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYS).DLLReference.NeoConfig.zalrovio.devicesV2, General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYS).DLLReference.NeoConfig.zalrovio.busConfiguredMode, General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYS).DLLReference.NeoConfig.zalrovio.discoverEnabled, General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYS).DLLReference.NeoConfig.acsinetConfig, selectedZalrovioDir, General.Sistema.isNeoPlusProject, Not General.Sistema.SysStatus.SysCtrlActive)
+        Me.frmZalrovioMicsEditor = New clsFormZalrovioMicsEditor(General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.devicesV2, General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busConfiguredMode, General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.discoverEnabled, General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.acsinetConfig, selectedZalrovioDir, General.Sistema.isNeoPlusProject, Not General.Sistema.SysStatus.SysCtrlActive)
         ' The editor is put in V1 mode when the bus is configured as V1. It is also put in V1
         ' mode when the bus is running as V1 in OEM work mode. It receives the same status
         ' text shown in the toolbar label.
-        Me.frmZalrovioMicsEditor.pUpdateZalrovioBusMode(General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYS).DLLReference.NeoConfig.zalrovio.busConfiguredMode, ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYS).DLLReference.NeoConfig.zalrovio.busConfiguredMode = ZALROVIO_BUS_MODES.V1) Or ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYS).DLLReference.NeoConfig.zalrovio.busRuntimeMode = ZALROVIO_BUS_MODES.V1) And General.Sistema.WorkMode = Sys.WorkingMode.OEM)), lblZalrovioBusMode.Text)
+        Me.frmZalrovioMicsEditor.pUpdateZalrovioBusMode(General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busConfiguredMode, ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busConfiguredMode = ZALROVIO_BUS_MODES.V1) Or ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busRuntimeMode = ZALROVIO_BUS_MODES.V1) And General.Sistema.WorkMode = Sys.WorkingMode.Online)), lblZalrovioBusMode.Text)
         Me.frmZalrovioMicsEditor.pShow(tab)
 
     End Sub

@@ -57,6 +57,17 @@ Public Class clsFormZoneGroupEditor
     Private _lblTotalBytesCount As ToolStripStatusLabel = Nothing
     Private _configErrorStatus As StatusStrip = Nothing
     Private _lblError As ToolStripStatusLabel = Nothing
+
+    ''' <summary>
+    ''' Columns of the setup grid, which is a clsFormZoneGroupList: the member list sits in its
+    ''' SELECTION column and the description in its NAME column.
+    ''' </summary>
+    Private Enum COLS
+        ID = clsFormZoneGroupList.COLS.ID
+        TYPE = clsFormZoneGroupList.COLS.TYPE
+        DESCRIPTION = clsFormZoneGroupList.COLS.NAME
+        ITEM_ID_LIST = clsFormZoneGroupList.COLS.SELECTION
+    End Enum
 #End Region
 
 #Region "Proc and Func"

@@ -135,7 +135,7 @@ Public Class clsFormZoneGroupList
                 .ImageAlign = ContentAlignment.MiddleLeft
 
                 .Text = My.Resources.StringResources.GruposEditarConfiguración & My.Resources.StringResources.PuntosSuspensivos
-                .Font = GetInstance(9, FontStyle.Regular)
+                .Font = CustomFont.GetInstance(9, FontStyle.Regular)
                 .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
                 .Margin = New Padding(0, 0, 1, 0)
                 .AutoSize = True
@@ -410,7 +410,7 @@ Public Class clsFormZoneGroupList
 
         ' Each call builds a new editor from the SYSCTRL equipment groups and zones and replaces
         ' the previous reference.
-        frmZoneGroupsEditor = New clsFormZoneGroupEditor(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYSCTRL).DLLReference.NeoConfig.zm.groups, Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYSCTRL).DLLReference.NeoConfig.zm.zones)
+        frmZoneGroupsEditor = New clsFormZoneGroupEditor(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.groups, Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones)
         frmZoneGroupsEditor.pShow()
 
     End Sub

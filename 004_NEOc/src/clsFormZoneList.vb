@@ -1001,16 +1001,16 @@ Public Class clsFormZoneList
     End Function
 
     Public Sub pDataRefreshed(ByVal idCol As Collection, Optional ByVal target As Sys.SYSCTRL_TARGET =
-                                  Sys.SYSCTRL_TARGET.Controller, Optional ByVal resetNeedRefresh As Boolean = True)
+                                  Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, Optional ByVal resetNeedRefresh As Boolean = True)
         ' Indica que los datos de la lista ya han sido recibidos 
         ' y por tanto las entradas obsoletas  podrán ser 
         ' eliminadas si se detecta alguna
 
         Dim ds As clsFrmDatagridTemplate
 
-        If target = Sys.SYSCTRL_TARGET.Controller Then
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
             ds = frmZoneListDatagrid
-        ElseIf target = Sys.SYSCTRL_TARGET.Backup Then
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
             ds = frmAudioMsgBackup
         Else
             Exit Sub
@@ -1031,7 +1031,7 @@ Public Class clsFormZoneList
                     Dim dgvRow As DataGridViewRow
                     Dim iCol As Integer
 
-                    If target = Sys.SYSCTRL_TARGET.Controller Then
+                    If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                         iCol = COLS.ID
                     Else
                         iCol = COLS_MSGS.ID
@@ -1096,7 +1096,7 @@ Public Class clsFormZoneList
             pDoSort(target)
 
             ' Actualizar los controles disponibles
-            If target = Sys.SYSCTRL_TARGET.Controller Then pSelectionChanged(Nothing, Nothing) _
+            If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then pSelectionChanged(Nothing, Nothing) _
                 Else pSelectionChangedMsgbkp(Nothing, Nothing)
 
         End If
@@ -1110,8 +1110,8 @@ Public Class clsFormZoneList
     ''' </summary>
     Private Sub pDoSort(ByVal target As Sys.SYSCTRL_TARGET)
 
-        ' The branches exclude each other, so a target of All enters only this first one.
-        If target = Sys.SYSCTRL_TARGET.Controller OrElse target = Sys.SYSCTRL_TARGET.All Then
+        ' The branches exclude each other, so a target of BOTH enters only this first one.
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then
 
             ' Ordenar el datagrid si el usuario no está seleccionando una celda
             If Not frmZoneListDatagrid.dgvShowInfo.IsCurrentCellInEditMode Then
@@ -1134,7 +1134,7 @@ Public Class clsFormZoneList
                 End Try
             End If
 
-        ElseIf target = Sys.SYSCTRL_TARGET.Backup OrElse target = Sys.SYSCTRL_TARGET.All Then
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then
 
             ' Ordenar el datagrid si el usuario no está seleccionando una celda
             If Not frmAudioMsgBackup.dgvShowInfo.IsCurrentCellInEditMode Then
@@ -1330,7 +1330,7 @@ Public Class clsFormZoneList
                 .Cells(23).Value = isSpareCh ' Salida de canal de reserva
 
                 ' Celda de filtro
-                If Sistema.WorkMode = Sys.WorkingMode.Maestro Then
+                If Sistema.WorkMode = Sys.WorkingMode.Online Then
                     If flt Then
                         .Cells(22).Value = My.Resources.StringResources.FLT
                     Else
@@ -1620,8 +1620,8 @@ Public Class clsFormZoneList
             ' Lists are only cleared when the type changes. Showing another key of the same type
             ' keeps the rows until pDataRefreshed prunes them.
             If _itemType <> itemType Then
-                pClearList(Sys.SYSCTRL_TARGET.Controller)
-                pClearList(Sys.SYSCTRL_TARGET.Backup)
+                pClearList(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
+                pClearList(Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
             End If
 
             _itemType = itemType
@@ -1648,8 +1648,8 @@ Public Class clsFormZoneList
             frmZoneListDatagrid.pnlBottomBarMain.Hide()
 
             ' Ocultar valores del almacenamiento de mensajes por defecto
-            pHideMessageStorageValues(Sys.SYSCTRL_TARGET.Controller)
-            pHideMessageStorageValues(Sys.SYSCTRL_TARGET.Backup)
+            pHideMessageStorageValues(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
+            pHideMessageStorageValues(Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
 
 
             Select Case _itemType
@@ -1777,7 +1777,7 @@ Public Class clsFormZoneList
 
             ' No es posible editar nada a menos que estemos en modo configuración
             .ReadOnly = Not isConfig Or
-                        (Not Sistema.SysStatus.SysCtrlActive And Sistema.WorkMode = Sys.WorkingMode.Maestro) _
+                        (Not Sistema.SysStatus.SysCtrlActive And Sistema.WorkMode = Sys.WorkingMode.Online) _
                         Or _isNeoBackup
             ' The main grid is read-only outside configuration mode, when a master has no active
             ' system controller, and when the selected tree node is the backup. In any of those
@@ -1978,14 +1978,14 @@ Public Class clsFormZoneList
     ''' <summary>
     ''' Empties one or both grids and records their sort state.
     ''' </summary>
-    Public Sub pClearList(Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.All)
+    Public Sub pClearList(Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.BOTH)
 
-        If target = Sys.SYSCTRL_TARGET.Controller OrElse target = Sys.SYSCTRL_TARGET.All Then
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then
             frmZoneListDatagrid.dgvShowInfoRowsClear()
             _sortingColumn = frmZoneListDatagrid.dgvShowInfo.SortedColumn
             _sortDirection = frmZoneListDatagrid.dgvShowInfo.SortOrder
         End If
-        If target = Sys.SYSCTRL_TARGET.Backup OrElse target = Sys.SYSCTRL_TARGET.All Then
+        If target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then
             frmAudioMsgBackup.dgvShowInfoRowsClear()
             _sortingColumnMsgBkp = frmAudioMsgBackup.dgvShowInfo.SortedColumn
             _sortDirectionMsgBkp = frmAudioMsgBackup.dgvShowInfo.SortOrder
@@ -2382,7 +2382,7 @@ Public Class clsFormZoneList
 
                 ' Message edits in the main grid go to the main controller. The backup grid has
                 ' its own handler.
-                clsNEOcGUI.raiseAudioMsgSetInfo(Sys.SYSCTRL_TARGET.Controller, dgvRow.Cells(0).Value,
+                clsNEOcGUI.raiseAudioMsgSetInfo(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, dgvRow.Cells(0).Value,
                                                 dgvRow.Cells(COLS.NAME).Value, dgvRow.Cells(COLS.DESC).Value)
 
             ElseIf _isZoneConfig And e.ColumnIndex = COLS.USE_GAIN_VA Then
@@ -2415,7 +2415,7 @@ Public Class clsFormZoneList
             If (_isMessage) And (e.ColumnIndex = COLS_MSGS.NAME Or e.ColumnIndex = COLS_MSGS.DESC) Then
 
                 'backup
-                clsNEOcGUI.raiseAudioMsgSetInfo(Sys.SYSCTRL_TARGET.Backup, dgvRow.Cells(COLS_MSGS.ID).Value,
+                clsNEOcGUI.raiseAudioMsgSetInfo(Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER, dgvRow.Cells(COLS_MSGS.ID).Value,
                                                 dgvRow.Cells(COLS_MSGS.NAME).Value, dgvRow.Cells(COLS_MSGS.DESC).Value)
             End If
 
@@ -2987,10 +2987,10 @@ fin:
             ' One handler serves both toolbars. The sender picks the grid and the controller the
             ' request goes to.
             If sender.Equals(btnDeleteSelectedMessage) Then
-                target = Sys.SYSCTRL_TARGET.Controller
+                target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER
                 If Not (frmZoneListDatagrid Is Nothing) Then dgv = frmZoneListDatagrid.dgvShowInfo
             ElseIf sender.Equals(btnDeleteSelectedMessageBackup) Then
-                target = Sys.SYSCTRL_TARGET.Backup
+                target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER
                 If Not (frmAudioMsgBackup Is Nothing) Then dgv = frmAudioMsgBackup.dgvShowInfo
             Else
                 Exit Sub
@@ -3000,7 +3000,7 @@ fin:
                 If .SelectedRows.Count >= 1 Then
                     For i As Integer = 0 To .SelectedRows.Count - 1
                         ReDim Preserve IDs(i)
-                        If target = Sys.SYSCTRL_TARGET.Controller Then
+                        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                             ' Each entry is the ID and the tag joined by a space, for example
                             ' "0005 EVAC", or "0005 " for an untagged message.
                             IDs(i) = .SelectedRows(i).Cells(COLS.ID).Value +
@@ -3026,10 +3026,10 @@ fin:
 
         If _isMessageConfig Then
             If sender.Equals(btnSetAsEVAC) Then
-                target = Sys.SYSCTRL_TARGET.Controller
+                target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER
                 If Not (frmZoneListDatagrid Is Nothing) Then dgv = frmZoneListDatagrid.dgvShowInfo
             ElseIf sender.Equals(btnSetAsEVACBackup) Then
-                target = Sys.SYSCTRL_TARGET.Backup
+                target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER
                 If Not (frmAudioMsgBackup Is Nothing) Then dgv = frmAudioMsgBackup.dgvShowInfo
             Else
                 Exit Sub
@@ -3037,7 +3037,7 @@ fin:
             If dgv Is Nothing Then Exit Sub
             With dgv
                 If .SelectedRows.Count = 1 Then
-                    If target = Sys.SYSCTRL_TARGET.Controller Then
+                    If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                         clsNEOcGUI.raiseAudioMsgSetAsEVAC(target, .SelectedRows(0).Cells(COLS.ID).Value)
                     Else
                         clsNEOcGUI.raiseAudioMsgSetAsEVAC(target, .SelectedRows(0).Cells(COLS_MSGS.ID).Value)
@@ -3057,10 +3057,10 @@ fin:
 
         If _isMessageConfig Then
             If sender.Equals(btnSetAsALERT) Then
-                target = Sys.SYSCTRL_TARGET.Controller
+                target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER
                 If Not (frmZoneListDatagrid Is Nothing) Then dgv = frmZoneListDatagrid.dgvShowInfo
             ElseIf sender.Equals(btnSetAsALERTBackup) Then
-                target = Sys.SYSCTRL_TARGET.Backup
+                target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER
                 If Not (frmAudioMsgBackup Is Nothing) Then dgv = frmAudioMsgBackup.dgvShowInfo
             Else
                 Exit Sub
@@ -3068,7 +3068,7 @@ fin:
             If dgv Is Nothing Then Exit Sub
             With dgv
                 If .SelectedRows.Count = 1 Then
-                    If target = Sys.SYSCTRL_TARGET.Controller Then
+                    If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                         clsNEOcGUI.raiseAudioMsgSetAsALERT(target, .SelectedRows(0).Cells(COLS.ID).Value)
                     Else
                         clsNEOcGUI.raiseAudioMsgSetAsALERT(target, .SelectedRows(0).Cells(COLS_MSGS.ID).Value)
@@ -3099,10 +3099,10 @@ fin:
 
         If _isMessageConfig Then
             If sender.Equals(btnBackupSelectedMessage) Then
-                target = Sys.SYSCTRL_TARGET.Controller
+                target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER
                 If Not (frmZoneListDatagrid Is Nothing) Then dgv = frmZoneListDatagrid.dgvShowInfo
             ElseIf sender.Equals(btnBackupSelectedMessageBackup) Then
-                target = Sys.SYSCTRL_TARGET.Backup
+                target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER
                 If Not (frmAudioMsgBackup Is Nothing) Then dgv = frmAudioMsgBackup.dgvShowInfo
             Else
                 Exit Sub
@@ -3111,7 +3111,7 @@ fin:
             If dgv Is Nothing Then Exit Sub
             With dgv
                 If .SelectedRows.Count = 1 Then
-                    If target = Sys.SYSCTRL_TARGET.Controller Then
+                    If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                         clsNEOcGUI.raiseAudioMsgDownload(target, "", .SelectedRows(0).Cells(COLS.ID).Value _
                                                          , .SelectedRows(0).Cells(COLS.NAME).Value)
                     Else
@@ -3143,7 +3143,7 @@ fin:
     ''' </summary>
     Private Sub pUpdateExtraInfo(ByVal target As Sys.SYSCTRL_TARGET)
 
-        If target = Sys.SYSCTRL_TARGET.Controller Then
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
 
             frmZoneListDatagrid._lblExtraInfo.Text = _extraInfoTexts(extraInfoItems.msgUploadProgress)
 
@@ -3160,7 +3160,7 @@ fin:
                 frmZoneListDatagrid._lblExtraInfo.Visible = True
             End If
 
-        ElseIf target = Sys.SYSCTRL_TARGET.Backup Then
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
 
             frmAudioMsgBackup._lblExtraInfo.Text = _extraInfoTextsBackup(extraInfoItems.msgUploadProgress)
 
@@ -3190,7 +3190,7 @@ fin:
         ' result is not clamped, so a used value above the total shows as negative.
         Dim free As Integer = totalKB - usedKB
 
-        If target = Sys.SYSCTRL_TARGET.Controller Then
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
 
             _extraInfoTexts(extraInfoItems.msgStorage) =
                 My.Resources.StringResources.AlmacenamientoParaPregrabados & " - " & My.Resources.StringResources.Total & ": " &
@@ -3200,7 +3200,7 @@ fin:
 
             pUpdateExtraInfo(target)
 
-        ElseIf target = Sys.SYSCTRL_TARGET.Backup Then
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
 
             _extraInfoTextsBackup(extraInfoItems.msgStorage) =
                 My.Resources.StringResources.AlmacenamientoParaPregrabados & " - " & My.Resources.StringResources.Total & ": " &
@@ -3218,12 +3218,12 @@ fin:
 
         On Error Resume Next
 
-        If target = Sys.SYSCTRL_TARGET.Controller Then
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
 
             _extraInfoTexts(extraInfoItems.msgStorage) = String.Empty
             pUpdateExtraInfo(target)
 
-        ElseIf target = Sys.SYSCTRL_TARGET.Backup Then
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
 
             _extraInfoTextsBackup(extraInfoItems.msgStorage) = String.Empty
             pUpdateExtraInfo(target)
@@ -3236,7 +3236,7 @@ fin:
 
         On Error Resume Next
 
-        If target = Sys.SYSCTRL_TARGET.Controller Then
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
 
             If prog <> String.Empty Then
                 ' prog is the bare number, so "40" is shown as "...: 40%". An empty string clears
@@ -3248,7 +3248,7 @@ fin:
 
             pUpdateExtraInfo(target)
 
-        ElseIf target = Sys.SYSCTRL_TARGET.Backup Then
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
 
             If prog <> String.Empty Then
                 _extraInfoTextsBackup(extraInfoItems.msgUploadProgress) = My.Resources.StringResources.ProgresoEnvioFicherosAudio & ": " & prog & "%"

@@ -211,8 +211,8 @@ Partial Public Class clsFrmMain
 
         ' The cloud window reference is released once it has been shown.
         If cloudMode Then
-            frmECloud.pShowWindow()
-            frmECloud = Nothing
+            clsNEOcGUI.frmECloud.pShowWindow()
+            clsNEOcGUI.frmECloud = Nothing
         End If
 
         frmMain.pShowECloudState(cloudConnActive)
@@ -280,7 +280,7 @@ Partial Public Class clsFrmMain
         foShowOkDialog(fsInfoTitle, STR_APP_NAME, clsFrmDialog.Image.Information, "", False)
 
 
-        frmWelcome.pShowWindow()
+        clsNEOcGUI.frmWelcome.pShowWindow()
     End Sub
 
 #End Region
@@ -506,22 +506,22 @@ Partial Public Class clsFrmMain
         raiseEventsFactoryReset()
     End Sub
     Private Sub mnuPrincipalToolsUploadProjectBackupMain_Click(sender As Object, e As EventArgs) Handles mnuPrincipalToolsUploadProjectBackupMain.Click
-        raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.MAIN)
+        raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
     End Sub
     Private Sub mnuPrincipalToolsUploadProjectBackupBackup_Click(sender As Object, e As EventArgs) Handles mnuPrincipalToolsUploadProjectBackupBackup.Click
-        raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.BACKUP)
+        raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
     End Sub
     Private Sub mnuPrincipalToolsDownloadProjectBackupMain_Click(sender As Object, e As EventArgs) Handles mnuPrincipalToolsDownloadProjectBackupMain.Click
-        raiseDownloadProjectBackup(Sys.SYSCTRL_SELECTION.MAIN)
+        raiseDownloadProjectBackup(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
     End Sub
     Private Sub mnuPrincipalToolsDownloadProjectBackupBackup_Click(sender As Object, e As EventArgs) Handles mnuPrincipalToolsDownloadProjectBackupBackup.Click
-        raiseDownloadProjectBackup(Sys.SYSCTRL_SELECTION.BACKUP)
+        raiseDownloadProjectBackup(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
     End Sub
     Private Sub mnuPrincipalToolsRemoveProjectBackupMain_Click(sender As Object, e As EventArgs) Handles mnuPrincipalToolsRemoveProjectBackupMain.Click
-        raiseRemoveUploadedProjectBackup(Sys.SYSCTRL_SELECTION.MAIN)
+        raiseRemoveUploadedProjectBackup(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
     End Sub
     Private Sub mnuPrincipalToolsRemoveProjectBackupBackup_Click(sender As Object, e As EventArgs) Handles mnuPrincipalToolsRemoveProjectBackupBackup.Click
-        raiseRemoveUploadedProjectBackup(Sys.SYSCTRL_SELECTION.BACKUP)
+        raiseRemoveUploadedProjectBackup(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
     End Sub
 
     ' Menú de Ayuda

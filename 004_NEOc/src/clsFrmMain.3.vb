@@ -624,6 +624,37 @@ Partial Public Class clsFrmMain
         End If
     End Sub
 
+    Public Sub pHideMessageStorageValues()
+        _extraInfoTexts(extraInfoItems.msgStorage) = String.Empty
+        pUpdateExtraInfo()
+    End Sub
+
+    ''' <summary>
+    ''' prog is the bare percentage, so "40" is shown as "...: 40%". An empty string clears it.
+    ''' </summary>
+    Public Sub pSetUploadAudioFilesProgress(ByVal prog As String)
+        If prog <> String.Empty Then
+            _extraInfoTexts(extraInfoItems.msgUploadProgress) = My.Resources.StringResources.ProgresoEnvioFicherosAudio & ": " & prog & "%"
+        Else
+            _extraInfoTexts(extraInfoItems.msgUploadProgress) = String.Empty
+        End If
+        pUpdateExtraInfo()
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds Project > Recent Projects from the list, most recent first. Empty slots are left
+    ''' out; each item's Tag holds the path that mnuPrincipalRecentProjectOpen_Click opens.
+    ''' </summary>
+    Public Sub pUpdateRecentProjects(ByVal prjs As String())
+        mnuPrincipalRecentProjects.DropDownItems.Clear()
+        For Each prj As String In prjs
+            If String.IsNullOrEmpty(prj) Then Continue For
+            Dim item As New ToolStripMenuItem(prj) With {.Tag = prj}
+            AddHandler item.Click, AddressOf mnuPrincipalRecentProjectOpen_Click
+            mnuPrincipalRecentProjects.DropDownItems.Add(item)
+        Next
+    End Sub
+
     ''' <summary>
     ''' Layout is suspended so the caption and its LED change visibility in one layout pass.
     ''' </summary>

@@ -1,4 +1,3 @@
-Imports NEOcDataModel
 Imports System.Threading
 Imports log4net.Core
 

@@ -1,6 +1,5 @@
 Imports log4net
 Imports System.Net.WebRequestMethods
-Imports MYLIB
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class clsFrmMain

@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports Sys = NEO240_DLL.clsNEO240_DLL
 
 Partial Public Class clsFrmPropertyViewMain
     Public viewFilters As clsFrmPropertyFiltersView
@@ -161,7 +160,7 @@ Partial Public Class clsFrmPropertyViewMain
         viewItemProps.Dock = DockStyle.Fill
         viewItemProps.Hide()
 
-        viewPresetList = New clsFormPresetList(Sys.SYSCTRL_TARGET.Preset)
+        viewPresetList = New clsFormPresetList(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
         Me.scProperties.Panel2.Controls.Add(viewPresetList.frmPresetsPanel)
         viewPresetList.frmPresetsPanel.Dock = DockStyle.Fill
         viewPresetList.frmPresetsDatagrid.Dock = DockStyle.Fill
@@ -170,7 +169,7 @@ Partial Public Class clsFrmPropertyViewMain
 
         ' A second preset list on the backup target. It is docked Bottom and added after the main
         ' list, so it is docked first and the main Fill list takes the space above it.
-        viewPresetBackupList = New clsFormPresetList(Sys.SYSCTRL_TARGET.TargetBackup)
+        viewPresetBackupList = New clsFormPresetList(Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
         Me.scProperties.Panel2.Controls.Add(viewPresetBackupList.frmPresetsPanel)
         viewPresetBackupList.frmPresetsPanel.Dock = DockStyle.Bottom
         viewPresetBackupList.frmPresetsDatagrid.Dock = DockStyle.Fill
@@ -527,7 +526,7 @@ Partial Public Class clsFrmPropertyViewMain
             ' The event edit toolbar goes only with the four event-related lists, and only while a
             ' NEO equipment is selected.
             Case clsFrmPropertyViewMain.viewItemList.Actions, clsFrmPropertyViewMain.viewItemList.Conditions, clsFrmPropertyViewMain.viewItemList.Events, clsFrmPropertyViewMain.viewItemList.Triggers
-                If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Seleccionado) IsNot Nothing Then
+                If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER) IsNot Nothing Then
                     tsEventEditMode.tsEventsEditMode.Show()
                 Else
                     tsEventEditMode.tsEventsEditMode.Hide()

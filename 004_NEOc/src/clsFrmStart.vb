@@ -1,5 +1,4 @@
 Imports FireBaseClient
-Imports NEOcDataModel.clsUser
 
 Public Class clsFrmStart
     Private _dragging As Boolean

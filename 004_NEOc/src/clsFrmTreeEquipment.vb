@@ -301,6 +301,34 @@ Public Class clsFrmTreeEquipment
     End Sub
 
     ''' <summary>
+    ''' Selects the node and raises its selection even when it is already the selected one (then
+    ''' BeforeSelect does not fire), so the view is shown again. A failing step, such as n being
+    ''' Nothing, does not reach the caller.
+    ''' </summary>
+    Public Sub pSelectNode(ByVal n As TreeNode)
+        On Error Resume Next
+        tvEquipment.SelectedNode = n
+        _lastSelectedKey = n.Name
+        clsNEOcGUI.raiseTreeItemSelected(CStr(n.Tag), n.Name, clsFrmMain.MainFormView.Equipment)
+    End Sub
+
+    Public Sub pSelectController()
+        pSelectNode(gEquip_Ctrl)
+    End Sub
+
+    Public Sub pSelectExtensions()
+        pSelectNode(gEquip_Ext)
+    End Sub
+
+    Public Sub pSelectZALROVIODevices()
+        pSelectNode(gEquip_ZALROVIO)
+    End Sub
+
+    Public Sub pSelectPAZC()
+        pSelectNode(gEquip_Acc_PAZC)
+    End Sub
+
+    ''' <summary>
     ''' When the tree becomes visible again, the current selection is reapplied, falling back to the
     ''' root when nothing is selected.
     ''' </summary>
@@ -380,7 +408,7 @@ Public Class clsFrmTreeEquipment
                             tsmiResetNEOdevice.Tag = CStr(node.Name)
                             ' The reset entry is shown to these four roles in any mode but can
                             ' only be clicked while the system works on line.
-                            tsmiResetNEOdevice.Enabled = (General.Sistema.WorkMode = Sys.WorkingMode.On_Line)
+                            tsmiResetNEOdevice.Enabled = (General.Sistema.WorkMode = Sys.WorkingMode.Online)
                             cmsDevices.Items.Insert(0, tsmiResetNEOdevice)
                         End If
                         If clsNEOcGUI.currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf) Then
@@ -422,7 +450,7 @@ Public Class clsFrmTreeEquipment
                            CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole().Level = clsUserProfile.appUserProfiles.AdministratorProfile Or
                            CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole().Level = clsUserProfile.appUserProfiles.InstallerProfile Then
                             tsmiResetNEOdevice.Tag = CStr(node.Name)
-                            tsmiResetNEOdevice.Enabled = (General.Sistema.WorkMode = Sys.WorkingMode.On_Line)
+                            tsmiResetNEOdevice.Enabled = (General.Sistema.WorkMode = Sys.WorkingMode.Online)
                             cmsDevices.Items.Insert(0, tsmiResetNEOdevice)
                         End If
                         cmsDevices.Show(tvEquipment, mousePos)

@@ -101,7 +101,7 @@ Public Class clsFrmTreePAS
     ''' Keyboard selection comes only through here and leaves _lastSelectedKey unchanged.
     ''' </summary>
     Private Sub tvPAS_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvPAS.AfterSelect
-        clsNEOcGUI.raiseTreeItemSelected(CStr(tvPAS.SelectedNode.Tag), tvPAS.SelectedNode.Name)
+        clsNEOcGUI.raiseTreeItemSelected(CStr(tvPAS.SelectedNode.Tag), tvPAS.SelectedNode.Name, clsFrmMain.MainFormView.PAVA)
     End Sub
 
     Private Sub tvPAS_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvPAS.NodeMouseClick
@@ -116,7 +116,7 @@ Public Class clsFrmTreePAS
                 ' AfterSelect does not report.
                 tvPAS.SelectedNode = treeNode
                 _lastSelectedKey = treeNode.Name
-                clsNEOcGUI.raiseTreeItemSelected(CStr(treeNode.Tag), treeNode.Name)
+                clsNEOcGUI.raiseTreeItemSelected(CStr(treeNode.Tag), treeNode.Name, clsFrmMain.MainFormView.PAVA)
             End If
         End If
     End Sub
@@ -239,7 +239,7 @@ Public Class clsFrmTreePAS
         On Error Resume Next
         tvPAS.SelectedNode = n
         _lastSelectedKey = n.Name
-        clsNEOcGUI.raiseTreeItemSelected(CStr(n.Tag), n.Name)
+        clsNEOcGUI.raiseTreeItemSelected(CStr(n.Tag), n.Name, clsFrmMain.MainFormView.PAVA)
     End Sub
 
     Function fcPaMicKeysInView() As Collection

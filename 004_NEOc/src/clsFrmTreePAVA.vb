@@ -158,6 +158,34 @@ Public Class clsFrmTreePAVA
     End Sub
 
     ''' <summary>
+    ''' Selects the node and raises its selection even when it is already the selected one (then
+    ''' BeforeSelect does not fire), so the view is shown again. A failing step, such as n being
+    ''' Nothing, does not reach the caller.
+    ''' </summary>
+    Public Sub pSelectNode(ByVal n As TreeNode)
+        On Error Resume Next
+        tvPAVA.SelectedNode = n
+        _lastSelectedKey = n.Name
+        clsNEOcGUI.raiseTreeItemSelected(CStr(n.Tag), n.Name, clsFrmMain.MainFormView.PAVA)
+    End Sub
+
+    Public Sub pSelectZALROVIO()
+        pSelectNode(gPAVA_Sources_ZALROVIO)
+    End Sub
+
+    Public Sub pSelectMsgs()
+        pSelectNode(gPAVA_Sources_Msgs)
+    End Sub
+
+    Public Sub pSelectZones()
+        pSelectNode(gPAVA_Zones)
+    End Sub
+
+    Public Sub pSelectEvents()
+        pSelectNode(gPAVA_Events)
+    End Sub
+
+    ''' <summary>
     ''' Only items are cleared; the fixed category nodes stay. _lastSelectedKey is kept, so the
     ''' selection returns when the items are added again.
     ''' </summary>

@@ -108,7 +108,7 @@ Public Class clsFrmTreeVAS
     End Sub
 
     Private Sub tvVAS_AfterSelect(sender As Object, e As System.Windows.Forms.TreeViewEventArgs) Handles tvVAS.AfterSelect
-        clsNEOcGUI.raiseTreeItemSelected(tvVAS.SelectedNode.Tag, tvVAS.SelectedNode.Name)
+        clsNEOcGUI.raiseTreeItemSelected(tvVAS.SelectedNode.Tag, tvVAS.SelectedNode.Name, clsFrmMain.MainFormView.PAVA)
     End Sub
 
     Private Sub tvVAS_NodeMouseClick(sender As Object, e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvVAS.NodeMouseClick
@@ -127,7 +127,7 @@ Public Class clsFrmTreeVAS
                 ' Only clicks and pSelectNode record the key; selection by keyboard does not
                 ' update it.
                 _lastSelectedKey = selectedNode.Name
-                clsNEOcGUI.raiseTreeItemSelected(selectedNode.Tag, selectedNode.Name)
+                clsNEOcGUI.raiseTreeItemSelected(selectedNode.Tag, selectedNode.Name, clsFrmMain.MainFormView.PAVA)
             End If
         End If
     End Sub
@@ -262,7 +262,7 @@ Public Class clsFrmTreeVAS
         tvVAS.SelectedNode = n
         _lastSelectedKey = n.Name
 
-        clsNEOcGUI.raiseTreeItemSelected(n.Tag, n.Name)
+        clsNEOcGUI.raiseTreeItemSelected(n.Tag, n.Name, clsFrmMain.MainFormView.PAVA)
     End Sub
 
 #Region "Sources"

@@ -1,5 +1,3 @@
-Imports NEOc.API
-Imports NEOcDataModel
 Imports L4ToGrpcClient
 
 Partial Public Class clsNEOcGUI

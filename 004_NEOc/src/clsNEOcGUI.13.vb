@@ -1,4 +1,3 @@
-Imports grpc_comunication_manager
 
 Partial Public Class clsNEOcGUI
     '---------------------------------------------------------------------------------------------------

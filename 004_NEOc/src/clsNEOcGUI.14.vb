@@ -5,7 +5,6 @@ Imports System.Net.Sockets
 Imports System.Linq
 Imports System
 
-Imports NEO240_DLL
 Imports LOG
 
 Imports FireBaseClient

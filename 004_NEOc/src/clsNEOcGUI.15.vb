@@ -1,8 +1,5 @@
 Imports L4ToGrpcClient
-Imports NEOcDataModel
-Imports NEOc.ErrorHandling
 Imports FireBase
-Imports NEOc.dspManagament
 
 Partial Public Class clsNEOcGUI
 

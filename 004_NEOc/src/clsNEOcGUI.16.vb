@@ -1,8 +1,6 @@
 Imports Firebase
 Imports Firebase.Database
 Imports Firebase.Database.Offline
-Imports NEOc.clsFirebaseClient.cloudFirebaseDataClasses
-Imports NEOcDataModel.SharedGUI
 
 
 Partial Public Class clsNEOcGUI
@@ -537,8 +535,8 @@ Partial Public Class clsNEOcGUI
         ' Clear Zones In list and update View
         '-------------------------------------------------------------------------------------------------------
         If frmMain.viewProps.viewZoneList IsNot Nothing Then
-            ' Clears only the entries for the Zone target.
-            frmMain.viewProps.viewZoneList.pClearList(Sys.SYSCTRL_TARGET.Zone)
+            ' Clears only the zone grid (the main controller target).
+            frmMain.viewProps.viewZoneList.pClearList(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
             frmMain.viewProps.viewZoneList.pNeedDataRefresh()
         End If
     End Sub

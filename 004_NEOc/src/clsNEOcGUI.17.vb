@@ -1,11 +1,8 @@
 Option Explicit On
 
-Imports MELDAREL.Audio
 Imports MELDAREL.Device.NEO240EN
 Imports System.Collections.ObjectModel
-Imports NEOc.Controls.Components
 Imports MELDAREL.Device
-Imports DATA.NEOc.Model
 
 Partial Public Class clsNEOcGUI
 

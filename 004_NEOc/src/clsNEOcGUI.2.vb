@@ -1,7 +1,5 @@
-Imports NEOcDataModel
 Imports LOG
 Imports Firebase.Storage
-Imports NEO240_DLL
 Imports System.Drawing.Printing
 Imports iTextSharp.text
 Imports iTextSharp.text.pdf

@@ -1,8 +1,6 @@
 Option Strict On
 
-Imports NEOc.clsConstants.BackupUI
 
-Imports NEOc.clsConstants.INIfile
 
 
 

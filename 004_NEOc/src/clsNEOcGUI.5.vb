@@ -1,9 +1,7 @@
 Imports System.Diagnostics.Eventing
 Imports log4net
 
-Imports NEOc.NEO240dll
 
-Imports NEOcDataModel
 
 Partial Public Class clsNEOcGUI
 

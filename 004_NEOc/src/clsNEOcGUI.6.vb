@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports NEOcDataModel
 
 Partial Public Class clsNEOcGUI
 
@@ -26,15 +25,15 @@ Partial Public Class clsNEOcGUI
     ''' <summary>
     ''' Omitting sysSel targets the full system. Download and remove use the same default.
     ''' </summary>
-    Friend Shared Sub raiseUploadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.FULL_SYS)
+    Friend Shared Sub raiseUploadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         RaiseEvent evUploadProjectBackup(sysSel)
     End Sub
 
-    Friend Shared Sub raiseDownloadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.FULL_SYS)
+    Friend Shared Sub raiseDownloadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         RaiseEvent evDownloadProjectBackup(sysSel)
     End Sub
 
-    Friend Shared Sub raiseRemoveUploadedProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.FULL_SYS)
+    Friend Shared Sub raiseRemoveUploadedProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         RaiseEvent evRemoveUploadedProjectBackup(sysSel)
     End Sub
 

@@ -1,10 +1,4 @@
-Imports LOG.Basic
-Imports LOG.Logger
-Imports NEOc.clsNDM
 Imports log4net
-Imports PostMELDAREL.clsPostMELDAREL
-Imports PostMELDAREL.clsPostMELDAREL.DEV_TYPE
-Imports MELDAREL.clsMELDAREL
 Imports MELDAREL.Device
 
 Partial Public Class clsNEOcGUI

@@ -1,4 +1,3 @@
-Imports Sys = Neo.ApplicationFramework.Interfaces
 
 
 Partial Public Class clsNEOcGUI

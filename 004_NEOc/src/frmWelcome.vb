@@ -22,6 +22,19 @@ Public Class frmWelcome
         AddHandler Me.Load, AddressOf frmWelcome_Load
     End Sub
 
+    ''' <summary>
+    ''' Lists the recent projects by file name, in the order of RECENT_PRJS, so a row index is also
+    ''' the index of its full path there. Empty slots come last and are left out.
+    ''' </summary>
+    Private Sub frmWelcome_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        lbxRecentProjects.Items.Clear()
+        For Each prj As String In mdlMain.RECENT_PRJS
+            If String.IsNullOrEmpty(prj) Then Exit For
+            lbxRecentProjects.Items.Add(IO.Path.GetFileNameWithoutExtension(prj))
+        Next
+        btnOpenSelected.Enabled = False
+    End Sub
+
     Private Sub lbxRecentProjects_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbxRecentProjects.SelectedIndexChanged
         If Me.lbxRecentProjects.SelectedIndices.Count = 1 Then
             Me.btnOpenSelected.Enabled = True

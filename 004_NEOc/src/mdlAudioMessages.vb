@@ -21,11 +21,11 @@ Module mdlAudioMessages
         'manage GUI exceptions
         On Error Resume Next
 
-        Call pUpdateUploadingFilesTransferStatus(Sys.SYSCTRL_TARGET.NEOc)
-        Call pUpdateUploadingFilesTransferStatus(Sys.SYSCTRL_TARGET.MirrorNEOc)
+        Call pUpdateUploadingFilesTransferStatus(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
+        Call pUpdateUploadingFilesTransferStatus(Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
 
-        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
         'tiempo transcurrido
         Dim ElapsedTimeNEO As TimeSpan
@@ -70,7 +70,7 @@ Module mdlAudioMessages
 
             ' The mirror counters stay 0 when the mirror is absent, so in that case only the main
             ' unit's transfers can pass this test.
-            If General.Sistema.WorkMode = Sys.WorkingMode.pOnLine And (iTransfersNeo > 0 Or iTransfersNeoMirror > 0) Then
+            If General.Sistema.WorkMode = Sys.WorkingMode.Online And (iTransfersNeo > 0 Or iTransfersNeoMirror > 0) Then
 
                 Dim strStatus As String = String.Empty
                 Dim elapsedTime As TimeSpan
@@ -148,14 +148,14 @@ Module mdlAudioMessages
                 frmMain.pSetUploadAudioFilesProgress(iProgress.ToString)
                 'pintar el estado en las zonas, solo a los targets que tienen transferencias
                 If (iTransfersNeo > 0) Then
-                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(progressINT.ToString, Sys.SYSCTRL_TARGET.NEOc)
+                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(progressINT.ToString, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
                 Else
-                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.NEOc)
+                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
                 End If
                 If (iTransfersNeoMirror > 0) Then
-                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(progressINTNeoMirror.ToString, Sys.SYSCTRL_TARGET.MirrorNEOc)
+                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(progressINTNeoMirror.ToString, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
                 Else
-                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.MirrorNEOc)
+                    frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
                 End If
                 General.Sistema.SysStatus.SysAudioUpload = True
 
@@ -164,8 +164,8 @@ Module mdlAudioMessages
                 frmUploadAudioFiles.pWriteProcessingFilesInfo(String.Empty)
                 frmUploadAudioFiles.pSetProgressBarValue(0, False)
                 frmMain.pSetUploadAudioFilesProgress(String.Empty)
-                frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.NEOc)
-                frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.MirrorNEOc)
+                frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
+                frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
                 General.Sistema.SysStatus.SysAudioUpload = False
 
             End If
@@ -175,8 +175,8 @@ Module mdlAudioMessages
             frmUploadAudioFiles.pWriteProcessingFilesInfo(String.Empty)
             frmUploadAudioFiles.pSetProgressBarValue(0, False)
             frmMain.pSetUploadAudioFilesProgress(String.Empty)
-            frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.NEOc)
-            frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.MirrorNEOc)
+            frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
+            frmMain.viewProps.viewZoneList.pSetUploadAudioFilesProgress(String.Empty, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
             General.Sistema.SysStatus.SysAudioUpload = False
 
         End If
@@ -190,10 +190,10 @@ Module mdlAudioMessages
 
         Dim neo As NEO = Nothing
 
-        If target = Sys.SYSCTRL_TARGET.NEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         End If
 
         'comprobaciones
@@ -294,10 +294,10 @@ Module mdlAudioMessages
         If files.Length = 0 Then Exit Sub
 
         'procesar update para targets NEOs
-        If target = Sys.SYSCTRL_TARGET.NEOc OrElse target = Sys.SYSCTRL_TARGET.Both Then hGui_AudioMsgUploadListAux(files, Sys.SYSCTRL_TARGET.NEOc)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then hGui_AudioMsgUploadListAux(files, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
         ' With Both, this call runs only after the main unit's modal dialog has closed, and it
         ' uses the same file list.
-        If target = Sys.SYSCTRL_TARGET.MirrorNEOc OrElse target = Sys.SYSCTRL_TARGET.Both Then hGui_AudioMsgUploadListAux(files, Sys.SYSCTRL_TARGET.MirrorNEOc)
+        If target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then hGui_AudioMsgUploadListAux(files, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
 
     End Sub
 
@@ -309,10 +309,10 @@ Module mdlAudioMessages
 
         Dim neo As NEO = Nothing
 
-        If target = Sys.SYSCTRL_TARGET.NEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         End If
 
         If neo Is Nothing Then
@@ -320,7 +320,7 @@ Module mdlAudioMessages
         End If
 
         'modo de trabajo (0ff/on line)
-        If General.Sistema.WorkMode = Sys.WorkingMode.pOnLine Then
+        If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
 
             'estado emg
             If Not General.Sistema.SysStatus.SysEmg Then
@@ -394,10 +394,10 @@ Module mdlAudioMessages
 
             Dim neo As NEO = Nothing
 
-            If parameters.target = Sys.SYSCTRL_TARGET.NEOc Then
-                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-            ElseIf parameters.target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+            If parameters.target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            ElseIf parameters.target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
             End If
 
             If neo Is Nothing Then Exit Sub
@@ -487,8 +487,8 @@ Module mdlAudioMessages
         On Error Resume Next
 
         'definiciones
-        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         Dim result As Collection
         Dim neoUids() As UInt32 = New UInt32() {}
         Dim neoMirrorUids() As UInt32 = New UInt32() {}
@@ -499,13 +499,13 @@ Module mdlAudioMessages
 
         If neo IsNot Nothing Then
             'modo de trabajo (off/on line)
-            If General.Sistema.WorkMode = Sys.WorkingMode.pOnLine Then
+            If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                 'recolectar los uids de por separado
                 For index As Integer = 0 To uids.Length - 1
-                    If target(index) = Sys.SYSCTRL_TARGET.NEOc Then
+                    If target(index) = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                         ReDim Preserve neoUids(neoUids.Length)
                         neoUids(neoUids.Length - 1) = uids(index)
-                    ElseIf target(index) = Sys.SYSCTRL_TARGET.MirrorNEOc Then
+                    ElseIf target(index) = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
                         ReDim Preserve neoMirrorUids(neoMirrorUids.Length)
                         neoMirrorUids(neoMirrorUids.Length - 1) = uids(index)
                     End If
@@ -548,13 +548,13 @@ Module mdlAudioMessages
         On Error Resume Next
 
         'definiciones
-        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
         If neo IsNot Nothing Then
 
             'modo de trabajo (0ff/on line)
-            If General.Sistema.WorkMode = Sys.WorkingMode.pOnLine Then
+            If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                 'estado emg
                 If Not General.Sistema.SysStatus.SysEmg Then
 
@@ -609,22 +609,22 @@ Module mdlAudioMessages
             If parameters.target Is Nothing Then Exit Sub
             If parameters.uids.Length <> parameters.target.Length Then Exit Sub
 
-            Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-            Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+            Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            Dim neoMirror As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
             ' Online state is checked again on the worker, since it may have changed after the
             ' dialog opened.
-            If neo IsNot Nothing AndAlso General.Sistema.WorkMode = Sys.WorkingMode.pOnLine Then
+            If neo IsNot Nothing AndAlso General.Sistema.WorkMode = Sys.WorkingMode.Online Then
 
                 Dim listNEO() As UInt32 = New UInt32() {}
                 Dim listNEOMirror() As UInt32 = New UInt32() {}
 
                 'recolectar los uids de por separado
                 For itemIndex As Integer = 0 To parameters.uids.Length - 1
-                    If parameters.target(itemIndex) = Sys.SYSCTRL_TARGET.NEOc Then
+                    If parameters.target(itemIndex) = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                         ReDim Preserve listNEO(listNEO.Length)
                         listNEO(listNEO.Length - 1) = parameters.uids(itemIndex)
-                    ElseIf parameters.target(itemIndex) = Sys.SYSCTRL_TARGET.MirrorNEOc Then
+                    ElseIf parameters.target(itemIndex) = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
                         ReDim Preserve listNEOMirror(listNEOMirror.Length)
                         listNEOMirror(listNEOMirror.Length - 1) = parameters.uids(itemIndex)
                     End If
@@ -687,10 +687,10 @@ Module mdlAudioMessages
     Friend Sub hGui_AudioMsgClearFromQueue(ByVal target As Sys.SYSCTRL_TARGET, ByVal cleanFailed As Boolean, ByVal cleanAborted As Boolean, ByVal cleanSucceded As Boolean, ByVal clrAll As Boolean, ByVal uids As UInt32(), ByVal targets As Sys.SYSCTRL_TARGET())
 
         'procesar clear para targets NEOs
-        If target = Sys.SYSCTRL_TARGET.NEOc OrElse target = Sys.SYSCTRL_TARGET.Both Then hGui_AudioMsgClearFromQueueAux(Sys.SYSCTRL_TARGET.NEOc, cleanFailed, cleanAborted, cleanSucceded, clrAll, uids, targets)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then hGui_AudioMsgClearFromQueueAux(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, cleanFailed, cleanAborted, cleanSucceded, clrAll, uids, targets)
         ' With Both, the same uids and targets arrays go to each unit, and each unit keeps only
         ' its own entries.
-        If target = Sys.SYSCTRL_TARGET.MirrorNEOc OrElse target = Sys.SYSCTRL_TARGET.Both Then hGui_AudioMsgClearFromQueueAux(Sys.SYSCTRL_TARGET.MirrorNEOc, cleanFailed, cleanAborted, cleanSucceded, clrAll, uids, targets)
+        If target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER OrElse target = Sys.SYSCTRL_TARGET.BOTH Then hGui_AudioMsgClearFromQueueAux(Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER, cleanFailed, cleanAborted, cleanSucceded, clrAll, uids, targets)
 
     End Sub
 
@@ -701,10 +701,10 @@ Module mdlAudioMessages
 
         Dim neo As NEO = Nothing
 
-        If target = Sys.SYSCTRL_TARGET.NEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         End If
         If neo Is Nothing Then Exit Sub
 
@@ -759,7 +759,7 @@ Module mdlAudioMessages
 
 
         'modo de trabajo (off/on line)
-        If General.Sistema.WorkMode = Sys.WorkingMode.pOffLine Then
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
             Call pShowErrorActionNotValidInOfflineMode()
             Exit Sub
@@ -768,10 +768,10 @@ Module mdlAudioMessages
 
         Dim neo As NEO = Nothing
 
-        If target = Sys.SYSCTRL_TARGET.NEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         End If
         If neo Is Nothing Then Exit Sub
 
@@ -842,17 +842,17 @@ Module mdlAudioMessages
     Friend Sub hGui_AudioMsgSetInfo(ByVal target As Sys.SYSCTRL_TARGET, ByVal id As String, ByVal name As String, ByVal desc As String)
 
         'modo de trabajo (0ff/on line)
-        If General.Sistema.WorkMode = Sys.WorkingMode.pOffLine Then
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
             Call pShowErrorActionNotValidInOfflineMode()
             Exit Sub
         End If
 
         Dim neo As NEO = Nothing
 
-        If target = Sys.SYSCTRL_TARGET.NEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         End If
         If neo Is Nothing Then Exit Sub
 
@@ -891,17 +891,17 @@ Module mdlAudioMessages
         Dim strError As String = String.Empty
 
         'modo de trabajo (0ff/on line)
-        If General.Sistema.WorkMode = Sys.WorkingMode.pOffLine Then
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
             Call pShowErrorActionNotValidInOfflineMode()
             Exit Sub
         End If
 
         Dim neo As NEO = Nothing
 
-        If target = Sys.SYSCTRL_TARGET.NEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-        ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+            neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         End If
         If neo Is Nothing Then Exit Sub
 
@@ -967,7 +967,7 @@ Module mdlAudioMessages
     Friend Sub hGui_AudioMsgSetAsEVAC(ByVal target As Sys.SYSCTRL_TARGET, ByVal id As String)
 
         'modo de trabajo (0ff/on line)
-        If General.Sistema.WorkMode = Sys.WorkingMode.pOffLine Then
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
             Call pShowErrorActionNotValidInOfflineMode()
             Exit Sub
         End If
@@ -977,10 +977,10 @@ Module mdlAudioMessages
 
             Dim neo As NEO = Nothing
 
-            If target = Sys.SYSCTRL_TARGET.NEOc Then
-                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-            ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+            If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
             End If
             If neo Is Nothing Then Exit Sub
 
@@ -1005,7 +1005,7 @@ Module mdlAudioMessages
     Friend Sub hGui_AudioMsgSetAsALERT(ByVal target As Sys.SYSCTRL_TARGET, ByVal id As String)
 
         'modo de trabajo (0ff/on line)
-        If General.Sistema.WorkMode = Sys.WorkingMode.pOffLine Then
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
             Call pShowErrorActionNotValidInOfflineMode()
             Exit Sub
         End If
@@ -1015,10 +1015,10 @@ Module mdlAudioMessages
 
             Dim neo As NEO = Nothing
 
-            If target = Sys.SYSCTRL_TARGET.NEOc Then
-                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOc)
-            ElseIf target = Sys.SYSCTRL_TARGET.MirrorNEOc Then
-                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MirrorNEOc)
+            If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            ElseIf target = Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER Then
+                neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
             End If
             If neo Is Nothing Then Exit Sub
 

@@ -471,7 +471,7 @@ exit_:
       Select Case dd.type
         Case "neomaster", "neomasterplus"
           Select Case .IsPossibleAddEquipment(dd.type)
-            Case Sys.ADD_EQUIPMENT_RESULT.ADD_EQUIPMENT_RESULT_OK
+            Case Sys.ADD_EQUIPMENT_RESULT.OK
               Select Case dd.model
                 Case STR_SYS_CTRL_8060_PLUS, STR_SYS_CTRL_8060, STR_SYS_CTRL_8060_STANDALONE
                   If dd.type = "neomasterplus" Then
@@ -575,9 +575,9 @@ exit_:
                   foShowOkDialog(My.Resources.StringResources.ErrorDireccionIPrepetida, STR_APP_NAME, clsFrmDialog.Image.Warning)
                 End If
               End If
-            Case Sys.ADD_EQUIPMENT_RESULT.ADD_EQUIPMENT_RESULT_MAXNUMBER
+            Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
               foShowOkDialog(My.Resources.StringResources.NMaxNEOMaster, STR_APP_NAME, clsFrmDialog.Image.Warning)
-            Case Sys.ADD_EQUIPMENT_RESULT.ADD_EQUIPMENT_RESULT_NEOPLUSINCOMPATIBLE
+            Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
               foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)
           End Select
 
@@ -598,13 +598,13 @@ exit_:
               check = False
           End Select
           If check Then
-            Dim obtNx = .getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER)
+            Dim obtNx = .getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
             If obtNx IsNot Nothing Then
               If obtNx.ModelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._8060_STAND Then
                 foShowOkDialog(My.Resources.StringResources.ErrorNEOstandaloneExtensions, STR_APP_NAME, clsFrmDialog.Image.Warning)
               Else
                 Select Case .IsPossibleAddEquipment(dd.type)
-                  Case Sys.ADD_EQUIPMENT_RESULT.ADD_EQUIPMENT_RESULT_OK
+                  Case Sys.ADD_EQUIPMENT_RESULT.OK
                     If .fbFreeIP(dd.ip) Then
                       ' If the key is already used in the project, the extension is not added and
                       ' no message is shown.
@@ -677,9 +677,9 @@ exit_:
                     Else
                       foShowOkDialog(My.Resources.StringResources.ErrorDireccionIPrepetida, STR_APP_NAME, clsFrmDialog.Image.Warning)
                     End If
-                  Case Sys.ADD_EQUIPMENT_RESULT.ADD_EQUIPMENT_RESULT_MAXNUMBER
+                  Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                     foShowOkDialog(My.Resources.StringResources.NMaxNEOExtension, STR_APP_NAME, clsFrmDialog.Image.Warning)
-                  Case Sys.ADD_EQUIPMENT_RESULT.ADD_EQUIPMENT_RESULT_NEOPLUSINCOMPATIBLE
+                  Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                     foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)
                 End Select
               End If
@@ -691,7 +691,7 @@ exit_:
         ' ZALROVIO microphones are added only to the project master whose IP matches the one they were
         ' discovered through.
         Case "mpsmic", "mpsmicplus", "vapmic", "vapdemic"
-          Dim nxMas = .getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER)
+          Dim nxMas = .getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
           If nxMas IsNot Nothing Then
             If dd.ip = nxMas.IP Then
               Dim isFreeAddress As Boolean
@@ -833,7 +833,7 @@ exit_:
         pHideWaitDialog()
       End If
 
-      Dim projectMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN)
+      Dim projectMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
       If projectMaster IsNot Nothing Then
         dres = foShowYesNoDialog(My.Resources.StringResources.ImportarSistema.ToUpper & " " & dd.ip & ControlChars.NewLine & My.Resources.StringResources.AvisoImportarSistema, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -1117,7 +1117,7 @@ exit_:
 
           If discDev.type = "neoextension" OrElse discDev.type = "neoextensionplus" Then
             'Associate slave's ip address with master's slaves table
-            projectDev = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER)
+            projectDev = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
             ' The master's Flexnet slave entry that held the extension's old IP is rewritten to
             ' the new address.
             Dim nxConfig As MELDAREL.Device.NEO240EN.sNEO240EN_NEO_CONFIG = CType(projectDev, NEO).DLLReference.NeoConfig
@@ -1150,7 +1150,7 @@ exit_:
           Sistema.replaceEquipmentKey(projectDeviceKey, discDev.key)
           Sistema.getEquipment(discDev.key).Linked = True
           CType(Sistema.getEquipment(discDev.key), MPS).Address = discDev.ACSIdir
-          Dim nx_Mas As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER)
+          Dim nx_Mas As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
           If nx_Mas IsNot Nothing Then
             nx_Mas.ReplaceACSIdeviceKey(projectDeviceKey, discDev.key)
@@ -1163,7 +1163,7 @@ exit_:
           Sistema.replaceEquipmentKey(projectDeviceKey, discDev.key)
           Sistema.getEquipment(discDev.key).Linked = True
           CType(Sistema.getEquipment(discDev.key), FPMic).Address = discDev.ACSIdir
-          Dim nx_Mas As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER)
+          Dim nx_Mas As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
           If nx_Mas IsNot Nothing Then
             nx_Mas.ReplaceACSIdeviceKey(projectDeviceKey, discDev.key)
@@ -1331,7 +1331,7 @@ exit_:
     ' last dash. With master key "K" and ZALROVIO key "X-5", the new key is "K-5" at address 5. ZALROVIO
     ' and VCC items take the master's IP.
     On Error Resume Next
-    Dim nxMas As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER)
+    Dim nxMas As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
     Dim strIndex As String = String.Empty
     Dim strKey As String = String.Empty
 

@@ -36,7 +36,7 @@ Partial Module mdlEvents
             name = fsValidateStringForNEO(name)
             desc = fsValidateStringForNEO(desc)
 
-            Dim oResult As Collection = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO).DLLReference.foSetAddCondition(expr, name, desc, True)
+            Dim oResult As Collection = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAddCondition(expr, name, desc, True)
 
             ' The refresh is requested whatever the add result was. pShowErrorDialog then gets the
             ' result.
@@ -69,7 +69,7 @@ Partial Module mdlEvents
             'Check if NEO master is available
             If oRequest.Item("state") = API_RESULT.OK Then
 
-                Dim oNeo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+                Dim oNeo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 'Stop any action if file transfer is sending
                 If oNeo.DLLReference.FileTransferStatus.sending = True _
@@ -182,7 +182,7 @@ Partial Module mdlEvents
 
         ' The expression is checked before either path. If it is invalid, nothing is stored and
         ' only an information dialog is shown.
-        If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO).DLLReference.fCheckValidCondition(expr, False) Then
+        If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fCheckValidCondition(expr, False) Then
 
             ' ID 0 is a condition not yet on the master. Its expression goes only to the editor,
             ' and nothing is sent.
@@ -199,7 +199,7 @@ Partial Module mdlEvents
                 name = fsValidateStringForNEO(name)
                 desc = fsValidateStringForNEO(desc)
 
-                oResult = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO).DLLReference.foSetEditCondition(CByte(id), expr, name, desc, True)
+                oResult = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEditCondition(CByte(id), expr, name, desc, True)
                 If oResult.Item("state") = API_RESULT.OK Then
                     clsNEOcGUI.frmMain.viewProps.viewConditionList.pNeedDataRefresh(False)
                     If clsNEOcGUI.frmMain.viewProps.viewConditionList.fbConditionEditorIsVisible Then
@@ -240,7 +240,7 @@ Partial Module mdlEvents
             'Check if NEO master is available
             If oRequest.Item("state") = API_RESULT.OK Then
 
-                Dim oNeo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+                Dim oNeo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 'Stop any action if file transfer is sending
                 If oNeo.DLLReference.FileTransferStatus.sending = True _

@@ -30,22 +30,22 @@ Partial Module mdlEvents
 			' type leaves buffer_action Nothing and is reported as missing parameters.
 			Select Case action.GetType()
 				Case GetType(sT_Action_Volume)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionVol(action.vol, action.sources, action.zones)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionVol(action.vol, action.sources, action.zones)
 				Case GetType(sT_Action_Volume_Incr)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionVolIncr(action.vol_incr, action.sources, action.zones)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionVolIncr(action.vol_incr, action.sources, action.zones)
 				Case GetType(sT_Action_Mute)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionMute(action.mute, action.sources, action.zones)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionMute(action.mute, action.sources, action.zones)
 				Case GetType(sT_Action_Command_RS485)
 					If action.is_text_cmd Then
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildAction485Cmd(action.cmd_text, action.portVa)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildAction485Cmd(action.cmd_text, action.portVa)
 					ElseIf action.cmd_bin IsNot Nothing Then
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildAction485Cmd(action.cmd_bin, action.portVa)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildAction485Cmd(action.cmd_bin, action.portVa)
 					End If
 				Case GetType(sT_Action_Command_UDP)
 					If action.is_text_cmd Then
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionUDPCmd(action.port, action.ip, action.cmd_text)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionUDPCmd(action.port, action.ip, action.cmd_text)
 					ElseIf action.cmd_bin IsNot Nothing Then
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionUDPCmd(action.port, action.ip, action.cmd_bin)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionUDPCmd(action.port, action.ip, action.cmd_bin)
 					End If
 				Case GetType(sT_Action_GPIO)
 					' Compared against the resource string, so the override path depends on the
@@ -60,7 +60,7 @@ Partial Module mdlEvents
 								v_override(i) = action.override(i)
 							Next
 						End If
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionSetGPIO_Override(action.value, v_override)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetGPIO_Override(action.value, v_override)
 					Else
 						Dim v_gpio() As UShort = Nothing
 						If action.gpio IsNot Nothing Then
@@ -69,19 +69,19 @@ Partial Module mdlEvents
 								v_gpio(i) = action.gpio(i)
 							Next
 						End If
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionSetGPIO(action.value, v_gpio)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetGPIO(action.value, v_gpio)
 					End If
 				Case GetType(sT_Action_Set_External_Fault)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionSetExternalFault(action.enable, action.errors)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetExternalFault(action.enable, action.errors)
 				Case GetType(sT_Action_Play_Msg)
 					' Loop mode is sent as zero repetitions, and the repetitions value is ignored.
 					If action.loopMode Then
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionPlayMsg(action.msgId, 0, action.playerSlot)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionPlayMsg(action.msgId, 0, action.playerSlot)
 					Else
-						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionPlayMsg(action.msgId, action.repetitions, action.playerSlot)
+						buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionPlayMsg(action.msgId, action.repetitions, action.playerSlot)
 					End If
 				Case GetType(sT_Action_Route)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionRoute(action.source, action.zones)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionRoute(action.source, action.zones)
 				Case GetType(sT_Action_Execute_Other_Actions)
 					Dim v_other() As UShort = Nothing
 					If action.actions IsNot Nothing Then
@@ -90,22 +90,22 @@ Partial Module mdlEvents
 							v_other(i) = action.actions(i)
 						Next
 					End If
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionExeOtherActions(v_other)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionExeOtherActions(v_other)
 				Case GetType(sT_Action_Delay)
 					' Built by the module function rather than through the master's reference.
 					buffer_action = MELDAREL.Device.NEO240EN.fBuildActionDelay(action.hours, action.minutes, action.seconds)
 				Case GetType(sT_Action_Enter_EMG)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionEnterEMG()
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionEnterEMG()
 				Case GetType(sT_Action_Exit_EMG)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionExitEMG()
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionExitEMG()
 				Case GetType(sT_Action_Undo_Changes)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionUndoChanges()
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionUndoChanges()
 				Case GetType(sT_Action_Evac_Zone)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionEvacZone(action.enable, action.zones)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionEvacZone(action.enable, action.zones)
 				Case GetType(sT_Action_Alert_Zone)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionAlertZone(action.enable, action.zones)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionAlertZone(action.enable, action.zones)
 				Case GetType(sT_Action_Set_Zone_EMG)
-					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.fBuildActionSetZoneEMG(action.enable, action.zones)
+					buffer_action = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetZoneEMG(action.enable, action.zones)
 			End Select
 
 			If buffer_action IsNot Nothing Then
@@ -117,9 +117,9 @@ Partial Module mdlEvents
 				' Any id other than "0" edits that action; "0" adds one and lets the device assign
 				' the ID.
 				If id <> "0" Then
-					nResult = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.foSetEditAction(id, buffer_action, name, desc)
+					nResult = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEditAction(id, buffer_action, name, desc)
 				Else
-					nResult = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference.foSetAddAction(buffer_action, name, desc)
+					nResult = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAddAction(buffer_action, name, desc)
 					is_new_act = True
 				End If
 

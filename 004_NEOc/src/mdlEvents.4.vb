@@ -22,44 +22,44 @@ Partial Module mdlEvents
                 ' sources and sources_cn.
                 If subtype = My.Resources.StringResources.Zona Then
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.zones})
+                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones})
                 Else
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources,
-                                                                                                Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn})
+                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources,
+                                                                                                Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn})
                 End If
             Case My.Resources.StringResources.CambioDeVolumen
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Volume_Incr)
                 If subtype = My.Resources.StringResources.Zona Then
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.zones})
+                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones})
                 Else
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources,
-                                                                                                Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn})
+                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources,
+                                                                                                Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn})
                 End If
             Case My.Resources.StringResources.Mute
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Mute)
                 If subtype = My.Resources.StringResources.Zona Then
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.zones})
+                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones})
                 Else
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources,
-                                                                                                Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn})
+                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources,
+                                                                                                Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn})
                 End If
             Case My.Resources.StringResources.AccionEVACzonal
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Evac_Zone)
                 clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                              New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.zones})
+                                                                              New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones})
             Case My.Resources.StringResources.AccionALERTzonal
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Alert_Zone)
                 clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                              New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.zones})
+                                                                              New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones})
             Case My.Resources.StringResources.AccionEMGzonal
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Set_Zone_EMG)
                 clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                              New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.zones})
+                                                                              New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones})
             Case My.Resources.StringResources.AccionErrorExterno
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Set_External_Fault)
                 clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action, Nothing)
@@ -79,29 +79,29 @@ Partial Module mdlEvents
             Case My.Resources.StringResources.EjecutarAcciones
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Execute_Other_Actions)
                 ' With no installed actions the editor gets Nothing instead of empty arrays.
-                If Not Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.events.aInstalled Is Nothing Then
+                If Not Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.aInstalled Is Nothing Then
                     Dim aTypes() As String = Nothing
                     Dim aSubtypes() As String = Nothing
                     Dim aIds() As String = Nothing
                     ' The three arrays run parallel to aInstalled: entry i in each describes
                     ' aInstalled(i), which is passed last so the editor can map a choice back to
                     ' the installed action.
-                    ReDim aTypes(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.events.aInstalled.Length - 1)
+                    ReDim aTypes(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.aInstalled.Length - 1)
                     ReDim aSubtypes(aTypes.Length - 1)
                     ReDim aIds(aTypes.Length - 1)
                     For i As Integer = 0 To aTypes.Length - 1
-                        Dim decodedAction As Object = MELDAREL.Device.NEO240EN.fDecodeAction(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.events.aInstalled(i))
+                        Dim decodedAction As Object = MELDAREL.Device.NEO240EN.fDecodeAction(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.aInstalled(i))
                         aTypes(i) = fsGetActionType(decodedAction)
                         aSubtypes(i) = fsGetActionSubtype(decodedAction)
                         aIds(i) = fsGetActionArgument(decodedAction)
                     Next i
-                    clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action, New Object() {aTypes, aSubtypes, aIds, Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.events.aInstalled})
+                    clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action, New Object() {aTypes, aSubtypes, aIds, Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.aInstalled})
                 Else
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action, Nothing)
                 End If
             Case My.Resources.StringResources.GPIO
                 Dim GPIOs() As stGPIO_INFO = {}
-                Dim equipment As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED)
+                Dim equipment As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_GPIO)
                 ' The editor is opened only inside this branch, when the device reports GPIO pins.
                 If Not equipment.DLLReference.NeoConfig.ioPins.gpio Is Nothing Then
@@ -141,7 +141,7 @@ Partial Module mdlEvents
                 End If
             Case My.Resources.StringResources.Override
                 Dim OVs() As stOVERRIDE_INFO = {}
-                Dim equipment As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED)
+                Dim equipment As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 Dim ov_total As Integer = 0
                 Dim ov_count As Integer = 0
                 Dim ov_zone_ID As Integer = 0
@@ -252,15 +252,15 @@ Partial Module mdlEvents
                 ' list is replaced by an empty array.
                 If Sistema.WorkMode = Sys.WorkingMode.OFFLINE Then
                     clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.audioRecords})
+                                                                                  New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.audioRecords})
                 Else
-                    If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.audioRecords Is Nothing Then
+                    If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.audioRecords Is Nothing Then
                         ' ar(-1) declares a zero-length array.
                         Dim ar(-1) As MELDAREL.Device.NEO240EN.sT_AUDIO_RECORD
                         clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action, New Object() {ar})
                     Else
                         clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
-                                                                                      New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.audioRecords})
+                                                                                      New Object() {Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.audioRecords})
                     End If
                 End If
             Case My.Resources.StringResources.Rutar
@@ -269,23 +269,23 @@ Partial Module mdlEvents
                 ' and a visible permanent sources_cn entry must not reuse an id from sources.
                 Dim sources As New Dictionary(Of Byte, String)
                 ' sources must not be Nothing here; only sources_cn is checked below.
-                For i As Integer = 0 To Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources.Length - 1
-                    sources.Add(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources(i).id,
-                                      Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources(i).name)
+                For i As Integer = 0 To Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources.Length - 1
+                    sources.Add(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources(i).id,
+                                      Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources(i).name)
                 Next i
-                If Not Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn Is Nothing Then
-                    For i As Integer = 0 To Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn.Length - 1
+                If Not Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn Is Nothing Then
+                    For i As Integer = 0 To Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn.Length - 1
                         ' Only entries that are both not hidden and permanent are offered as route
                         ' sources.
-                        If Not Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn(i).hidden And Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn(i).permanent Then
-                            sources.Add(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn(i).id,
-                                              Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.sources_cn(i).name)
+                        If Not Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn(i).hidden And Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn(i).permanent Then
+                            sources.Add(Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn(i).id,
+                                              Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.sources_cn(i).name)
                         End If
                     Next i
                 End If
                 clsNEOcGUI.frmMain.viewProps.viewActionList.pOpenActionEditor(idnum, type, subtype, action,
                                                                               New Object() {sources,
-                                                                                            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENTLY_SELECTED).DLLReference.NeoConfig.zm.zones})
+                                                                                            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.zones})
             Case My.Resources.StringResources.DeshacerCambios
                 action = CType(action, MELDAREL.Device.NEO240EN.sT_Action_Undo_Changes)
             Case My.Resources.StringResources.IniciarEmergencia

@@ -23,15 +23,15 @@ Partial Module mdlEvents
             ' leaves iChanged False, so nothing is stored and the editor stays open.
             Select Case type
                 Case My.Resources.StringResources.IniciarEmergencia  'accion entrar en emergencia
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionEnterEMG
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionEnterEMG
                     iChanged = True
 
                 Case My.Resources.StringResources.DetenerEmergencia  'accion salir de la emergencia
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionExitEMG
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionExitEMG
                     iChanged = True
 
                 Case My.Resources.StringResources.DeshacerCambios  'accion deshacer cambios
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionUndoChanges
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionUndoChanges
                     iChanged = True
 
                 Case My.Resources.StringResources.Retardo
@@ -56,9 +56,9 @@ Partial Module mdlEvents
                     ' Nothing. Any other subtype swaps them.
                     If subtype = My.Resources.StringResources.Zona Then
 
-                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionVol(args(0), Nothing, vols)
+                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionVol(args(0), Nothing, vols)
                     Else
-                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionVol(args(0), vols, Nothing)
+                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionVol(args(0), vols, Nothing)
                     End If
                     iChanged = True
 
@@ -71,11 +71,11 @@ Partial Module mdlEvents
                         iVolIndex += 1
                     Next
                     If subtype = My.Resources.StringResources.Zona Then
-                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionVolIncr(args(0), Nothing, iVols)
+                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionVolIncr(args(0), Nothing, iVols)
 
 
                     Else
-                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionVolIncr(args(0), iVols, Nothing)
+                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionVolIncr(args(0), iVols, Nothing)
 
                     End If
                     iChanged = True
@@ -89,10 +89,10 @@ Partial Module mdlEvents
                         iZoneIndex += 1
                     Next
                     If subtype = My.Resources.StringResources.Zona Then
-                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionMute(args(0), Nothing, bZ)
+                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionMute(args(0), Nothing, bZ)
 
                     Else
-                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionMute(args(0), bZ, Nothing)
+                        bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionMute(args(0), bZ, Nothing)
 
                     End If
 
@@ -108,7 +108,7 @@ Partial Module mdlEvents
                         bZoneAction(iZoneActionIndex) = args(1)(iZoneActionIndex)
                         iZoneActionIndex += 1
                     Next
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionEvacZone(args(0), bZoneAction)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionEvacZone(args(0), bZoneAction)
                     iChanged = True
 
                 Case My.Resources.StringResources.AccionALERTzonal  'Agrupacion de acciones  por zona (activacion aviso)
@@ -119,7 +119,7 @@ Partial Module mdlEvents
                         bZoneAction(iZoneActionIndex) = args(1)(iZoneActionIndex)
                         iZoneActionIndex += 1
                     Next
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionAlertZone(args(0), bZoneAction)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionAlertZone(args(0), bZoneAction)
                     iChanged = True
 
                 Case My.Resources.StringResources.AccionEMGzonal  'Agrupacion de acciones  por zona (activacion EMG)
@@ -130,7 +130,7 @@ Partial Module mdlEvents
                         bZoneAction(iZoneActionIndex) = args(1)(iZoneActionIndex)
                         iZoneActionIndex += 1
                     Next
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionSetZoneEMG(args(0), bZoneAction)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetZoneEMG(args(0), bZoneAction)
                     iChanged = True
 
                 Case My.Resources.StringResources.Comando
@@ -146,23 +146,23 @@ Partial Module mdlEvents
                     If subtype = My.Resources.StringResources.UDP Then
                         If buff Is Nothing Then
                             ' args(2) must fit 0 to 65535, or CUShort throws.
-                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionUDPCmd(CUShort(args(2)),
+                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionUDPCmd(CUShort(args(2)),
                               args(1), args(3))
 
                         Else
-                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionUDPCmd(CUShort(args(2)),
+                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionUDPCmd(CUShort(args(2)),
                                 args(1), buff)
                         End If
                         iChanged = True
 
                     ElseIf subtype = My.Resources.StringResources.RS4851puertoPA Then
                         If buff Is Nothing Then
-                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildAction485Cmd(args(3))
+                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildAction485Cmd(args(3))
 
 
                         Else
                             ' The PA hex path passes False, while both VA paths pass True.
-                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildAction485Cmd(buff, False)
+                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildAction485Cmd(buff, False)
 
                         End If
                         iChanged = True
@@ -170,10 +170,10 @@ Partial Module mdlEvents
                     ElseIf subtype = My.Resources.StringResources.RS4851puertoVA Then     'commando COM
 
                         If buff Is Nothing Then
-                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildAction485Cmd(args(3), True)
+                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildAction485Cmd(args(3), True)
 
                         Else
-                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildAction485Cmd(buff, True)
+                            bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildAction485Cmd(buff, True)
 
                         End If
                         iChanged = True
@@ -188,7 +188,7 @@ Partial Module mdlEvents
                         iGPIos(iGPIoIndex) = args(1)(iGPIoIndex)
                         iGPIoIndex += 1
                     Next
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionSetGPIO(args(0), iGPIos)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetGPIO(args(0), iGPIos)
                     iChanged = True
 
                 Case My.Resources.StringResources.AccionErrorExterno
@@ -199,7 +199,7 @@ Partial Module mdlEvents
                         iGPIos(iGPIoIndex) = args(1)(iGPIoIndex)
                         iGPIoIndex += 1
                     Next
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionSetExternalFault(args(0), iGPIos)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetExternalFault(args(0), iGPIos)
 
 
                     iChanged = True
@@ -212,7 +212,7 @@ Partial Module mdlEvents
                         iGPIos(iGPIoIndex) = args(1)(iGPIoIndex)
                         iGPIoIndex += 1
                     Next
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionSetGPIO_Override(args(0), iGPIos)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionSetGPIO_Override(args(0), iGPIos)
 
                     iChanged = True
 
@@ -229,7 +229,7 @@ Partial Module mdlEvents
                     Else
                         iMsgID = CUShort(args(0))
                     End If
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionPlayMsg(args(2), iMsgID, bType)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionPlayMsg(args(2), iMsgID, bType)
 
 
                     iChanged = True
@@ -254,7 +254,7 @@ Partial Module mdlEvents
                     Next
 
 
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionRoute(bRouteID, bRoutes)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionRoute(bRouteID, bRoutes)
                     iChanged = True
                 Case My.Resources.StringResources.EjecutarAcciones
                     Dim bActions As UInt16() = Nothing
@@ -266,7 +266,7 @@ Partial Module mdlEvents
                         bActions(iAIndex) = args(0)(iAIndex)
                         iAIndex += 1
                     Next
-                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fBuildActionExeOtherActions(bActions)
+                    bActionCode = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildActionExeOtherActions(bActions)
                     iChanged = True
 
             End Select
@@ -274,7 +274,7 @@ Partial Module mdlEvents
                 ' id must convert to a byte (0 to 255), or CByte throws. A value above 0
                 ' overwrites that stored action on the master device, and 0 adds a new one.
                 If CByte(id) > 0 Then            'edit
-                    result = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.foSetEditAction(CByte(id), bActionCode, action.name, action.desc)
+                    result = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEditAction(CByte(id), bActionCode, action.name, action.desc)
                     ' The list is refreshed and the editor closed only when the state is 1. On any
                     ' other state the editor stays open with the user's input.
                     If result("state") = 1 Then
@@ -331,9 +331,9 @@ Partial Module mdlEvents
             ' is active. Otherwise the locally held offline event manager is encoded, so unsaved
             ' edits are what gets exported.
             If Sistema.WorkMode = Sys.WorkingMode.OnLine And Not Sistema.EventEditActive Then
-                result = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.foExportEventConfiguration(saveFileDialog.FileName)
+                result = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foExportEventConfiguration(saveFileDialog.FileName)
             Else
-                result = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVICE_MASTER).DLLReference.fEncodeOfflineEventManager(saveFileDialog.FileName)
+                result = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fEncodeOfflineEventManager(saveFileDialog.FileName)
 
             End If
             ' The result is compared against the device result code, not the API result code used

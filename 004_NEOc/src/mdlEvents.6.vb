@@ -25,7 +25,7 @@ Partial Module mdlEvents
         If (frmFileOpen.ShowDialog() = DialogResult.OK) Then
 
             'Importamos----------------------------------------------------------------------------
-            If (General.Sistema.WorkMode = Sys.WorkingMode.workOnline) Then
+            If (General.Sistema.WorkMode = Sys.WorkingMode.Online) Then
                 ' Any work mode other than workOnline gets the offline warning text.
                 msgText = My.Resources.StringResources.EventoImportarAviso
             Else
@@ -38,14 +38,14 @@ Partial Module mdlEvents
 
                 'se envía el comando----------------------------------------------------------------
                 If General.Sistema.EventEditActive _
-                Or (General.Sistema.WorkMode = Sys.WorkingMode.workOffline) Then
+                Or (General.Sistema.WorkMode = Sys.WorkingMode.Offline) Then
                     ' With edit mode active, or when offline, the file is decoded into the local
                     ' event manager and pFixEvents runs on the decoded data. Otherwise the import
                     ' command goes to the master.
-                    col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.fDecodeOfflineEventManager(frmFileOpen.FileName)
+                    col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fDecodeOfflineEventManager(frmFileOpen.FileName)
                     pFixEvents()
                 Else
-                    col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.foImportEventConfiguration(frmFileOpen.FileName)
+                    col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foImportEventConfiguration(frmFileOpen.FileName)
                 End If
                 If col("state") <> NEO240EN.NEO_RESULT.OK Then
                     pShowErrorDialog(col, "")
@@ -80,7 +80,7 @@ Partial Module mdlEvents
         ' The reset is sent only after the user answers Yes.
         If clsNEOcGUI.foShowYesNoDialog(msgText, STR_APP_NAME, clsFrmDialog.Image.Question, "", False, False, "", False) = DialogResult.Yes Then
             'se envía el comando----------------------------------------------------------------
-            col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.foSetEventsFactoryReset()
+            col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEventsFactoryReset()
             If col("state") <> NEO240EN.NEO_RESULT.OK Then
                 pShowErrorDialog(col, "")
                 Exit Sub
@@ -106,7 +106,7 @@ Partial Module mdlEvents
 
         ' This call returns no result here; the mode actually in force is read back in
         ' pUpdateSystemEventsEditMode.
-        General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.sEventManagerEnterEditorMode()
+        General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.sEventManagerEnterEditorMode()
         pUpdateSystemEventsEditMode()
     End Sub
 
@@ -134,7 +134,7 @@ Partial Module mdlEvents
         clsNEOcGUI.frmMain.viewProps.viewActionList.pClearList()
 
         ' confirmChanges tells the master whether to keep or discard the edits.
-        col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.foEventManagerExitEditorMode(confirmChanges)
+        col = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foEventManagerExitEditorMode(confirmChanges)
         If col("state") <> NEO240EN.NEO_RESULT.OK Then
             pShowErrorDialog(col, "")
         End If
@@ -146,9 +146,9 @@ Partial Module mdlEvents
     Friend Sub pUpdateSystemEventsEditMode()
         '(el método EventManagerEditModeActive chequea internamente el simulador)
         If General.Sistema IsNot Nothing Then
-            If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER) IsNot Nothing Then
+            If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER) IsNot Nothing Then
                 ' The flag always comes from the device; with no master it is forced to False.
-                General.Sistema.EventEditActive = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.EventManagerEditModeActive
+                General.Sistema.EventEditActive = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.EventManagerEditModeActive
             Else
                 General.Sistema.EventEditActive = False
             End If
@@ -440,7 +440,7 @@ Partial Module mdlEvents
         ' enabled event uses the item.
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
             'Se actualiza el estado local-------------------------------------------------------------
-            status = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.NeoConfig.events
+            status = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events
 
             If status.tInstalled IsNot Nothing Then
                 For Each itemT In status.tInstalled
@@ -488,7 +488,7 @@ Partial Module mdlEvents
 
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
             'Se actualiza el estado local-------------------------------------------------------------
-            status = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.NeoConfig.events
+            status = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events
 
             If status.cInstalled IsNot Nothing Then
                 For Each itemE In status.cInstalled
@@ -531,7 +531,7 @@ Partial Module mdlEvents
 
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
             'Se actualiza el estado local-------------------------------------------------------------
-            status = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOMASTER).DLLReference.NeoConfig.events
+            status = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events
 
             If status.aInstalled IsNot Nothing Then
                 For Each itemA In status.aInstalled

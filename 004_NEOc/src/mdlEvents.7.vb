@@ -16,7 +16,7 @@ Partial Module mdlEvents
     Private Function fbEventEnabled(ByVal id As Byte) As Boolean
         Dim bResult As Boolean = False
         If fcCheckNeoMasterAvailable().item("state") = API_RESULT.OK Then
-            With Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO).DLLReference.NeoConfig.events
+            With Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events
                 If .eInstalled IsNot Nothing Then
                     For Each tEvent In .eInstalled
                         If tEvent.id = id Then
@@ -45,7 +45,7 @@ Partial Module mdlEvents
         Dim cResult As Collection
         cResult = fcCheckNeoMasterAvailable()
         If cResult.item("state") = API_RESULT.OK Then
-            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             With dev.DLLReference.NeoConfig.events
                 If .eInstalled IsNot Nothing Then
                     For Each tEvent In .eInstalled
@@ -71,7 +71,7 @@ Partial Module mdlEvents
         Dim cResult As Collection
         cResult = fcCheckNeoMasterAvailable()
         If cResult.item("state") = API_RESULT.OK Then
-            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             With dev.DLLReference.NeoConfig.events
                 If .eInstalled IsNot Nothing Then
                     For Each tEvent In .eInstalled
@@ -98,7 +98,7 @@ Partial Module mdlEvents
         Dim cResult As Collection
         cResult = fcCheckNeoMasterAvailable()
         If cResult.item("state") = API_RESULT.OK Then
-            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             With dev.DLLReference.NeoConfig.events
                 If .tInstalled IsNot Nothing Then
                     For Each tTrigger In .tInstalled
@@ -122,7 +122,7 @@ Partial Module mdlEvents
         Dim cResult As Collection
         cResult = fcCheckNeoMasterAvailable()
         If cResult.item("state") = API_RESULT.OK Then
-            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             With dev.DLLReference.NeoConfig.events
                 If .cInstalled IsNot Nothing Then
                     For Each tCondition In .cInstalled
@@ -145,7 +145,7 @@ Partial Module mdlEvents
         Dim cResult As Collection
         cResult = fcCheckNeoMasterAvailable()
         If cResult.item("state") = API_RESULT.OK Then
-            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            Dim dev As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             With dev.DLLReference.NeoConfig.events
                 If .aInstalled IsNot Nothing Then
                     For Each tAction In .aInstalled

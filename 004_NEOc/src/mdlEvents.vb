@@ -92,7 +92,7 @@ Partial Module mdlEvents
             '
             If CByte(id) > 0 Then
                 '
-                result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master).DLLReference.foSetEditEvent(CByte(id), ev.prio, ev.cond_in, ev.cond_out, ev.ret, ev.partialEvent,
+                result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEditEvent(CByte(id), ev.prio, ev.cond_in, ev.cond_out, ev.ret, ev.partialEvent,
                                                                                                  ev.undoChanges, ev.vaEvent, ev.evacSequence, ev.rememberTrig,
                                                                                                  ev.repetitions, ev.to_min, ev.to_sec, ev.actions, ev.name, ev.desc, ev.enabled)
                 '
@@ -172,7 +172,7 @@ Partial Module mdlEvents
             Exit Sub
         End If
         '
-        Dim masterNEO As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master)
+        Dim masterNEO As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
         ' No deletion while a file transfer is sending or the master is not OnDate. This exits
         ' without a dialog.
@@ -181,8 +181,8 @@ Partial Module mdlEvents
             Exit Sub
         End If
 
-        ' The connection is required only in NORMAL work mode. Other modes skip this check.
-        If General.Sistema.WorkMode = Sys.WorkingMode.NORMAL And Not masterNEO.DLLReference.Connected Then
+        ' The connection is required only in Offline work mode. Online skips this check.
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline And Not masterNEO.DLLReference.Connected Then
             mutexProcessingEvents.ReleaseMutex()
             foShowOkDialog(My.Resources.StringResources.ErrorControladorSistemaNoConexion, STR_APP_NAME, clsFrmDialog.Image.Warning)
             Exit Sub
@@ -347,7 +347,7 @@ Partial Module mdlEvents
                     '
                     If arg2 = My.Resources.StringResources.ASCII Then
                         '
-                        result2 = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master).DLLReference.fBuildTriggerRS485(arg3)
+                        result2 = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildTriggerRS485(arg3)
                         '
                     ElseIf arg2 = My.Resources.StringResources.HEX Then
                         '
@@ -365,7 +365,7 @@ Partial Module mdlEvents
                     '
                     If arg2 = My.Resources.StringResources.ASCII Then
                         '
-                        result2 = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master).DLLReference.fBuildTriggerRS485(arg3, True)
+                        result2 = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fBuildTriggerRS485(arg3, True)
                         '
                     ElseIf arg2 = My.Resources.StringResources.HEX Then
                         '
@@ -613,7 +613,7 @@ Partial Module mdlEvents
         buildData = result2("data")
         '
         If id = String.Empty OrElse CByte(id) = 0 Then
-            result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master).DLLReference.foSetAddTrigger(codeTrigger, name, desc, buildData)
+            result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAddTrigger(codeTrigger, name, desc, buildData)
             If result("state") = API_RESULT.OK Then
                 ' A successful add refreshes with True. A failed add refreshes without it.
                 frmMain.viewProps.viewTriggerList.pNeedDataRefresh(True)
@@ -621,7 +621,7 @@ Partial Module mdlEvents
                 frmMain.viewProps.viewTriggerList.pNeedDataRefresh()
             End If
         Else
-            result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master).DLLReference.foSetEditTrigger(CByte(id), codeTrigger, name, desc, buildData)
+            result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEditTrigger(CByte(id), codeTrigger, name, desc, buildData)
             ' After an edit the list is refreshed whether or not the master accepted it.
             frmMain.viewProps.viewTriggerList.pNeedDataRefresh()
         End If

@@ -17,8 +17,8 @@ Partial Module mdlEvents
         clsNEOcGUI.pShowWaitDialog(waitTxt, STR_APP_NAME)
 
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
-            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.EventManagerActivateSubscription(60)
-            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.AudioRecordsActivateSubscription(60)
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.EventManagerActivateSubscription(60)
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.AudioRecordsActivateSubscription(60)
             bVAevents = isVA
         End If
 
@@ -28,8 +28,8 @@ Partial Module mdlEvents
 
     Friend Sub hGui_EventsStopEventManagement()
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
-            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.EventManagerCancelSubscription()
-            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.AudioRecordsCancelSubscription()
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.EventManagerCancelSubscription()
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.AudioRecordsCancelSubscription()
         End If
         ' The timer stops whatever the master's state.
         tmrNEOEventsDataRetrieval.Stop()
@@ -53,7 +53,7 @@ Partial Module mdlEvents
 
             col = fcCheckNeoMasterAvailable()
             If col("state") = API_RESULT.OK Then
-                Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER)
+                Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 ' Exits without a message while a file transfer is sending or the OnDate check
                 ' fails. The mutex is released first because it is held at this point.
@@ -61,7 +61,7 @@ Partial Module mdlEvents
                     mutexProcessingEvents.ReleaseMutex()
                     Exit Sub
                 End If
-                If (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) And (neoMaster.DLLReference.Connected = False) Then ' no se puede borrar evento estando offline y sin conexión
+                If (Sistema.WorkMode = Sys.WorkingMode.Offline) And (neoMaster.DLLReference.Connected = False) Then ' no se puede borrar evento estando offline y sin conexión
                     mutexProcessingEvents.ReleaseMutex()
                     clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorControladorSistemaNoConexion, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
                     Exit Sub
@@ -100,7 +100,7 @@ Partial Module mdlEvents
                     Exit Sub
                 ElseIf (idListBasic.Length + idListEnabled.Length) = ids.Length Then
 
-                    If (idListEnabled.Length > 0) And (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) Then
+                    If (idListEnabled.Length > 0) And (Sistema.WorkMode = Sys.WorkingMode.Offline) Then
                         Array.Sort(idListEnabled)
                         dlgRes = clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.AvisoEventosHabilitados & vbCrLf & (String.Join(", ", idListEnabled)) & vbCrLf & My.Resources.StringResources.AvisoEventosEliminarlos,
                                                              STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
@@ -172,7 +172,7 @@ Partial Module mdlEvents
                     ' there was nothing to warn about.
                     If dlgRes = DialogResult.Yes Then
 
-                        If (idListEnabled.Length > 0) And (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) Then
+                        If (idListEnabled.Length > 0) And (Sistema.WorkMode = Sys.WorkingMode.Offline) Then
                             dlgRes = clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.AvisoEventosHabilitados & vbCrLf & (String.Join(", ", idListEnabled)) & vbCrLf & My.Resources.StringResources.AvisoEventosEliminarlos,
                                                                   STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
                         Else
@@ -220,7 +220,7 @@ Partial Module mdlEvents
             If id Is Nothing Then id = "0" : Exit Sub
             If id = String.Empty Then id = "0" : Exit Sub
             If id = "0" Then Exit Sub
-            col = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.foSetEventEnable(state, CByte(id))
+            col = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEventEnable(state, CByte(id))
             ' The refresh is requested before the result is checked, so the list reloads even when
             ' the call fails.
             clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
@@ -241,13 +241,13 @@ Partial Module mdlEvents
 
             col = fcCheckNeoMasterAvailable()
             If col("state") = API_RESULT.OK Then
-                Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER)
+                Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 If (neoMaster.DLLReference.FileTransferStatus.sending = True) Or (neoMaster.DLLReference.OnDate(CType(1234, NEO240EN.NEO_DATA_VERSIONS)) = False) Then
                     mutexProcessingEvents.ReleaseMutex()
                     Exit Sub
                 End If
-                If (Sistema.WorkMode = Sys.WorkingMode.OfflineMode) And (neoMaster.DLLReference.Connected = False) Then
+                If (Sistema.WorkMode = Sys.WorkingMode.Offline) And (neoMaster.DLLReference.Connected = False) Then
                     mutexProcessingEvents.ReleaseMutex()
                     clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorControladorSistemaNoConexion, STR_APP_NAME, clsFrmDialog.Image.Warning, , False)
                     Exit Sub
@@ -335,7 +335,7 @@ Partial Module mdlEvents
             Dim bEventTimeOutMin As Byte = 0
             Dim bEventTimeOutSec As Byte = 0
             Dim splitTo As String() = Nothing
-            Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER)
+            Dim neoMaster As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
             name = fsValidateStringForNEO(name)
             desc = fsValidateStringForNEO(desc)
@@ -428,9 +428,9 @@ Partial Module mdlEvents
                 Dim condListAreValid() As Boolean
                 Dim idx As Integer = 0
                 Dim res As Boolean = False
-                If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.cInstalled Is Nothing = False Then
-                    For Each cnd As NEO240EN.sT_CONDITION In Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.cInstalled
-                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.fCheckValidCondition(cnd.expr, bVAevents)
+                If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.cInstalled Is Nothing = False Then
+                    For Each cnd As NEO240EN.sT_CONDITION In Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.cInstalled
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fCheckValidCondition(cnd.expr, bVAevents)
 
                         ' Outside voice-alarm mode, only conditions that pass the check are
                         ' listed, and each flag is False (res And False). In voice-alarm mode,
@@ -458,9 +458,9 @@ Partial Module mdlEvents
                 Dim actArgumentsList() As String
                 Dim res As Boolean = False
 
-                If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.aInstalled Is Nothing = False Then
-                    For Each act As sT_ACTION In Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.NeoConfig.events.aInstalled
-                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER).DLLReference.fCheckValidAction(act.id)
+                If Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.aInstalled Is Nothing = False Then
+                    For Each act As sT_ACTION In Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.events.aInstalled
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fCheckValidAction(act.id)
 
                         ' Every installed action is listed whether or not it passes the check. The
                         ' parallel flag array records the result.

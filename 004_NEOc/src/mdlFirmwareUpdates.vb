@@ -72,7 +72,7 @@ Module mdlFirmwareUpdates
 
         ' For Cancel no question is asked and result stays None, so the next condition depends
         ' only on the action check.
-        If action = clsFormFirmware.FirmwareAction.Send Then
+        If action = clsFormFirmware.FirmwareAction.Update Then
             result = clsNEOcGUI.frmDialog.ShowDialog(STR_APP_NAME, My.Resources.updateFirmwareQuestion, clsFrmDialog.Type.YesNo, clsFrmDialog.Image.Question)
         End If
 
@@ -219,7 +219,7 @@ Module mdlFirmwareUpdates
 
                     If Not wait Then
                         Select Case action
-                            Case clsFormFirmware.FirmwareAction.Send
+                            Case clsFormFirmware.FirmwareAction.Update
 
                                 ' For example, the 2nd of 3 units gives " (2/3)".
                                 transferDescription = " (" & deviceCount.ToString & "/" & devicesToUpdate.Count.ToString & ")"
@@ -234,8 +234,8 @@ Module mdlFirmwareUpdates
                                         Dim bProgramaEquipo As Boolean = True
 
                                         If General.Sistema IsNot Nothing Then
-                                            If General.Sistema.WorkMode = Sys.WorkingMode.NEOMasterMode Then
-                                                Dim NeoMaster As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO_MASTER)
+                                            If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
+                                                Dim NeoMaster As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                                                 If NeoMaster IsNot Nothing Then
                                                     ' Same unit as the working master when both the
                                                     ' serial and the dotted IP match. That unit is not

@@ -108,7 +108,7 @@ Module mdlLogs
         If ret.Item("state") = API_RESULT.OK Then
             ' The order of these checks decides which warning is shown: link mode first, then
             ' connection, then emergency state.
-            If General.Sistema.WorkMode <> Sys.WorkingMode.Normal Then
+            If General.Sistema.WorkMode <> Sys.WorkingMode.Online Then
                 clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.SistemaNoEnlazado, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
             ElseIf Not isConnected Then
                 clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorEquipoNoConexion, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
@@ -176,17 +176,17 @@ Module mdlLogs
                         ' Suggested default name per log type; a type not listed leaves the name
                         ' blank.
                         Select Case t
-                            Case LOG.LogType.logDis
+                            Case LOG.LogType.LOG_TYPE_DIS
                                 .FileName = "logDIS.bkp"
-                            Case LOG.LogType.logEmg
+                            Case LOG.LogType.LOG_TYPE_EMG
                                 .FileName = "logEMG.bkp"
-                            Case LOG.LogType.logErr
+                            Case LOG.LogType.LOG_TYPE_ERR
                                 .FileName = "logERR.bin"
-                            Case LOG.LogType.logFlt
+                            Case LOG.LogType.LOG_TYPE_FLT
                                 .FileName = "logFLT.bkp"
-                            Case LOG.LogType.logGW
+                            Case LOG.LogType.LOG_TYPE_FLT_BCK
                                 .FileName = "logFLT.bkp"
-                            Case LOG.LogType.PAVA_user
+                            Case LOG.LogType.LOG_TYPE_PA
                                 .FileName = "user.log"
                         End Select
                         .OverwritePrompt = True

@@ -5,7 +5,6 @@ Imports Firebase.Auth
 Imports FireBaseClient
 Imports Firebase.Database.Streaming
 Imports System.Threading.Tasks
-Imports NEO240_DLL
 Imports NEOcDataModel
 
 Partial Module mdlMain
@@ -37,9 +36,9 @@ Partial Module mdlMain
                 If obsoleteCloudClient IsNot Nothing Then
                     ECloudSessionCoordinator.Invalidate(obsoleteCloudClient)
                     Dim expectedCleanupTask = _firebaseCleanupTask
-                    ' The previous cleanup task is handed to DisposeClient, so cleanups form a
+                    ' The previous cleanup task is handed to the disposal, so cleanups form a
                     ' chain.
-                    _firebaseCleanupTask = Task.Run(Function() DisposeClient(obsoleteCloudClient, expectedCleanupTask))
+                    _firebaseCleanupTask = Task.Run(Function() pDisposeFirebaseAfterPendingCleanupAsync(expectedCleanupTask, obsoleteCloudClient))
                 End If
                 ' Still set when nothing was detached, so a new login always waits for earlier
                 ' teardown. It must not be Nothing here.

@@ -4,7 +4,7 @@ Imports LibPDFcreator
 Imports System.Threading
 Imports Microsoft.VisualBasic.FileIO
 Imports System.Reflection
-Imports Sys = General.Sistema
+Imports NEOc.Sys
 Imports System.Net
 Imports System.Net.Sockets
 Imports NEOcDataModel.System
@@ -198,13 +198,13 @@ Partial Module mdlMain
 
                             appModel.SetModifiedProject()
 
-                        Case Sys.ADD_EQUIPMENT_RESULT.NMAX_NEOMASTER
+                        Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                             REM Mensaje error
                             foShowOkDialog(My.Resources.StringResources.NMaxNEOMaster, STR_APP_NAME, clsFrmDialog.Image.Warning)
 
                             Exit Select
 
-                        Case Sys.ADD_EQUIPMENT_RESULT.ERR_MODEL_PLUS_INCOMPATIBLE
+                        Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                             REM Mensaje error
                             foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)
 
@@ -215,7 +215,7 @@ Partial Module mdlMain
                 ' Extensions require a controller. The missing-controller message is shown even
                 ' when fromDevice is set.
                 Case "neoextension", "neoextensionplus"
-                    Dim neoMaster As NEO = General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.NEOMASTER)
+                    Dim neoMaster As NEO = General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.MAIN_CONTROLLER)
                     If neoMaster IsNot Nothing Then
                         ' A standalone controller accepts no extensions. The message is shown only
                         ' when the add comes from the GUI.
@@ -342,7 +342,7 @@ Partial Module mdlMain
                                         returnValues.Add(1, "state")
                                     Else
                                         REM Añadimos el equipo al bus del neomaster
-                                        returnValues = General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.NEOMASTER).DLLReference.foSetAddFlexnetDevice(neoEquips.IP, mdlNEO)
+                                        returnValues = General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.foSetAddFlexnetDevice(neoEquips.IP, mdlNEO)
                                     End If
 
                                     ' Only state 1 counts as success. Any other result is passed
@@ -403,7 +403,7 @@ Partial Module mdlMain
                                     End If
                                 End If
 
-                            Case Sys.ADD_EQUIPMENT_RESULT.NMAX_NEOEXT
+                            Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.NMaxNEOExtension, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -411,7 +411,7 @@ Partial Module mdlMain
                                 Else
                                     Exit Select
                                 End If
-                            Case Sys.ADD_EQUIPMENT_RESULT.ERR_MODEL_PLUS_INCOMPATIBLE
+                            Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -429,7 +429,7 @@ Partial Module mdlMain
                 ' Microphones need a controller. They take a fixed model string and are named from
                 ' their bus Address, not from an IP address.
                 Case "mpsmic"
-                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.NEOMASTER) IsNot Nothing Then
+                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.MAIN_CONTROLLER) IsNot Nothing Then
                         Select Case General.Sistema.IsPossibleAddEquipment(type)
                             Case Sys.ADD_EQUIPMENT_RESULT.OK
                                 REM Actualmente solo se oferta a partir de la release 3.4.0
@@ -443,7 +443,7 @@ Partial Module mdlMain
                                 pSys2GUIviews()
                                 appModel.SetModifiedProject()
 
-                            Case Sys.ADD_EQUIPMENT_RESULT.NMAX_BUS_ACI
+                            Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.NMaxBusSACI, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -451,7 +451,7 @@ Partial Module mdlMain
                                 Else
                                     Exit Select
                                 End If
-                            Case Sys.ADD_EQUIPMENT_RESULT.ERR_MODEL_PLUS_INCOMPATIBLE
+                            Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -467,7 +467,7 @@ Partial Module mdlMain
                     End If
 
                 Case "mpsmicplus"
-                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.NEOMASTER) IsNot Nothing Then
+                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.MAIN_CONTROLLER) IsNot Nothing Then
                         Select Case General.Sistema.IsPossibleAddEquipment(type)
                             Case Sys.ADD_EQUIPMENT_RESULT.OK
                                 REM Actualmente solo se oferta a partir de la release 3.4.0
@@ -481,7 +481,7 @@ Partial Module mdlMain
                                 pSys2GUIviews()
                                 appModel.SetModifiedProject()
 
-                            Case Sys.ADD_EQUIPMENT_RESULT.NMAX_BUS_ACI
+                            Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.NMaxBusSACI, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -489,7 +489,7 @@ Partial Module mdlMain
                                 Else
                                     Exit Select
                                 End If
-                            Case Sys.ADD_EQUIPMENT_RESULT.ERR_MODEL_PLUS_INCOMPATIBLE
+                            Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -505,7 +505,7 @@ Partial Module mdlMain
                     End If
 
                 Case "vapmic"
-                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.NEOMASTER) IsNot Nothing Then
+                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.MAIN_CONTROLLER) IsNot Nothing Then
                         Select Case General.Sistema.IsPossibleAddEquipment(type)
                             Case Sys.ADD_EQUIPMENT_RESULT.OK
                                 REM Actualmente solo se oferta a partir de la release 3.4.0
@@ -519,7 +519,7 @@ Partial Module mdlMain
                                 pSys2GUIviews()
                                 appModel.SetModifiedProject()
 
-                            Case Sys.ADD_EQUIPMENT_RESULT.NMAX_BUS_ACI
+                            Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.NMaxBusSACI, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -527,7 +527,7 @@ Partial Module mdlMain
                                 Else
                                     Exit Select
                                 End If
-                            Case Sys.ADD_EQUIPMENT_RESULT.ERR_MODEL_PLUS_INCOMPATIBLE
+                            Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -543,7 +543,7 @@ Partial Module mdlMain
                     End If
 
                 Case "vapdemic"
-                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.NEOMASTER) IsNot Nothing Then
+                    If General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.MAIN_CONTROLLER) IsNot Nothing Then
                         Select Case General.Sistema.IsPossibleAddEquipment(type)
                             Case Sys.ADD_EQUIPMENT_RESULT.OK
                                 REM Actualmente solo se oferta a partir de la release 3.4.0
@@ -557,7 +557,7 @@ Partial Module mdlMain
                                 pSys2GUIviews()
                                 appModel.SetModifiedProject()
 
-                            Case Sys.ADD_EQUIPMENT_RESULT.NMAX_BUS_ACI
+                            Case Sys.ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.NMaxBusSACI, STR_APP_NAME, clsFrmDialog.Image.Warning)
@@ -565,7 +565,7 @@ Partial Module mdlMain
                                 Else
                                     Exit Select
                                 End If
-                            Case Sys.ADD_EQUIPMENT_RESULT.ERR_MODEL_PLUS_INCOMPATIBLE
+                            Case Sys.ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                                 If Not fromDevice Then
                                     REM Mensaje error
                                     foShowOkDialog(My.Resources.StringResources.ErrorPlusModeloEquipoNoCompatibleConControlador, STR_APP_NAME, clsFrmDialog.Image.Warning)

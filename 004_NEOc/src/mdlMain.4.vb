@@ -62,7 +62,7 @@ Partial Module mdlMain
         mutEquipment.WaitOne()
 
         eqToRemove = General.Sistema.getEquipment(key)
-        neoEQ_toWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENT)
+        neoEQ_toWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
         Select Case eqToRemove.GetType
             Case GetType(MPS), GetType(MPSplus), GetType(FPMic), GetType(VAP1DE), GetType(NEXO_ZALROVIO)
@@ -82,9 +82,9 @@ Partial Module mdlMain
                     neoEQ_toWork.RemoveACSIdeviceByKey(key)
                     ' Remove device from backup master system controller
                     If neoEQ_toWork.IsBackup Then
-                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER)
+                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
                     Else
-                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SLAVE)
+                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                     End If
                     If Not (neoEQ_NoWork Is Nothing) Then
                         ' NEXO_ZALROVIO has no case here, so address 0 is passed for it.
@@ -196,9 +196,9 @@ Partial Module mdlMain
                     End If
                     neoEQ_toWork.RemovePAZCdeviceByKey(key)
                     If neoEQ_toWork.IsBackup Then
-                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER)
+                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
                     Else
-                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SLAVE)
+                        neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                     End If
                     If Not (neoEQ_NoWork Is Nothing) AndAlso DLLaddr >= 0 Then neoEQ_NoWork.RemovePAZCdeviceByAddress(DLLaddr)
                     clsNEOcGUI.frmMain.viewEquipment.pRemovePAZCtrl(key)
@@ -489,7 +489,7 @@ Partial Module mdlMain
         Dim result As New Collection
 
         If Not (General.Sistema Is Nothing) Then
-            eqToWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CURRENT)
+            eqToWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             If Not (eqToWork Is Nothing) Then
                 If Not (eqToWork.DLLReference Is Nothing) Then
                     ' Offline mode counts as available with no connection. Online mode needs the

@@ -258,7 +258,7 @@ Partial Module mdlMain
     ''' collection is made on each call, so the "state" key cannot collide with an earlier entry.
     ''' </summary>
     Friend Sub pShowErrorActionNotValidInOfflineMode()
-        Dim varErrors As Collection
+        Dim varErrors As Microsoft.VisualBasic.Collection
         varErrors = New Microsoft.VisualBasic.Collection
         ' The result code is stored under the key "state" for pShowErrorDialog to read.
         varErrors.Add(API_RESULT.ACTION_NOT_VALID_IN_OFFLINE_MODE, "state")

@@ -7,7 +7,6 @@ Imports LOG
 Imports MELDAREL.Device
 Imports MELDAREL.Device.NEO240EN
 Imports MELDAREL.Utils
-Imports NEO240_DLL
 Imports NEOc.General
 Imports Utility
 
@@ -192,8 +191,8 @@ Partial Module mdlMain
         ' Any exception below is discarded; fields already set before it keep their new values.
         If Sistema IsNot Nothing Then
             Try
-                en = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYSCTRL)
-                enBkp = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYSCTRL_BACKUP)
+                en = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+                enBkp = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
                 If en IsNot Nothing Then
                     If en.Linked OrElse (enBkp IsNot Nothing AndAlso enBkp.Linked) Then

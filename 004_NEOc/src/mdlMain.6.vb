@@ -43,9 +43,9 @@ Partial Module mdlMain
 
         ' sysState is the source for FoundMain, SIMEcontrol, the ZALROVIO bus lists and the extension
         ' master IP checks below.
-        sysState = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.STATE)
-        sysCtrl = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN)
-        sysCtrl_Backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP)
+        sysState = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
+        sysCtrl = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        sysCtrl_Backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
         FoundState = False
         FoundHotState = False

@@ -41,6 +41,79 @@ Partial Module mdlMain
 
     End Function
 
+    ''' <summary>
+    ''' Text of a call result, read from its "state" entry: an API_RESULT of this program or a
+    ''' NEO_RESULT of the unit. OK gives Nothing, so callers show no error. A code with no text of
+    ''' its own gives the unknown-error text followed by the code.
+    ''' </summary>
+    Friend Function fsGetErrorText(ByVal err As Collection) As String
+        Dim state As Integer = CInt(err("state"))
+        Select Case state
+            Case API_RESULT.OK, NEO_RESULT.OK
+                Return Nothing
+            Case API_RESULT.NO_SYSTEM_CREATED
+                Return My.Resources.StringResources.NoHaySistema
+            Case API_RESULT.NO_SYSTEM_CONTROLLER_INSTALLED
+                Return My.Resources.StringResources.ErrorControladorSistemaNoInstalado
+            Case API_RESULT.NO_SYSTEM_CONTROLLER_LINKED, API_RESULT.NO_SYSTEM_LINKED
+                Return My.Resources.StringResources.ErrorControladorSistemaNoEnlazado
+            Case API_RESULT.NO_SYSTEM_CONTROLLER_CONNECTION
+                Return My.Resources.StringResources.ErrorControladorSistemaNoConexion
+            Case API_RESULT.REPORT_FILE_ERROR
+                Return My.Resources.StringResources.ErrorGenerarInforme
+            Case API_RESULT.REPORT_VIEWER_ERROR
+                Return My.Resources.StringResources.ErrorMostrarInforme
+            Case API_RESULT.ACTION_NOT_VALID_IN_OFFLINE_MODE
+                Return My.Resources.StringResources.AccionNoPermitidaModoOffline
+            Case API_RESULT.MISSING_PARAMETERS
+                Return My.Resources.StringResources.ErrorFaltanParametros
+            Case API_RESULT.SYSTEM_CONTROLLER_UPDATING
+                Return My.Resources.StringResources.ActualizandoSistema
+            Case API_RESULT.BACKUP_FILE_NOT_FOUND_IN_DEVICE
+                Return My.Resources.StringResources.ErrorFicheroNoExiste
+            Case API_RESULT.BACKUP_FILE_DOWNLOAD_TARGET_NOT_VALID
+                Return My.Resources.StringResources.ErrorFicheroNoValido
+            Case API_RESULT.ZALROVIO_DEVICE_NOT_FOUND
+                Return My.Resources.StringResources.ErrorDispositivoACSInoEncontrado
+            Case API_RESULT.ERROR_ENCODING_EQ_FILE
+                Return My.Resources.StringResources.ErrorCodificandoFicheroEq
+            Case API_RESULT.ERROR_PARAMETER_NOT_COMPATIBLE_WITH_FW_VER
+                Return My.Resources.StringResources.ErrorVersionDeFirmwareNoCompatible
+            Case API_RESULT.ERROR_DEVICE_SYNC_DATA
+                Return My.Resources.StringResources.ErrorNoOnDate
+            Case API_RESULT.ERROR_ECLOUD_DEVICE_HAS_NO_LINK
+                Return My.Resources.StringResources.eCloudErrorNoExisteEnlaceEquipo
+            Case API_RESULT.ERROR_ECLOUD_MODE_NOT_ACTIVE
+                Return My.Resources.StringResources.eCloudModoNoActivo
+            Case API_RESULT.ERROR_MASTER_BACKUP_MASTER_IP_WRONG
+                Return My.Resources.StringResources.ErrorMasterBackupMasterIpMal
+            Case API_RESULT.ERROR_MASTER_BACKUP_BACKUP_IP_WRONG
+                Return My.Resources.StringResources.ErrorMasterBackupBackupIpMal
+            Case API_RESULT.ERROR_MASTER_BACKUP_BACKUP_NOT_CONNECTED
+                Return My.Resources.StringResources.ErrorMasterBackupNoConexionBackup
+            Case API_RESULT.ERROR_MASTER_BACKUP_BACKUP_IP_ALREADY_USED
+                Return My.Resources.StringResources.ErrorMasterBackupBackupIpEnUso
+            Case API_RESULT.ERROR_MASTER_BACKUP_MASTER_IP_ALREADY_USED
+                Return My.Resources.StringResources.ErrorMasterBackupMasterIpEnUso
+            Case API_RESULT.ERROR_MASTER_BACKUP_IPS_EQUAL
+                Return My.Resources.StringResources.ErrorMasterBackupDireccionesIguales
+            Case API_RESULT.ERROR_MASTER_CONTROLLER_ACTIVE_IS_BACKUP
+                Return My.Resources.StringResources.ErrorMasterBackupControladorActivoEsBackup
+            Case API_RESULT.ERROR_MASTER_BACKUP_WITH_NO_EXTENSIONS
+                Return My.Resources.StringResources.ErrorMasterBackupSinExtensions
+            Case API_RESULT.ERROR_VLAN_AUDIO_AND_DATA_CANT_BE_EQUAL
+                Return My.Resources.StringResources.VlanErrorDatosAudioRepetido
+            Case NEO_RESULT.ERR_NEO240EN_COMM_NO_COMMUNICATION
+                Return My.Resources.StringResources.ErrorEquipoNoConexion
+            Case NEO_RESULT.ERR_NEO240EN_FW_EMG
+                Return My.Resources.StringResources.ErrorNoPermitidoEnEMG
+            Case NEO_RESULT.ERR_NEO240EN_INVALID_OPERANDS
+                Return My.Resources.StringResources.ErrorOperandosInvalidos
+            Case Else
+                Return My.Resources.StringResources.ErrorDesconocido & " (" & state.ToString & ")"
+        End Select
+    End Function
+
 #End Region
 
 #Region " Neo "
@@ -86,7 +159,7 @@ Partial Module mdlMain
 
             If res("state") = API_RESULT.OK Then
 
-                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 Dim otherNeo As NEO = Nothing
                 Dim activeDev As IEquipment = Nothing
                 Dim otherDev As IEquipment = Nothing
@@ -105,9 +178,9 @@ Partial Module mdlMain
                 If activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2 IsNot Nothing Then
 
                     If activeNeo.IsBackup Then
-                        otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master)
+                        otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
                     Else
-                        otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+                        otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                     End If
 
                     ' Slots for uninstalled entries stay 0, and addresses run from 1, so IndexOf
@@ -205,7 +278,7 @@ Partial Module mdlMain
 
             If res("state") = API_RESULT.OK Then
 
-                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 Dim otherNeo As NEO = Nothing
                 Dim activeDev As IEquipment = Nothing
                 Dim otherDev As IEquipment = Nothing
@@ -223,9 +296,9 @@ Partial Module mdlMain
                 End If
 
                 If activeNeo.IsBackup Then
-                    otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master)
+                    otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
                 Else
-                    otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+                    otherNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                 End If
 
                 For addr As Integer = 0 To 7
@@ -316,7 +389,7 @@ Partial Module mdlMain
 
             If res("state") = API_RESULT.OK Then
 
-                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+                Dim activeNeo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 Dim changed As Boolean = False
                 Dim projectCount As Integer = 0
                 Dim deviceCount As Integer = 0
@@ -404,8 +477,8 @@ Partial Module mdlMain
 
         If Sistema.WorkMode = Sys.WorkingMode.Online Then Exit Sub
 
-        Master = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master)
-        Backup = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+        Master = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        Backup = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
         If Master Is Nothing Then Exit Sub
 
@@ -428,9 +501,9 @@ Partial Module mdlMain
         Dim activeNeo As NEO
         Dim dvNeo As Date
 
-        activeNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active)
+        activeNeo = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         If activeNeo IsNot Nothing Then
-            If Sistema.WorkMode = Sys.WorkingMode.Simu Then
+            If Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 gcDateAlreadyUpdated = False
 
                 activeNeo.DLLReference.foSetTimeAutoUpdateEnable(False)
@@ -613,6 +686,17 @@ Partial Module mdlMain
         Dim result As New List(Of UserAuth)(entries)
         result.RemoveAll(Function(e) fbIsSystemUserAccountDbEntry(e))
         Return result
+    End Function
+
+    ''' <summary>
+    ''' True for an entry that is no account of the seven application roles, such as a partner or
+    ''' system entry, which the login (clsFrmStart) also keeps out of the account selector. The
+    ''' role name is compared ignoring case; an entry with no profile counts as such an entry.
+    ''' </summary>
+    Friend Function fbIsSystemUserAccountDbEntry(entry As UserAuth) As Boolean
+        Dim roles As UserProfile() = {UserProfile.Installer, UserProfile.Administrator, UserProfile.Superadmin, UserProfile.Manufacturer,
+                                      UserProfile.Maintainer, UserProfile.Operator, UserProfile.Reporter}
+        Return entry Is Nothing OrElse Not roles.Any(Function(r) String.Equals(r.ToString(), entry.userProfile, StringComparison.OrdinalIgnoreCase))
     End Function
 
     Public Sub pFinishECloud()

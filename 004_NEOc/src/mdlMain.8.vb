@@ -60,7 +60,7 @@ Partial Module mdlMain
                 ' The entries are fetched from the database only when the cached list is empty,
                 ' then read again from the cache.
                 If userEntries Is Nothing OrElse userEntries.Count = 0 Then
-                    Dim fetchTask = Task.Run(Function() FirebaseFetchUserAuthEntriesData())
+                    Dim fetchTask = Task.Run(Function() FirebaseLoadUserAuthEntriesByAuthUserAsync())
                     Task.WaitAll({fetchTask})
                     userEntries = FirebaseGetUserAuthEntriesByAuthUser()
                 End If
@@ -82,7 +82,7 @@ Partial Module mdlMain
                     If Not String.IsNullOrEmpty(resolvedUserUid) AndAlso dbEvacCloud IsNot Nothing Then
                         Dim restoreSessionTask = Task.Run(
                             Function()
-                                Return ensureInitializingECloudSessionStamp(resolvedUserUid)
+                                Return FirebaseSelectUserAccountAsync(resolvedUserUid)
                             End Function
                         )
                         Task.WaitAll({restoreSessionTask})
@@ -104,7 +104,7 @@ Partial Module mdlMain
                     Try
                         Dim lastAccountTask = Task.Run(
                             Function()
-                                Return fbGetLastECloudSelectorAccount()
+                                Return FirebaseGetDefaultUserUidAsync()
                             End Function
                         )
                         Task.WaitAll({lastAccountTask})
@@ -138,7 +138,7 @@ Partial Module mdlMain
 
                             If dbEvacCloud IsNot Nothing AndAlso Not String.IsNullOrEmpty(frm.SelectedAccount.userUid) Then
                                 Dim handshakeTask = Task.Run(Function()
-                                                                 Return ensureInitializingECloudSessionStamp(frm.SelectedAccount.userUid)
+                                                                 Return FirebaseSelectUserAccountAsync(frm.SelectedAccount.userUid)
                                                              End Function)
                                 Task.WaitAll({handshakeTask})
 
@@ -153,7 +153,7 @@ Partial Module mdlMain
                     End Using
                 ElseIf dbEvacCloud IsNot Nothing AndAlso Not String.IsNullOrEmpty(userEntries.Item(0).userUid) Then
                     Dim handShakeTask = Task.Run(Function()
-                                                     Return ensureInitializingECloudSessionStamp(userEntries.Item(0).userUid)
+                                                     Return FirebaseSelectUserAccountAsync(userEntries.Item(0).userUid)
                                                  End Function)
                     Task.WaitAll({handShakeTask})
                     If handShakeTask.Result Is Nothing Then Return False

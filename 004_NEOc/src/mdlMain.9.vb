@@ -93,7 +93,7 @@ Partial Module mdlMain
                                                               ' place, so the session is checked once more on the
                                                               ' UI thread.
                                                               If Not ECloudSessionCoordinator.IsCurrent(_sessionStamp) Then Return
-                                                              clsNEOcGUI.frmMain.ShowCurrentUserAndProfile(sCompanyName, _userName, "", _profileGUICopy.ToUserProfileCaptionREAD)
+                                                              appGUI.ShowCurrentUserAndProfile(_userName, clsUserProfile.fsGetProfileName(_profileGUICopy), sCompanyName)
                                                           End Sub
                                 If Not _frmMain Is Nothing Then
                                     ' After ConfigureAwait(False) this may be a pool thread, and

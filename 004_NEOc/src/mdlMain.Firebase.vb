@@ -67,6 +67,15 @@ Partial Module mdlMain
     End Function
 
 
+    ''' <summary>
+    ''' Signs the application user in again with the stored credential, as the cloud login did:
+    ''' the principal's name is the e-mail. isAuth tells whether it worked.
+    ''' </summary>
+    Friend Function FirebaseAuth(cred As String, ByRef isAuth As Boolean) As Boolean
+        isAuth = FirebaseLoginUserAsync(My.User.Name.Trim(), cred).GetAwaiter().GetResult()
+        Return isAuth
+    End Function
+
     ' Cloud cleanup: wait for the previous cleanup, then dispose the retired database.
     Private Async Function pDisposeFirebaseAfterPendingCleanupAsync(previousCleanup As Task, retiringDb As FireBaseClient.FireBaseRealTimeDataBase) As Task
         ' Waiting first keeps cleanups in order, so two retired databases are never disposed at

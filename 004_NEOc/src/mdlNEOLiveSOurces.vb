@@ -12,7 +12,7 @@ Friend Module mdlNEOLiveSOurces
     ''' other equipment type sends nothing and shows no dialog.
     ''' </summary>
     Friend Sub hGui_SetLiveSourceConfiguration(ByVal devKey As String, ByVal idLiveSrc As String, ByVal srcPrio As String, ByVal ovSysVol As Boolean, ByVal vol As String)
-        Dim selEQ As General.IEquipment = Nothing
+        Dim selEQ As IEquipment = Nothing
         Dim selNeoDeviceNeo As MELDAREL.Device.NEO240EN = Nothing
         ' Stays at no flags unless ovSysVol is set. MODE_VOL_OVERRIDE is the only flag this sends.
         Dim src As MELDAREL.Device.NEO240EN.LIVE_SOURCES_MODE_FLAGS = Nothing
@@ -35,8 +35,8 @@ Friend Module mdlNEOLiveSOurces
             Call pShowErrorDialog(selNeoDeviceNeo.foSetLiveSourceConfiguration(idLiveSrc, src, CByte(srcPrio), vol), "")
 
 
-            ' Only Normal work mode marks the view for a reload after the write.
-            If Sistema.WorkMode = Sys.WorkingMode.Normal Then
+            ' Only Offline work mode marks the view for a reload after the write.
+            If Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 Call frmMain.viewProps.viewNeoLiveSources.pNeedDataRefresh()
             End If
         End If
@@ -48,7 +48,7 @@ Friend Module mdlNEOLiveSOurces
     ''' </summary>
     Friend Sub hAPI_NeoLiveSourcesDataRetrieval()
         Dim selEQkey As String
-        Dim selEQ As General.IEquipment = Nothing
+        Dim selEQ As IEquipment = Nothing
         Dim selNeoDeviceNeo As MELDAREL.Device.NEO240EN = Nothing
 
         Dim lstLiveSources As Collection = Nothing

@@ -74,7 +74,7 @@ Module mdlNEOinfo
         ' The array has one byte per requested id, so an empty input gives a zero-length array.
         Dim ids(flexnetIds.Length - 1) As Byte
 
-        neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE)
+        neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         If neoMaster Is Nothing Then Exit Sub
         neo_dev = neoMaster.DLLReference
         If neo_dev Is Nothing Then Exit Sub
@@ -135,7 +135,7 @@ Module mdlNEOinfo
 
         If General.Sistema.WorkMode <> Sys.WorkingMode.Online Then Exit Sub
 
-        neoctrl = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE)
+        neoctrl = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         For i As Integer = 0 To flexnetIds.Length - 1
             neoext = General.Sistema.getEquipmentNEOextensionByFlexnetId(CByte(flexnetIds(i)))
             If Not neoext Is Nothing Then
@@ -156,7 +156,7 @@ Module mdlNEOinfo
         Dim neoMaster As NEO = Nothing
         Dim neo_dev As MELDAREL.Device.NEO240EN = Nothing
 
-        neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE)
+        neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         If neoMaster Is Nothing Then Exit Sub
         neo_dev = neoMaster.DLLReference
         If neo_dev Is Nothing Then Exit Sub
@@ -185,7 +185,7 @@ Module mdlNEOinfo
     ''' only when not online.
     ''' </summary>
     Friend Sub hGui_RemoveNEOmaster(ByVal key As String)
-        Dim ctrl As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER)
+        Dim ctrl As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
         If Not ctrl Is Nothing AndAlso ctrl.Key = key Then
             'El equipo a borrar es el master
@@ -225,7 +225,7 @@ Module mdlNEOinfo
             End If
         Else
             'Revisar si es el backup
-            ctrl = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_BACKUP)
+            ctrl = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
             If Not ctrl Is Nothing AndAlso ctrl.Key = key Then
                 If General.Sistema.WorkMode <> Sys.WorkingMode.Online Then
                     'Borrar backup
@@ -285,7 +285,7 @@ Module mdlNEOinfo
         'Verificar la conexión con el equipo
         If fcCheckNeoMasterAvailable()("state") <> API_RESULT.OK Then
             'No hay conexión con el equipo
-            Dim master As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE)
+            Dim master As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             ' With no connection, only the active controller is listed, with placeholders: index
             ' "001", outputs fixed at "1-8 (8)", and all device fields empty.
             If Not master Is Nothing Then
@@ -421,29 +421,29 @@ Module mdlNEOinfo
                             'No compatible (extension not compatible)
                             'No supported (extension model not compatible)
                             'Blocked (extension assigned to another master)
-                            If CType(eq, IEquipment_MELDAREL).DLLReference.Connected Then
+                            If CType(eq, NEOExtension).DLLReference.Connected Then
                                 ' Checks run in order and the first failing one sets the status:
                                 ' model code, expected model, firmware, master assignment, then
                                 ' ring link.
-                                If fsGetInnerModelStringFromModelCode(CType(eq, IEquipment_MELDAREL).DLLReference.NeoConfig.deviceInfo.modelCode) <> CType(eq, IEquipment_MELDAREL).DLLReference.NeoConfig.deviceInfo.modelo Then
+                                If fsGetInnerModelStringFromModelCode(CType(eq, NEOExtension).DLLReference.NeoConfig.deviceInfo.modelCode) <> CType(eq, NEOExtension).DLLReference.NeoConfig.deviceInfo.modelo Then
                                     neoInfoOnlineNeoStatus = My.Resources.StringResources.ErrorModeloDeEquipoDesconocido
-                                ElseIf eq.Model <> CType(eq, IEquipment_MELDAREL).DLLReference.NeoConfig.deviceInfo.modelo Then
+                                ElseIf eq.Model <> CType(eq, NEOExtension).DLLReference.NeoConfig.deviceInfo.modelo Then
                                     neoInfoOnlineNeoStatus = My.Resources.StringResources.ErrorEquipoModeloNoEsperado
-                                ElseIf Not fbCheckCompatibleEtxFirmware(CType(eq, IEquipment_MELDAREL).DLLReference.EtxFwVer) Then
+                                ElseIf Not fbCheckCompatibleEtxFirmware(CType(eq, NEOExtension).DLLReference.EtxFwVer) Then
                                     neoInfoOnlineNeoStatus = My.Resources.StringResources.ErrorFirmwareNoCompatibleCorto
                                 Else
-                                    If CType(eq, IEquipment_MELDAREL).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP Is Nothing Then
+                                    If CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP Is Nothing Then
                                         'Not assigned
                                         neoInfoOnlineNeoStatus = My.Resources.StringResources.Cogido
                                         'Figure out if it's assigned to another NEO master
-                                    ElseIf Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE).DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable _
-                                       AndAlso Not String.Join(".", CType(eq, IEquipment_MELDAREL).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) = String.Join(".", General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE).DLLReference.NeoConfig.ethConfig.ip) Then
+                                    ElseIf Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable _
+                                       AndAlso Not String.Join(".", CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) = String.Join(".", General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.ethConfig.ip) Then
                                         neoInfoOnlineNeoStatus = My.Resources.StringResources.Cogido
-                                    ElseIf General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE).DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable _
-                                       AndAlso Not String.Join(".", CType(eq, IEquipment_MELDAREL).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) = String.Join(".", General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER_ACTIVE).DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
+                                    ElseIf General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable _
+                                       AndAlso Not String.Join(".", CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) = String.Join(".", General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
                                         'Take into account the case in which MASTER BKP uses MASTER MAIN as backup
                                         neoInfoOnlineNeoStatus = My.Resources.StringResources.Cogido
-                                    ElseIf CType(eq, IEquipment_MELDAREL).DLLReference.NeoConfig.flexnetSlaveConfig.linkActive = False Then
+                                    ElseIf CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.linkActive = False Then
                                         'No flexnet link through the ring
                                         neoInfoOnlineNeoStatus = My.Resources.StringResources.FLT
                                     Else

@@ -57,7 +57,7 @@ Module mdlNeoAdvanced
                     ' A Nothing devKey also compares equal to String.Empty in Visual Basic, so it
                     ' selects the master too.
                     If devKey = String.Empty Then
-                        neoAd = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference
+                        neoAd = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference
                     Else
                         eq = General.Sistema.getEquipment(devKey)
                         ' Only exact NEO or NEOExtension types are accepted. Any other type leaves
@@ -76,7 +76,7 @@ Module mdlNeoAdvanced
                     If Not IsNothing(neoAd) Then
                         Dim neoMstr As NEO
 
-                        neoMstr = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER)
+                        neoMstr = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                         col.Clear()
                         col.Add(API_RESULT.OK, "state")
 
@@ -129,9 +129,9 @@ Module mdlNeoAdvanced
             End If
 
             ' A refresh after a failure makes the next retrieval pass rebuild the rows from
-            ' NeoConfig, so a value that was not applied does not stay on screen. In Virtual mode
+            ' NeoConfig, so a value that was not applied does not stay on screen. In Offline mode
             ' it refreshes even on success.
-            If col("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Virtual Then
+            If col("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoAdvanced.pNeedDataRefresh()
             End If
         End If
@@ -166,12 +166,12 @@ Module mdlNeoAdvanced
                     col.Add(API_RESULT.MISSING_PARAMETERS, "state")
                     pShowErrorDialog(col, "")
                 Else
-                    Dim neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER)
+                    Dim neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                     neoAd = Nothing
 
                     If devKey = String.Empty Then
-                        neoAd = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference
+                        neoAd = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference
                         singleEquipment = True
                     Else
                         eq = General.Sistema.getEquipment(devKey)
@@ -326,7 +326,7 @@ Module mdlNeoAdvanced
                                     ' Serial number writes need a physical link. The check uses
                                     ' the master's working mode, even when another unit is
                                     ' targeted.
-                                    If neoMaster.GetWorkingMode = Sys.WorkingMode.Physical Then
+                                    If neoMaster.GetWorkingMode = Sys.WorkingMode.Online Then
                                         value = fsValidateStringForNEO(value)
                                         col = neoAd.foSetSerialNumber(value, True)
                                         pShowErrorDialog(col, "")
@@ -345,7 +345,7 @@ Module mdlNeoAdvanced
                 End If
             End If
 
-            If col("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Virtual Then
+            If col("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoAdvanced.pNeedDataRefresh()
             End If
         Else
@@ -380,10 +380,10 @@ Module mdlNeoAdvanced
             End If
 
             ' Screensaver settings always go to the master, since there is no device key.
-            neoAd = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER).DLLReference
+            neoAd = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference
             col = neoAd.foSetScreenSaverConfig(ena, hiVol, loVol)
 
-            If col("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Virtual Then
+            If col("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoAdvanced.pNeedDataRefresh()
             End If
         End If
@@ -463,7 +463,7 @@ Module mdlNeoAdvanced
                         End If
                     Else
                         ' Caso de ¿cualquiera? (master) o deviceId = String.Empty
-                        neoMstr = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER)
+                        neoMstr = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                         If Not IsNothing(neoMstr) Then
                             neoDll = neoMstr.DLLReference
                         End If

@@ -49,10 +49,10 @@ Module mdlNeoCobranet
                         Return
                     End If
 
-                    state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.foAddAESAudioSource(CUShort(bundle), CByte(channel), False, name, desc, False)
+                    state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foAddAESAudioSource(CUShort(bundle), CByte(channel), False, name, desc, False)
                     ' The list is reloaded only when the call failed or the tool works
                     ' disconnected. A successful change in connected mode is not re-read here.
-                    If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.DISCONNECTED Then
+                    If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                         clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
                     End If
                 Else 'Modo stream
@@ -84,11 +84,11 @@ Module mdlNeoCobranet
 
                     'Lanzamos la solicitud de reserva del stream (si se ha indicado)
                     ' y una vez tenemos el stream (bien el indicado o el reservado) realizamos el enlace a la fuente.
-                    result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.foAddAESCustomStream(ipAddr, CUShort(port), bundleId, port2)
+                    result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foAddAESCustomStream(ipAddr, CUShort(port), bundleId, port2)
                     state = result
                     If state.Item("state") = API_RESULT.OK Then
                         If bundleId > 0 Then
-                            state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.foAddAESAudioSource(bundleId, CByte(channel), False, name, desc, False)
+                            state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foAddAESAudioSource(bundleId, CByte(channel), False, name, desc, False)
                         Else
                             If port2 <> 0 Then
                                 'Hay que mostrar error y salir
@@ -100,7 +100,7 @@ Module mdlNeoCobranet
                         End If
                     End If
 
-                    If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.DISCONNECTED Then
+                    If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                         clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
                     End If
                 End If
@@ -121,8 +121,8 @@ Module mdlNeoCobranet
                     Return
                 End If
 
-                state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.foAddCobranetSource(CUShort(bundle), CByte(channel), name, desc, False)
-                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.DISCONNECTED Then
+                state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foAddCobranetSource(CUShort(bundle), CByte(channel), name, desc, False)
+                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                     clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
                 End If
             End If
@@ -160,7 +160,7 @@ Module mdlNeoCobranet
                 If boolConvertOK = False Then
                     'Tenemos un identificador, hay que mirar cual es el bundle universal que almacena
                     Dim idUShort As UShort = CUShort(id)
-                    With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference
+                    With General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference
                         bundleId = 0
                         If Not (.NeoConfig.zm.sources_cn Is Nothing OrElse .NeoConfig.zm.sources_cn.Length <= 0) Then
                             For Each src As MELDAREL.Device.NEO240EN.sT_SOURCE_CN_STATUS In .NeoConfig.zm.sources_cn
@@ -182,8 +182,8 @@ Module mdlNeoCobranet
 
                 End If
 
-                state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.foEditAESAudioSource(CByte(id), bundleId, CByte(channel), fastLink, False)
-                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.DISCONNECTED Then
+                state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foEditAESAudioSource(CByte(id), bundleId, CByte(channel), fastLink, False)
+                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                     clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
                 End If
 
@@ -198,8 +198,8 @@ Module mdlNeoCobranet
                     Return
                 End If
 
-                state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.foEditCobranetSource(CByte(id), CUShort(bundle), CByte(channel), False)
-                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.DISCONNECTED Then
+                state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foEditCobranetSource(CByte(id), CUShort(bundle), CByte(channel), False)
+                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                     clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
                 End If
             End If
@@ -219,9 +219,9 @@ Module mdlNeoCobranet
         state = fcCheckNeoMasterAvailable()
 
         If state.Item("state") = API_RESULT.OK Then
-            state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.foRemoveCobranetSource(CByte(id), False)
+            state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foRemoveCobranetSource(CByte(id), False)
 
-            If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.DISCONNECTED Then
+            If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
             End If
         End If
@@ -332,7 +332,7 @@ Module mdlNeoCobranet
                     End If
                 End If
 
-                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.DISCONNECTED Then
+                If state.Item("state") <> API_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                     clsNEOcGUI.frmMain.viewProps.viewNeoCnBroadcast.pNeedDataRefresh()
                 End If
             End If
@@ -352,7 +352,7 @@ Module mdlNeoCobranet
         Dim ipAddr As String = String.Empty
         Dim port As UShort
         Try
-            If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE).DLLReference.fbGetAesStreamInfoAdv(streamId, macAddr, ipAddr, port) Then
+            If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.fbGetAesStreamInfoAdv(streamId, macAddr, ipAddr, port) Then
                 strResult = String.Format(My.Resources.StringResources.AES67RxStreamDetailsFormat, macAddr, ipAddr, port)
             End If
         Catch ex As Exception
@@ -400,7 +400,7 @@ Module mdlNeoCobranet
         'Primero comprobamos la pantalla de fuentes cn.
         If Not clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList Is Nothing Then
             If clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.fbIsVisible() Then
-                Dim neoObj As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE)
+                Dim neoObj As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 Dim TmpMacAddr As String = String.Empty
                 Dim TmpIpAddr As String = String.Empty
                 Dim TmpPort As UShort
@@ -486,7 +486,7 @@ Module mdlNeoCobranet
                 Dim sources As Integer = 0
 
                 'Obtenemos el Equipo a mostrar
-                Dim devNeo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SINGLE_DEVICE)
+                Dim devNeo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 Dim isMergedEquipment As Boolean = False
                 Dim ipAddr As String = "0.0.0.0"
 

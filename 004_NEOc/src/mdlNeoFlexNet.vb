@@ -3,7 +3,6 @@ Imports System.Security.Permissions
 Imports System.Security.Principal
 Imports System.Configuration
 Imports System.Net
-Imports NEOc.DataModels.NEOcDataModel
 Module mdlNeoFlexNet
 
     ''' <summary>
@@ -15,17 +14,17 @@ Module mdlNeoFlexNet
     Friend Sub hGui_NeoVLANEditValues(ByVal datos As String, ByVal audio As String, Optional ByVal onDevice As Boolean = False)
         Dim vlan_datos_old As UShort
         Dim error_state As New Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         Dim onIpChange As Boolean = False
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
             eq = Sistema.getEquipment(whichDevice)
-            If eq.GetType() Is GetType(DataModels.NEOcDataModel.NEO) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEO).DLLReference
+            If eq.GetType() Is GetType(NEO) Then
+                DLLref = CType(eq, NEO).DLLReference
                 onIpChange = True
-            ElseIf eq.GetType() Is GetType(DataModels.NEOcDataModel.NEOExtension) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEOExtension).DLLReference
+            ElseIf eq.GetType() Is GetType(NEOExtension) Then
+                DLLref = CType(eq, NEOExtension).DLLReference
             End If
         End If
         If DLLref IsNot Nothing Then
@@ -50,7 +49,7 @@ Module mdlNeoFlexNet
                 rackModel = eq.Model
                 unitIp = String.Join(".", DLLref.NeoConfig.ethConfig.ip)
             End If
-            If (Sistema.WorkMode = Sys.WorkingMode.offline) Then
+            If (Sistema.WorkMode = Sys.WorkingMode.Online) Then
                 If DLLref.NeoConfig.deviceInfo.etxFwVer < 302 AndAlso vlan_d = vlan_a Then  'NEO firmware version is under the minimum. The datos and audio vlans must be different
                     If error_state Is Nothing Then
                         error_state = New Collection()
@@ -96,11 +95,11 @@ Module mdlNeoFlexNet
                     error_state.Add(API_RESULT.ERROR_VLAN_AUDIO_AND_DATA_CANT_BE_EQUAL, "state", , )
                 Else
                     'Apply audio and data vlan to all equipment
-                    For Each eq_primary As DataModels.NEOcDataModel.IEquipment In Sistema.Equipment
-                        If eq_primary.GetType() = GetType(DataModels.NEOcDataModel.NEO) Then
-                            error_state = CType(eq_primary, DataModels.NEOcDataModel.NEO).DLLReference.foSetVLAN(vlan_d, vlan_a, True)
-                        ElseIf eq_primary.GetType() = GetType(DataModels.NEOcDataModel.NEOExtension) Then
-                            error_state = CType(eq_primary, DataModels.NEOcDataModel.NEOExtension).DLLReference.foSetVLAN(vlan_d, vlan_a, True)
+                    For Each eq_primary As IEquipment In Sistema.Equipment
+                        If eq_primary.GetType() = GetType(NEO) Then
+                            error_state = CType(eq_primary, NEO).DLLReference.foSetVLAN(vlan_d, vlan_a, True)
+                        ElseIf eq_primary.GetType() = GetType(NEOExtension) Then
+                            error_state = CType(eq_primary, NEOExtension).DLLReference.foSetVLAN(vlan_d, vlan_a, True)
                         End If
                         If error_state("state") <> 1 Then Exit For
                     Next
@@ -109,7 +108,7 @@ Module mdlNeoFlexNet
             clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
             pShowErrorDialog(error_state, "")
             If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = 1 Then
-                CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).pCloseVlanEditor()
+                CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pCloseVlanEditor()
             End If
         End If
     End Sub
@@ -121,15 +120,15 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoEnableSubnetBroadcastMode(ByVal val As Boolean)
         Dim error_state As Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
             eq = Sistema.getEquipment(whichDevice)
-            If eq.GetType() Is GetType(DataModels.NEOcDataModel.NEO) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEO).DLLReference
-            ElseIf eq.GetType() Is GetType(DataModels.NEOcDataModel.NEOExtension) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEOExtension).DLLReference
+            If eq.GetType() Is GetType(NEO) Then
+                DLLref = CType(eq, NEO).DLLReference
+            ElseIf eq.GetType() Is GetType(NEOExtension) Then
+                DLLref = CType(eq, NEOExtension).DLLReference
             End If
         End If
         If DLLref IsNot Nothing Then
@@ -147,15 +146,15 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoEnablePortXAudioOnEMGEdit(ByVal val As String)
         Dim error_state As Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
             eq = Sistema.getEquipment(whichDevice)
-            If eq.GetType() Is GetType(DataModels.NEOcDataModel.NEO) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEO).DLLReference
-            ElseIf eq.GetType() Is GetType(DataModels.NEOcDataModel.NEOExtension) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEOExtension).DLLReference
+            If eq.GetType() Is GetType(NEO) Then
+                DLLref = CType(eq, NEO).DLLReference
+            ElseIf eq.GetType() Is GetType(NEOExtension) Then
+                DLLref = CType(eq, NEOExtension).DLLReference
             End If
         End If
         If DLLref IsNot Nothing Then
@@ -179,15 +178,15 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoEnablePortXDataOnEMGEdit(ByVal val As String)
         Dim error_state As Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
             eq = Sistema.getEquipment(whichDevice)
-            If eq.GetType() Is GetType(DataModels.NEOcDataModel.NEO) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEO).DLLReference
-            ElseIf eq.GetType() Is GetType(DataModels.NEOcDataModel.NEOExtension) Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEOExtension).DLLReference
+            If eq.GetType() Is GetType(NEO) Then
+                DLLref = CType(eq, NEO).DLLReference
+            ElseIf eq.GetType() Is GetType(NEOExtension) Then
+                DLLref = CType(eq, NEOExtension).DLLReference
             End If
         End If
         If DLLref IsNot Nothing Then
@@ -214,19 +213,19 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoPlusMasterBackupEditValues(ByVal enable As Boolean, ByVal masterIp As String, ByVal backupIp As String)
         Dim error_state As New Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).fsWhichDevice()
+        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         Dim neoplusCount As Integer = 0
-        If Sistema.WorkMode = Sys.WorkingMode.offline Then
+        If Sistema.WorkMode = Sys.WorkingMode.Online Then
             clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.AvisoConfiguracionMasterBackupSoloOffline,
                                     STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
             Exit Sub
         End If
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
             eq = Sistema.getEquipment(whichDevice)
-            If eq.GetType() Is GetType(DataModels.NEOcDataModel.NEO) AndAlso CType(eq, DataModels.NEOcDataModel.NEO).IsNeoPlus Then
-                DLLref = CType(eq, DataModels.NEOcDataModel.NEO).DLLReference
+            If eq.GetType() Is GetType(NEO) AndAlso CType(eq, NEO).IsNeoPlus Then
+                DLLref = CType(eq, NEO).DLLReference
             End If
         End If
         If DLLref IsNot Nothing Then
@@ -285,11 +284,11 @@ Module mdlNeoFlexNet
 
             If valid Then error_state = DLLref.foSetMasterBackupModeConfig(enable, masterIp, backupIp)
             If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = 1 Then
-                CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).pCloseMasterBackupEditor()
+                CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pCloseMasterBackupEditor()
 
                 'Checking if neo plus have changed or have to be created
-                Dim neoPlus1 As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.A)
-                Dim neoPlus2 As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.B)
+                Dim neoPlus1 As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+                Dim neoPlus2 As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                 Dim tmpString As String = String.Empty
                 Dim updateMasterBackupIp As Boolean = False
                 If Not enable AndAlso neoPlus2 IsNot Nothing Then
@@ -353,23 +352,23 @@ Module mdlNeoFlexNet
             Exit Sub
         End If
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
-            If clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet IsNot Nothing AndAlso CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).fbIsVisible() Then
-                Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).fsWhichDevice()
+            If clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet IsNot Nothing AndAlso CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fbIsVisible() Then
+                Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
                 Dim eq As IEquipment = Nothing
                 Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
                 If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
                     eq = Sistema.getEquipment(whichDevice)
-                    If eq.GetType() Is GetType(DataModels.NEOcDataModel.NEO) Then
-                        DLLref = CType(eq, DataModels.NEOcDataModel.NEO).DLLReference
-                    ElseIf eq.GetType() Is GetType(DataModels.NEOcDataModel.NEOExtension) Then
-                        DLLref = CType(eq, DataModels.NEOcDataModel.NEOExtension).DLLReference
+                    If eq.GetType() Is GetType(NEO) Then
+                        DLLref = CType(eq, NEO).DLLReference
+                    ElseIf eq.GetType() Is GetType(NEOExtension) Then
+                        DLLref = CType(eq, NEOExtension).DLLReference
                     End If
                 End If
                 If DLLref IsNot Nothing Then
                     If neoUpdateOther Then
                         clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
                         neoUpdateOther = False
-                    ElseIf CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).fbNeedDataRefresh() Then
+                    ElseIf CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fbNeedDataRefresh() Then
                         Dim setup_data As New Collection
                         Dim entry_nr As Byte = 1
                         Dim val As String = String.Empty
@@ -378,19 +377,19 @@ Module mdlNeoFlexNet
                             entry_nr = 1
                             'Entry with VLAN datos
                             val = .vlan_datos.ToString()
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANdatos, val)
+                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANdatos, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
                             'Entry with VLAN audio
                             entry_nr = 2
                             val = .vlan_audio.ToString()
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANaudio, val)
+                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANaudio, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
                         End With
                         'Getting broadcast info
                         If TypeOf (eq) Is NEO Then
                             entry_nr = 3
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsViewNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.HabilitarModoBroadcastSubred, DLLref.NeoConfig.deviceInfo.enableFlexnetSubnetBroadcast)
+                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.HabilitarModoBroadcastSubred, DLLref.NeoConfig.deviceInfo.enableFlexnetSubnetBroadcast)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
                         End If
                         clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pDataRefreshed(setup_data)
@@ -400,27 +399,27 @@ Module mdlNeoFlexNet
                 End If
             End If
             'CHECK Master backup config view is visible
-            If clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup IsNot Nothing AndAlso CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).fbIsVisible() Then
-                Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).fsWhichDevice()
+            If clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup IsNot Nothing AndAlso CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fbIsVisible() Then
+                Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fsWhichDevice()
                 Dim eq As IEquipment = Nothing
                 Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
                 If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
                     eq = Sistema.getEquipment(whichDevice)
-                    If eq.GetType() Is GetType(DataModels.NEOcDataModel.NEO) Then
-                        DLLref = CType(eq, DataModels.NEOcDataModel.NEO).DLLReference
+                    If eq.GetType() Is GetType(NEO) Then
+                        DLLref = CType(eq, NEO).DLLReference
                     End If
                 End If
                 If DLLref IsNot Nothing Then
                     If neoUpdateOther Then
                         clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pNeedDataRefresh()
                         neoUpdateOther = False
-                    ElseIf CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).fbNeedDataRefresh() Then
+                    ElseIf CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fbNeedDataRefresh() Then
                         Dim setup_data As New Collection
                         Dim entry_nr As Byte = 1
                         Dim val As String = String.Empty
                         'Getting master/backup info
                         With DLLref.NeoConfig.deviceInfo.masterBkpConfig
-                            If General.Sistema.WorkMode = Sys.WorkingMode.offline Then
+                            If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                 If .enable Then
                                     If .iAmBackup Then
                                         val = My.Resources.StringResources.NeoPlusMasterBackupBackup
@@ -438,24 +437,24 @@ Module mdlNeoFlexNet
                             Else
                                 val = String.Empty
                             End If
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupEstado, val)
+                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupEstado, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
                             entry_nr = entry_nr + 1
                             val = mdlGeneralGUI.fsBool2YesNo(.enable)
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupHabilitado, val)
+                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupHabilitado, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
 
                             entry_nr = entry_nr + 1
                             val = String.Join(".", .MainMasterIP)
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupMasterIp, val)
+                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupMasterIp, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
 
                             entry_nr = entry_nr + 1
                             val = String.Join(".", .BackupMasterIP)
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsViewNeoPlusMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupBackupIp, val)
+                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupBackupIp, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
                         End With

@@ -1,12 +1,11 @@
 Imports MELDAREL.Device.NEO240EN
-Imports NEO240_DLL
 
 Module mdlNeoGpio
 
     Friend Sub hGui_GpioEditFunction(id As String, func As String)
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
             Dim result As MELDAREL.Device.NEO240EN.enRESULT_CODES
-            Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARY_SYSTEM_COMPONENT)
+            Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             ' Input (1) is the default when func matches neither label. Output is 0.
             Dim dir As Byte = 1
             If func = My.Resources.StringResources.Entrada Then
@@ -25,7 +24,7 @@ Module mdlNeoGpio
     Friend Sub hGui_GpioStartRefresh(waitTxt As String)
         On Error Resume Next
         clsNEOcGUI.pShowWaitDialog(waitTxt, STR_APP_NAME)
-        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARY_SYSTEM_COMPONENT)
+        Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         neo.DLLReference.EventManagerActivateSubscription(NEO_EVENT_CLASS.GPIO_STATUS)
         tmrNEOGpioDataRetrieval.Start()
     End Sub
@@ -33,9 +32,9 @@ Module mdlNeoGpio
     Friend Sub hGui_GpioStopRefresh()
         On Error Resume Next
         ' Each level is checked before cancelling. The timer stops either way.
-        If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARY_SYSTEM_COMPONENT) IsNot Nothing Then
-            If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARY_SYSTEM_COMPONENT).DLLReference IsNot Nothing Then
-                General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.PRIMARY_SYSTEM_COMPONENT).DLLReference.EventManagerCancelSubscription()
+        If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER) IsNot Nothing Then
+            If General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference IsNot Nothing Then
+                General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.EventManagerCancelSubscription()
             End If
         End If
         tmrNEOGpioDataRetrieval.Stop()

@@ -8,7 +8,7 @@ Module mdlNeoOther
     ''' </summary>
     Friend Sub hGui_ResetNEOdevice(ByVal key As String)
         Dim rBack As Collection = fcCheckNeoMasterAvailable()
-        Dim selEQ As General.IEquipment = Nothing
+        Dim selEQ As IEquipment = Nothing
 
         If rBack("state") = API_RESULT.OK Then
             ' Cleared so that only this reset's outcome is reported. The "DEVctrl" path adds a
@@ -16,8 +16,8 @@ Module mdlNeoOther
             rBack.Clear()
 
             If key = "DEVctrl" Then
-                Dim selNEO1 As General.IEquipment = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVctrl_NEO1)
-                Dim selNEO2 As General.IEquipment = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVctrl_NEO2)
+                Dim selNEO1 As IEquipment = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+                Dim selNEO2 As IEquipment = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
                 If Sistema.WorkMode = Sys.WorkingMode.Online Then
                     ' Resets are refused while the system is in emergency state.

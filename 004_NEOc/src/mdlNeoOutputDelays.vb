@@ -21,7 +21,7 @@ Module mdlNeoOutputDelays
     ''' and with no handler here the exception reaches the caller.
     ''' </summary>
     Friend Sub hGui_NeoSetOutputDelays(ByVal devKey As String, ByVal delays() As String)
-        Dim genEquip As Sys.IEquipment = Nothing
+        Dim genEquip As IEquipment = Nothing
         Dim neoEquip As MELDAREL.Device.NEO240EN = Nothing
         Dim values() As Byte = {}
 
@@ -58,7 +58,7 @@ Module mdlNeoOutputDelays
 
             pShowErrorDialog(res, "")
 
-            If (General.Sistema.WorkMode = Sys.WorkingMode.EDIT_CONFIG) Then
+            If (General.Sistema.WorkMode = Sys.WorkingMode.Offline) Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoOutputDelays.pNeedDataRefresh()
             End If
 
@@ -91,7 +91,7 @@ Module mdlNeoOutputDelays
             If (clsNEOcGUI.frmMain.viewProps.viewNeoOutputDelays IsNot Nothing AndAlso clsNEOcGUI.frmMain.viewProps.viewNeoOutputDelays.fbIsVisible) Then
 
                 Dim devKey As String = clsNEOcGUI.frmMain.viewProps.viewNeoOutputDelays.fsWhichDevice
-                Dim genEquip As Sys.IEquipment = Nothing
+                Dim genEquip As IEquipment = Nothing
                 Dim neoEquip As MELDAREL.Device.NEO240EN = Nothing
                 Dim avTmpOutIdx As UInt16 = 0
                 Dim avTmpOutName As String = String.Empty
@@ -137,9 +137,9 @@ Module mdlNeoOutputDelays
 
                                     ' Channel ids are one-based. With FirstOutputChannelId 17,
                                     ' output 0 is channel 17, shown as "0017", and its name is
-                                    ' outputs(16) of the SECUENCIA_PRUEBAS equipment.
+                                    ' outputs(16) of the ACTIVE_CONTROLLER equipment.
                                     avTmpOutIdx = CType(genEquip, NEOExtension).FirstOutputChannelId + neoOutIdx
-                                    avTmpOutName = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SECUENCIA_PRUEBAS).DLLReference.NeoConfig.zm.outputs(avTmpOutIdx - 1).name
+                                    avTmpOutName = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zm.outputs(avTmpOutIdx - 1).name
 
                                     'calculamos los milisegundos - cuantos Tics
                                     milisDelay = .valueMs(neoOutIdx) \ 24

@@ -16,7 +16,7 @@ Friend Module mdlNeoPrioConfig
     ''' nothing.
     ''' </summary>
     Friend Sub hGui_NeoSetInputPrioGain(ByVal devKey As String, ByVal prioVol As Decimal)
-        Dim selEQ As General.IEquipment = Nothing
+        Dim selEQ As IEquipment = Nothing
         Dim selNeoDeviceNeo As MELDAREL.Device.NEO240EN = Nothing
 
 
@@ -30,14 +30,14 @@ Friend Module mdlNeoPrioConfig
         If Not selNeoDeviceNeo Is Nothing Then
             ' CSByte rounds half to even and throws outside -128..127, so -6.5 is sent as -6.
             Call pShowErrorDialog(selNeoDeviceNeo.foSetPrioInVolume(CSByte(prioVol)), "")
-            If Sistema.WorkMode = sys.WorkingMode.Normal Then
+            If Sistema.WorkMode = sys.WorkingMode.Offline Then
                 Call frmMain.viewProps.viewNeoPrioConfig.pNeedDataRefresh()
             End If
         End If
     End Sub
 
     Friend Sub hGui_NeoSetOutChPrioConfig(ByVal devkey As String, ByVal chOut As String, ByVal vol As String, ByVal ovMute As Boolean, ByVal ovVol As Boolean, ByVal offVol As Boolean)
-        Dim selEQ As General.IEquipment = Nothing
+        Dim selEQ As IEquipment = Nothing
         Dim selNeoDeviceNeo As MELDAREL.Device.NEO240EN = Nothing
         Dim bAPP As Boolean = False
         Dim idCh As Byte = 0
@@ -60,7 +60,7 @@ Friend Module mdlNeoPrioConfig
             Call pShowErrorDialog(selNeoDeviceNeo.foSetOutputPrioConfig(idCh, bAPP, ovMute, ovVol, offVol, CSByte(vol)), "")
 
 
-            If Sistema.WorkMode = Sys.WorkingMode.Normal Then
+            If Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 Call frmMain.viewProps.viewNeoPrioConfig.pNeedDataRefresh()
             End If
         End If
@@ -73,7 +73,7 @@ Friend Module mdlNeoPrioConfig
     ''' </summary>
     Friend Sub hAPI_NeoPrioConfigDataRetrieval()
         Dim selEQkey As String
-        Dim selEQ As General.IEquipment = Nothing
+        Dim selEQ As IEquipment = Nothing
         Dim selNeoDeviceNeo As MELDAREL.Device.NEO240EN = Nothing
 
         Dim lstPrioConfig As Collection = Nothing

@@ -7,7 +7,7 @@ Friend Module mdlNeoPttConfig
         Dim rback As Collection = fcCheckNeoMasterAvailable()
 
         If rback("state") = API_RESULT.OK Then
-            Dim selDevice As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.DEVctrl_LOC_NEO)
+            Dim selDevice As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim boolValue As Boolean = fbYesNo2Bool(value)
 
 
@@ -64,7 +64,7 @@ Friend Module mdlNeoPttConfig
                 Dim RecList As New Collection
                 Dim strNeoText As String
                 Dim selEQkey = frmMain.viewProps.viewNeoPttConfig.fsWhichDevice
-                Dim selEQ As General.IEquipment = Nothing
+                Dim selEQ As IEquipment = Nothing
                 Dim selNeoDeviceNeo As MELDAREL.Device.NEO240EN = Nothing
 
                 If selEQkey IsNot Nothing AndAlso selEQkey <> String.Empty Then

@@ -24,7 +24,7 @@ Module mdlNeoScreensaver
         If fcCheckNeoMasterAvailable("state") = API_RESULT.OK Then
             If Not clsNEOcGUI.frmMain.viewProps.viewNeoScreensaver Is Nothing AndAlso
                     clsNEOcGUI.frmMain.viewProps.viewNeoScreensaver.fbIsVisible Then
-                Dim neoref As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SLAVE)
+                Dim neoref As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 ' No refresh while the user is editing, so pending edits are not overwritten.
                 If Not clsNEOcGUI.frmMain.viewProps.viewNeoScreensaver.fbIsInEditMode Then

@@ -44,13 +44,13 @@ Module mdlNeoSerialPorts
             If ((iSerialMode >= 0) And (iBaudRate >= 0) And (iParity >= 0) And (iStopBits >= 0)) Then
 
                 'obtenemos el equipo
-                Dim foundEquip As Sys.IEquipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SECUENCIA_PRUEBAS)
+                Dim foundEquip As IEquipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 fcRes.Clear()
                 fcRes.Add(API_RESULT.OK, "state")
 
                 'si conseguimos el equipo
-                General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SECUENCIA_PRUEBAS).DLLReference.foSetSerialPortConfig( _
+                General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSerialPortConfig( _
                                     portVA, _
                                     CType(iSerialMode, MELDAREL.Device.NEO240EN.SERIAL_MODES), _
                                     CType(iBaudRate, MELDAREL.Device.NEO240EN.SERIAL_BAUD_RATES), _
@@ -143,7 +143,7 @@ Module mdlNeoSerialPorts
 
                     'obtenemos el equipo
                     Dim devKey As String = clsNEOcGUI.frmMain.viewProps.viewNeoSerialPorts.fsWhichDevice
-                    Dim genEquip As Sys.IEquipment = Nothing
+                    Dim genEquip As IEquipment = Nothing
                     Dim neoEquip As NEO = Nothing
 
                     'buscamos el dispositivo 

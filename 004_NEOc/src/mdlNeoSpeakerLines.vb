@@ -54,10 +54,10 @@ Module mdlNeoSpeakerLines
             End Select
 
 
-            ' A failed write, or LOCAL mode, marks the list for reload so the row is rebuilt from
+            ' A failed write, or Offline mode, marks the list for reload so the row is rebuilt from
             ' the stored configuration on the next timer tick.
             If res("state") <> 1 Or _
-                Sistema.WorkMode = Sys.WorkingMode.LOCAL Then
+                Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
             End If
@@ -108,7 +108,7 @@ Module mdlNeoSpeakerLines
 
 
             If res("state") <> 1 Or _
-                Sistema.WorkMode = Sys.WorkingMode.LOCAL Then
+                Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
 
@@ -169,7 +169,7 @@ Module mdlNeoSpeakerLines
             End Select
 
             If res("state") <> 1 Or _
-                Sistema.WorkMode = Sys.WorkingMode.LOCAL Then
+                Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
             End If
@@ -216,7 +216,7 @@ Module mdlNeoSpeakerLines
             res = refDev.foSetLineProtectEnable(val, lineNumber)
 
             If res("state") <> 1 Or _
-                Sistema.WorkMode = Sys.WorkingMode.LOCAL Then
+                Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
             End If
@@ -240,8 +240,8 @@ Module mdlNeoSpeakerLines
 
         Dim lines() As Byte = {}
 
-        ' Calibration is refused in LOCAL mode with a warning. Nothing is sent.
-        If Sistema.WorkMode = Sys.WorkingMode.LOCAL Then
+        ' Calibration is refused in Offline mode with a warning. Nothing is sent.
+        If Sistema.WorkMode = Sys.WorkingMode.Offline Then
             foShowOkDialog(My.Resources.StringResources.SistemaNoEnlazado, _
                            STR_APP_NAME, clsFrmDialog.Image.Warning)
         Else
@@ -308,7 +308,7 @@ Module mdlNeoSpeakerLines
                                               lowerZtol, _
                                               upperZtol)
             If res("state") <> 1 Or _
-                Sistema.WorkMode = Sys.WorkingMode.LOCAL Then
+                Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
 
@@ -328,7 +328,7 @@ Module mdlNeoSpeakerLines
         ' The initial fetch runs only when the master answers. The timer starts regardless and
         ' keeps retrying on each tick.
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
-            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYSCTRL_NEO).DLLReference.foGetAmpSupervisionData(100)
+            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foGetAmpSupervisionData(100)
         End If
 
         tmrNEOSpeakerLinesDataRetrieval.Start()
@@ -361,7 +361,7 @@ Module mdlNeoSpeakerLines
         Dim e As IEquipment = Nothing
         Dim refDev As MELDAREL.Device.NEO240EN = Nothing
         Dim output_count As Integer = 0
-        Dim m As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYSCTRL_NEO)
+        Dim m As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         Dim backupCh As Boolean = False
 
         If key IsNot Nothing Then

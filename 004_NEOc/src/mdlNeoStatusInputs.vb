@@ -544,9 +544,9 @@ Module mdlNeoStatusInputs
                                     status = String.Empty
                                     field4 = String.Empty
                                 End If
-                                ' The ON/OFF value column is filled only in normal work mode; in
+                                ' The ON/OFF value column is filled only in Online work mode; in
                                 ' any other mode it is left empty.
-                                If General.Sistema.WorkMode = Sys.WorkingMode.normal Then
+                                If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                     If neoDll.NeoConfig.eci.RST_value Then
                                         field6 = My.Resources.StringResources._On.ToUpper
                                     Else
@@ -578,7 +578,7 @@ Module mdlNeoStatusInputs
                                     status = String.Empty
                                     field4 = String.Empty
                                 End If
-                                If General.Sistema.WorkMode = Sys.WorkingMode.normal Then
+                                If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                     If neoDll.NeoConfig.eci.EMG_value Then
                                         field6 = My.Resources.StringResources._On.ToUpper
                                     Else
@@ -607,7 +607,7 @@ Module mdlNeoStatusInputs
                                         status = String.Empty
                                         field4 = String.Empty
                                     End If
-                                    If General.Sistema.WorkMode = Sys.WorkingMode.normal Then
+                                    If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                         If neoDll.NeoConfig.eci.Zx_values(z - 1) Then
                                             field6 = My.Resources.StringResources._On.ToUpper
                                         Else
@@ -736,7 +736,7 @@ Module mdlNeoStatusInputs
                         ' only rewrites the value column of the reset, emergency and zone rows,
                         ' using the same 0001-based keys as the rebuild. Power rows are not
                         ' touched here.
-                        If General.Sistema.WorkMode = Sys.WorkingMode.normal Then
+                        If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                             If neoDll.NeoConfig.eci.RST_value Then
                                 field6 = My.Resources.StringResources._On.ToUpper
                             Else
@@ -747,7 +747,7 @@ Module mdlNeoStatusInputs
                         End If
                         Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), field6)
                         line += 1
-                        If General.Sistema.WorkMode = Sys.WorkingMode.normal Then
+                        If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                             If neoDll.NeoConfig.eci.EMG_value Then
                                 field6 = My.Resources.StringResources._On.ToUpper
                             Else
@@ -759,7 +759,7 @@ Module mdlNeoStatusInputs
                         Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), field6)
                         For z As Integer = 1 To outCount
                             line += 1
-                            If General.Sistema.WorkMode = Sys.WorkingMode.normal Then
+                            If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                 If neoDll.NeoConfig.eci.Zx_values(z - 1) Then
                                     field6 = My.Resources.StringResources._On.ToUpper
                                 Else

@@ -61,78 +61,78 @@ Module mdlOEM
 
     '=============================
 
-    Public STR_COMPANY_NAME As Object = MELDAREL.COMPANY_NAME
+    Public STR_COMPANY_NAME As Object = My.Resources.MELDAREL.COMPANY_NAME
 
-    Public STR_COMPANY_COPYRIGHT As Object = MELDAREL.COPYRIGHT
+    Public STR_COMPANY_COPYRIGHT As Object = My.Resources.MELDAREL.COPYRIGHT
 
-    Public STR_COMPANY_ADDR1 As Object = MELDAREL.COMPANY_ADDRESS1
+    Public STR_COMPANY_ADDR1 As Object = My.Resources.MELDAREL.COMPANY_ADDRESS1
 
-    Public STR_COMPANY_ADDR2 As Object = MELDAREL.COMPANY_ADDRESS2
+    Public STR_COMPANY_ADDR2 As Object = My.Resources.MELDAREL.COMPANY_ADDRESS2
 
-    Public STR_COMPANY_ADDR3 As Object = MELDAREL.COMPANY_ADDRESS3
+    Public STR_COMPANY_ADDR3 As Object = My.Resources.MELDAREL.COMPANY_ADDRESS3
 
-    Public STR_COMPANY_ADDR4 As Object = MELDAREL.COMPANY_ADDRESS4
+    Public STR_COMPANY_ADDR4 As Object = My.Resources.MELDAREL.COMPANY_ADDRESS4
 
-    Public STR_COMPANY_EMAIL As Object = MELDAREL.COMPANY_EMAIL
+    Public STR_COMPANY_EMAIL As Object = My.Resources.MELDAREL.COMPANY_EMAIL
 
-    Public STR_COMPANY_FAX As Object = MELDAREL.COMPANY_FAX
+    Public STR_COMPANY_FAX As Object = My.Resources.MELDAREL.COMPANY_FAX
 
-    Public STR_COMPANY_TEL As Object = MELDAREL.COMPANY_TEL
+    Public STR_COMPANY_TEL As Object = My.Resources.MELDAREL.COMPANY_TEL
 
-    Public STR_COMPANY_WEB As Object = MELDAREL.COMPANY_WEB
+    Public STR_COMPANY_WEB As Object = My.Resources.MELDAREL.COMPANY_WEB
 
-    Public STR_APP_NAME As Object = MELDAREL.APP_NAME
+    Public STR_APP_NAME As Object = My.Resources.MELDAREL.APP_NAME
 
-    Public STR_APP_NAME_SHORT As Object = MELDAREL.APP_NAME_SHORT
+    Public STR_APP_NAME_SHORT As Object = My.Resources.MELDAREL.APP_NAME_SHORT
 
-    Public STR_SYS_MIC_PA As Object = MELDAREL.SYS_MIC_PA
-    Public STR_SYS_MIC_PA_PLUS As Object = MELDAREL.SYS_MIC_PA_PLUS
-    Public STR_SYS_MIC_E As Object = MELDAREL.SYS_MIC_E
+    Public STR_SYS_MIC_PA As Object = My.Resources.MELDAREL.SYS_MIC_PA
+    Public STR_SYS_MIC_PA_PLUS As Object = My.Resources.MELDAREL.SYS_MIC_PA_PLUS
+    Public STR_SYS_MIC_E As Object = My.Resources.MELDAREL.SYS_MIC_E
     ''' <summary>
     ''' Same resource as the next line, so the standalone and plain 8060 names are equal. Lookups
     ''' match whichever is tested first.
     ''' </summary>
-    Public STR_SYS_CTRL_8060_STANDALONE As String = MELDAREL.SYS_CTRL_8060
-    Public STR_SYS_CTRL_8060 As String = MELDAREL.SYS_CTRL_8060
-    Public STR_SYS_CTRL_8060_PLUS As String = MELDAREL.SYS_CTRL_8060_PLUS
-    Public STR_SYS_EXT_8120 As String = MELDAREL.SYS_EX_8120
-    Public STR_SYS_EXT_8250 As String = MELDAREL.SYS_EX_8250
+    Public STR_SYS_CTRL_8060_STANDALONE As String = My.Resources.MELDAREL.SYS_CTRL_8060
+    Public STR_SYS_CTRL_8060 As String = My.Resources.MELDAREL.SYS_CTRL_8060
+    Public STR_SYS_CTRL_8060_PLUS As String = My.Resources.MELDAREL.SYS_CTRL_8060_PLUS
+    Public STR_SYS_EXT_8120 As String = My.Resources.MELDAREL.SYS_EX_8120
+    Public STR_SYS_EXT_8250 As String = My.Resources.MELDAREL.SYS_EX_8250
     ''' <summary>
     ''' Same resource as the next line, so the L and non-L 4250 names are equal.
     ''' </summary>
-    Public STR_SYS_EXT_4250_L As String = MELDAREL.SYS_EX_4250
-    Public STR_SYS_EXT_4250 As String = MELDAREL.SYS_EX_4250
-    Public STR_SYS_EXT_4500_L As String = MELDAREL.SYS_EX_4500L
-    Public STR_SYS_EXT_4500 As String = MELDAREL.SYS_EX_4500
-    Public STR_SYS_EXT_4250_PLUS As String = MELDAREL.SYS_EX_4250_PLUS
-    Public STR_SYS_EXT_4500_PLUS As String = MELDAREL.SYS_EX_4500_PLUS
-    Public STR_SYS_EXT_4500_L_PLUS As String = MELDAREL.SYS_EX_4500L_PLUS
-    Public STR_SYS_EXT_8250_PLUS As String = MELDAREL.SYS_EX_8250_PLUS
-    Public STR_SYS_ONE As String = MELDAREL.SYS_ONE
-    Public STR_SYS_NEXO As String = MELDAREL.SYS_NEXO
-    Public STR_SYS_NEXOv2 As String = MELDAREL.SYS_NEXOv2
-    Public STR_SYS_MIPAUD As String = MELDAREL.SYS_MIPAUD
-    Public STR_SYS_VAP1DE As String = MELDAREL.SYS_MIC_E_DE
-    Public STR_SYS_VAP1FES As String = MELDAREL.SYS_MIC_E_FES
-    Public STR_SYS_VCC As String = MELDAREL.SYS_VCC
+    Public STR_SYS_EXT_4250_L As String = My.Resources.MELDAREL.SYS_EX_4250
+    Public STR_SYS_EXT_4250 As String = My.Resources.MELDAREL.SYS_EX_4250
+    Public STR_SYS_EXT_4500_L As String = My.Resources.MELDAREL.SYS_EX_4500L
+    Public STR_SYS_EXT_4500 As String = My.Resources.MELDAREL.SYS_EX_4500
+    Public STR_SYS_EXT_4250_PLUS As String = My.Resources.MELDAREL.SYS_EX_4250_PLUS
+    Public STR_SYS_EXT_4500_PLUS As String = My.Resources.MELDAREL.SYS_EX_4500_PLUS
+    Public STR_SYS_EXT_4500_L_PLUS As String = My.Resources.MELDAREL.SYS_EX_4500L_PLUS
+    Public STR_SYS_EXT_8250_PLUS As String = My.Resources.MELDAREL.SYS_EX_8250_PLUS
+    Public STR_SYS_ONE As String = My.Resources.MELDAREL.SYS_ONE
+    Public STR_SYS_NEXO As String = My.Resources.MELDAREL.SYS_NEXO
+    Public STR_SYS_NEXOv2 As String = My.Resources.MELDAREL.SYS_NEXOv2
+    Public STR_SYS_MIPAUD As String = My.Resources.MELDAREL.SYS_MIPAUD
+    Public STR_SYS_VAP1DE As String = My.Resources.MELDAREL.SYS_MIC_E_DE
+    Public STR_SYS_VAP1FES As String = My.Resources.MELDAREL.SYS_MIC_E_FES
+    Public STR_SYS_VCC As String = My.Resources.MELDAREL.SYS_VCC
     ''' <summary>
     ''' Fallback from both name lookups. The forward lookup may return it with a '*' appended.
     ''' </summary>
     Public STR_SYS_UNKNOWN As Object = "UNKNOWN"
 
-    Public APP_COMMON_DOC_FOLDER As Object = MELDAREL.COMMON_DOC_FOLDER
+    Public APP_COMMON_DOC_FOLDER As Object = My.Resources.MELDAREL.COMMON_DOC_FOLDER
 
-    Public APP_COMMON_FILE_EXTENSION As Object = MELDAREL.COMMON_FILE_EXTENSION
+    Public APP_COMMON_FILE_EXTENSION As Object = My.Resources.MELDAREL.COMMON_FILE_EXTENSION
 
-    Public IMG_APP_ICON As Icon = MELDAREL.COMPANY_ICON
+    Public IMG_APP_ICON As Icon = My.Resources.MELDAREL.COMPANY_ICON
 
-    Public IMG_WINDOW_ICON As Image = MELDAREL.WINDOW_ICON
+    Public IMG_WINDOW_ICON As Image = My.Resources.MELDAREL.WINDOW_ICON
 
-    Public IMG_PRODUCT_LOGO As Image = MELDAREL.PRODUCT_LOGO
+    Public IMG_PRODUCT_LOGO As Image = My.Resources.MELDAREL.PRODUCT_LOGO
 
-    Public IMG_PRODUCT2_LOGO As Image = MELDAREL.PRODUCT2_LOGO
+    Public IMG_PRODUCT2_LOGO As Image = My.Resources.MELDAREL.PRODUCT2_LOGO
 
-    Public IMG_COMPANY_LOGO As Image = MELDAREL.COMPANY_LOGO
+    Public IMG_COMPANY_LOGO As Image = My.Resources.MELDAREL.COMPANY_LOGO
 
     Public BOOL_SHOW_CLOUD_LOGO As Object = True
 

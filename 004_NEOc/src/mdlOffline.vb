@@ -126,16 +126,16 @@ Module mdlOffline
       Exit Sub
     End If
 
-    main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
+    main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
     If (main Is Nothing) Then
       Exit Sub
     End If
-    backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+    backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
     If General.Sistema.EventEditActive Then
       Select Case clsNEOcGUI.foShowYesNoCancelDialog(My.Resources.StringResources.AvisoModoEdicionEventosActivo, STR_APP_NAME, clsFrmDialog.Image.Warning)
         Case DialogResult.Yes
-          Call mdlEvents.hGui_ExitEventsEditMode()
+          Call mdlEvents.hGui_ExitEventsEditMode(True)
         Case DialogResult.No
           Call mdlEvents.hGui_ExitEventsEditMode(False)
         Case Else
@@ -235,14 +235,14 @@ Module mdlOffline
     If showDialogs AndAlso mdlMain.fbCheckAudioFileTransfersAndCancelAction Then Exit Sub
 
     If Not General.Sistema Is Nothing Then
-      Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
-      Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+      Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+      Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
       If Not main Is Nothing Then
 
         If General.Sistema.EventEditActive Then
           Select Case clsNEOcGUI.foShowYesNoCancelDialog(My.Resources.StringResources.AvisoModoEdicionEventosActivo, STR_APP_NAME, clsFrmDialog.Image.Warning)
             Case DialogResult.Yes
-              Call mdlEvents.hGui_ExitEventsEditMode()
+              Call mdlEvents.hGui_ExitEventsEditMode(True)
             Case DialogResult.No
               Call mdlEvents.hGui_ExitEventsEditMode(False)
             Case Else
@@ -439,8 +439,8 @@ Module mdlOffline
     Dim voidThread As Thread = Nothing
     Dim exportSystemConfig As Boolean = True
     If Not General.Sistema Is Nothing Then
-      Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
-      Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+      Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+      Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
       If Not main Is Nothing Then
         If (main.Linked OrElse (Not backup Is Nothing AndAlso backup.Linked)) Then
           If linked Then
@@ -659,7 +659,7 @@ Module mdlOffline
               End If
 
               If update And exportSystemConfig Then
-                Call clsNEOcGUI.pShowSyncDialog(My.Resources.StringResources.ResetDeFrabrica, My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active).IP)
+                Call clsNEOcGUI.pShowSyncDialog(My.Resources.StringResources.ResetDeFrabrica, My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).IP)
                 ' The reset runs on a worker thread while this thread pumps messages, so the sync
                 ' dialog keeps repainting. devCount is passed as the thread argument.
                 voidThread = New Thread(New ParameterizedThreadStart(AddressOf pSetDevicesFactoryReset))
@@ -704,7 +704,7 @@ Module mdlOffline
                       ' The dialog stays modal until the user cancels or an update handler hides
                       ' it. The outcome is then read from the status the handler stored, and only
                       ' inside the Cancel branch.
-                      If clsNEOcGUI.foShowCancelDialog($"{My.Resources.StringResources.TiempoTranscurrido}: ", My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active).IP, clsFrmDialog.Image.Information) = Windows.Forms.DialogResult.Cancel Then
+                      If clsNEOcGUI.foShowCancelDialog($"{My.Resources.StringResources.TiempoTranscurrido}: ", My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).IP, clsFrmDialog.Image.Information) = Windows.Forms.DialogResult.Cancel Then
                         tmrUpdating.Stop()
                         ' This maps the status reported by the handler to the system flags.
                         ' updating means the user pressed Cancel before any outcome arrived.
@@ -992,15 +992,15 @@ Module mdlOffline
                 If (Not systemUpdatingStatus.cancelled) And (Not systemUpdatingStatus.errors) Then
                   If clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.AvisoBackupExportacionCorrecta, STR_APP_NAME, clsFrmDialog.Image.Question) = Windows.Forms.DialogResult.Yes Then
                     General.Sistema.SysStatus.SysUpdating = False
-                    Call clsNEOcGUI.raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.Main)
+                    Call clsNEOcGUI.raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
                     If General.Sistema.isNeoPlusProject AndAlso General.Sistema.MasterBackupEnabled Then
-                      Call clsNEOcGUI.raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.Backup)
+                      Call clsNEOcGUI.raiseUploadProjectBackup(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                     End If
                   End If
                 End If
                 ' The final software reset is skipped after a cancel or any emergency.
                 If (Not systemUpdatingStatus.cancelled) And (Not systemUpdatingStatus.emgOn) And systemUpdatingStatus.aDevicesUpdatingStatus(0).status <> eUpdatingStatus.updatingEMG Then
-                  Call clsNEOcGUI.pShowSyncDialog(My.Resources.StringResources.ReiniciarEquipos, My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Active).IP)
+                  Call clsNEOcGUI.pShowSyncDialog(My.Resources.StringResources.ReiniciarEquipos, My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).IP)
                   voidThread = New Thread(AddressOf pSetDevicesSoftwareReset)
                   voidThread.Start()
                   While voidThread.IsAlive
@@ -1057,7 +1057,7 @@ Module mdlOffline
   ''' controller is missing or offline, if the send fails, or on timeout.
   ''' </summary>
   Private Function foSetSystemVLAN(vlan_datos As UShort, vlan_audio As UShort) As Boolean
-    Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
+    Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
     Dim maxWaitTime As Integer = 0
     Dim TimeOut As Boolean = False
 
@@ -1099,11 +1099,11 @@ Module mdlOffline
     Try
       Dim zipData As IO.MemoryStream = Nothing
       If reverse Then
-        main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
-        backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
+        main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
+        backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
       Else
-        main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
-        backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+        main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        backup = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
       End If
       Dim backupEthernetConfig As New MELDAREL.Device.NEO240EN.sNEO240EN_ETHERNET_CONFIG
       Dim backupSerial As String = String.Empty
@@ -1142,8 +1142,8 @@ Module mdlOffline
   Private Sub pSystemUpdatingStatusInit()
 
     Try
-      Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
-      Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+      Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+      Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
       Dim extension As NEOExtension
       With systemUpdatingStatus
         .vlanStatus.vlan_datos = 1
@@ -1348,8 +1348,8 @@ Module mdlOffline
   ''' on-date. copyOn2Off is passed to each device's pSetOffline.
   ''' </summary>
   Private Sub pSetOffline(Optional copyOn2Off As Boolean = False, Optional copyBackupToMain As Boolean = False)
-    Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main)
-    Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup)
+    Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+    Dim backup As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
     Dim count As Byte = 0
     Dim backup_enabled As Boolean = False
     If main Is Nothing Then Exit Sub
@@ -1563,11 +1563,11 @@ Module mdlOffline
   ''' </summary>
   Private Sub hTimerMaintenanceMode()
     Try
-      If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main) Is Nothing Then
-        Call General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main).DLLReference.foSetRemoteMaintenance(True)
+      If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER) Is Nothing Then
+        Call General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.foSetRemoteMaintenance(True)
       End If
-      If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup) Is Nothing Then
-        Call General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup).DLLReference.foSetRemoteMaintenance(True)
+      If Not General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER) Is Nothing Then
+        Call General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER).DLLReference.foSetRemoteMaintenance(True)
       End If
     Catch ex As Exception
 

@@ -55,7 +55,7 @@ Module mdlPAZC
 						End If
 
 
-						neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.LINKED)
+						neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 						' A free address creates a new device. An occupied one is an error when
 						' adding; otherwise it is treated as an update of the existing device.
 						If neoMaster.PAZCdirIsFree(CByte(addr)) = True Then
@@ -132,7 +132,7 @@ Module mdlPAZC
 						Dim neoConfig As sNEO240EN_NEO_CONFIG
 
 
-						neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.LINKED)
+						neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
 						neoConfig = neoMaster.DLLReference.NeoConfig
 
@@ -169,7 +169,7 @@ Module mdlPAZC
 						Dim neoConfig As sNEO240EN_NEO_CONFIG
 
 
-						neoConfig = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.LINKED).DLLReference.NeoConfig
+						neoConfig = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig
 
 						If Not neoConfig.zm.zones Is Nothing Then
 								If neoConfig.zm.zones.Length > 0 Then
@@ -226,7 +226,7 @@ Module mdlPAZC
 										' If the configuration check fires or the system is
 										' unlinked, the list is only flagged and gets rebuilt on a
 										' later tick.
-										neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.LINKED)
+										neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
 
 										' Shall we update config ?

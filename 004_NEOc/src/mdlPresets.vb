@@ -57,9 +57,9 @@ Module mdlPresets
                     pShowErrorDialog(dicErr)
                 End If
                 ' The list is flagged whether or not the request succeeded, so the view re-syncs
-                ' with the unit even after an error. Any target other than Master refreshes the
+                ' with the unit even after an error. Any target other than MAIN_CONTROLLER refreshes the
                 ' backup list.
-                If target = Sys.SYSCTRL_TARGET.Master Then
+                If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                     clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
                 Else
                     clsNEOcGUI.frmMain.viewProps.viewPresetBackupList.pNeedDataRefresh()
@@ -96,7 +96,7 @@ Module mdlPresets
             Else
                 pShowErrorDialog(dicErr)
             End If
-            If target = Sys.SYSCTRL_TARGET.Master Then
+            If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                 clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
             Else
                 clsNEOcGUI.frmMain.viewProps.viewPresetBackupList.pNeedDataRefresh()
@@ -130,7 +130,7 @@ Module mdlPresets
             Else
                 pShowErrorDialog(dicErr)
             End If
-            If target = Sys.SYSCTRL_TARGET.Master Then
+            If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
                 clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
             Else
                 clsNEOcGUI.frmMain.viewProps.viewPresetBackupList.pNeedDataRefresh()
@@ -332,7 +332,7 @@ Module mdlPresets
             Exit Sub
         End If
 
-        Dim neoMaster As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MasterEquipment)
+        Dim neoMaster As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
         If Not neoMaster Is Nothing Then
             With neoMaster
                 ' Preset list:
@@ -368,7 +368,7 @@ Module mdlPresets
 
         ' The backup list follows the same rules as the master list, but it is kept in its own
         ' view.
-        Dim neoSlave As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BackupEquipment)
+        Dim neoSlave As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         If Not neoSlave Is Nothing Then
             With neoSlave
                 ' Preset list:

@@ -33,7 +33,7 @@ Partial Module mdlPrintProject
         ' The result is a collection whose "state" entry is compared with API_RESULT.OK before
         ' each part that depends on the unit's live configuration. When it is not OK,
         ' fsGetErrorText turns the same collection into the printed message.
-        Dim neoMasterFound As Collection = mdlMain.fcCheckNeoMasterAvailable()
+        Dim neoMasterFound As Microsoft.VisualBasic.Collection = mdlMain.fcCheckNeoMasterAvailable()
 
         currentPrintSection = My.Resources.PAVAsystem
         pWriteText(currentPrintSection.ToUpper, baseFontBoldBlack, 0)
@@ -41,7 +41,7 @@ Partial Module mdlPrintProject
 
         ' Every part below reads this master's configuration, so nothing but the notice at the end
         ' is written when it is Nothing.
-        neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER)
+        neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
         If neoMaster IsNot Nothing Then
 

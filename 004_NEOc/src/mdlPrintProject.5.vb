@@ -68,7 +68,7 @@ Partial Module mdlPrintProject
 
         Dim saveDialog As SaveFileDialog
         Dim filePath As String
-        Dim result As Collection
+        Dim result As Microsoft.VisualBasic.Collection
         Dim dlgResult As DialogResult
         Dim neoEquipment As NEO
 
@@ -98,12 +98,12 @@ Partial Module mdlPrintProject
 
         saveDialog = New SaveFileDialog
 
-        Dim avaliable As Collection = fcCheckNeoMasterAvailable()
+        Dim avaliable As Microsoft.VisualBasic.Collection = fcCheckNeoMasterAvailable()
 
         ' On failure, the availability result is shown as the error and nothing is generated.
         If avaliable("state") = API_RESULT.OK Then
 
-            neoEquipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            neoEquipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             neoEquipment.DLLReference.AudioRecordsActivateSubscription(60)
             neoEquipment.DLLReference.EventManagerActivateSubscription(60)
             If toFile Then
@@ -145,10 +145,10 @@ Partial Module mdlPrintProject
     '''<summary>
     ''' Generate project values report file
     ''' </summary>
-    Private Function pGenerateReportFile(ByVal filePath As String) As Collection
+    Private Function pGenerateReportFile(ByVal filePath As String) As Microsoft.VisualBasic.Collection
 
         ' Callers read the outcome through the "state" key.
-        Dim returnCollection As New Collection
+        Dim returnCollection As New Microsoft.VisualBasic.Collection
 
         Try
 

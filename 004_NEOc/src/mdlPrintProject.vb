@@ -45,7 +45,7 @@ Partial Module mdlPrintProject
         pWriteText(My.Resources.StringResources.ControladorDelSistema & ":", baseFontBoldBlack, 1)
         ' Nothing here means no controller in the project. All controller tables are then replaced
         ' by the message in the Else branch.
-        tmpNEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ONLY_NEO_CTRL)
+        tmpNEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         If Not (tmpNEO Is Nothing) Then
             pWriteCrLf(1)
 

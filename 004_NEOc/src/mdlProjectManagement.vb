@@ -223,7 +223,7 @@ Module mdlProjectManagement
 			dlgOpenFile.FileName = prj
 		End If
 
-		frmWelcome.pWindowClose()
+		clsNEOcGUI.frmWelcome.pWindowClose()
 
 		'si hay proyecto cerramos uno antes
 		If appModel.fbIsProjectOpen Then pGuiCloseProjectAux()
@@ -246,7 +246,7 @@ Module mdlProjectManagement
 		' controller the code counts as success.
 		If retCode = 6 Then
 
-			Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master_Device)
+			Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
 			If neo IsNot Nothing Then
 
@@ -298,7 +298,7 @@ Module mdlProjectManagement
 				'discover NEO
 				AddHandler General.Sistema.evSystemOnDate, AddressOf pSystemOnDate
 
-				Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master_Device)
+				Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 				If neo IsNot Nothing Then
 
 
@@ -332,7 +332,7 @@ Module mdlProjectManagement
 
 					' The neo variable is reused for the backup controller, whose setup runs only
 					' when a master exists.
-					neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup_Device)
+					neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 
 					If neo IsNot Nothing Then
 
@@ -648,7 +648,7 @@ Module mdlProjectManagement
             Return False
         End If
     End Function
-	Friend Sub hGui_UploadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.Master_Device)
+	Friend Sub hGui_UploadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
 		Dim cmd As Collection
 		Dim neo As NEO
@@ -770,7 +770,7 @@ LBL_NO_SYSTEM_2:
 		Return
 
 	End Sub
-	Friend Sub hGui_DownloadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.Master_Device)
+	Friend Sub hGui_DownloadProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
 		If (General.Sistema Is Nothing) Then GoTo LBL_NO_SYSTEM_2
 
@@ -877,7 +877,7 @@ LBL_NO_SYSTEM_2:
 		Return
 
 	End Sub
-	Friend Sub hGui_RemoveProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.Master_Device)
+	Friend Sub hGui_RemoveProjectBackup(Optional sysSel As Sys.SYSCTRL_SELECTION = Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
 		If (General.Sistema Is Nothing) Then GoTo LBL_NO_SYSTEM_2
 
@@ -969,7 +969,7 @@ LBL_NO_SYSTEM_2:
 		' Flags are rebuilt from the equipment. No main controller clears both flags. A Plus main
 		' sets isNeoPlusProject, and MasterBackupEnabled then follows whether a backup controller
 		' exists.
-		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Main_Device)
+		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
 		If neo Is Nothing Then
 
@@ -982,7 +982,7 @@ LBL_NO_SYSTEM_2:
 
 		If neo.IsNeoPlus Then
 			General.Sistema.isNeoPlusProject = True
-			Dim tmp As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Backup_Device)
+			Dim tmp As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
 			If tmp Is Nothing Then
 				General.Sistema.MasterBackupEnabled = False
 			Else
@@ -1003,7 +1003,7 @@ LBL_NO_SYSTEM_2:
 
 		Dim locRes As Boolean = True
 
-		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master_Device)
+		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
 		If General.Sistema.WorkMode = Sys.WorkingMode.Online Then Return locRes
 
@@ -1031,7 +1031,7 @@ LBL_NO_SYSTEM_2:
 
 		Dim locRes As Boolean = True
 
-		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master_Device)
+		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 		If General.Sistema.WorkMode = Sys.WorkingMode.Online Then Return locRes
 		If neo Is Nothing Then Return locRes
 
@@ -1061,7 +1061,7 @@ LBL_NO_SYSTEM_2:
 
 		Dim locRes As Boolean = True
 
-		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master_Device)
+		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 		Dim numZones As Integer = 0
 
 		If General.Sistema.WorkMode = Sys.WorkingMode.Online Then Return locRes
@@ -1119,7 +1119,7 @@ LBL_NO_SYSTEM_2:
         Dim locRes As Boolean = True
         Dim zalrovioInstaled As Boolean = False
 
-		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master_Device)
+		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 
 		If General.Sistema.WorkMode = Sys.WorkingMode.Online Then Return locRes
 
@@ -1175,7 +1175,7 @@ LBL_NO_SYSTEM_2:
     End Function
 	Friend Sub pDisableVAEventRestrictions()
 
-		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.Master_Device)
+		Dim neo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
 		If neo IsNot Nothing Then
 			' Only the manufacturer profile gets restrictions disabled, compared by localized
 			' resource name. Every open resets this for the current profile.

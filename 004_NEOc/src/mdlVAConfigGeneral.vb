@@ -1,5 +1,4 @@
 Imports MELDAREL.Device.NEO240EN
-Imports NEO240_DLL.NEO240EN
 Module mdlVAConfigGeneral
 
     ''' <summary>
@@ -13,7 +12,7 @@ Module mdlVAConfigGeneral
             Exit Sub
         End If
 
-        Dim neoref As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SLAVE)
+        Dim neoref As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
         Dim entryID As Integer = CType(id, Integer)
         Dim convertedAction As Boolean = False
@@ -86,7 +85,7 @@ Module mdlVAConfigGeneral
         If fcCheckNeoMasterAvailable("state") = API_RESULT.OK Then
             If Not clsNEOcGUI.frmMain.viewProps.viewVAConfigGeneral Is Nothing Then
                 If clsNEOcGUI.frmMain.viewProps.viewVAConfigGeneral.fbIsVisible Then
-                    Dim neoref As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SLAVE)
+                    Dim neoref As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                     ' Or evaluates both sides. While either condition holds, the pass only flags a
                     ' refresh. Rows are rebuilt on a later pass, once the data is not on date and

@@ -30,7 +30,7 @@ Module mdlZalrovioDevices
 
         If result.Item("state") = API_RESULT.OK Then
 
-            Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
             If zalrovioMics Is Nothing Then
 
@@ -73,12 +73,12 @@ Module mdlZalrovioDevices
 
             Else
 
-                ' In AMCP_1 mode (configured, or at runtime in DEVELOP), addresses above 8 need
+                ' In AMCP_1 mode (configured, or at runtime in Online), addresses above 8 need
                 ' confirmation, and answering No cancels the whole write. In NEO plus projects
                 ' only entries marked installed count, so an uninstalled entry at address 12
                 ' raises no warning.
                 If neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode = MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES.AMCP_1 OrElse
-                    (Sistema.WorkMode = Sys.WorkingMode.DEVELOP AndAlso
+                    (Sistema.WorkMode = Sys.WorkingMode.Online AndAlso
                     neo.DLLReference.NeoConfig.zalrovio.busRuntimeMode = MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES.AMCP_1) Then
 
                     Dim v1count As Boolean = False
@@ -127,10 +127,10 @@ Module mdlZalrovioDevices
 
                         End If
 
-                        ' In CONFIG mode the local equipment list is rebuilt to mirror the table
+                        ' In Offline mode the local equipment list is rebuilt to mirror the table
                         ' just written. Every ZALROVIO equipment is removed and one is re-added per
                         ' table entry.
-                        If Sistema.WorkMode = Sys.WorkingMode.CONFIG Then
+                        If Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                             ' Keys are collected first so that hGui_RemoveEquipment doesn't change
                             ' Sistema.Equipment while it is being enumerated.
@@ -191,7 +191,7 @@ Module mdlZalrovioDevices
         Dim Result As Collection = fcCheckNeoMasterAvailable()
         If Result.Item("state") = API_RESULT.OK Then
 
-            Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+            Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim acsicfg As New List(Of MELDAREL.Device.NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO)()
             acsicfg = neo.DLLReference.NeoConfig.zalrovio.devicesV2.ToList()
             For Each acsimic In acsicfg
@@ -229,7 +229,7 @@ Module mdlZalrovioDevices
                         If result.Item("state") = API_RESULT.OK Then
 
                             Dim senderIdx As Integer
-                            Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+                            Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                             With neo.DLLReference.NeoConfig
                                 ' Edits go to the value returned by Clone and reach the device
                                 ' only through foSetZALROVIONetConfig below.
@@ -312,7 +312,7 @@ Module mdlZalrovioDevices
 
             Else
 
-                Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+                Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 'Verificamos si la dirección referente se encuentra libre para su asignación
                 If neo.fbACSIdirIsFree(CByte(zalrovioDir)) Then
@@ -420,7 +420,7 @@ Module mdlZalrovioDevices
 
                             Else
 
-                                If Sistema.WorkMode = Sys.WorkingMode.CONFIG Then
+                                If Sistema.WorkMode = Sys.WorkingMode.Offline Then
                                     frmMain.viewProps.viewZalrovioMicsList.pNeedDataRefresh()
                                 End If
 
@@ -472,7 +472,7 @@ Module mdlZalrovioDevices
 
             If frmMain.viewProps.viewZalrovioMicsList.fbIsVisible Then
 
-                Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+                Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
                 frmMain.viewProps.viewZalrovioMicsList.fbIsInEditMode()
 
@@ -493,11 +493,11 @@ Module mdlZalrovioDevices
                             Dim busModeString As String = My.Resources.StringResources.ACSIbusMode & ": "
                             Dim discoverEnabled As Boolean = False
 
-                            ' Discovery is enabled when AMCP_1 is configured, or in DEVELOP when
+                            ' Discovery is enabled when AMCP_1 is configured, or in Online when
                             ' NO_DEFINED is configured and AMCP_1 is the runtime mode.
                             If neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode = MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES.AMCP_1 OrElse
                                 (neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode = MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES.NO_DEFINED AndAlso
-                                 Sistema.WorkMode = Sys.WorkingMode.DEVELOP AndAlso
+                                 Sistema.WorkMode = Sys.WorkingMode.Online AndAlso
                                  neo.DLLReference.NeoConfig.zalrovio.busRuntimeMode = MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES.AMCP_1 _
                                 ) Then
                                 discoverEnabled = True
@@ -505,10 +505,10 @@ Module mdlZalrovioDevices
 
                             busModeString &= COMBO_OPS_ZALROVIO_BUS_MODE(neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode)
 
-                            ' In DEVELOP an undefined configured mode is followed by the runtime
+                            ' In Online an undefined configured mode is followed by the runtime
                             ' mode in brackets: "label: configured [ runtime ]".
                             If neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode = MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES.NO_DEFINED AndAlso
-                                Sistema.WorkMode = Sys.WorkingMode.DEVELOP Then
+                                Sistema.WorkMode = Sys.WorkingMode.Online Then
 
                                 busModeString &= " [ " & COMBO_OPS_ZALROVIO_BUS_MODE(neo.DLLReference.NeoConfig.zalrovio.busRuntimeMode) & " ]"
 
@@ -516,7 +516,7 @@ Module mdlZalrovioDevices
 
                             frmMain.viewProps.viewZalrovioMicsList.pUpdateBusModeStatus(neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode, discoverEnabled, busModeString)
 
-                            If frmMain.viewProps.viewZalrovioMicsList.fbItemShowed = clsFormZalrovioMicsList.ItemTypeToShow.ACSIdevice Then
+                            If frmMain.viewProps.viewZalrovioMicsList.fbItemShowed = clsFormZalrovioMicsList.ItemTypeToShow.Mic Then
 
                                 ' devices holds the addresses in devicesV2 order, so an index from
                                 ' Array.IndexOf is valid in devicesV2 as well. An empty table
@@ -541,14 +541,14 @@ Module mdlZalrovioDevices
                                     'Existe el equipo y el ZALROVIO esta en configruación
                                     If eq IsNot Nothing And deviceIndex >= 0 Then
 
-                                        ' NO_DEFINED shows every model. The MPS filter also shows
+                                        ' All shows every model. The MPS filter also shows
                                         ' MPSplus and NEXO_ZALROVIO, and the VAP filter also shows
                                         ' VAP1DE.
                                         Dim zalrovioType As clsFormZalrovioMicsList.ZalrovioModel = frmMain.viewProps.viewZalrovioMicsList.fiModelShowed()
 
                                         'Si no hay previamente ningun tipo escogido o el tipo mostrado
                                         'coincide
-                                        If zalrovioType = clsFormZalrovioMicsList.ZalrovioModel.NO_DEFINED OrElse
+                                        If zalrovioType = clsFormZalrovioMicsList.ZalrovioModel.All OrElse
                                             (((eq.GetType Is GetType(MPS)) OrElse
                                               (eq.GetType Is GetType(MPSplus)) OrElse
                                               (eq.GetType Is GetType(NEXO_ZALROVIO))) AndAlso
@@ -614,9 +614,9 @@ Module mdlZalrovioDevices
                                                 End If
 
                                                 'El equipo no configuration, no hay vínculo
-                                                If Sistema.WorkMode = Sys.WorkingMode.CONFIG Then
+                                                If Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
-                                                    ' CONFIG leaves the status blank. Otherwise the
+                                                    ' Offline leaves the status blank. Otherwise the
                                                     ' first failing check wins, in this order: not
                                                     ' linked, not found, wrong type.
                                                     busyString = String.Empty
@@ -868,7 +868,7 @@ Module mdlZalrovioDevices
 
             ElseIf Sistema.isNeoPlusProject AndAlso frmMain.viewProps.viewNeoPlusZALROVIONetDomain.fbIsVisible Then
                 ' Reached only when the mics list is hidden or missing.
-                Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
+                Dim neo As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 neo.DLLReference.OnDate(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.ACSIdevs)
 
                 If neoUpdateZALROVIOMics Then
@@ -922,9 +922,9 @@ Module mdlZalrovioDevices
                                                                                       String.Empty)
                     dataKeys.Add(id.ToString, id.ToString)
 
-                    ' Receiver rows come only from runtime data, so they appear only in DEVELOP.
+                    ' Receiver rows come only from runtime data, so they appear only in Online.
                     ' Receiver 2 appears only when a backup configuration exists.
-                    If Sistema.WorkMode = Sys.WorkingMode.DEVELOP Then
+                    If Sistema.WorkMode = Sys.WorkingMode.Online Then
                         Dim receptorModel As String
                         Dim receptorUIDStr As String
                         Dim dispName As String = My.Resources.StringResources.ZALROVIONetReceptor & " 1"
@@ -996,9 +996,9 @@ Module mdlZalrovioDevices
                         strStatus = My.Resources.StringResources.ZALROVIONetDispositivoEstadoNoEnlace
                         dataOnline = False
 
-                        ' DEVELOP reads live status from acsinetRuntime; other modes show the
+                        ' Online reads live status from acsinetRuntime; other modes show the
                         ' stored config.
-                        If Sistema.WorkMode = Sys.WorkingMode.DEVELOP Then
+                        If Sistema.WorkMode = Sys.WorkingMode.Online Then
                             With neo.DLLReference.NeoConfig.acsinetRuntime
                                 ' A sender missing from the status list gets no row, although
                                 ' pSetNumberOfSenders still receives the full senderCount.

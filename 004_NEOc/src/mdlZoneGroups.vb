@@ -1,4 +1,4 @@
-Imports NEO240API
+Imports MELDAREL.Device.NEO240EN
 
 Module mdlZoneGroups
     Friend _groupFilesDir As String = mdlProjectManagement.DEFAULT_APP_FILES_FULLPATH

@@ -6,7 +6,7 @@ Imports NEOc.clsFormZoneList
 
 ''' <summary>
 ''' GUI handlers for zones, audio sources, input and output channels and messages. Each handler does
-''' nothing unless fcCheckNeoMasterAvailable returns API_RESULT.OK. Commands go to the NEOREMOTE
+''' nothing unless fcCheckNeoMasterAvailable returns API_RESULT.OK. Commands go to the ACTIVE_CONTROLLER
 ''' equipment or to one of its extensions.
 ''' </summary>
 Module mdlZonesAndIO
@@ -27,8 +27,8 @@ Module mdlZonesAndIO
         clsNEOcGUI.pShowWaitDialog(waitTxt, mdlOEM.STR_APP_NAME)
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
-            Dim neoEx As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOEX)
+            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            Dim neoEx As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
             If (clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsRouting Or _
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsAudioSourceList Or _
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsInputChannelsList Or _
@@ -59,8 +59,8 @@ Module mdlZonesAndIO
     Friend Sub hGui_StopZoneRefresh()
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
-            Dim neoEx As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOEX)
+            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            Dim neoEx As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
             If (clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsRouting Or _
                clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsAudioSourceList Or _
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsInputChannelsList Or _
@@ -91,10 +91,10 @@ Module mdlZonesAndIO
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
             Dim ret As Collection
-            ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetAddZones(1)
+            ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAddZones(1)
             ' A failed command or PRG work mode marks the list for a full reload. In RUN a
             ' successful command does not mark it. The same rule is used by most handlers below.
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -106,13 +106,13 @@ Module mdlZonesAndIO
         If res("state") = mdlMain.API_RESULT.OK Then
             ' The dialog limits the count to 1 to 1024, which fits the UInt16 passed to
             ' foSetAddZones.
-            If clsNEOcGUI.foShowNudValueDialog(StringResources.NumeroDeZonas, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Question, 1, 1024, "") = DialogResult.OK Then
+            If clsNEOcGUI.foShowNudValueDialog(StringResources.NumeroDeZonas, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Question, 1, 1024, "") = Windows.Forms.DialogResult.OK Then
                 Dim ZoneCount As UInt16 = 1
                 If IsNumeric(clsNEOcGUI.frmDialog.nudValue.Value) Then
                     ZoneCount = Convert.ToUInt16(clsNEOcGUI.frmDialog.nudValue.Value)
                     Dim ret As Collection
-                    ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetAddZones(ZoneCount)
-                    If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+                    ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAddZones(ZoneCount)
+                    If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                         clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                     End If
                     mdlMain.pShowErrorDialog(ret, "")
@@ -134,8 +134,8 @@ Module mdlZonesAndIO
                     End If
                 Next
                 If newId.Length Then
-                    Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetDeleteZone(newId)
-                    If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+                    Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetDeleteZone(newId)
+                    If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                         clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                     End If
                     mdlMain.pShowErrorDialog(ret, "")
@@ -147,8 +147,8 @@ Module mdlZonesAndIO
     Friend Sub hGui_DeleteZone(ByVal id As String)
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetDeleteZone(CUShort(id))
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetDeleteZone(CUShort(id))
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -158,9 +158,9 @@ Module mdlZonesAndIO
     Friend Sub hGui_SetDefaultZoneConfig()
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            If clsNEOcGUI.foShowYesNoDialog(StringResources.AvisoConfiguracionZonasPorDefecto, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = DialogResult.Yes Then
-                Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneManagerFactoryReset()
-                If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            If clsNEOcGUI.foShowYesNoDialog(StringResources.AvisoConfiguracionZonasPorDefecto, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = Windows.Forms.DialogResult.Yes Then
+                Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneManagerFactoryReset()
+                If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                     clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                 End If
                 mdlMain.pShowErrorDialog(ret, "")
@@ -175,10 +175,10 @@ Module mdlZonesAndIO
 
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            If clsNEOcGUI.foShowYesNoDialog(StringResources.AvisoCopiarVolumenesPAaVA, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = DialogResult.Yes Then
+            If clsNEOcGUI.foShowYesNoDialog(StringResources.AvisoCopiarVolumenesPAaVA, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = Windows.Forms.DialogResult.Yes Then
                 ' From here on res holds the command result, not the master check.
-                res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetClonePAVolumesToVA()
-                If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+                res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetClonePAVolumesToVA()
+                If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                     clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                 End If
                 mdlMain.pShowErrorDialog(res, "")
@@ -193,8 +193,8 @@ Module mdlZonesAndIO
         If res("state") = mdlMain.API_RESULT.OK Then
             ' Unlike copying PA volumes to VA, enabling and disabling all VA volumes asks for no
             ' confirmation.
-            res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetAllVaVolumesEnable(True)
-            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAllVaVolumesEnable(True)
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(res, "")
@@ -206,8 +206,8 @@ Module mdlZonesAndIO
 
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetAllVaVolumesEnable(False)
-            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAllVaVolumesEnable(False)
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(res, "")
@@ -234,7 +234,7 @@ Module mdlZonesAndIO
 
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim equipEx As NEOExtension = Nothing
             Dim item() As String = {}
             Dim chZone As String = String.Empty
@@ -290,7 +290,7 @@ Module mdlZonesAndIO
 
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim equipEx As NEOExtension = Nothing
             Dim item() As String = {}
             Dim chZone As String = String.Empty
@@ -351,8 +351,8 @@ Module mdlZonesAndIO
             ' source is an "id:name" entry as built by hGui_RequestAvailableAudioInputs, so
             ' "3:Name" routes source 3 and "0:..." routes none. Ids above 255 do not fit the Byte.
             Dim auSource As Byte = source.Split(CChar(":"))(0)
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneRoute(id, auSource, False)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneRoute(id, auSource, False)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -373,8 +373,8 @@ Module mdlZonesAndIO
                 zns(i) = CUShort(ids(i))
                 sces(i) = auSource
             Next
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneMultiRoute(zns, sces, False)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneMultiRoute(zns, sces, False)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -386,8 +386,8 @@ Module mdlZonesAndIO
         If res("state") = mdlMain.API_RESULT.OK Then
             name = fsValidateStringForNEO(name)
             desc = fsValidateStringForNEO(desc)
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneExtraInfo(id, name, desc)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneExtraInfo(id, name, desc)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -401,7 +401,7 @@ Module mdlZonesAndIO
 
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             ' The zone's channels are cleared first and then rebuilt from chs, so chs must hold
             ' the full wanted set, not only additions.
             equip.DLLReference.foSetClearZoneChannels(zoneId)
@@ -419,7 +419,7 @@ Module mdlZonesAndIO
             res = equip.DLLReference.foSetAddChToZone(zoneId, values)
             ' The editor closes before the result is shown, whether the command succeeded or not.
             clsNEOcGUI.frmMain.viewProps.viewZoneList.pCloseZoneEditor()
-            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(res, "")
@@ -435,7 +435,7 @@ Module mdlZonesAndIO
 
             Dim zoneId As UInt16 = CUShort(id)
             Dim tmp As Boolean = False
-            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim equipEx As NEOExtension = Nothing
             Dim count As Integer = 1
 
@@ -499,8 +499,8 @@ Module mdlZonesAndIO
             ' The unit suffix StringResources.DecibeliosAbr is stripped before conversion. The
             ' number must fit a signed byte, -128 to 127, or CSByte throws.
             Dim volume As SByte = CSByte(vol.Replace(StringResources.DecibeliosAbr, ""))
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneVolume(id, volume, False)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneVolume(id, volume, False)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -515,8 +515,8 @@ Module mdlZonesAndIO
             ' An empty VA volume is sent as 0.
             If vol = String.Empty Then vol = "0"
             Dim volume As SByte = CSByte(vol.Replace(StringResources.DecibeliosAbr, ""))
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneVolumeVA(id, enable, volume, True)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneVolumeVA(id, enable, volume, True)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -526,8 +526,8 @@ Module mdlZonesAndIO
     Friend Sub hGui_ZoneEditDisarm(ByVal id As String, ByVal dis As Boolean)
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneDisarm(id, dis, False)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneDisarm(id, dis, False)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -537,8 +537,8 @@ Module mdlZonesAndIO
     Friend Sub hGui_ZoneEditMute(ByVal id As String, ByVal mute As Boolean)
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneMute(id, mute, True)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneMute(id, mute, True)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -559,7 +559,7 @@ Module mdlZonesAndIO
                         If IsNumeric(ids(i)) Then
                             ' Individual mute results are ignored, and the whole request reports
                             ' OK. Non-numeric ids are skipped.
-                            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetZoneMute(CUShort(ids(i)), mute, False)
+                            Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetZoneMute(CUShort(ids(i)), mute, False)
                         End If
                     Next
                 End If
@@ -577,8 +577,8 @@ Module mdlZonesAndIO
         If res("state") = mdlMain.API_RESULT.OK Then
             name = fsValidateStringForNEO(name)
             desc = fsValidateStringForNEO(desc)
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceExtraInfo(CByte(id), name, desc)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceExtraInfo(CByte(id), name, desc)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                 ' Both the zone list and the CobraNet sources list are reloaded.
                 clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
@@ -591,8 +591,8 @@ Module mdlZonesAndIO
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
             Dim volume As SByte = CSByte(vol.Replace(StringResources.DecibeliosAbr, ""))
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceVolume(CUShort(id), volume, True)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceVolume(CUShort(id), volume, True)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -603,8 +603,8 @@ Module mdlZonesAndIO
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
             Dim volume As SByte = CSByte(vol.Replace(StringResources.DecibeliosAbr, ""))
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceVolumeVA(CUShort(id), enable, volume, True)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceVolumeVA(CUShort(id), enable, volume, True)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -614,8 +614,8 @@ Module mdlZonesAndIO
     Friend Sub hGui_AudioSourceEditMute(ByVal id As String, ByVal mute As Boolean)
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceMute(CUShort(id), mute, True)
-            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Then
+            Dim ret As Collection = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceMute(CUShort(id), mute, True)
+            If ret("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(ret, "")
@@ -636,7 +636,7 @@ Module mdlZonesAndIO
         If res("state") = mdlMain.API_RESULT.OK Then
             Select Case type
                 Case clsFormZoneList.ItemTypeToShow.ChIn
-                    With Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+                    With Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                         Dim index As UInt16 = 0
                         ' The inProc index is zero-based and lines up with fsParseChInId minus 1:
                         ' EMIC is 5, MSG1 is 6, MSG2 is 7, and channel n is n - 1.
@@ -746,12 +746,12 @@ Module mdlZonesAndIO
 
             Select Case chType
                 Case clsFormZoneList.ItemTypeToShow.ChIn
-                    With Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+                    With Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                         ' The check is made only in RUN on a connected device. If any band uses
                         ' eqBarValue 163, 164, 166, 167 or 168 while etxFwVer is below 140,
                         ' nothing is sent and the result becomes
                         ' ERROR_PARAMETER_NOT_COMPATIBLE_WITH_FW_VER.
-                        If Sistema.WorkMode = Sys.WorkingMode.RUN And .DLLReference.Connected Then
+                        If Sistema.WorkMode = Sys.WorkingMode.Online And .DLLReference.Connected Then
                             For Each item In eqBands
                                 If .DLLReference.NeoConfig.deviceInfo.etxFwVer < 140 Then
                                     auType = Array.IndexOf(COMBO_CH_IN_EQ_FILTERS, item(4))
@@ -821,7 +821,7 @@ Module mdlZonesAndIO
                                 ' Global 30 on an extension starting at 25 is local 6.
                                 chOutId = chOutId - first + 1
 
-                                If Sistema.WorkMode = Sys.WorkingMode.RUN And equipRef.Connected Then
+                                If Sistema.WorkMode = Sys.WorkingMode.Online And equipRef.Connected Then
                                     For Each item In eqBands
                                         If equipRef.NeoConfig.deviceInfo.etxFwVer < 140 Then
                                             auType = Array.IndexOf(COMBO_CH_IN_EQ_FILTERS, item(4))
@@ -895,12 +895,12 @@ Module mdlZonesAndIO
                     ' For an unrecognised input key the warning dialog is shown and ret stays
                     ' Nothing.
                     If chId > 0 Then
-                        ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceExtraInfo(chId, name, desc)
+                        ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceExtraInfo(chId, name, desc)
                     Else
                         clsNEOcGUI.foShowOkDialog(StringResources.ErrorCanalIncorrecto, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
                     End If
                 Case clsFormZoneList.ItemTypeToShow.ChOut
-                    ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetOutputExtraInfo(CUShort(id), name, desc)
+                    ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetOutputExtraInfo(CUShort(id), name, desc)
             End Select
             ' Unlike the zone handlers, the list is reloaded only on failure, whatever the work
             ' mode.
@@ -919,10 +919,10 @@ Module mdlZonesAndIO
                 Case clsFormZoneList.ItemTypeToShow.ChIn
                     Dim chId As Byte = fsParseChInId(id)
                     If chId > 0 Then
-                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceVolume(chId, volume, True)
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceVolume(chId, volume, True)
                     End If
                 Case clsFormZoneList.ItemTypeToShow.ChOut
-                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetOutputVolume(CUShort(id), volume, True)
+                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetOutputVolume(CUShort(id), volume, True)
             End Select
             clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             mdlMain.pShowErrorDialog(res, "")
@@ -934,7 +934,7 @@ Module mdlZonesAndIO
 
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim volIO As SByte = CSByte(vol.Replace(StringResources.DecibeliosAbr, ""))
             Dim zoneGain As SByte = 0
             Dim chZone As UInt16 = 0
@@ -966,7 +966,7 @@ ErrExit:
                 Case clsFormZoneList.ItemTypeToShow.ChIn
                     Dim chId As Byte = fsParseChInId(id)
                     If chId > 0 Then
-                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceVolumeVA(chId, enable, volume, True)
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceVolumeVA(chId, enable, volume, True)
                     End If
                 Case clsFormZoneList.ItemTypeToShow.ChOut
                     ' VA volume is never sent for output channels. The result is set to
@@ -986,10 +986,10 @@ ErrExit:
                 Case clsFormZoneList.ItemTypeToShow.ChIn
                     Dim chId As Byte = fsParseChInId(id)
                     If chId > 0 Then
-                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceMute(chId, mute, True)
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceMute(chId, mute, True)
                     End If
                 Case clsFormZoneList.ItemTypeToShow.ChOut
-                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetOutputMute(CUShort(id), mute, True)
+                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetOutputMute(CUShort(id), mute, True)
             End Select
             clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             mdlMain.pShowErrorDialog(res, "")
@@ -1010,12 +1010,12 @@ ErrExit:
                             Case clsFormZoneList.ItemTypeToShow.ChIn
                                 Dim chId As Byte = fsParseChInId(ids(i))
                                 If chId > 0 Then
-                                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceMute(chId, mute, False)
+                                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceMute(chId, mute, False)
                                 End If
                             Case clsFormZoneList.ItemTypeToShow.ChOut
                                 ' res keeps only the last channel's result, so earlier failures
                                 ' are not reported.
-                                res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetOutputMute(CUShort(ids(i)), mute, False)
+                                res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetOutputMute(CUShort(ids(i)), mute, False)
                         End Select
                     Next
                 End If
@@ -1032,10 +1032,10 @@ ErrExit:
                 Case clsFormZoneList.ItemTypeToShow.ChIn
                     Dim chId As Byte = fsParseChInId(id)
                     If chId > 0 Then
-                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceEqualizer(chId, eq, True)
+                        res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceEqualizer(chId, eq, True)
                     End If
                 Case clsFormZoneList.ItemTypeToShow.ChOut
-                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetOutputEqualizer(CUShort(id), eq, True)
+                    res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetOutputEqualizer(CUShort(id), eq, True)
             End Select
             If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
@@ -1051,7 +1051,7 @@ ErrExit:
             ' With an unrecognised key nothing is sent, and res keeps the OK state from the master
             ' check.
             If chId > 0 Then
-                res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetSourceEnhancer(chId, lse, True)
+                res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceEnhancer(chId, lse, True)
             End If
             If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
@@ -1065,7 +1065,7 @@ ErrExit:
         If res("state") = mdlMain.API_RESULT.OK Then
             ' CBool accepts "True", "False" or a number. Any other text throws
             ' InvalidCastException.
-            res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE).DLLReference.foSetOutputLoudness(CUShort(id), CBool(loud), True)
+            res = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetOutputLoudness(CUShort(id), CBool(loud), True)
             If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
@@ -1078,7 +1078,7 @@ ErrExit:
         If res("state") = mdlMain.API_RESULT.OK Then
             Dim refreshAll As Boolean = False
             Dim equipEx As NEOExtension = Nothing
-            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim ok_ As UInt16 = 0
             ok_ = CUShort(chId)
             If devkey = String.Empty Then
@@ -1109,7 +1109,7 @@ ErrExit:
                 If zoneId Then
                     ' A channel that belongs to a zone becomes a spare only after the user
                     ' confirms. If the user declines, nothing is sent.
-                    If foShowYesNoDialog(String.Format(StringResources.AvisoCanalAsignadoZona, CUShort(chId), zoneId), mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = DialogResult.Yes Then
+                    If foShowYesNoDialog(String.Format(StringResources.AvisoCanalAsignadoZona, CUShort(chId), zoneId), mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = Windows.Forms.DialogResult.Yes Then
                         zoneId = 0
                     Else
                         ' A declined change still reloads the list, so the view goes back to the
@@ -1127,7 +1127,7 @@ ErrExit:
                         res = equipEx.DLLReference.foSetOutputAsBackup(ok2_)
                         ' In PRG the master's configuration is updated with the global id too, so
                         ' both configurations agree.
-                        If Sistema.WorkMode = Sys.WorkingMode.PRG Then equip.DLLReference.foSetOutputAsBackup(ok_)
+                        If Sistema.WorkMode = Sys.WorkingMode.Offline Then equip.DLLReference.foSetOutputAsBackup(ok_)
                     End If
                 End If
             Else
@@ -1135,10 +1135,10 @@ ErrExit:
                     res = equip.DLLReference.foSetClearBackupChannel(ok_, False)
                 Else
                     res = equipEx.DLLReference.foSetClearBackupChannel(CUShort(ok_ - equipEx.FirstOutputChannelId + 1), False)
-                    If Sistema.WorkMode = Sys.WorkingMode.PRG Then equip.DLLReference.foSetClearBackupChannel(ok_, False)
+                    If Sistema.WorkMode = Sys.WorkingMode.Offline Then equip.DLLReference.foSetClearBackupChannel(ok_, False)
                 End If
             End If
-            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.PRG Or refreshAll Then
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Or refreshAll Then
                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             End If
             mdlMain.pShowErrorDialog(res, "")
@@ -1156,7 +1156,7 @@ ErrExit:
             ' The spare entry is StringResources.Canal, a space and the number. After the prefix
             ' is removed, CUShort still accepts the leading space.
             If spareChId <> StringResources.Ninguno Then bkp_ = CUShort(spareChId.Replace(StringResources.Canal, ""))
-            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim equipEx As NEOExtension = Nothing
             Dim chOffset As UInt16 = 0
             Dim loopEnd As UInt16 = 0
@@ -1252,7 +1252,7 @@ ErrExit:
         End If
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim zalrovioInstalled As Boolean = False
 
             ' The first entry, "0:" plus Ninguna with key "0", stands for no source. Entries are
@@ -1262,7 +1262,7 @@ ErrExit:
                 ' Local source 5 is offered only when no ZALROVIO is in use. That means ZALROVIO_Mode is
                 ' off in RUN, or no devicesV2 entry is installed.
                 If i = 5 Then
-                    If Sistema.WorkMode = Sys.WorkingMode.RUN And equip.DLLReference.NeoConfig.systemStatus.ZALROVIO_Mode Then
+                    If Sistema.WorkMode = Sys.WorkingMode.Online And equip.DLLReference.NeoConfig.systemStatus.ZALROVIO_Mode Then
                         zalrovioInstalled = True
                     Else
                         If Not (equip.DLLReference.NeoConfig.zalrovio.devicesV2 Is Nothing) Then
@@ -1302,7 +1302,7 @@ ErrExit:
 
         Dim res As Collection = fcCheckNeoMasterAvailable()
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+            Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim neoEx As NEOExtension = Nothing
 
             ' The "none" entry is always added first, even when chId is missing or not numeric.
@@ -1379,7 +1379,7 @@ ErrExit:
 
     Friend Sub hGui_ChOutEnableAmpChSup(ByVal devKey As String, ByVal id As String, ByVal val As Boolean)
         Dim r As New Collection
-        Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
+        Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
         Dim equip As IEquipment = Nothing
         Dim equipRef As MELDAREL.Device.NEO240EN = Nothing
         Dim chOutId As Byte = 0
@@ -1438,9 +1438,9 @@ ErrExit:
         ' middle of a rebuild.
         On Error Resume Next
 
-        Dim neoRef As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOREMOTE)
-        Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEO)
-        Dim neoEx As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.NEOEX)
+        Dim neoRef As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
+        Dim neoMain As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        Dim neoEx As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
         Dim sysReady As Boolean = True
         ' A tick that cannot get the mutex within 1000 ms does nothing at all. It does not hide
         ' the wait dialog either, so the dialog stays up until a later tick gets through.
@@ -1624,7 +1624,7 @@ ErrExit:
                                 ' In RUN, with ZALROVIO discovered, source 5 is listed as ZALROVIO with
                                 ' empty gains and flagged for the report. In PRG it is listed as
                                 ' an ordinary local source.
-                                If intC.id = 5 And Not (neoRef.DLLReference.NeoConfig.zalrovio.discovered Is Nothing) And Sistema.WorkMode = Sys.WorkingMode.RUN Then
+                                If intC.id = 5 And Not (neoRef.DLLReference.NeoConfig.zalrovio.discovered Is Nothing) And Sistema.WorkMode = Sys.WorkingMode.Online Then
                                     chInForReport = True
                                     srcGain = String.Empty
                                     srcGainVAenabled = False
@@ -1680,7 +1680,7 @@ ErrExit:
                                         recId = Rec.id
                                     End If
                                     description = String.Empty
-                                    If Sistema.WorkMode = Sys.WorkingMode.RUN Then
+                                    If Sistema.WorkMode = Sys.WorkingMode.Online Then
                                         rr = Rec.name
                                         description = Rec.desc
                                         ' Sizes are shown as size / 1024 rounded to a whole
@@ -1704,7 +1704,7 @@ ErrExit:
                                                                               rd, Rec.isEvacFile, Rec.isAlertFile, False, False, False, False)
                                     items.Add(recId, recId)
                                 Next
-                                clsNEOcGUI.frmMain.viewProps.viewZoneList.pShowMessageStorageValues(1996800, recSizeTotal, Sys.SYSCTRL_TARGET.NEO)
+                                clsNEOcGUI.frmMain.viewProps.viewZoneList.pShowMessageStorageValues(1996800, recSizeTotal, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
                             End If
                         End If
                         ' Reset so that the extension's storage is totalled on its own and not
@@ -1719,7 +1719,7 @@ ErrExit:
                                         recId = Rec.id
                                     End If
                                     description = String.Empty
-                                    If Sistema.WorkMode = Sys.WorkingMode.RUN Then
+                                    If Sistema.WorkMode = Sys.WorkingMode.Online Then
                                         rr = Rec.name
                                         description = Rec.desc
                                         rt = CUInt(Rec.size / 1024).ToString
@@ -1731,11 +1731,11 @@ ErrExit:
                                     recSizeTotal += CInt(Rec.size / 1024)
 
                                     ' Extension records go to the backup message list and to
-                                    ' itemsZone, which is reported under the NEOEX target.
+                                    ' itemsZone, which is reported under the BACKUP_CONTROLLER target.
                                     clsNEOcGUI.frmMain.viewProps.viewZoneList.pAddMsgBackupListEntry(recId, rr, description, rt, rs, rd, Rec.isEvacFile, Rec.isAlertFile)
                                     itemsZone.Add(recId, recId)
                                 Next
-                                clsNEOcGUI.frmMain.viewProps.viewZoneList.pShowMessageStorageValues(1996800, recSizeTotal, Sys.SYSCTRL_TARGET.NEOEX)
+                                clsNEOcGUI.frmMain.viewProps.viewZoneList.pShowMessageStorageValues(1996800, recSizeTotal, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
                             End If
                         End If
                     ElseIf clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsInputChannelsList And Not (neoRef.DLLReference.NeoConfig.zm.sources Is Nothing) Then
@@ -1786,7 +1786,7 @@ ErrExit:
                                     If intC.id <= 5 Then
                                         ' This needs at least one discovered ZALROVIO device. The
                                         ' audio source list above only needs the array to exist.
-                                        If intC.id = 5 AndAlso Sistema.WorkMode = Sys.WorkingMode.RUN AndAlso
+                                        If intC.id = 5 AndAlso Sistema.WorkMode = Sys.WorkingMode.Online AndAlso
                                            Not .DLLReference.NeoConfig.zalrovio.discovered Is Nothing AndAlso .DLLReference.NeoConfig.zalrovio.discovered.Length > 0 Then
                                             chInForReport = True
                                             srcGainVAenabled = False
@@ -1924,7 +1924,7 @@ ErrExit:
                                 eq = outChConfig.equalizer
                                 description = outChConfig.desc
                                 auSourceLvl = String.Empty
-                                If Sistema.WorkMode = Sys.WorkingMode.RUN Then outChFlt = outChConfig.fltActive
+                                If Sistema.WorkMode = Sys.WorkingMode.Online Then outChFlt = outChConfig.fltActive
                                 ' Buscar el canal en los equipos.
                                 If outChConfig.id <= .DLLReference.NeoConfig.deviceInfo.outputsCount Then        ' Es un canal de la neo
                                     ' The master's label is its screen model string, with the
@@ -1939,13 +1939,13 @@ ErrExit:
                                     outChBkpCH = outChConfig.bkpChannel
                                     outChIsBkpCH = outChConfig.isBackupCh
                                     outEnableAmpChSup = .DLLReference.NeoConfig.ampSupervisionConfig.chEnable(outChConfig.id - 1)
-                                    If Sistema.WorkMode = Sys.WorkingMode.RUN Then outChSwitched = outChConfig.swicthedToBkp
+                                    If Sistema.WorkMode = Sys.WorkingMode.Online Then outChSwitched = outChConfig.swicthedToBkp
                                 ElseIf Not .DLLReference.NeoConfig.flexnetSlaves Is Nothing Then
                                     If tmpOutCh.ContainsKey(outChConfig.id) Then
                                         devEx = CType(Sistema.getEquipment(tmpOutCh(outChConfig.id)), NEOExtension)
                                         currentEquipNEOEx = devEx.Key
                                         devExrf = devEx.DLLReference
-                                        If Sistema.WorkMode = Sys.WorkingMode.RUN Then
+                                        If Sistema.WorkMode = Sys.WorkingMode.Online Then
                                             ' In RUN, outputs of an extension that is not
                                             ' connected are flagged with offlineAmpSup for the
                                             ' amplifier supervision column.
@@ -1966,7 +1966,7 @@ ErrExit:
                                                 ' its raw value.
                                                 If Not outChIsBkpCH And outChBkpCH > 0 Then outChBkpCH = CUShort(outChBkpCH + devEx.FirstOutputChannelId - 1)
                                                 outEnableAmpChSup = devExrf.NeoConfig.ampSupervisionConfig.chEnable(auOut)
-                                                If Sistema.WorkMode = Sys.WorkingMode.RUN Then outChSwitched = devExrf.NeoConfig.zm_ex.outputs(auOut).swicthedToBkp
+                                                If Sistema.WorkMode = Sys.WorkingMode.Online Then outChSwitched = devExrf.NeoConfig.zm_ex.outputs(auOut).swicthedToBkp
                                             End If
                                             devKeyNEOEx = mdlMain.fsGetScreenModelStringFromModelCode(devEx.ModelCode) & " (" & devEx.FlexnetId.ToString & ")"
                                         End If
@@ -1996,9 +1996,9 @@ ErrExit:
                         End With
                     End If
                     ' Both targets are reported on every rebuild. itemsZone is filled only by the
-                    ' message list, so every other list reports an empty NEOEX set.
-                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pDataRefreshed(items, Sys.SYSCTRL_TARGET.NEO, False)     '  Comunicar nuevos elementos.
-                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pDataRefreshed(itemsZone, Sys.SYSCTRL_TARGET.NEOEX, True)     '  Comunicar nuevos elementos.
+                    ' message list, so every other list reports an empty BACKUP_CONTROLLER set.
+                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pDataRefreshed(items, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, False)     '  Comunicar nuevos elementos.
+                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pDataRefreshed(itemsZone, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER, True)     '  Comunicar nuevos elementos.
                     items.Clear()
                     items = Nothing
                     itemsZone.Clear()
