@@ -480,9 +480,9 @@ exit_:
                   ' A description containing "controller" selects the controller model; anything
                   ' else is treated as standalone.
                   If dd.description.ToLower.Contains("controller") Then
-                    devicePar = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._8060_CTRL
+                    devicePar = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060
                   Else
-                    devicePar = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._8060_STAND
+                    devicePar = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE
                   End If
                   '
                   If isPlus AndAlso .WorkMode = Sys.WorkingMode.ONLINE AndAlso .SysStatus.SysCtrlDefined Then
@@ -584,15 +584,15 @@ exit_:
         Case "neoextension", "neoextensionplus"
           Select Case dd.model
             Case STR_SYS_EXT_8120
-              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._8120_SLAVE
+              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8120
             Case STR_SYS_EXT_8250, STR_SYS_EXT_8250_PLUS
-              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._8250_SLAVE
+              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250
             Case STR_SYS_EXT_4250, STR_SYS_EXT_4250_PLUS
-              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._4250_SLAVE
+              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250
             Case STR_SYS_EXT_4500, STR_SYS_EXT_4500_PLUS
-              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._4500_SLAVE
+              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500
             Case STR_SYS_EXT_4500_L, STR_SYS_EXT_4500_L_PLUS
-              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._4500L_SLAVE
+              deviceModel = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500_L
             Case Else
               foShowOkDialog(My.Resources.StringResources.ErrorModeloDeEquipoDesconocido, STR_APP_NAME, clsFrmDialog.Image.Warning)
               check = False
@@ -600,7 +600,7 @@ exit_:
           If check Then
             Dim obtNx = .getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
             If obtNx IsNot Nothing Then
-              If obtNx.ModelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._8060_STAND Then
+              If obtNx.ModelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE Then
                 foShowOkDialog(My.Resources.StringResources.ErrorNEOstandaloneExtensions, STR_APP_NAME, clsFrmDialog.Image.Warning)
               Else
                 Select Case .IsPossibleAddEquipment(dd.type)
@@ -610,7 +610,7 @@ exit_:
                       ' no message is shown.
                       If .fbFreeKey(dd.key) Or dd.key = String.Empty Then
                         '
-                        Dim maxDevicePar As MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS._8250_SLAVE
+                        Dim maxDevicePar As MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250
                         Dim maxZone As UShort = obtNx.GetNumZones()
                         '
                         Dim baseIP As System.Net.IPAddress = Nothing
@@ -628,7 +628,7 @@ exit_:
                         ' returned error is shown.
                         Dim resD = obtNx.DLLReference.foSetAddFlexnetDevice(dd.ip, maxDevicePar)
 
-                        If resD("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.NEO_OK Then
+                        If resD("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                           If dd.type = "neoextensionplus" Then
                             isPlus = True
                           End If
@@ -728,11 +728,11 @@ exit_:
                   ReDim devs(dd.ACSIdir - 1).btnInGroupMode(63)
                   Select Case dd.type
                     Case "mpsmic"
-                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_MIC_STANDARD
+                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA
                     Case "mpsmicplus"
-                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_MIC_STANDARD_PLUS
+                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA_PLUS
                     Case "vapmic"
-                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_MIC_E
+                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_E
                     Case "vapdemic"
                       devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_DMIC
                   End Select
@@ -773,11 +773,11 @@ exit_:
                   ReDim devs(devs.Length - 1).btnInGroupMode(63)
                   Select Case dd.type
                     Case "mpsmic"
-                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_MIC_STANDARD
+                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA
                     Case "mpsmicplus"
-                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_MIC_STANDARD_PLUS
+                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA_PLUS
                     Case "vapmic"
-                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_MIC_E
+                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_E
                     Case "vapdemic"
                       devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_DMIC
                   End Select
@@ -1278,7 +1278,7 @@ exit_:
       retD = nx.foConnect(deviceIP, 60000, False, fsGetAppNameAndVersion())
     End If
 
-    If retD("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.NEO_OK Then
+    If retD("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
       ' Both the connection and OnDate get up to 5 s each. On timeout the result is replaced by
       ' NEO_TCP_NODATA for the error dialog.
       While Not nx.Connected And wt < 5

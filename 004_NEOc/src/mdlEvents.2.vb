@@ -73,7 +73,7 @@ Partial Module mdlEvents
 
                 'Stop any action if file transfer is sending
                 If oNeo.DLLReference.FileTransferStatus.sending = True _
-                    Or Not oNeo.DLLReference.OnDate(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.ALL_DATA) Then
+                    Or Not oNeo.DLLReference.OnDate(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.ALL) Then
                     ' Every early exit must release the mutex itself, because Exit Sub skips the
                     ' release at the end. This exit shows no dialog, both while a transfer is
                     ' sending and when the data is not up to date.
@@ -244,7 +244,7 @@ Partial Module mdlEvents
 
                 'Stop any action if file transfer is sending
                 If oNeo.DLLReference.FileTransferStatus.sending = True _
-                    Or Not oNeo.DLLReference.OnDate(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.ALL_DATA) Then
+                    Or Not oNeo.DLLReference.OnDate(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.ALL) Then
                     mutexProcessingEvents.ReleaseMutex()
                     Exit Sub
                 End If

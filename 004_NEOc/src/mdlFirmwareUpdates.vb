@@ -292,7 +292,7 @@ Module mdlFirmwareUpdates
 
                                 ' Any state other than SUCCESS ends this unit with an error
                                 ' dialog, and the timer is never started.
-                                If reason("state") <> NEO240EN.NEO_RESULT.SUCCESS Then
+                                If reason("state") <> NEO240EN.NEO_RESULT.OK Then
 
                                     pRemoveTransferHandlers(sysUpdating)
 
@@ -382,7 +382,7 @@ Module mdlFirmwareUpdates
                                 ' Cancel casts item to stZalrovioAddresses, so it expects devFwType
                                 ' ZalrovioDevice.
                                 reason = sysUpdating.foSetZalrovioCancelFwUpdate(CType(item, stZalrovioAddresses).zalrovioAddresses.ToArray)
-                                If reason("state") <> NEO240EN.NEO_RESULT.SUCCESS Then
+                                If reason("state") <> NEO240EN.NEO_RESULT.OK Then
                                     pShowErrorDialog(reason, "")
                                 End If
 

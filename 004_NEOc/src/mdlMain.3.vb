@@ -51,7 +51,7 @@ Partial Module mdlMain
                     ' added. Any result not handled by a Case adds nothing and shows no message.
                     Select Case General.Sistema.IsPossibleAddEquipment(type)
                         Case Sys.ADD_EQUIPMENT_RESULT.OK
-                            Dim mdlNEO As MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.NEO8060
+                            Dim mdlNEO As MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060
                             Dim Plus As Boolean = False
                             Dim ipAddr As IPAddress
                             Dim neoEquips As NEO
@@ -79,15 +79,15 @@ Partial Module mdlMain
                             End If
 
                             ' A model text that contains both the Standalone text and the 8060
-                            ' name selects NEO8060MINI1. Any other text keeps the NEO8060 default
+                            ' name selects SYSTEM_CONTROLLER_8060_STAND_ALONE. Any other text keeps the SYSTEM_CONTROLLER_8060 default
                             ' set above.
                             If model.IndexOf(My.Resources.StringResources.Standalone) >= 0 Then
                                 If model.IndexOf(STR_SYS_CTRL_8060) >= 0 Then
-                                    mdlNEO = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.NEO8060MINI1
+                                    mdlNEO = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE
                                 End If
                             Else
                                 If model.IndexOf(STR_SYS_CTRL_8060) >= 0 Then
-                                    mdlNEO = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.NEO8060
+                                    mdlNEO = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060
                                 End If
                             End If
 
@@ -95,7 +95,7 @@ Partial Module mdlMain
                             ' ordinal name uses the Id of the new unit.
                             neoEquips = New NEO(mdlNEO, fsGetAppNameAndVersion(), Plus)
 
-                            If mdlNEO = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.NEO8060MINI1 Then
+                            If mdlNEO = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE Then
                                 neoEquips.Model = STR_SYS_CTRL_8060_STANDALONE
                                 neoEquips.Description = My.Resources.StringResources.Standalone
                             Else
@@ -219,7 +219,7 @@ Partial Module mdlMain
                     If neoMaster IsNot Nothing Then
                         ' A standalone controller accepts no extensions. The message is shown only
                         ' when the add comes from the GUI.
-                        If neoMaster.ModelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.NEO8060MINI1 Then
+                        If neoMaster.ModelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE Then
                             If Not fromDevice Then
                                 REM Mensaje error
                                 foShowOkDialog(My.Resources.StringResources.ErrorNEOstandaloneExtensions, STR_APP_NAME, clsFrmDialog.Image.Warning)

@@ -61,19 +61,19 @@ Partial Module mdlMain
                             ' Any profile not listed in the Select stays Undefined.
                             Dim _profileGUI As clsUserProfile.appUserProfiles = clsUserProfile.appUserProfiles.Undefined
                             Select Case _profile
-                                Case UserProfile.ManufacturerProfile
+                                Case UserProfile.Manufacturer
                                     _profileGUI = clsUserProfile.appUserProfiles.ManufacturerProfile
-                                Case UserProfile.SuperadminProfile
+                                Case UserProfile.Superadmin
                                     _profileGUI = clsUserProfile.appUserProfiles.SuperadminProfile
-                                Case UserProfile.AdministratorProfile
+                                Case UserProfile.Administrator
                                     _profileGUI = clsUserProfile.appUserProfiles.AdministratorProfile
-                                Case UserProfile.InstallerProfile
+                                Case UserProfile.Installer
                                     _profileGUI = clsUserProfile.appUserProfiles.InstallerProfile
-                                Case UserProfile.MaintainerProfile
+                                Case UserProfile.Maintainer
                                     _profileGUI = clsUserProfile.appUserProfiles.MaintainerProfile
-                                Case UserProfile.OperatorProfile
+                                Case UserProfile.Operator
                                     _profileGUI = clsUserProfile.appUserProfiles.OperatorProfile
-                                Case UserProfile.ReporterProfile
+                                Case UserProfile.Reporter
                                     _profileGUI = clsUserProfile.appUserProfiles.ReporterProfile
                             End Select
                             Dim _user As User = Await ECloudSessionCoordinator.RunAsync(_sessionStamp, Function(db) db.GetUser(), Nothing).ConfigureAwait(False)

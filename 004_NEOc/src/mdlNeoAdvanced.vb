@@ -223,11 +223,11 @@ Module mdlNeoAdvanced
                                     Case ADVANCED_PARAMS.ZALROVIO_BUS_MODE
                                         ' Text that matches none of the three options falls back
                                         ' to auto-detect.
-                                        Dim zalrovioBusMode As ZALROVIO_BUS_MODES = ZALROVIO_BUS_MODES.ZALROVIO_AUTO
+                                        Dim zalrovioBusMode As ZALROVIO_BUS_MODES = ZALROVIO_BUS_MODES.AUTO_DETECTION
 
                                         Select Case value
                                             Case My.Resources.StringResources.ACSIbusModeAutodetect
-                                                zalrovioBusMode = ZALROVIO_BUS_MODES.ZALROVIO_AUTO
+                                                zalrovioBusMode = ZALROVIO_BUS_MODES.AUTO_DETECTION
                                             Case My.Resources.StringResources.ACSIbusModeVersion1
                                                 zalrovioBusMode = ZALROVIO_BUS_MODES.ZALROVIO_v1
                                             Case My.Resources.StringResources.ACSIbusModeVersion2

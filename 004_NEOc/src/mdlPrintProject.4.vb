@@ -659,7 +659,7 @@ Partial Module mdlPrintProject
                 If ii Mod 2 = 0 Then
                     Table.DefaultCell.BackgroundColor = BaseColor.BLACK
                 Else
-                    Table.DefaultCell.BackgroundColor = BaseColor.DARK_GRAY
+                    Table.DefaultCell.BackgroundColor = BaseColor.DarkGray
                 End If
             End If
 
@@ -712,7 +712,7 @@ Partial Module mdlPrintProject
             If jj Mod 2 = 0 Then
                 Table.DefaultCell.BackgroundColor = BaseColor.WHITE
             Else
-                Table.DefaultCell.BackgroundColor = BaseColor.LIGHT_GRAY
+                Table.DefaultCell.BackgroundColor = BaseColor.LightGray
             End If
 
             For ii = 0 To columnCount - 1
@@ -723,7 +723,7 @@ Partial Module mdlPrintProject
                         Table.DefaultCell.BackgroundColor = BaseColor.WHITE
                     Else
                         If ii Mod 2 = 0 Then
-                            Table.DefaultCell.BackgroundColor = BaseColor.LIGHT_GRAY
+                            Table.DefaultCell.BackgroundColor = BaseColor.LightGray
                         Else
                             Table.DefaultCell.BackgroundColor = BaseColor.WHITE
                         End If

@@ -690,24 +690,24 @@ LBL_DEF_PROC_5:
 		' An existing file triggers an overwrite question. NO_FILE is rewritten to OK so the
 		' upload goes ahead. Any other state skips the upload and reaches pShowErrorDialog
 		' unchanged.
-		If cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_OK Then
+		If cmd("state") = Device.NEO240EN.NEO_RESULT.OK Then
 			'ask for overwrite
 			If frmDialog.fbIsWaiting Then pHideWaitDialog()
 			If foShowYesNoDialog(String.Format(My.Resources.StringResources.AvisoSobreescribirBackupProyecto, neo.IP), STR_APP_NAME, clsFrmDialog.Image.Question, "", False, False, "", False) <> DialogResult.Yes Then Return
 		ElseIf cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_NO_FILE Then
 			'overwrite it (set it as ok)
 			cmd.Clear()
-			cmd.Add(Device.NEO240EN.NEO_RESULT.API_RESULT_OK, "state")
+			cmd.Add(Device.NEO240EN.NEO_RESULT.OK, "state")
 		End If
 
 LBL_DEF_PROC_6:
 
-		If cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_OK Then
+		If cmd("state") = Device.NEO240EN.NEO_RESULT.OK Then
 
 			cmd = neo.DLLReference.foUdpFileWriteToETXSD(filename)
 LBL_DEF_PROC_FILE_TRANSFER_1:
 
-			If cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_OK Then
+			If cmd("state") = Device.NEO240EN.NEO_RESULT.OK Then
 
 				' Handlers are attached and the transfer state reset before the cancel dialog
 				' opens.
@@ -788,7 +788,7 @@ LBL_DEF_PROC_4:
 
 		Dim cmd As Collection = neo.DLLReference.foCheckFileExistsOnEtx(DEFAULT_PROJECT_FILE_BACKUP)
 
-        If cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_OK Then
+        If cmd("state") = Device.NEO240EN.NEO_RESULT.OK Then
 
             dlgSaveFile.Filter = My.Resources.StringResources.ArchivosDeProyecto & " " & STR_APP_NAME & "|*." & APP_COMMON_FILE_EXTENSION & "|" & My.Resources.StringResources.TodosLosArchivos & "|*.*"
             dlgSaveFile.InitialDirectory = DEFAULT_PROJECT_FILES_FULLPATH
@@ -803,7 +803,7 @@ LBL_DEF_PROC_4:
                 cmd = neo.DLLReference.foUdpFileReadFromETXSD(DEFAULT_PROJECT_FILE_BACKUP, IO.Path.GetDirectoryName(dlgSaveFile.FileName), IO.Path.GetFileName(dlgSaveFile.FileName))
 LBL_DEF_PROC_FILE_TRANSFER_1:
 
-				If cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_OK Then
+				If cmd("state") = Device.NEO240EN.NEO_RESULT.OK Then
 
 					pAddTransferHandlers(neo.DLLReference)
 					transferStatus = TransferStatusType.Running
@@ -839,7 +839,7 @@ LBL_DEF_PROC_FILE_TRANSFER_1:
 				' Cancelling the save dialog forces state OK, so pShowErrorDialog gets the same
 				' state as a started transfer.
 				cmd.Clear()
-				cmd.Add(Device.NEO240EN.NEO_RESULT.API_RESULT_OK, "state")
+				cmd.Add(Device.NEO240EN.NEO_RESULT.OK, "state")
 
 			End If
 
@@ -894,7 +894,7 @@ LBL_DEF_PROC_4:
 
 		Dim cmd As Collection = neo.DLLReference.foCheckFileExistsOnEtx(DEFAULT_PROJECT_FILE_BACKUP)
 
-		If cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_OK Then
+		If cmd("state") = Device.NEO240EN.NEO_RESULT.OK Then
 
 LBL_DEF_PROC_FILE_TRANSFER_1:
 
@@ -902,7 +902,7 @@ LBL_DEF_PROC_FILE_TRANSFER_1:
 			' download.
 			cmd = neo.DLLReference.foUdpFileDeleteFromETXSD(DEFAULT_PROJECT_FILE_BACKUP)
 
-			If cmd("state") = Device.NEO240EN.NEO_RESULT.API_RESULT_OK Then
+			If cmd("state") = Device.NEO240EN.NEO_RESULT.OK Then
 				foShowOkDialog(My.Resources.StringResources.FicheroEliminadoCorrectamente, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
 			End If
 
