@@ -736,7 +736,7 @@ exit_:
                     Case "vapdemic"
                       devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_DMIC
                   End Select
-                  hGui_Zalrovio2SetConfig(devs, nxMas.DLLReference.NeoConfig.zalrovio.busConfiguredMode, nxMas.DLLReference.NeoConfig.zalrovio.discoverEnabled)
+                  hGui_Zalrovio2SetConfig(devs, nxMas.DLLReference.NeoConfig.zalrovio.busConfiguredMode, nxMas.DLLReference.NeoConfig.zalrovio.discoverEnabled, New MELDAREL.Device.NEO240EN.stACSINET_CONFIG())
                 Else
                   foShowOkDialog(My.Resources.StringResources.ErrorACSIhayDireccionesRepetidas, STR_APP_NAME, clsFrmDialog.Image.Warning)
                 End If
@@ -781,7 +781,7 @@ exit_:
                     Case "vapdemic"
                       devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_DMIC
                   End Select
-                  hGui_Zalrovio2SetConfig(devs, nxMas.DLLReference.NeoConfig.zalrovio.busConfiguredMode, nxMas.DLLReference.NeoConfig.zalrovio.discoverEnabled)
+                  hGui_Zalrovio2SetConfig(devs, nxMas.DLLReference.NeoConfig.zalrovio.busConfiguredMode, nxMas.DLLReference.NeoConfig.zalrovio.discoverEnabled, New MELDAREL.Device.NEO240EN.stACSINET_CONFIG())
                 Else
                   foShowOkDialog(My.Resources.StringResources.ErrorACSIhayDireccionesRepetidas, STR_APP_NAME, clsFrmDialog.Image.Warning)
                 End If

@@ -327,7 +327,7 @@ Module mdlFirmwareUpdates
                                             ' ends the whole request at once, after closing an
                                             ' extension unit's connection.
                                             If deviceCount < devicesToUpdate.Count Then
-                                                If clsNEOcGUI.foShowYesNoDialog(My.Resources.CancelarFirmwareUpdatesPendientes, STR_APP_NAME + " - " + My.Resources.ActualizacionDeFirmware,, , False) = DialogResult.Yes Then
+                                                If clsNEOcGUI.foShowYesNoDialog(My.Resources.CancelarFirmwareUpdatesPendientes, STR_APP_NAME + " - " + My.Resources.ActualizacionDeFirmware, clsFrmDialog.Image.Question, , False) = DialogResult.Yes Then
                                                     transferResult = TransferResultType.None
                                                     transferStatus = TransferStatusType.Idle
                                                     If devFwType = clsFormFirmware.FirmwareDevices.NeoExtensionDevice Then

@@ -49,7 +49,7 @@ Partial Module mdlMain
 
 #Region "Ciclo de vida de la aplicación"
 
-    Private Sub hGui_ExitApp()
+    Private Sub hGui_ExitApp() Handles appGUI.evExitApp
 
         'otros dispositivos audio
         If restarting = False AndAlso
@@ -111,7 +111,7 @@ Partial Module mdlMain
         End If
     End Sub
 
-    Private Sub hGui_ChangeLanguage()
+    Private Sub hGui_ChangeLanguage() Handles appGUI.evChangeLanguage
 
         If clsNEOcGUI.foShowYesNoCancelDialog(My.Resources.StringResources.AvisoCambioIdioma, STR_APP_NAME, clsFrmDialog.Image.Information, "") = DialogResult.Yes Then
 
@@ -119,7 +119,7 @@ Partial Module mdlMain
         End If
     End Sub
 
-    Private Sub hGui_ChangeDateFormat()
+    Private Sub hGui_ChangeDateFormat() Handles appGUI.evChangeDateFormat
 
         If clsNEOcGUI.foShowYesNoCancelDialog(My.Resources.StringResources.AvisoCambioFormatoFecha, STR_APP_NAME, clsFrmDialog.Image.Information, "") = DialogResult.Yes Then
 
@@ -127,7 +127,7 @@ Partial Module mdlMain
         End If
     End Sub
 
-    Private Sub hGui_RestartApp()
+    Private Sub hGui_RestartApp() Handles appGUI.evRestartApp
 
         ' Reset at entry and set to True only just before the restart worker starts. hGui_ExitApp
         ' skips its audio-transfer check while this flag is True.

@@ -24,7 +24,7 @@ Partial Module mdlMain
     ''' <summary>
     ''' Gestiona la insercion de un nuevo equipo en el sistema
     ''' </summary>
-    Friend Sub hGui_AddNewEquipment(type As String, addr As String, model As String, Optional fromDevice As Boolean = False)
+    Friend Sub hGui_AddNewEquipment(type As String, addr As String, model As String, Optional fromDevice As Boolean = False) Handles appGUI.evAddNewEquipment
         ' With On Error Resume Next, any runtime error here moves on to the next statement instead
         ' of leaving the method. A failed step therefore does not stop the steps after it, and
         ' execution still reaches ReleaseMutex at the end.

@@ -14,12 +14,12 @@ Partial Module mdlMain
 
 
 #Region "Close app and call pExit_final"
-    Private Sub hGui_TreeItemSelected(ByVal type As String, ByVal key As String)
+    Private Sub hGui_TreeItemSelected(ByVal type As String, ByVal key As String) Handles appGUI.evTreeItemSelected
         clsNEOcGUI.frmMain.ShowItemFilters(type, key, False)
     End Sub
 
     ' Request min/max gain values for controls being added
-    Private Sub hGui_RequestMinMaxGain(ByVal itemType As clsFormZoneList.ItemTypeToShow, ByRef minGain As Integer, ByRef maxGain As Integer)
+    Private Sub hGui_RequestMinMaxGain(ByVal itemType As clsFormZoneList.ItemTypeToShow, ByRef minGain As Integer, ByRef maxGain As Integer) Handles appGUI.evRequestMinMaxGain
         ' Item types not listed here leave minGain and maxGain as the caller passed them, because
         ' both are ByRef.
         Select Case itemType
@@ -47,7 +47,7 @@ Partial Module mdlMain
 
 
     ' Remove equipment from local repository, update GUI and delete equipment in NEO if necessary
-    Friend Sub hGui_RemoveEquipment(ByVal key As String, Optional ByVal fromDevice As Boolean = False, Optional updateGUI As Boolean = True)
+    Friend Sub hGui_RemoveEquipment(ByVal key As String, Optional ByVal fromDevice As Boolean = False, Optional updateGUI As Boolean = True) Handles appGUI.evRemoveEquipment
 
         Dim dllError As Collection
         Dim eqToRemove As IEquipment

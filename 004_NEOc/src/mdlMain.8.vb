@@ -437,7 +437,7 @@ Partial Module mdlMain
             Return rtnWinBlock
         End Function
 
-        Private Async Sub hGui_ChangeConnectionMode()
+        Private Async Sub hGui_ChangeConnectionMode() Handles appGUI.evChangeConnectionMode
 
             mdlProjectManagement.hGui_CloseProject(True)
             ' If the project is still open after the close request, the mode is left unchanged.

@@ -456,7 +456,7 @@ Partial Module mdlPrintProject
         Next
 
         pp_add.Font = fnt
-        pp_add.Add(txt)
+        pp_add.Add(New Chunk(txt, fnt))
         ' A Phrase does not end the line by itself, which is why section headings are followed by
         ' pWriteCrLf.
         pdfFile.Add(pp_add)
@@ -481,7 +481,7 @@ Partial Module mdlPrintProject
         pp_add.Alignment = 1
         pp_add.SpacingAfter = spaceAfter
         pp_add.SpacingBefore = spaceBefore
-        pp_add.Add(txt)
+        pp_add.Add(New Chunk(txt, fnt))
         pdfFile.Add(pp_add)
         pp_add.Clear()
 
@@ -497,7 +497,7 @@ Partial Module mdlPrintProject
         Dim pp_add As New Phrase
 
         pp_add.Font = currentFont
-        pp_add.Add(vbCrLf)
+        pp_add.Add(New Chunk(vbCrLf, currentFont))
 
         ' The same Phrase is added n times; n of zero or less adds nothing.
         For ii As Integer = 1 To n
@@ -596,7 +596,7 @@ Partial Module mdlPrintProject
                 titlePara.Font = smallFontBoldBlack
                 titlePara.Alignment = 1
                 titlePara.SpacingAfter = 5
-                titlePara.Add(title)
+                titlePara.Add(New Chunk(title, titlePara.Font))
                 pdfFile.Add(titlePara)
                 titlePara.Clear()
             Else
@@ -614,7 +614,7 @@ Partial Module mdlPrintProject
             titlePara.SpacingBefore = spaceBefore
             titlePara.SpacingAfter = spaceAfter
             titlePara.Font = smallFontNormalBlack
-            titlePara.Add(My.Resources.StringResources.NA)
+            titlePara.Add(New Chunk(My.Resources.StringResources.NA, titlePara.Font))
             pdfFile.Add(titlePara)
             titlePara.Clear()
             pWriteCrLf()
