@@ -35,6 +35,166 @@ Partial Module mdlEvents
         tmrNEOEventsDataRetrieval.Stop()
     End Sub
 
+    ''' <summary>
+    ''' Tick of tmrNEOEventsDataRetrieval: fills the visible event, trigger, condition and action
+    ''' lists from the event manager of the active controller when they ask for a refresh.
+    ''' </summary>
+    Friend Sub hAPI_NEOEventsDataRetrieval()
+        Static processing As Boolean = False
+        If processing Then Exit Sub
+        processing = True
+        Try
+            If fcCheckNeoMasterAvailable()("state") <> API_RESULT.OK Then
+                clsNEOcGUI.pHideWaitDialog()
+                Exit Try
+            End If
+            Dim dll As NEO240EN = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference
+            If Not dll.OnDate(NEO240EN.NEO_DATA_VERSIONS.ALL) Then Exit Try
+            Dim evs As NEO240EN.sNEO240EN_EVENTS_STATUS = dll.NeoConfig.events
+            Dim ids As Collection
+            With clsNEOcGUI.frmMain.viewProps
+                If neoUpdateEvents Then
+                    neoUpdateEvents = False
+                    If .viewEventList IsNot Nothing Then .viewEventList.pNeedDataRefresh()
+                    If .viewTriggerList IsNot Nothing Then .viewTriggerList.pNeedDataRefresh()
+                    If .viewConditionList IsNot Nothing Then .viewConditionList.pNeedDataRefresh()
+                    If .viewActionList IsNot Nothing Then .viewActionList.pNeedDataRefresh()
+                End If
+
+                If .viewEventList IsNot Nothing AndAlso .viewEventList.fbIsVisible AndAlso .viewEventList.fbNeedDataRefresh Then
+                    ids = New Collection
+                    For Each e As sT_EVENT In If(evs.eInstalled, {})
+                        Dim cOut As String = String.Empty
+                        If e.ret = 1 Then cOut = STR_OUT_COND_V1 Else If e.ret = 3 Then cOut = STR_OUT_COND_V2 Else If e.ret = 2 Then cOut = e.cond_out.ToString("00")
+                        .viewEventList.pAddEventStateListEntry(e.id, e.uiid, e.name, e.desc, e.enabled, e.prio, e.rememberTrig,
+                            If(e.partialEvent, My.Resources.StringResources.Parcial, My.Resources.StringResources.Completo),
+                            e.to_min.ToString("00") & ":" & e.to_sec.ToString("00"),
+                            If(e.lastExecution = Date.MinValue, String.Empty, e.lastExecution.ToString(DateFormat & " HH:mm:ss", clsNEOcGUI.currentCulture)),
+                            e, e.in_use, e.vaEvent, e.evacSequence, If(e.cond_in > 0, e.cond_in.ToString("00"), String.Empty), cOut,
+                            If(e.actions Is Nothing, String.Empty, String.Join(" ", Array.ConvertAll(e.actions, Function(n As Byte) n.ToString("00")))))
+                        ids.Add(e.id, e.id.ToString)
+                    Next
+                    .viewEventList.pDataRefreshed(ids)
+                    clsNEOcGUI.pHideWaitDialog()
+                End If
+
+                If .viewTriggerList IsNot Nothing AndAlso .viewTriggerList.fbIsVisible AndAlso .viewTriggerList.fbNeedDataRefresh Then
+                    ids = New Collection
+                    For Each t As sT_TRIGGER In If(evs.tInstalled, {})
+                        Dim a As Object() = foTriggerListArgs(t, dll)
+                        .viewTriggerList.pAddTriggerListEntry(t.id.ToString("00"), t.code, t.name, t.desc, a(0), a(1), a(2), a(3), t.in_use, True, True)
+                        ids.Add(t.id, t.id.ToString)
+                    Next
+                    .viewTriggerList.pDataRefreshed(ids)
+                    clsNEOcGUI.pHideWaitDialog()
+                End If
+                If .viewTriggerList IsNot Nothing AndAlso evs.tActive IsNot Nothing Then .viewTriggerList.pUpdateTriggersStatus(evs.tActive.Select(Function(c) CStr(c)).ToArray)
+
+                If .viewConditionList IsNot Nothing AndAlso .viewConditionList.fbIsVisible AndAlso .viewConditionList.fbNeedDataRefresh Then
+                    ids = New Collection
+                    For Each c As sT_CONDITION In If(evs.cInstalled, {})
+                        .viewConditionList.pAddConditionListEntry(c.id.ToString("00"), c.name, c.desc, ConvertCond2Text(c.expr), c.in_use,
+                                                                  dll.fCheckValidCondition(c.expr, True), dll.fCheckValidCondition(c.expr, False))
+                        ids.Add(c.id, c.id.ToString)
+                    Next
+                    .viewConditionList.pDataRefreshed(ids)
+                    clsNEOcGUI.pHideWaitDialog()
+                End If
+                If .viewConditionList IsNot Nothing Then .viewConditionList.pUpdateConditionsStatus(evs.cActive)
+
+                If .viewActionList IsNot Nothing AndAlso .viewActionList.fbIsVisible AndAlso .viewActionList.fbNeedDataRefresh Then
+                    ids = New Collection
+                    For Each act As sT_ACTION In If(evs.aInstalled, {})
+                        Dim decoded As Object = NEO240EN.fDecodeAction(act)
+                        .viewActionList.pAddActionListEntry(act.id.ToString("00"), act.name, act.desc, fsGetActionType(decoded), fsGetActionSubtype(decoded),
+                                                            fsGetActionArgument(decoded), act.in_use, decoded, dll.fCheckValidAction(act.id), True)
+                        ids.Add(act.id, act.id.ToString)
+                    Next
+                    .viewActionList.pDataRefreshed(ids)
+                    clsNEOcGUI.pHideWaitDialog()
+                End If
+            End With
+        Catch ex As Exception
+            clsNEOcGUI.pHideWaitDialog()
+        Finally
+            processing = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Type character and the three list arguments of a trigger, as hGui_EventsAddTrigger takes
+    ''' them back. fDecodeTrigger gives the values the trigger was built with (fBuildTrigger*);
+    ''' without them the text of the trigger (info) is shown as its only argument.
+    ''' </summary>
+    Private Function foTriggerListArgs(ByVal t As sT_TRIGGER, ByVal dll As NEO240EN) As Object()
+        Dim trg As Object = NEO240EN.fDecodeTrigger(t)
+        Dim typ As Char = If(String.IsNullOrEmpty(t.code), " "c, t.code(0))
+        Try
+            Dim v As Object() = trg.values
+            Select Case typ
+                Case "I"c
+                    Dim idx As Integer = Array.FindIndex(dll.NeoConfig.zm.sources, Function(s) s.id = CByte(v(0)))
+                    Return {typ, If(CByte(v(0)) = 0, 0, idx + 1), v(1), String.Empty}
+                Case "C"c
+                    Return {typ, fsEventsItemName(dll.NeoConfig.events.cInstalled, v(0)), String.Empty, String.Empty}
+                Case "U"c, "R"c, "r"c
+                    Dim port As String = If(typ = "U"c, My.Resources.StringResources.UDP, If(typ = "R"c, My.Resources.StringResources.RS4851puertoPA, My.Resources.StringResources.RS4851puertoVA))
+                    If TypeOf v(0) Is String Then Return {typ, port, My.Resources.StringResources.ASCII, v(0)}
+                    Return {typ, port, My.Resources.StringResources.HEX, BitConverter.ToString(CType(v(0), Byte())).Replace("-", "")}
+                Case "D"c
+                    If TypeOf v(0) Is Byte() Then
+                        Return {typ, My.Resources.StringResources.Semanal, String.Join(" ", CType(v(0), Byte()).Select(Function(d) clsNEOcGUI.currentCulture.DateTimeFormat.GetAbbreviatedDayName(d))), String.Empty}
+                    ElseIf TypeOf v(1) Is Date Then
+                        Return {typ, My.Resources.StringResources.Periodo, CDate(v(0)).ToString(DateFormat, clsNEOcGUI.currentCulture), CDate(v(1)).ToString(DateFormat, clsNEOcGUI.currentCulture)}
+                    ElseIf CBool(v(2)) Then
+                        Return {typ, My.Resources.StringResources.Mensual, CDate(v(0)).ToString("dd", clsNEOcGUI.currentCulture), String.Empty}
+                    ElseIf CBool(v(1)) Then
+                        Return {typ, My.Resources.StringResources.Anual, CDate(v(0)).ToString("dd MMMM", clsNEOcGUI.currentCulture), String.Empty}
+                    End If
+                    Return {typ, My.Resources.StringResources.Unica, CDate(v(0)).ToString(DateFormat, clsNEOcGUI.currentCulture), String.Empty}
+                Case "E"c, "V"c
+                    Dim st As String
+                    Select Case CType(v(1), NEO240EN.ACTION_EVENT_TYPES)
+                        Case NEO240EN.ACTION_EVENT_TYPES.Initia_execucio : st = My.Resources.StringResources.IniciaEjecución
+                        Case NEO240EN.ACTION_EVENT_TYPES.Finalitza_execucio : st = My.Resources.StringResources.FinalizaEjecución
+                        Case NEO240EN.ACTION_EVENT_TYPES.En_execucio : st = My.Resources.StringResources.EnEjecución
+                        Case Else : st = My.Resources.StringResources.Detenido
+                    End Select
+                    Return {typ, fsEventsItemName(dll.NeoConfig.events.eInstalled, v(0)), st, String.Empty}
+                Case "G"c
+                    Return {typ, CInt(v(0)) - 1, String.Empty, String.Empty}
+                Case "e"c
+                    Return {typ, v(0), String.Empty, String.Empty}
+                Case "T"c
+                    Dim t1 As String = New TimeSpan(CInt(v(0)), CInt(v(1)), CInt(v(2))).ToString("hh\:mm\:ss")
+                    If v.Length < 6 OrElse (CInt(v(3)) = 0 AndAlso CInt(v(4)) = 0 AndAlso CInt(v(5)) = 0) Then Return {typ, My.Resources.StringResources.Unico, t1, String.Empty}
+                    Return {typ, My.Resources.StringResources.Periodo, t1, New TimeSpan(CInt(v(3)), CInt(v(4)), CInt(v(5))).ToString("hh\:mm\:ss")}
+                Case "A"c
+                    Dim mdl As String = My.Resources.StringResources.Cualquiera
+                    Select Case CByte(v(0))
+                        Case 1 : mdl = STR_SCREEN_SYS_MIC_PA
+                        Case 7 : mdl = STR_SCREEN_SYS_MIC_PA_PLUS
+                        Case 2 : mdl = STR_SCREEN_SYS_MIC_E
+                    End Select
+                    Return {typ, mdl, v(1), v(2)}
+                Case "S"c
+                    Return {typ, COMBO_OPS_TRIGGER_SYS_STATUS_ARG1(CInt(v(0))), COMBO_OPS_TRIGGER_SYS_STATUS_ARG2(CInt(v(1))), String.Empty}
+            End Select
+        Catch ex As Exception
+        End Try
+        Return {" "c, CStr(trg.info), String.Empty, String.Empty}
+    End Function
+
+    ''' <summary>"id:name" of the installed item with that id, as the trigger editor lists them.</summary>
+    Private Function fsEventsItemName(ByVal items As Object, ByVal id As Object) As String
+        If items IsNot Nothing Then
+            For Each it As Object In items
+                If it.id = CByte(id) Then Return it.id.ToString & ":" & it.name
+            Next
+        End If
+        Return CStr(id)
+    End Function
+
     Friend Sub hGui_EventsDeleteEvent(ids() As String)
         On Error Resume Next
 

@@ -4,6 +4,7 @@ Option Explicit On
 Imports System.Configuration
 Imports System.Globalization
 Imports System.Threading
+Imports SR = NEOc.My.Resources.StringResources
 
 ' Arranque de la aplicación: Sub Main (StartupObject NEOc.mdlMain), inicialización de la
 ' configuración, tablas, objetos GUI, temporizadores y enlace de los eventos de clsNEOcGUI.
@@ -74,6 +75,83 @@ Partial Module mdlMain
         clsNEOcGUI.frmMain = New clsFrmMain
         appGUI.ShowCurrentUserAndProfile(My.User.Name, clsNEOcGUI.currentProfile.fsGetProfileName(), clsNEOcGUI.frmStart.UserParentName, clsNEOcGUI.frmStart.UserRealName)
         Application.Run(clsNEOcGUI.frmMain)
+    End Sub
+
+    ' Tablas de opciones de los combos y modelos reconocidos en la búsqueda de equipos
+    Private Sub pFillComboTables()
+        COMBO_OPS_SYS_CTRL_MODELS = {STR_SCREEN_SYS_CTRL_8060}
+        COMBO_OPS_SYS_CTRL_PLUS_MODELS = {STR_SCREEN_SYS_CTRL_8060_PLUS}
+        COMBO_OPS_SYS_EXT_MODELS = {STR_SCREEN_SYS_EXT_8120, STR_SCREEN_SYS_EXT_8250, STR_SCREEN_SYS_EXT_4250, STR_SCREEN_SYS_EXT_4500, STR_SCREEN_SYS_EXT_4500_L}
+        COMBO_OPS_SYS_EXT_PLUS_MODELS = {STR_SCREEN_SYS_EXT_8250_PLUS, STR_SCREEN_SYS_EXT_4250_PLUS, STR_SCREEN_SYS_EXT_4500_PLUS, STR_SCREEN_SYS_EXT_4500_L_PLUS}
+        DISCOVER_SYS_CTRL_MODELS = {STR_SYS_CTRL_8060}
+        DISCOVER_SYS_CTRL_PLUS_MODELS = {STR_SYS_CTRL_8060_PLUS}
+        DISCOVER_SYS_EXT_MODELS = {STR_SYS_EXT_8120, STR_SYS_EXT_8250, STR_SYS_EXT_4250, STR_SYS_EXT_4500, STR_SYS_EXT_4500_L}
+        DISCOVER_SYS_EXT_PLUS_MODELS = {STR_SYS_EXT_8250_PLUS, STR_SYS_EXT_4250_PLUS, STR_SYS_EXT_4500_PLUS, STR_SYS_EXT_4500_L_PLUS,
+                                        My.Resources.MELDAREL.SYS_EX_8250_PLUS_DISC, My.Resources.MELDAREL.SYS_EX_4250_PLUS_DISC,
+                                        My.Resources.MELDAREL.SYS_EX_4500_PLUS_DISC, My.Resources.MELDAREL.SYS_EX_4500L_PLUS_DISC}
+
+        ' Gestor de eventos
+        COMBO_OPS_TRIGGERS_PA = {SR.NivelEntrada, SR.Condicion, SR.Comando, SR.Fecha, SR.Evento, SR.GPIOentrada, SR.ECIentrada, SR.Tiempo, SR.ZALROVIO, SR.EstadoDelSistema}
+        COMBO_OPS_TRIGGERS_VA = COMBO_OPS_TRIGGERS_PA
+        COMBO_OPS_TRIGGER_SYS_STATUS_ARG1 = {SR.PA, SR.VA, SR.FLT, SR.DIS}
+        COMBO_OPS_TRIGGER_SYS_STATUS_ARG2 = {SR.Entrar, SR.Salir, SR.Activo, SR.Inactivo}
+        COMBO_OPS_TRIGGER_EVENT_ARG2 = {SR.IniciaEjecución, SR.FinalizaEjecución, SR.EnEjecución, SR.Detenido}
+        COMBO_OPS_COMMAND_FORMAT = {SR.ASCII, SR.HEX}
+        COMBO_OPS_TRIGGERS_DATE = {SR.Unica, SR.Periodo, SR.Anual, SR.Mensual, SR.Semanal}
+        COMBO_OPS_TRIGGERS_TIME = {SR.Unico, SR.Periodo}
+        COMBO_OPS_WEEKDAYS = clsNEOcGUI.currentCulture.DateTimeFormat.AbbreviatedDayNames
+        ' GPIO G01..G14, luego las puertas ECI (número + TRIGGER_GPIO_ECI_NEO_OFFSET)
+        COMBO_OPS_TRIGGER_GPIO = Enumerable.Range(1, TRIGGER_GPIO_ECI_PA_COMBO_OFFSET).Select(Function(i) "G" & i.ToString("00")).Concat(
+                                 Enumerable.Range(TRIGGER_GPIO_ECI_NEO_OFFSET + 1, 8).Select(Function(i) "E" & i.ToString("00"))).ToArray
+        COMBO_OPS_TRIGGER_COMMAND_TYPE_PA = {SR.UDP, SR.RS4851puertoPA}
+        COMBO_OPS_TRIGGER_COMMAND_TYPE_VA = {SR.UDP, SR.RS4851puertoPA, SR.RS4851puertoVA}
+        COMBO_OPS_ACTION_COMMAND_TYPE_PA = COMBO_OPS_TRIGGER_COMMAND_TYPE_PA
+        COMBO_OPS_ACTION_COMMAND_TYPE_VA = COMBO_OPS_TRIGGER_COMMAND_TYPE_VA
+        COMBO_OPS_SOURCE_ZONE = {SR.Fuente, SR.Zona}
+        COMBO_OPS_ACTIONS_PA = {SR.NivelDeVolumen, SR.CambioDeVolumen, SR.Mute, SR.Comando, SR.Retardo, SR.EjecutarAcciones, SR.GPIO, SR.Override,
+                                SR.AccionErrorExterno, SR.Mensaje, SR.Rutar, SR.IniciarEmergencia, SR.DetenerEmergencia, SR.DeshacerCambios,
+                                SR.AccionALERTzonal, SR.AccionEVACzonal, SR.AccionEMGzonal}
+        COMBO_OPS_ACTIONS_VA = COMBO_OPS_ACTIONS_PA
+        COMBO_OPS_EVENT_OVERRIDE = {SR.Completo, SR.Parcial}
+        COMBO_OPS_ZALROVIO_DEVICE_MODELS_PA = {SR.Cualquiera, STR_SCREEN_SYS_MIC_PA, STR_SCREEN_SYS_MIC_PA_PLUS, STR_SCREEN_SYS_MIC_E}
+
+        ' Páginas de equipo
+        COMBO_OPS_YES_NO = {SR.Si, SR.No}
+        COMBO_OPS_ENABLE_DISABLE = {SR.Habilitado, SR.Deshabilitado}
+        COMBO_OPS_COBRANET_BROADCAST = {SR.Deshabilitado, SR.HabilitacionDinamica, SR.HabilitacionPermanente}
+        COMBO_OPS_RESET_ETHERNET_CONFIG = {SR.ResetearConfiguracionEthernetSi, SR.ResetearConfiguracionEthernetNo}
+        COMBO_OPS_SAMPLE_RATE = {SR._24KHz, SR._48KHz}
+        COMBO_OPS_ZALROVIO_BUS_MODE = {SR.ACSIbusModeAutodetect, SR.ACSIbusModeVersion1, SR.ACSIbusModeVersion2}
+        COMBO_OPS_GPIO_DIR = {SR.Entrada, SR.Salida}
+        COMBO_OPS_ACCESS_CONTROL = {SR.Pin, SR.Confirmar}
+        COMBO_OPS_SPK_LINES_IMP_SUP = {SR.Ninguna, SR.ImpMedSingleLine, SR.ImpMedAyB, SR.ImpMedClaseA}
+        COMBO_OPS_SPK_LINES_EOL_IN = {SR.Ninguna, SR.LineaA, SR.LineaB, SR.LineasAyB}
+        COMBO_OPS_STATUS_OUT_CONFIG = {fsGetStatusOutConfig(0), fsGetStatusOutConfig(1), fsGetStatusOutConfig(2), fsGetStatusOutConfig(3)}
+        COMBO_EQ_FILTERS_VALUES = {0, 160, 161, 162, 163, 164, 166, 167, 168}
+        COMBO_CH_OUT_EQ_FILTERS = {SR.EqFilterNone, SR.EqFilterPeaking, SR.EqFilterLowShelf, SR.EqFilterHighShelf, SR.EqFilterLowPass, SR.EqFilterHighPass,
+                                   SR.EqFilterLowPassButterworth, SR.EqFilterHighPassButterworth, SR.EqFilterIIRCoefficient}
+        ' Las entradas no admiten coeficientes IIR (168)
+        COMBO_CH_IN_EQ_FILTERS = COMBO_CH_OUT_EQ_FILTERS.Take(COMBO_CH_OUT_EQ_FILTERS.Length - 1).ToArray
+        ' En el orden de ZM_GROUP_TYPES
+        COMBO_ZONE_GROUP_TYPES = {SR.GruposGrupoDeZonas, SR.GruposGrupoDeGrupos, SR.GruposTodasLasZonas, SR.GruposTodosLosGrupos}
+        COMBO_OPS_SERIAL_PORT_BAUDRATE_PA = {"9600", "19200", "38400", "57600", "115200"}
+        COMBO_OPS_SERIAL_PORT_BAUDRATE_VA = COMBO_OPS_SERIAL_PORT_BAUDRATE_PA
+        COMBO_OPS_SERIAL_PORT_PARITY = {SR.Ninguna, SR.Impar, SR.Par}
+        COMBO_OPS_SERIAL_PORT_STOPBITS = {"1", "2"}
+        COMBO_OPS_SERIAL_PORT_MODE_PA = {SR.RS232, SR.RS485}
+        COMBO_OPS_SERIAL_PORT_MODE_VA = COMBO_OPS_SERIAL_PORT_MODE_PA
+
+        ' Descripciones de los NEO en todos los idiomas
+        NEO_CONTROLLER_LANG_DESCRIPTIONS = New List(Of String)
+        NEO_STANDALONE_LANG_DESCRIPTIONS = New List(Of String)
+        NEO_EXTENSION_LANG_DESCRIPTIONS = New List(Of String)
+        For Each lang As String In ARRAY_LANGUAGES
+            Dim ci As New CultureInfo(lang)
+            NEO_CONTROLLER_LANG_DESCRIPTIONS.Add(SR.ResourceManager.GetString("Controller", ci))
+            NEO_STANDALONE_LANG_DESCRIPTIONS.Add(SR.ResourceManager.GetString("Standalone", ci))
+            NEO_EXTENSION_LANG_DESCRIPTIONS.Add(SR.ResourceManager.GetString("Extension", ci))
+        Next
+        NEO_LANG_DESCRIPTIONS = NEO_CONTROLLER_LANG_DESCRIPTIONS.Concat(NEO_STANDALONE_LANG_DESCRIPTIONS).Concat(NEO_EXTENSION_LANG_DESCRIPTIONS).ToList
     End Sub
 
     Private Function foNewTimer(ByVal interval As Integer, ByVal tick As EventHandler) As System.Windows.Forms.Timer

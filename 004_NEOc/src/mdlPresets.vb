@@ -277,6 +277,66 @@ Module mdlPresets
     End Sub
 
     ''' <summary>
+    ''' Sends a preset file chosen by the operator to the SD of the target unit, with the same
+    ''' checks as the export, and then asks for the preset list again.
+    ''' </summary>
+    Friend Sub hGui_PresetsImportPresetFromFile(Optional ByVal target As Sys.SYSCTRL_TARGET = 0)
+        If General.Sistema Is Nothing Then
+            clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.NoHaySistema, STR_APP_NAME, clsFrmDialog.Image.Warning)
+            Exit Sub
+        End If
+        Dim neo As NEO = General.Sistema.getEquipmentNEO(target)
+        If neo Is Nothing Then
+            clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorControladorSistemaNoInstalado, STR_APP_NAME, clsFrmDialog.Image.Warning)
+            Exit Sub
+        End If
+        If Not neo.Linked Then
+            clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ControladorDelSistemaNoVinculado, STR_APP_NAME, clsFrmDialog.Image.Warning)
+            Exit Sub
+        End If
+        If General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
+            pShowErrorActionNotValidInOfflineMode()
+            Exit Sub
+        End If
+
+        clsNEOcGUI.dlgOpenFile.Filter = My.Resources.StringResources.ArchivosDePreset + "|*." + EXTENSION_FILE_PRESET + "|" + My.Resources.StringResources.TodosLosArchivos + "|*.*"
+        clsNEOcGUI.dlgOpenFile.InitialDirectory = DEFAULT_APP_FILES_FULLPATH
+        clsNEOcGUI.dlgOpenFile.FileName = String.Empty
+        If clsNEOcGUI.dlgOpenFile.ShowDialog(clsNEOcGUI.frmMain) <> DialogResult.OK Then Exit Sub
+
+        Dim coll As Collection = neo.DLLReference.foUdpFileWriteToETXSD(clsNEOcGUI.dlgOpenFile.FileName)
+        If coll("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
+            mdlFileTransfers.pAddTransferHandlers(neo.DLLReference)
+            mdlFileTransfers.transferStatus = mdlFileTransfers.TransferStatusType.Running
+            mdlFileTransfers.transferResult = mdlFileTransfers.TransferResultType.None
+            mdlFileTransfers.transferDirection = mdlFileTransfers.TransferDirectionType.Up
+            tmrCheckFileTransfer.Start()
+            If clsNEOcGUI.foShowCancelDialog(My.Resources.StringResources.TiempoTranscurrido & ":",
+                                             My.Resources.StringResources.SubiendoArchivo & " - " & My.Resources.StringResources.PresetImportarDesdeFichero & " " & "►" & " " & neo.IP,
+                                             clsFrmDialog.Image.Wait, "") = DialogResult.Cancel Then
+                If mdlFileTransfers.transferStatus = mdlFileTransfers.TransferStatusType.Running Then
+                    neo.DLLReference.foAbortAllAudioFileTx()
+                    mdlFileTransfers.transferStatus = mdlFileTransfers.TransferStatusType.Idle
+                ElseIf transferResult = mdlFileTransfers.TransferResultType.Ok Then
+                    clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.TransferenciaArchivoCorrecta, STR_APP_NAME, clsFrmDialog.Image.Information)
+                ElseIf transferResult <> mdlFileTransfers.TransferResultType.None Then
+                    clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.TransferenciaArchivoFallida, STR_APP_NAME, clsFrmDialog.Image.Warning)
+                End If
+                mdlFileTransfers.transferResult = mdlFileTransfers.TransferResultType.None
+            End If
+            tmrCheckFileTransfer.Stop()
+            mdlFileTransfers.pRemoveTransferHandlers(neo.DLLReference)
+            hGui_PresetsStartPresetListRefresh(My.Resources.StringResources.ActualizandoListaPresets)
+        End If
+        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+            clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
+        Else
+            clsNEOcGUI.frmMain.viewProps.viewPresetBackupList.pNeedDataRefresh()
+        End If
+        pShowErrorDialog(coll)
+    End Sub
+
+    ''' <summary>
     ''' Opens the wait dialog only when the master is available, then starts the periodic list
     ''' retrieval.
     ''' </summary>

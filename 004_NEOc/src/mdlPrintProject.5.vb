@@ -94,7 +94,7 @@ Partial Module mdlPrintProject
         ' Prepare temp directory, NOT checking result...
         Directory.CreateDirectory(mdlProjectManagement.DEFAULT_TEMP_FILES_FULLPATH)
         ' The same temp path is reused for every printout, replacing the previous file.
-        filePath = DEFAULT_TEMP_FILES_FULLPATH & "\" & DEFAULT_PRINT_FILE_NAME & DEFAULT_PRINT_FILE_EXTENSION
+        filePath = Path.Combine(DEFAULT_TEMP_FILES_FULLPATH, DEFAULT_PRINT_FILE_NAME & DEFAULT_PRINT_FILE_EXTENSION)
 
         saveDialog = New SaveFileDialog
 
