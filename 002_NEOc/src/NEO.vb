@@ -40,8 +40,8 @@ Public Class NEO
     Private _key As String = String.Empty
     Private _type As String = "neomaster"
     Private _name As String = String.Empty
-    Private _model As String = NEO240EN.NEO_DEVICE_MODELS.NEO_8_M10.ToString
-    Private _modelCode As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.NEO_8_M10
+    Private _model As String = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060.ToString
+    Private _modelCode As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060
     Private _description As String = String.Empty
     Private _ip As Net.IPAddress = Net.IPAddress.Any
     Private _mask As Net.IPAddress = Net.IPAddress.Any
@@ -84,17 +84,17 @@ Public Class NEO
 #Region "Constructors"
     ' *************************************************************************************************
 
-    Public Sub New(Optional ByVal model As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.NEO_8_M10, Optional tag As String = Nothing, Optional isNeoPlus As Boolean = False)
+    Public Sub New(Optional ByVal model As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060, Optional tag As String = Nothing, Optional isNeoPlus As Boolean = False)
         _connectionTag = tag
 
-        ' Only NEO_8_M10 and NEO_8_MA are kept. Any other model is replaced by NEO_8_M10
+        ' Only SYSTEM_CONTROLLER_8060 and its stand-alone model are kept. Any other model is replaced by SYSTEM_CONTROLLER_8060
         ' before the name, the code and the library object are built from it. Both give 8
         ' output channels.
         Select Case model
-            Case NEO240EN.NEO_DEVICE_MODELS.NEO_8_M10, NEO240EN.NEO_DEVICE_MODELS.NEO_8_MA
+            Case NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060, NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE
                 _numOutputChannels = 8
             Case Else
-                model = NEO240EN.NEO_DEVICE_MODELS.NEO_8_M10
+                model = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060
                 _numOutputChannels = 8
         End Select
 
@@ -765,8 +765,8 @@ Public Class NEO
             ' constructor. The four listed codes give 8 and any other code gives 0, which
             ' ModelCode's setter can store.
             Select Case _modelCode
-                Case NEO240EN.NEO_DEVICE_MODELS.NEO_8_M10,
-                    NEO240EN.NEO_DEVICE_MODELS.NEO_8_MA,
+                Case NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060,
+                    NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE,
                     NEO240EN.NEO_DEVICE_MODELS.NEO_8_INTERNAL_NETWORK,
                     NEO240EN.NEO_DEVICE_MODELS.NEO_8_STANDARD
                     Return 8

@@ -31,8 +31,8 @@ Public Class NEOExtension
     Private _key As String = String.Empty
     Private _type As String = "neoextension"
     Private _name As String = String.Empty
-    Private _model As String = NEO240EN.NEO_DEVICE_MODELS.NEO_16_M11.ToString
-    Private _modelCode As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.NEO_16_M11
+    Private _model As String = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250.ToString
+    Private _modelCode As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250
     Private _description As String = String.Empty
     Private _ip As Net.IPAddress = Net.IPAddress.Any
     Private _mask As Net.IPAddress = Net.IPAddress.Any
@@ -72,20 +72,20 @@ Public Class NEOExtension
 #Region "Constructors"
     ' *************************************************************************************************
 
-    Public Sub New(Optional ByVal model As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.NEO_16_M11, Optional ByVal Tag As String = Nothing, Optional isNeoPlus As Boolean = False)
+    Public Sub New(Optional ByVal model As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250, Optional ByVal Tag As String = Nothing, Optional isNeoPlus As Boolean = False)
 
         _connectionTag = Tag
 
         Select Case model
-            ' NEO_16_M11 and code 3 give 8 output channels, and codes 5 to 7 give 4. Any other
-            ' model is replaced by NEO_16_M11 with 8 channels before the name, the code and
+            ' SYSTEM_EXTENDER_8250 and code 3 give 8 output channels, and codes 5 to 7 give 4. Any other
+            ' model is replaced by SYSTEM_EXTENDER_8250 with 8 channels before the name, the code and
             ' the library object are built from it.
-            Case NEO240EN.NEO_DEVICE_MODELS.NEO_16_M11, CType(3, NEO240EN.NEO_DEVICE_MODELS)
+            Case NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250, CType(3, NEO240EN.NEO_DEVICE_MODELS)
                 _numOutputChannels = 8
             Case CType(5, NEO240EN.NEO_DEVICE_MODELS) To CType(7, NEO240EN.NEO_DEVICE_MODELS)
                 _numOutputChannels = 4
             Case Else
-                model = NEO240EN.NEO_DEVICE_MODELS.NEO_16_M11
+                model = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250
                 _numOutputChannels = 8
         End Select
 

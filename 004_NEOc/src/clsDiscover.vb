@@ -1104,11 +1104,11 @@ Partial Public Class clsDiscover
                 ' This description survives only for Nexo entries; fbCheckDeviceDiscovered
                 ' overwrites it for every other model it accepts.
                 If MELDAREL.Device.NEO240EN.foGetNeoModelCodeFromApVer(pdd.versionFW.TrimEnd("*"c), modelCode)("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
-                    If modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.neostandalone Or
-                        modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.NEOPlusSTANDALONE Then
+                    If modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE Or
+                        modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE Then
                         pdd.description = "Standalone"
-                    ElseIf modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.neo Or
-                    modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.neoplus Then
+                    ElseIf modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060 Or
+                    modelCode = MELDAREL.Device.NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060 Then
                         pdd.description = "Controller"
                     Else
                         pdd.description = "Extension"

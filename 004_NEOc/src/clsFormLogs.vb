@@ -51,6 +51,95 @@ Public Class clsFormLogs
     Private _scLogs As SplitContainer
     Private _logDir As String
     Private _dev_key As String
+    ''' <summary>
+    ''' Builds the log viewer of one unit: the downloaded records on top, with the number of days
+    ''' to fetch, and the log files saved in the logs folder below. The records of the last nDays
+    ''' days are requested when the window is shown.
+    ''' </summary>
+    Public Sub New(logType As LOG.LogType, nDays As Integer, device As String, Optional key As String = "")
+        _logType = logType
+        _device = device
+        _dev_key = key
+        _logDir = mdlProjectManagement.DEFAULT_LOG_FILES_FULLPATH
+        listLogFiles = New List(Of LOG.JsonLogFile)
+
+        _frmWindow = New frmWindowTemplate
+        _frmWindow.pnlTopBarRightMin.Hide()
+        _frmWindow.pnlTopBarRightMax.Hide()
+        _frmWindow.MinimumSize = New Size(900, 600)
+        _frmWindow.Size = _frmWindow.MinimumSize
+        pUpdateLogTitle(logType, , device)
+
+        _scLogs = New SplitContainer With {.Dock = DockStyle.Fill, .Orientation = Orientation.Horizontal, .SplitterWidth = 5,
+                                           .BackColor = Color.FromArgb(224, 224, 224)}
+        _frmWindow.pnlContent.Controls.Add(_scLogs)
+        _scLogs.SplitterDistance = CInt(_scLogs.Height * 2 / 3)
+
+        ' Records grid, columns in the order of the COL_*1 constants.
+        _frmLogs = foNewGrid(_scLogs.Panel1, My.Resources.StringResources.Log,
+                             {My.Resources.StringResources.Id, My.Resources.StringResources.Dispositivo, My.Resources.StringResources.Descripcion,
+                              My.Resources.StringResources.Entrada, My.Resources.StringResources.DireccionIP, My.Resources.StringResources.Fecha})
+        AddHandler _frmLogs.evSortCompare, AddressOf pSortCompare
+        btnSave = foNewButton(_frmLogs, My.Resources.saveIcon, My.Resources.StringResources.Guardar, AddressOf mnuSaveMouseClick)
+        _lblDays = New Label With {.Text = My.Resources.StringResources.dias, .AutoSize = True, .Margin = New Padding(10, 6, 3, 3)}
+        _tbxNumDays = New TextBox With {.Text = nDays.ToString, .Width = 50}
+        _btnGetNumDaysLog = New Button With {.Text = My.Resources.StringResources.Actualizar, .AutoSize = True, .FlatStyle = FlatStyle.Flat}
+        AddHandler _btnGetNumDaysLog.Click, AddressOf pRequestLog
+        Dim pnlDays As New FlowLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True, .BackColor = Color.White}
+        pnlDays.Controls.AddRange({_lblDays, _tbxNumDays, _btnGetNumDaysLog})
+        _scLogs.Panel1.Controls.Add(pnlDays)
+
+        ' Saved files grid, columns in the order of the COL_*2 constants.
+        _frmLogInFiles = foNewGrid(_scLogs.Panel2, _logDir,
+                                   {My.Resources.StringResources.Id, My.Resources.StringResources.Dispositivo, My.Resources.StringResources.Descripcion,
+                                    My.Resources.StringResources.TipoLog, My.Resources.StringResources.DuracionDias, My.Resources.StringResources.DireccionIP,
+                                    My.Resources.StringResources.Fecha})
+        btnBrowse = foNewButton(_frmLogInFiles, My.Resources.openIcon, My.Resources.StringResources.Examinar, AddressOf mnuBrowseMouseClick)
+        btnLoad = foNewButton(_frmLogInFiles, My.Resources.loadIcon, My.Resources.StringResources.Cargar, AddressOf mnuLoadMouseClick)
+        pUpdateLogFiles()
+
+        AddHandler _frmWindow.Shown, AddressOf pRequestLog
+        AddHandler _frmWindow.FormClosed, AddressOf pWindowClose
+    End Sub
+
+    Private Function foNewGrid(parent As Control, title As String, headers As String()) As clsFrmDatagridTemplate
+        Dim grid As New clsFrmDatagridTemplate With {.TopLevel = False, .Dock = DockStyle.Fill}
+        grid.pnlTopBar.Height = 25
+        grid.lblTopBarTitle.Text = title
+        grid.tsToolBar.Show()
+        With grid.dgvShowInfo
+            .ReadOnly = True
+            .AllowUserToAddRows = False
+            .SelectionMode = DataGridViewSelectionMode.FullRowSelect
+            .MultiSelect = False
+            For i As Integer = 0 To headers.Length - 1
+                .Columns.Add(i.ToString, headers(i))
+            Next
+        End With
+        parent.Controls.Add(grid)
+        grid.Show()
+        Return grid
+    End Function
+
+    Private Function foNewButton(grid As clsFrmDatagridTemplate, image As Image, text As String, handler As EventHandler) As ToolStripButton
+        Dim btn As New ToolStripButton With {.Image = image, .ImageAlign = ContentAlignment.MiddleLeft, .AutoSize = True,
+                                             .Text = text, .Margin = New Padding(0, 0, 5, 0), .BackColor = Color.Transparent}
+        AddHandler btn.Click, handler
+        grid.tsToolBar.Items.Add(btn)
+        Return btn
+    End Function
+
+    ''' <summary>
+    ''' Asks for the records of the last days typed (at first, those the viewer was opened with);
+    ''' hGui_LogRequestLogNumDays downloads them and fills this viewer.
+    ''' </summary>
+    Private Sub pRequestLog(sender As Object, e As EventArgs)
+        Dim n As Integer
+        If Integer.TryParse(_tbxNumDays.Text, n) Then
+            clsNEOcGUI.raiseRequestLogNumDays(n, _logType, _device, False, _dev_key)
+        End If
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
 
         Dispose(True)

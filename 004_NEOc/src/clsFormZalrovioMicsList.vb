@@ -72,6 +72,9 @@ Public Class clsFormZalrovioMicsList
         All = 0
         MPS = 1
         VAP = 2
+        ' Bus models that hGui_ZalrovioDevAdd can add besides the two shown as list filters.
+        MPSplus = 3
+        v1fes = 4
     End Enum
 
 #End Region
@@ -900,7 +903,7 @@ Public Class clsFormZalrovioMicsList
         ' The editor is put in V1 mode when the bus is configured as V1. It is also put in V1
         ' mode when the bus is running as V1 in OEM work mode. It receives the same status
         ' text shown in the toolbar label.
-        Me.frmZalrovioMicsEditor.pUpdateZalrovioBusMode(General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busConfiguredMode, ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busConfiguredMode = ZALROVIO_BUS_MODES.V1) Or ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busRuntimeMode = ZALROVIO_BUS_MODES.V1) And General.Sistema.WorkMode = Sys.WorkingMode.Online)), lblZalrovioBusMode.Text)
+        Me.frmZalrovioMicsEditor.pUpdateZalrovioBusMode(General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busConfiguredMode, ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busConfiguredMode = ZALROVIO_BUS_MODES.AMCP_1) Or ((General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.NeoConfig.zalrovio.busRuntimeMode = ZALROVIO_BUS_MODES.AMCP_1) And General.Sistema.WorkMode = Sys.WorkingMode.Online)), lblZalrovioBusMode.Text)
         Me.frmZalrovioMicsEditor.pShow(tab)
 
     End Sub

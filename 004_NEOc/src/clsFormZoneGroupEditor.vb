@@ -713,13 +713,13 @@ Public Class clsFormZoneGroupEditor
             ' the numeric ZM_GROUP_TYPES values. pGetGroupsFromConfigTable depends on the same
             ' order.
             Select Case Array.IndexOf(COMBO_ZONE_GROUP_TYPES, _dgZoneGroupsConfig.frmDatagrid.dgvShowInfo.SelectedRows(i).Cells(COLS.TYPE).Value)
-                Case CType(ZM_GROUP_TYPES.ZONE_GROUP_OF_ZONES, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_ZONES, Integer)
                     isZoneGroup = True
-                Case CType(ZM_GROUP_TYPES.GROUP_OF_GROUPS, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_GROUPS, Integer)
                     isGroupOfGroups = True
-                Case CType(ZM_GROUP_TYPES.ZONE, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_ALL_ZONES, Integer)
                     isZone = True
-                Case CType(ZM_GROUP_TYPES.ZONE_GROUP_OF_GROUPS, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_ALL_GROUPS, Integer)
                     isZoneGroupOfZones = True
             End Select
             If isZoneGroup And (isGroupOfGroups Or isZone Or isZoneGroupOfZones) Then Exit For
@@ -735,13 +735,13 @@ Public Class clsFormZoneGroupEditor
         Dim isZone As Boolean = False, isZoneGroup As Boolean = False, isZoneGroupOfZones As Boolean = False, isGroupOfGroups As Boolean = False, select_group As Boolean = False
         For i = 0 To _dgZoneGroupsConfig.frmDatagrid.dgvShowInfo.SelectedRows.Count - 1
             Select Case Array.IndexOf(COMBO_ZONE_GROUP_TYPES, _dgZoneGroupsConfig.frmDatagrid.dgvShowInfo.SelectedRows(i).Cells(COLS.TYPE).Value)
-                Case CType(ZM_GROUP_TYPES.ZONE_GROUP_OF_ZONES, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_ZONES, Integer)
                     isZoneGroup = True
-                Case CType(ZM_GROUP_TYPES.GROUP_OF_GROUPS, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_GROUPS, Integer)
                     isGroupOfGroups = True
-                Case CType(ZM_GROUP_TYPES.ZONE, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_ALL_ZONES, Integer)
                     isZone = True
-                Case CType(ZM_GROUP_TYPES.ZONE_GROUP_OF_GROUPS, Integer)
+                Case CType(ZM_GROUP_TYPES.ZM_GROUP_TYPE_ALL_GROUPS, Integer)
                     isZoneGroupOfZones = True
             End Select
             If isGroupOfGroups And (isZoneGroup Or isZone Or isZoneGroupOfZones) Then Exit For
@@ -1012,7 +1012,7 @@ Public Class clsFormZoneGroupEditor
 
             newgrp.id = fbGetFirstFreeGroupId()
             newgrp.desc = fsGetDefaultZoneGroupName(newgrp.id)
-            newgrp.type = NEO240EN.ZM_GROUP_TYPES.ZONE_GROUP_OF_ZONES
+            newgrp.type = NEO240EN.ZM_GROUP_TYPES.ZM_GROUP_TYPE_ZONES
             newgrp.itemIdList = {newgrp.id}
 
             ' Both grids are rebuilt from the array, which clears their selection.
@@ -1186,7 +1186,7 @@ Public Class clsFormZoneGroupEditor
             ReDim _newGroups(param_max - 1)
             For i = 0 To param_max - 1
                 _newGroups(i).id = CByte(i + 1)
-                _newGroups(i).type = NEO240EN.ZM_GROUP_TYPES.ZONE_GROUP_OF_ZONES
+                _newGroups(i).type = NEO240EN.ZM_GROUP_TYPES.ZM_GROUP_TYPE_ZONES
                 _newGroups(i).desc = NEO240EN.fsGetDefaultZoneGroupName(CUShort(i + 1))
                 _newGroups(i).itemIdList = {CUShort(i + 1)}
             Next

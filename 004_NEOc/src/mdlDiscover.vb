@@ -734,7 +734,7 @@ exit_:
                     Case "vapmic"
                       devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_E
                     Case "vapdemic"
-                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_DMIC
+                      devs(dd.ACSIdir - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.NEO_VIRTUAL_C2
                   End Select
                   hGui_Zalrovio2SetConfig(devs, nxMas.DLLReference.NeoConfig.zalrovio.busConfiguredMode, nxMas.DLLReference.NeoConfig.zalrovio.discoverEnabled, New MELDAREL.Device.NEO240EN.stACSINET_CONFIG())
                 Else
@@ -779,7 +779,7 @@ exit_:
                     Case "vapmic"
                       devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_E
                     Case "vapdemic"
-                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.ZALROVIO_DEV_TYPE_DMIC
+                      devs(devs.Length - 1).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.NEO_VIRTUAL_C2
                   End Select
                   hGui_Zalrovio2SetConfig(devs, nxMas.DLLReference.NeoConfig.zalrovio.busConfiguredMode, nxMas.DLLReference.NeoConfig.zalrovio.discoverEnabled, New MELDAREL.Device.NEO240EN.stACSINET_CONFIG())
                 Else

@@ -122,7 +122,7 @@ Module mdlLogs
                     If dllReference.AudioRecordsTxQueue.Length > 0 Then
                         Dim TxQueueFull As Boolean = False
                         For j = 0 To General.Sistema.getEquipmentNEO(2).DLLReference.AudioRecordsTxQueue.Length - 1
-                            If dllReference.AudioRecordsTxQueue(j).status = AUDIO_RECORD_TX_STATUS.request_processing Or dllReference.AudioRecordsTxQueue(j).status = AUDIO_RECORD_TX_STATUS.pending_request_dialog Then
+                            If dllReference.AudioRecordsTxQueue(j).status = AUDIO_RECORD_TX_STATUS.TRANSMITTING Or dllReference.AudioRecordsTxQueue(j).status = AUDIO_RECORD_TX_STATUS.PENDING Then
                                 TxQueueFull = True
                                 Exit For
                             End If

@@ -229,9 +229,9 @@ Module mdlNeoAdvanced
                                             Case My.Resources.StringResources.ACSIbusModeAutodetect
                                                 zalrovioBusMode = ZALROVIO_BUS_MODES.AUTO_DETECTION
                                             Case My.Resources.StringResources.ACSIbusModeVersion1
-                                                zalrovioBusMode = ZALROVIO_BUS_MODES.ZALROVIO_v1
+                                                zalrovioBusMode = ZALROVIO_BUS_MODES.AMCP_1
                                             Case My.Resources.StringResources.ACSIbusModeVersion2
-                                                zalrovioBusMode = ZALROVIO_BUS_MODES.ZALROVIO_v2
+                                                zalrovioBusMode = ZALROVIO_BUS_MODES.ZALROVIO_BUS_MODE_ACSINET
                                         End Select
 
                                         col = neoAd.foSetZalrovioBusMode(zalrovioBusMode)

@@ -15,7 +15,7 @@ Module mdlNeoGpio
             End If
             ' A non-numeric id, or one outside 0–255, makes CByte throw.
             result = neo.DLLReference.foSetGPIOPinConfig(CByte(id), dir, 0, False)
-            pShowErrorDialog(result, String.Empty)
+            pShowErrorDialog(New Collection From {{CInt(result), "state"}}, String.Empty)
             ' Marks the list stale so the next timer tick shows the new direction.
             clsNEOcGUI.frmMain.viewProps.viewGpioList.pNeedDataRefresh()
         End If

@@ -161,7 +161,7 @@ Module mdlNeoSerialPorts
 
                     'si todo registradoy disponible
                     If (neoEquip IsNot Nothing) Then
-                        Dim neoCfg As MELDAREL.Device.NEO240EN.sConfig = neoEquip.DLLReference.NeoConfig
+                        Dim neoCfg As MELDAREL.Device.NEO240EN.sNEO240EN_NEO_CONFIG = neoEquip.DLLReference.NeoConfig
 
                         'AÑADIMOS LOS DATOS PARA EL VISUALIZADOR
                         For Each spp As SERIAL_PORT_PARAMS In [Enum].GetValues(GetType(SERIAL_PORT_PARAMS))
