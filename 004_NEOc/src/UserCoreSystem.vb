@@ -14,6 +14,12 @@ Public Class UserCoreSystem
     Public Property lastConnectionDate As String
     Public Property partnerDisplay As String
     Public Property accountDisplay As String
+    ''' <summary>Version of the core's software as the systems list shows it.</summary>
+    Public ReadOnly Property CoreSoftwareVersionDisplay As String
+        Get
+            Return If(coreSoftwareVersion, String.Empty)
+        End Get
+    End Property
 
 
     ''' <summary>

@@ -5,6 +5,8 @@
 ''' the result to raiseEventEditApply.
 ''' </summary>
 Public Class clsFormEventEditor : Implements IDisposable
+    ' Most actions one event holds.
+    Private Const ACT_MAX_SIZE As Integer = 16
     ''' <summary>
     ''' These are the column indexes of the lower conditions grid. The upper grid has an extra icon
     ''' column in front, so each COL_CND_EV_* value is the matching COL_CND_SYS_* value plus one.

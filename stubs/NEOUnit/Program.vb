@@ -1,6 +1,6 @@
 ' Unit stand-in: plays one NEO unit (controller or extension) on a loopback address, so that the
 ' program's discovery and the device library stand-in have a unit to talk to. It is not the unit.
-' Usage: NEOUnit.exe [--ip 127.0.0.1] [--dir folder] [--name text] [--model code]
+' Usage: NEOUnit.exe [--ip 127.0.0.1] [--dir folder] [--name text] [--model n]  (n: index of UnitServer.ModelNames)
 Imports System.Net
 
 Module Program

@@ -12,7 +12,7 @@ Partial Public Class UnitServer
     Public Model As Integer = 0
     Public Mac As String
     Public Serial As String
-    Public FwVersion As String = "3.5.0"
+    Public FwVersion As String = "3.04"      ' becomes "<model>-3.04" (e.g. 8060-3.04) at the start
     Public Key As String = "00000000-0000-0000-0000-000000000000"
 
     Private sck As UdpClient
@@ -23,6 +23,7 @@ Partial Public Class UnitServer
         If Mac Is Nothing Then Mac = String.Format("00:1E:C0:{0:X2}:{1:X2}:{2:X2}", b(1), b(2), b(3))
         If Serial Is Nothing Then Serial = String.Format("NEO{0:000}{1:000}", b(2), b(3))
         IO.Directory.CreateDirectory(Folder)
+        StartDevice()
         Rebind()
         Console.WriteLine("NEO unit stand-in '{0}' on {1}:{2}, folder {3}", Name, Ip, UNIT_PORT, Folder)
         Do
