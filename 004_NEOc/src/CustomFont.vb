@@ -3,13 +3,14 @@ Imports System.Drawing.Text
 Module CustomFont
     Friend fontResource As Byte() = My.Resources.Century_Gothic
     Friend _pfc As System.Drawing.Text.PrivateFontCollection = Nothing
+    Private _family As FontFamily = Nothing
 
     Public ReadOnly Property GetInstance(Optional Size As Single = 9, Optional Style As FontStyle = FontStyle.Regular) As Drawing.Font
         Get
             ' The collection is built on the first request, and every later call makes its Font
             ' from that same collection.
-            If _pfc Is Nothing Then LoadFont()
-            Return New Drawing.Font(_pfc.Families(0), Size, Style)
+            If _family Is Nothing Then LoadFont()
+            Return New Drawing.Font(_family, Size, Style)
         End Get
     End Property
 
@@ -24,7 +25,11 @@ Module CustomFont
             _pfc.AddMemoryFont(fontDataPointer, fontResource.Length)
             Marshal.FreeCoTaskMem(fontDataPointer)
 
+            _family = _pfc.Families(0)
+            ' libgdiplus (Mono) can't measure a private font; the system sans-serif is used there.
+            Dim height As Integer = New Drawing.Font(_family, 9).Height
         Catch ex As Exception
+            _family = FontFamily.GenericSansSerif
 
         End Try
     End Sub

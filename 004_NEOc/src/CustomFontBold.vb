@@ -4,13 +4,14 @@ Imports System.Drawing.Text
 Module CustomFontBold
     Friend fontResource As Byte() = My.Resources.Century_Gothic_Bold
     Friend _pfc As System.Drawing.Text.PrivateFontCollection = Nothing
+    Private _family As FontFamily = Nothing
 
     Public ReadOnly Property GetInstance(Optional Size As Single = 9, Optional Style As FontStyle = FontStyle.Bold) As Drawing.Font
         Get
             ' The bold face has its own collection, separate from CustomFont, and is loaded on the
             ' first request.
-            If _pfc Is Nothing Then LoadFont()
-            Return New Drawing.Font(_pfc.Families(0), Size, Style)
+            If _family Is Nothing Then LoadFont()
+            Return New Drawing.Font(_family, Size, Style)
         End Get
     End Property
 
@@ -23,7 +24,11 @@ Module CustomFontBold
             Marshal.Copy(fontResource, 0, fontDataPointer, fontResource.Length)
             _pfc.AddMemoryFont(fontDataPointer, fontResource.Length)
             Marshal.FreeCoTaskMem(fontDataPointer)
+            _family = _pfc.Families(0)
+            ' libgdiplus (Mono) can't measure a private font; the system sans-serif is used there.
+            Dim height As Integer = New Drawing.Font(_family, 9).Height
         Catch ex As Exception
+            _family = FontFamily.GenericSansSerif
         End Try
     End Sub
 End Module

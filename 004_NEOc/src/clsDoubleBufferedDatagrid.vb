@@ -158,4 +158,39 @@ NoEditMode:
     End Sub
 
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessage" (ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wp As IntPtr, ByVal lp As IntPtr) As IntPtr
+    ''' <summary>
+    ''' Mono's DataGridViewCellCollection inserts a cell assigned by index (row.Cells(i) = cell) instead
+    ''' of replacing the old one. On Mono the extra cells are dropped when a row is added, and a cell
+    ''' assigned in a row of the grid replaces the old one.
+    ''' </summary>
+    Protected Overrides Function CreateRowsInstance() As DataGridViewRowCollection
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then Return MyBase.CreateRowsInstance()
+        Return New clsReplacingRows(Me)
+    End Function
+
+    Private Class clsReplacingRows : Inherits DataGridViewRowCollection
+        Public Sub New(dgv As DataGridView)
+            MyBase.New(dgv)
+        End Sub
+        Public Overrides Function Add(row As DataGridViewRow) As Integer
+            pTrimCells(row)
+            Return MyBase.Add(row)
+        End Function
+        Public Overrides Sub Insert(rowIndex As Integer, row As DataGridViewRow)
+            pTrimCells(row)
+            MyBase.Insert(rowIndex, row)
+        End Sub
+        Private Sub pTrimCells(row As DataGridViewRow)
+            While row.Cells.Count > DataGridView.Columns.Count
+                row.Cells.RemoveAt(row.Cells.Count - 1)
+            End While
+            AddHandler row.Cells.CollectionChanged, AddressOf hCellAssigned
+        End Sub
+        Private Sub hCellAssigned(sender As Object, e As System.ComponentModel.CollectionChangeEventArgs)
+            Dim cells As DataGridViewCellCollection = sender
+            Dim cell As DataGridViewCell = TryCast(e.Element, DataGridViewCell)
+            If e.Action = System.ComponentModel.CollectionChangeAction.Add AndAlso cell IsNot Nothing AndAlso cell.DataGridView IsNot Nothing AndAlso
+               cells.Count > cell.DataGridView.Columns.Count Then cells.RemoveAt(cells.IndexOf(cell) + 1)
+        End Sub
+    End Class
 End Class

@@ -28,7 +28,8 @@ Public Class clsDoubleBufferedFlowLayoutPanel
     End Function
 
     Protected Overrides Sub OnHandleCreated(ByVal e As System.EventArgs)
-        SendMessage(Me.Handle, TVM_SETEXTENDEDSTYLE, New IntPtr(TVS_EX_DOUBLEBUFFER), New IntPtr(TVS_EX_DOUBLEBUFFER))
+        ' user32 exists only on Windows; elsewhere the managed double buffering set in New is kept.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SendMessage(Me.Handle, TVM_SETEXTENDEDSTYLE, New IntPtr(TVS_EX_DOUBLEBUFFER), New IntPtr(TVS_EX_DOUBLEBUFFER))
 
         MyBase.OnHandleCreated(e)
 

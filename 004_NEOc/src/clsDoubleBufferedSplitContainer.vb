@@ -18,7 +18,8 @@ Public Class clsDoubleBufferedSplitContainer : Inherits SplitContainer
     ''' Runs each time a handle is created, and before the base raises HandleCreated.
     ''' </summary>
     Protected Overrides Sub OnHandleCreated(ByVal e As System.EventArgs)
-        SendMessage(Me.Handle, TVM_SETEXTENDEDSTYLE, New IntPtr(TVS_EX_DOUBLEBUFFER), _
+        ' user32 exists only on Windows; elsewhere the managed double buffering set in New is kept.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SendMessage(Me.Handle, TVM_SETEXTENDEDSTYLE, New IntPtr(TVS_EX_DOUBLEBUFFER), _
                     New IntPtr(TVS_EX_DOUBLEBUFFER))
         MyBase.OnHandleCreated(e)
     End Sub

@@ -17,7 +17,8 @@ Public Class clsDoubleBufferedTreeView : Inherits TreeView
     Protected Overrides Sub OnHandleCreated(ByVal e As System.EventArgs)
         ' wParam is the mask and lParam the value, so only the native double-buffer bit is turned
         ' on. It is reapplied whenever the handle is recreated.
-        SendMessage(Me.Handle, TVM_SETEXTENDEDSTYLE, New IntPtr(TVS_EX_DOUBLEBUFFER), _
+        ' user32 exists only on Windows; elsewhere the managed double buffering set in New is kept.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SendMessage(Me.Handle, TVM_SETEXTENDEDSTYLE, New IntPtr(TVS_EX_DOUBLEBUFFER), _
                     New IntPtr(TVS_EX_DOUBLEBUFFER))
         MyBase.OnHandleCreated(e)
     End Sub

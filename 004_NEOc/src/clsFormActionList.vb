@@ -699,11 +699,11 @@ Public Class clsFormActionList
             dgvRow.CreateCells(frmActionListDatagrid.dgvShowInfo)
             ' The three flag cells are replaced with popup-style check boxes.
             dgvRow.Cells(COLS.INUSE) = New DataGridViewCheckBoxCell
-            CType(dgvRow.Cells(COLS.INUSE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(dgvRow.Cells(COLS.INUSE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             dgvRow.Cells(COLS.VA) = New DataGridViewCheckBoxCell
-            CType(dgvRow.Cells(COLS.VA), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(dgvRow.Cells(COLS.VA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             dgvRow.Cells(COLS.PA) = New DataGridViewCheckBoxCell
-            CType(dgvRow.Cells(COLS.PA), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(dgvRow.Cells(COLS.PA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
         End If
 
         'Configuramos valores de la fila

@@ -527,13 +527,13 @@ Public Class clsFormConditionList
             oDgvRow.CreateCells(Me.frmConditionListDatagrid.dgvShowInfo)
             ' The check-box cells are replaced to give them the Popup flat style.
             oDgvRow.Cells(COLS.INUSE) = New DataGridViewCheckBoxCell
-            CType(oDgvRow.Cells(COLS.INUSE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(oDgvRow.Cells(COLS.INUSE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             oDgvRow.Cells(COLS.ACTIVE) = New DataGridViewCheckBoxCell
-            CType(oDgvRow.Cells(COLS.ACTIVE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(oDgvRow.Cells(COLS.ACTIVE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             oDgvRow.Cells(COLS.VA) = New DataGridViewCheckBoxCell
-            CType(oDgvRow.Cells(COLS.VA), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(oDgvRow.Cells(COLS.VA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             oDgvRow.Cells(COLS.PA) = New DataGridViewCheckBoxCell
-            CType(oDgvRow.Cells(COLS.PA), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(oDgvRow.Cells(COLS.PA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
         End If
 
         ' The ACTIVE cell is not set here. It is filled only by pUpdateConditionsStatus.

@@ -355,7 +355,7 @@ Public Class clsFormEventEditor : Implements IDisposable
             .Columns.Add(_dgvCheckBoxColumn)
             ' The cast needs the checkbox column to be the seventh column added, at index
             ' COL_ACT_PA.
-            CType(.Columns(COL_ACT_PA), DataGridViewCheckBoxColumn).FlatStyle = FlatStyle.Popup
+            CType(.Columns(COL_ACT_PA), DataGridViewCheckBoxColumn).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
         End With
 
@@ -418,7 +418,7 @@ Public Class clsFormEventEditor : Implements IDisposable
             _dgvCheckBoxColumn.CellTemplate = New DataGridViewCheckBoxCell
 
             .Columns.Add(_dgvCheckBoxColumn)
-            CType(.Columns(COL_ACT_PA), DataGridViewCheckBoxColumn).FlatStyle = FlatStyle.Popup
+            CType(.Columns(COL_ACT_PA), DataGridViewCheckBoxColumn).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
         End With
 
@@ -672,7 +672,7 @@ Public Class clsFormEventEditor : Implements IDisposable
             ' The VA column is shown only when the caller asks for it.
             _dgvCheckBoxColumn.Visible = _isVA
             .Columns.Add(_dgvCheckBoxColumn)
-            CType(.Columns(COL_CND_EV_VA), DataGridViewCheckBoxColumn).FlatStyle = FlatStyle.Popup
+            CType(.Columns(COL_CND_EV_VA), DataGridViewCheckBoxColumn).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
         End With
 
@@ -729,7 +729,7 @@ Public Class clsFormEventEditor : Implements IDisposable
             _dgvCheckBoxColumn.CellTemplate = New DataGridViewCheckBoxCell
             _dgvCheckBoxColumn.Visible = _isVA
             .Columns.Add(_dgvCheckBoxColumn)
-            CType(.Columns(COL_CND_SYS_VA), DataGridViewCheckBoxColumn).FlatStyle = FlatStyle.Popup
+            CType(.Columns(COL_CND_SYS_VA), DataGridViewCheckBoxColumn).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
         End With
 

@@ -872,15 +872,15 @@ Public Class clsFormEventList : Implements IDisposable
             targetRow = New DataGridViewRow
             targetRow.CreateCells(frmEventStatusListDatagrid.dgvShowInfo)
             targetRow.Cells(4) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(5) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(6) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(6), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(6), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(11) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(11), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(11), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(14) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(14), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(14), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             Dim cellTe As clsCustomComboBoxDGVCell = New clsCustomComboBoxDGVCell(mdlMain.COMBO_OPS_EVENT_OVERRIDE, 0)
             targetRow.Cells(13) = cellTe
             Dim cell2 As CalendarCell = New CalendarCell(CalendarCell.CalendarCellFormat.TimeMS, True)
@@ -1171,18 +1171,18 @@ Public Class clsFormEventList : Implements IDisposable
             targetRow.Cells(1).Value = Nothing
             targetRow.Cells(2).Value = Nothing
             targetRow.Cells(3) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(3), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(3), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(3).Value = False
             targetRow.Cells(4) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             ' New events default to VA in VA mode. Priority defaults to 10 in VA mode and 50
             ' otherwise.
             targetRow.Cells(4).Value = _isVA
             targetRow.Cells(5) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(5).Value = False
             targetRow.Cells(10) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(10), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(targetRow.Cells(10), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(10).Value = False
             targetRow.Cells(12) = New clsCustomComboBoxDGVCell(mdlMain.COMBO_OPS_EVENT_OVERRIDE, 1)
             targetRow.Cells(11) = New CalendarCell(CalendarCell.CalendarCellFormat.TimeMS, True)

@@ -198,7 +198,7 @@ continueEntryCreation:
                 .Cells(COLS.SOURCE_PRIO) = New NumericUpDownCell(0, 6, 0, 1, 0, "")
                 .Cells(COLS.VOLUME) = New NumericUpDownCell(-100, 0, 0, 1, 0, My.Resources.StringResources.DecibeliosAbr)
                 .Cells(COLS.OVER_SYSTEM_VOLUME) = New DataGridViewCheckBoxCell()
-                CType(.Cells(COLS.OVER_SYSTEM_VOLUME), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.Cells(COLS.OVER_SYSTEM_VOLUME), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
         End If
         With rowEditing

@@ -265,7 +265,7 @@ Public Class clsFormNEOserialPorts
             Select Case paramName
                 Case My.Resources.StringResources.PuertoSeriePA & " " & My.Resources.StringResources.VCCModoEspecial
                     dr.Cells(COLS.VALUE) = New DataGridViewCheckBoxCell
-                    DirectCast(dr.Cells(COLS.VALUE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                    DirectCast(dr.Cells(COLS.VALUE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
                     dr.Cells(COLS.VALUE).ReadOnly = True
 
                 Case My.Resources.StringResources.PuertoSeriePA & " " & My.Resources.StringResources.BaudRate

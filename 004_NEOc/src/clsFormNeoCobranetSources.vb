@@ -235,7 +235,7 @@ Public Class clsFormNeoCobranetSources
                 .AutoSizeMode = DataGridViewAutoSizeColumnMode.None
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                DirectCast(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                DirectCast(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(column)
 

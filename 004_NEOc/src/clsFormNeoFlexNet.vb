@@ -224,7 +224,7 @@ Public Class clsFormNeoFlexNet
 
                 Case ROWS.FLEXNET_SUBNET_BROADCAST
                     row.Cells(COLS.VALUE) = New DataGridViewCheckBoxCell
-                    CType(row.Cells(COLS.VALUE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                    CType(row.Cells(COLS.VALUE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
             End Select
 

@@ -283,11 +283,11 @@ Public Class clsFormPrioConfig
          'cell modos
          row.Cells(COLS.GAIN) = New NumericUpDownCell(-100, 100, 0, 1, 1, My.Resources.StringResources.DecibeliosAbr)
          row.Cells(COLS.OVER_MUTE) = New DataGridViewCheckBoxCell
-         CType(row.Cells(COLS.OVER_MUTE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+         CType(row.Cells(COLS.OVER_MUTE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
          row.Cells(COLS.OVER_VOLUME) = New DataGridViewCheckBoxCell
-         CType(row.Cells(COLS.OVER_VOLUME), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+         CType(row.Cells(COLS.OVER_VOLUME), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
          row.Cells(COLS.OFFSET_VOLUME) = New DataGridViewCheckBoxCell
-         CType(row.Cells(COLS.OFFSET_VOLUME), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+         CType(row.Cells(COLS.OFFSET_VOLUME), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
       End If
       '-------------------
       'cargar los datos

@@ -133,7 +133,7 @@ Public Class clsFormSpeakerLinesList
             newCol.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
             newCol.CellTemplate = New System.Windows.Forms.DataGridViewCheckBoxCell
             ' Popup style is set on the cell template, so every row created from the grid gets it.
-            DirectCast(newCol.CellTemplate, System.Windows.Forms.DataGridViewCheckBoxCell).FlatStyle = System.Windows.Forms.FlatStyle.Popup
+            DirectCast(newCol.CellTemplate, System.Windows.Forms.DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             .Columns.Add(newCol)
 
             'Column IMP NOMINAL 

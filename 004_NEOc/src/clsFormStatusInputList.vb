@@ -516,9 +516,9 @@ Public Class clsFormStatusInputList : Implements IDisposable
             iRow = New System.Windows.Forms.DataGridViewRow
             iRow.CreateCells(frmStatusInputsListDatagrid.dgvShowInfo)
             ' Cells 4 to 6 are the ENABLE, SUPERVISION and NCMODE checkboxes.
-            CType(iRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
-            CType(iRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
-            CType(iRow.Cells(6), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(iRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            CType(iRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            CType(iRow.Cells(6), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
         End If
         With iRow

@@ -583,19 +583,19 @@ Public Class clsFormTriggerList : Implements IDisposable
 
             'config checkbox
             r.Cells(COLS.INUSE) = New DataGridViewCheckBoxCell
-            CType(r.Cells(COLS.INUSE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(r.Cells(COLS.INUSE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
             'activo checkbox
             r.Cells(COLS.ACTIVE) = New DataGridViewCheckBoxCell
-            CType(r.Cells(COLS.ACTIVE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(r.Cells(COLS.ACTIVE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
             'VA checkbox
             r.Cells(COLS.VA) = New DataGridViewCheckBoxCell
-            CType(r.Cells(COLS.VA), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(r.Cells(COLS.VA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
             'PA checkbox
             r.Cells(COLS.PA) = New DataGridViewCheckBoxCell
-            CType(r.Cells(COLS.PA), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+            CType(r.Cells(COLS.PA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
         End If
         'id
         r.Cells(COLS.ID).Value = id

@@ -194,7 +194,7 @@ Public Class clsFormVAConfigGeneral
 
 
                     dgvRow.Cells(COLS.VALUE) = New DataGridViewCheckBoxCell
-                    CType(dgvRow.Cells(COLS.VALUE), DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                    CType(dgvRow.Cells(COLS.VALUE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
                     dgvRow.Cells(COLS.VALUE).ReadOnly = False
                 Case Else
                     dgvRow.Dispose()

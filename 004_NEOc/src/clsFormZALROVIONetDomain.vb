@@ -183,7 +183,7 @@ Public Class clsFormZALROVIONetDomain
                 .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
                 ' FlatStyle is set on the CellTemplate, from which new cells in this column are
                 ' cloned.
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(supColumn)
 
@@ -197,7 +197,7 @@ Public Class clsFormZALROVIONetDomain
             lockColumn.CellTemplate = New DataGridViewCheckBoxCell
             With lockColumn
                 .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(lockColumn)
 

@@ -179,7 +179,7 @@ Public Class clsFormZalrovioMicsList
                 .CellTemplate = New DataGridViewCheckBoxCell
             End With
             With installed
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             With installed
                 .Visible = False
@@ -234,7 +234,7 @@ Public Class clsFormZalrovioMicsList
                 .CellTemplate = New DataGridViewCheckBoxCell
             End With
             With supervision
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             With supervision
                 .AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
@@ -278,7 +278,7 @@ Public Class clsFormZalrovioMicsList
                 .CellTemplate = New DataGridViewCheckBoxCell
             End With
             With zones
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(zones)
 
@@ -294,7 +294,7 @@ Public Class clsFormZalrovioMicsList
                 .CellTemplate = New DataGridViewCheckBoxCell
             End With
             With zoneGrouQpButtons
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(zoneGrouQpButtons)
 

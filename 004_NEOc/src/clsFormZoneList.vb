@@ -464,7 +464,7 @@ Public Class clsFormZoneList
                 .FillWeight = 125
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvDisCol)
 
@@ -498,7 +498,7 @@ Public Class clsFormZoneList
                 With .DefaultCellStyle
                     .Alignment = DataGridViewContentAlignment.MiddleCenter
                 End With
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvMuteZoneCol)
 
@@ -540,7 +540,7 @@ Public Class clsFormZoneList
                 With .DefaultCellStyle
                     .Alignment = DataGridViewContentAlignment.MiddleCenter
                 End With
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvMuteCol)
 
@@ -553,7 +553,7 @@ Public Class clsFormZoneList
                 .FillWeight = 125
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvUseVAvolCol)
 
@@ -590,7 +590,7 @@ Public Class clsFormZoneList
                 .FillWeight = 100
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvLseCol)
 
@@ -603,7 +603,7 @@ Public Class clsFormZoneList
                 .FillWeight = 100
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvLoudCol)
 
@@ -616,7 +616,7 @@ Public Class clsFormZoneList
                 .FillWeight = 50
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvEqCol)
 
@@ -629,7 +629,7 @@ Public Class clsFormZoneList
                 .FillWeight = 125
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvAmpSupCol)
 
@@ -651,7 +651,7 @@ Public Class clsFormZoneList
                 .FillWeight = 100
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvIsSpareChCol)
 
@@ -675,7 +675,7 @@ Public Class clsFormZoneList
                 .FillWeight = 75
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
-                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = FlatStyle.Popup
+                CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
             .Columns.Add(dgvSecChannelActCol)
 

@@ -139,6 +139,8 @@ Partial Public Class clsFrmMain
         scMain.Panel2.Controls.Add(viewProps)
         viewProps.Dock = DockStyle.Fill
         viewProps.Show()
+        ' Mono raises Load before the child controls have handles; the views are built when viewProps gets its handle.
+        Dim viewPropsHandle As IntPtr = viewProps.Handle
 
         _lblECloud.Font = CustomFont.GetInstance(9, FontStyle.Regular)
         _lblBACKUP.Font = CustomFont.GetInstance(9, FontStyle.Regular)

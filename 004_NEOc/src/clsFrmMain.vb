@@ -196,7 +196,14 @@ Partial Public Class clsFrmMain
     ''' Win32 SetWindowPos moves, resizes or reorders a window in one call. wFlags combines SWP_
     ''' values to choose which of these happen, and a zero return means the call failed.
     ''' </summary>
-    Private Declare Function SetWindowPos Lib "User32" Alias "SetWindowPos" (ByVal hwnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
+    Private Declare Function SetWindowPosW32 Lib "User32" Alias "SetWindowPos" (ByVal hwnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
+
+    ' user32 exists only on Windows; elsewhere the window is placed through Bounds.
+    Private Function SetWindowPos(ByVal hwnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then Return SetWindowPosW32(hwnd, hWndInsertAfter, x, y, cx, cy, wFlags)
+        Bounds = New Rectangle(x, y, cx, cy)
+        Return 1
+    End Function
 
 #End Region
 

@@ -36,7 +36,8 @@ Module mdlContactManagement
             CreateContactsConfigSection()
             Dim Config = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
             Dim ContactsConfig As Object = CType(Config.GetSection(contactsConfigSectionName), clsContactConfig)
-            If Not ContactsConfig.SectionInformation.IsProtected Then
+            ' DPAPI protection exists only on Windows; elsewhere saving a protected section drops the file's sections.
+            If Not ContactsConfig.SectionInformation.IsProtected AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then
                 ' Protection is applied once. A full save then writes the whole section back
                 ' encrypted.
                 ContactsConfig.SectionInformation.ProtectSection("DataProtectionConfigurationProvider")

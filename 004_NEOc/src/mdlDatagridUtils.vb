@@ -11,6 +11,10 @@ Module mdlDatagridUtils
     Private Const TagMarginTop As Integer = 4
     Private Const TagMarginLeft As Integer = 4
     Private Const TagRoundCorner As Integer = 3
+    ''' <summary>
+    ''' Flat style of the check-box cells. Mono's DataGridViewCheckBoxCell refuses Popup, so Flat is used there.
+    ''' </summary>
+    Friend ReadOnly CHECKBOX_CELL_FLATSTYLE As FlatStyle = If(Environment.OSVersion.Platform = PlatformID.Win32NT, FlatStyle.Popup, FlatStyle.Flat)
 
 
     Friend Sub dataGridView1_CellPainting(ByVal sender As Object, ByVal e As DataGridViewCellPaintingEventArgs)

@@ -459,7 +459,8 @@ Partial Module mdlMain
             Dim section As Object = CType(config.GetSection("appSettings"), System.Configuration.AppSettingsSection)
             ' Encrypts appSettings only the first time. DPAPI makes the file readable only on the
             ' machine that encrypted it.
-            If Not section.SectionInformation.IsProtected Then
+            ' DPAPI protection exists only on Windows; elsewhere saving a protected section drops the file's sections.
+            If Not section.SectionInformation.IsProtected AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then
                 section.SectionInformation.ProtectSection("DataProtectionConfigurationProvider")
                 ' ForceSave with Full mode makes sure the encrypted section is written back.
                 section.SectionInformation.ForceSave = True

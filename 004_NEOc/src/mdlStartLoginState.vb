@@ -26,7 +26,8 @@ Module mdlStartLoginState
             Dim startLoginStateSection As clsStartLoginStateConfig = config.GetSection(startLoginStateConfigSectionName)
             If startLoginStateSection Is Nothing Then Exit Sub
 
-            If Not startLoginStateSection.SectionInformation.IsProtected Then
+            ' DPAPI protection exists only on Windows; elsewhere saving a protected section drops the file's sections.
+            If Not startLoginStateSection.SectionInformation.IsProtected AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then
                 startLoginStateSection.SectionInformation.ProtectSection("DataProtectionConfigurationProvider")
                 startLoginStateSection.SectionInformation.ForceSave = True
                 config.Save(ConfigurationSaveMode.Full)

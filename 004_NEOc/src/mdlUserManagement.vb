@@ -39,7 +39,8 @@ Module mdlUserManagement
             CreateUsersConfigSection()
             Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
             Dim usersSection As Object = CType(config.GetSection(usersConfigSectionName), clsUserConfig)
-            If Not usersSection.SectionInformation.IsProtected Then
+            ' DPAPI protection exists only on Windows; elsewhere saving a protected section drops the file's sections.
+            If Not usersSection.SectionInformation.IsProtected AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then
                 usersSection.SectionInformation.ProtectSection("DataProtectionConfigurationProvider")
                 usersSection.SectionInformation.ForceSave = True
                 config.Save(ConfigurationSaveMode.Full)
