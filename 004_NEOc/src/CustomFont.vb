@@ -4,13 +4,18 @@ Module CustomFont
     Friend fontResource As Byte() = My.Resources.Century_Gothic
     Friend _pfc As System.Drawing.Text.PrivateFontCollection = Nothing
     Private _family As FontFamily = Nothing
+    Private ReadOnly _fonts As New Dictionary(Of String, Drawing.Font)
 
     Public ReadOnly Property GetInstance(Optional Size As Single = 9, Optional Style As FontStyle = FontStyle.Regular) As Drawing.Font
         Get
             ' The collection is built on the first request, and every later call makes its Font
             ' from that same collection.
             If _family Is Nothing Then LoadFont()
-            Return New Drawing.Font(_family, Size, Style)
+            ' One Font per size and style: Mono's Control.Font compares fonts by reference, so an
+            ' equal new Font set in a Paint handler would repaint the control endlessly.
+            Dim key As String = Size & "|" & Style
+            If Not _fonts.ContainsKey(key) Then _fonts(key) = New Drawing.Font(_family, Size, Style)
+            Return _fonts(key)
         End Get
     End Property
 

@@ -109,8 +109,9 @@ Public Class clsFormWelcome : Implements IDisposable
         ' SelectedIndex is -1 when nothing is selected, so a double-click on empty list space does
         ' nothing.
         If _frmWelcome.lbxRecentProjects.SelectedIndex >= 0 Then
+            Dim prj As String = RECENT_PRJS(_frmWelcome.lbxRecentProjects.SelectedIndex)
             pWindowClose()
-            clsNEOcGUI.raiseOpenRecentProjectEvent(RECENT_PRJS(_frmWelcome.lbxRecentProjects.SelectedIndex))
+            clsNEOcGUI.frmMain.BeginInvoke(Sub() clsNEOcGUI.raiseOpenRecentProjectEvent(prj))
         End If
     End Sub
 
@@ -125,12 +126,14 @@ Public Class clsFormWelcome : Implements IDisposable
         ' This instance is already disposed when the event is raised, so its handlers must not use
         ' it.
         pWindowClose()
-        clsNEOcGUI.raiseNewProjectEvent()
+        ' The next window opens once this one's modal loop has ended: Mono never ends a disposed
+        ' modal window's loop when another modal window was opened from its handler.
+        clsNEOcGUI.frmMain.BeginInvoke(Sub() clsNEOcGUI.raiseNewProjectEvent())
     End Sub
 
     Private Sub hOpenFirmwareUpdate()
         pWindowClose()
-        clsNEOcGUI.frmFirmware.pShowFirmwareWindow()
+        clsNEOcGUI.frmMain.BeginInvoke(Sub() clsNEOcGUI.frmFirmware.pShowFirmwareWindow())
     End Sub
 
 End Class

@@ -139,8 +139,17 @@ Partial Public Class clsFrmMain
         scMain.Panel2.Controls.Add(viewProps)
         viewProps.Dock = DockStyle.Fill
         viewProps.Show()
-        ' Mono raises Load before the child controls have handles; the views are built when viewProps gets its handle.
-        Dim viewPropsHandle As IntPtr = viewProps.Handle
+        ' Mono raises Load before the child controls have handles (.NET creates them first); the views
+        ' are built when viewProps gets its handle, so the handles are made here, outermost first.
+        Dim noHandle As New Stack(Of Control)
+        Dim ctl As Control = viewProps
+        Do While ctl IsNot Nothing AndAlso Not ctl.IsHandleCreated
+            noHandle.Push(ctl)
+            ctl = ctl.Parent
+        Loop
+        For Each ctl In noHandle
+            ctl.Handle.ToInt64()
+        Next
 
         _lblECloud.Font = CustomFont.GetInstance(9, FontStyle.Regular)
         _lblBACKUP.Font = CustomFont.GetInstance(9, FontStyle.Regular)

@@ -370,7 +370,8 @@ Public Class CustomMenuStripRenderer
         End If
 
         'set the button padding
-        e.Item.Padding = New Padding(2, 1, 0, 0)
+        ' Mono's ToolStripItem.Padding repaints the item even for an unchanged value, so it is set only when it differs.
+        If e.Item.Padding <> New Padding(2, 1, 0, 0) Then e.Item.Padding = New Padding(2, 1, 0, 0)
 
         'button background and border color when selected (hover)
         If e.Item.Selected = True Then

@@ -32,6 +32,21 @@ Public Class frmWindowTemplate
         clsNEOcGUI.frmMain.pSetEnabled(False)
     End Sub
 
+    ''' <summary>
+    ''' Mono's ShowDialog disables every open form, the forms shown inside this window too; they are
+    ''' enabled again once the window is visible.
+    ''' </summary>
+    Private Sub frmWindowTemplate_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Visible AndAlso Environment.OSVersion.Platform <> PlatformID.Win32NT Then pEnableInnerForms(Me)
+    End Sub
+
+    Private Sub pEnableInnerForms(parent As Control)
+        For Each c As Control In parent.Controls
+            If TypeOf c Is Form Then c.Enabled = True
+            pEnableInnerForms(c)
+        Next
+    End Sub
+
     Private Sub frmWindowTemplate_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         clsNEOcGUI.frmMain.pSetEnabled(True)
     End Sub
