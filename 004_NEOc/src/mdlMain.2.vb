@@ -34,8 +34,11 @@ Partial Module mdlMain
             Dim logger As log4net.ILog = log4net.LogManager.GetLogger("AppLogger")
             logger.Error("[ " + STR_APP_NAME + " v" + Application.ProductVersion + " ] -> " + e.Exception.Message + vbNewLine + e.Exception.StackTrace + vbNewLine)
 
-            ' Opens the logs folder relative to the current working directory.
-            System.Diagnostics.Process.Start("logs\")
+            ' Opens the logs folder relative to the current working directory, where a shell can.
+            Try
+                System.Diagnostics.Process.Start("logs\")
+            Catch ex As System.ComponentModel.Win32Exception
+            End Try
 
             hGui_DeviceDiscoverStop()
 

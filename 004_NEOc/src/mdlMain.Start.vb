@@ -14,6 +14,25 @@ Partial Module mdlMain
     Public Sub Main()
         Application.EnableVisualStyles()
         Application.SetCompatibleTextRenderingDefault(False)
+        pInitApp()
+
+        ' Login: Cancelar termina la aplicación
+        clsNEOcGUI.frmStart = New clsFrmStart
+        If clsNEOcGUI.frmStart.ShowDialog() <> DialogResult.OK Then Return
+        With clsNEOcGUI.frmStart
+            cloudMode = .CloudModeOn
+            cloudCred = .tbxPass.Text
+            clsNEOcGUI.currentProfile = CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole()
+            clsNEOcGUI.StartScreen = Screen.FromRectangle(.Bounds)
+        End With
+
+        pCreateMainWindows()
+        appGUI.ShowCurrentUserAndProfile(My.User.Name, clsNEOcGUI.currentProfile.fsGetProfileName(), clsNEOcGUI.frmStart.UserParentName, clsNEOcGUI.frmStart.UserRealName)
+        Application.Run(clsNEOcGUI.frmMain)
+    End Sub
+
+    ' Configuración, tablas, objetos GUI y temporizadores, antes del login
+    Friend Sub pInitApp()
         AddHandler Application.ThreadException, AddressOf Application_ThreadException
         log4net.Config.XmlConfigurator.Configure()
 
@@ -56,25 +75,16 @@ Partial Module mdlMain
         mutProcessingPaMics = New Mutex : mutOnlineDevices = New Mutex
         mutProcessingZones = New Mutex : mutexProcessingEvents = New Mutex
         pCreateTimers()
+    End Sub
 
-        ' Login: Cancelar termina la aplicación
-        clsNEOcGUI.frmStart = New clsFrmStart
-        If clsNEOcGUI.frmStart.ShowDialog() <> DialogResult.OK Then Return
-        With clsNEOcGUI.frmStart
-            cloudMode = .CloudModeOn
-            cloudCred = .tbxPass.Text
-            clsNEOcGUI.currentProfile = CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole()
-            clsNEOcGUI.StartScreen = Screen.FromRectangle(.Bounds)
-        End With
-
+    ' Ventanas de la sesión, tras el login
+    Friend Sub pCreateMainWindows()
         If cloudMode Then clsNEOcGUI.frmECloud = New clsFormECloud
         clsNEOcGUI.frmWelcome = New clsFormWelcome
         clsNEOcGUI.frmDiscover = New clsFormDiscover
         clsNEOcGUI.frmFirmware = New clsFormFirmware
         clsNEOcGUI.frmUploadAudioFiles = New clsFormUploadAudioFiles
         clsNEOcGUI.frmMain = New clsFrmMain
-        appGUI.ShowCurrentUserAndProfile(My.User.Name, clsNEOcGUI.currentProfile.fsGetProfileName(), clsNEOcGUI.frmStart.UserParentName, clsNEOcGUI.frmStart.UserRealName)
-        Application.Run(clsNEOcGUI.frmMain)
     End Sub
 
     ' Tablas de opciones de los combos y modelos reconocidos en la búsqueda de equipos

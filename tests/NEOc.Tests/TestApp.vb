@@ -1,0 +1,100 @@
+' Test harness: starts the program's own objects once, as Sub Main does after the login (signed in
+' as the built-in administrator), shows the main window, answers the program's modal dialogs and
+' runs unit stand-ins (stubs/NEOUnit) on loopback addresses.
+Imports System.Threading
+Imports NEOc
+
+' The program keeps one project and one session in shared state: tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Friend Module TestApp
+    Private started As Boolean
+
+    ''' <summary>Texts of the dialogs answered since the last call of Answered().</summary>
+    Private ReadOnly seen As New List(Of String)
+    Private answers As New Queue(Of DialogResult)
+
+    ''' <summary>What to do with a modal window that is not a message (on its own thread); default: close it.</summary>
+    Friend OnWindow As Action(Of Form)
+
+    ''' <summary>Starts the program once: settings, tables, GUI objects, timers, main window.</summary>
+    Friend Sub Start()
+        If started Then Return
+        started = True
+        ' An exception in a window's handler fails the test instead of opening the program's error report.
+        Application.SetUnhandledExceptionMode(UnhandledExceptionMode.ThrowException)
+        mdlMain.pInitApp()
+        My.User.CurrentPrincipal = New clsIPrincipal(ConfigurationManager.AppSettings("adnm"), "neoc1234")
+        clsNEOcGUI.currentProfile = CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole()
+        clsNEOcGUI.StartScreen = Screen.PrimaryScreen
+        mdlMain.pCreateMainWindows()
+        Dim answerer As New Thread(AddressOf pAnswerDialogs) With {.IsBackground = True}
+        answerer.Start()
+        clsNEOcGUI.frmMain.Show()
+        Pump(2000)
+    End Sub
+
+    ''' <summary>Runs the message loop for ms milliseconds, so timers and Invoke calls run.</summary>
+    Friend Sub Pump(ms As Integer)
+        Dim t = Date.Now.AddMilliseconds(ms)
+        Do While Date.Now < t
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary>Answers the next dialogs with these results (default: the dialog's first button).</summary>
+    Friend Sub Answer(ParamArray results As DialogResult())
+        SyncLock seen
+            answers = New Queue(Of DialogResult)(results)
+        End SyncLock
+    End Sub
+
+    ''' <summary>The texts of the dialogs answered since the last call, and clears them.</summary>
+    Friend Function Answered() As String()
+        SyncLock seen
+            Dim r = seen.ToArray()
+            seen.Clear()
+            Return r
+        End SyncLock
+    End Function
+
+    Private Sub pAnswerDialogs()
+        Do
+            Thread.Sleep(100)
+            Try
+                For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                    If Not f.Visible OrElse Not f.Modal Then Continue For
+                    Dim d = TryCast(f, clsFrmDialog)
+                    If d Is Nothing Then
+                        Dim w = f, h = OnWindow
+                        f.BeginInvoke(Sub() If h IsNot Nothing Then h(w) Else w.Close())
+                        Thread.Sleep(300)
+                        Continue For
+                    End If
+                    If d.fbIsWaiting() Then Continue For
+                    Dim res As DialogResult = Nothing
+                    SyncLock seen
+                        seen.Add(d.lblDialogText.Text & d.tbxDialogLongText.Text)
+                        If answers.Count > 0 Then res = answers.Dequeue()
+                    End SyncLock
+                    d.BeginInvoke(Sub()
+                                      Dim b = {d.btn1, d.btn2, d.btn3}.FirstOrDefault(Function(x) x.Visible AndAlso (res = Nothing OrElse x.DialogResult = res))
+                                      d.DialogResult = If(b IsNot Nothing, b.DialogResult, DialogResult.OK)
+                                  End Sub)
+                    Thread.Sleep(300)
+                Next
+            Catch ex As InvalidOperationException
+            End Try
+        Loop
+    End Sub
+
+    ''' <summary>Starts a unit stand-in on ip:60000 with a fresh folder; dispose to stop it.</summary>
+    Friend Function StartUnit(ip As String, Optional model As Integer = 0, Optional name As String = "NEO") As Process
+        Dim exe = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "NEOUnit", "bin", "Debug", "NEOUnit.exe"))
+        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "neounit-test-" & ip & "-" & Guid.NewGuid().ToString("N"))
+        Dim p = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --ip {1} --dir ""{2}"" --model {3} --name {4}", exe, ip, dir, model, name)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        p.StandardOutput.ReadLine()   ' the stand-in prints one line once it listens
+        Return p
+    End Function
+End Module
