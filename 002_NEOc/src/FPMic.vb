@@ -16,9 +16,9 @@ Public Class FPMic
     Private _description As String = String.Empty
     Private _address As String = "0"
     Private _priority As String = "0"
-    Private _ip As IPAddress = IPAddress.Any
-    Private _mask As IPAddress = IPAddress.Any
-    Private _gateway As IPAddress = IPAddress.Any
+    Private _ip As IPAddress = New IPAddress(0) ' IPAddress.Any no es serializable en Mono
+    Private _mask As IPAddress = New IPAddress(0)
+    Private _gateway As IPAddress = New IPAddress(0)
     ''' <summary>
     ''' Holds the default Sys.WorkingMode value until SetOnline or SetOffline is called.
     ''' </summary>

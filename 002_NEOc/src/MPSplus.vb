@@ -32,9 +32,9 @@ Public Class MPSplus
     ''' 8 by 8 gives 64 cells, with both indices running from 0 to 7.
     ''' </summary>
     Private _extensions(MAX_PANEL_BUTTONS - 1, MAX_PANEL_EXTENSIONS - 1) As Integer
-    Private _ip As IPAddress = IPAddress.Any
-    Private _mask As IPAddress = IPAddress.Any
-    Private _gateway As IPAddress = IPAddress.Any
+    Private _ip As IPAddress = New IPAddress(0) ' IPAddress.Any no es serializable en Mono
+    Private _mask As IPAddress = New IPAddress(0)
+    Private _gateway As IPAddress = New IPAddress(0)
     ''' <summary>
     ''' Stays at the Sys.WorkingMode default until SetOnline or SetOffline is called.
     ''' </summary>

@@ -43,9 +43,9 @@ Public Class NEO
     Private _model As String = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060.ToString
     Private _modelCode As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060
     Private _description As String = String.Empty
-    Private _ip As Net.IPAddress = Net.IPAddress.Any
-    Private _mask As Net.IPAddress = Net.IPAddress.Any
-    Private _gateway As Net.IPAddress = Net.IPAddress.Any
+    Private _ip As Net.IPAddress = New Net.IPAddress(0) ' IPAddress.Any no es serializable en Mono
+    Private _mask As Net.IPAddress = New Net.IPAddress(0)
+    Private _gateway As Net.IPAddress = New Net.IPAddress(0)
     Private _workingMode As Sys.WorkingMode
     Private _numOutputChannels As Integer
     Private _linked As Boolean = False

@@ -34,9 +34,9 @@ Public Class NEOExtension
     Private _model As String = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250.ToString
     Private _modelCode As NEO240EN.NEO_DEVICE_MODELS = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250
     Private _description As String = String.Empty
-    Private _ip As Net.IPAddress = Net.IPAddress.Any
-    Private _mask As Net.IPAddress = Net.IPAddress.Any
-    Private _gateway As Net.IPAddress = Net.IPAddress.Any
+    Private _ip As Net.IPAddress = New Net.IPAddress(0) ' IPAddress.Any no es serializable en Mono
+    Private _mask As Net.IPAddress = New Net.IPAddress(0)
+    Private _gateway As Net.IPAddress = New Net.IPAddress(0)
     Private _workingMode As Sys.WorkingMode
     Private _numOutputChannels As Integer
     Private _firstOutputChannelId As Integer

@@ -50,17 +50,17 @@ Public Class RCP
     ''' <summary>
     ''' Dirección IP del equipo 
     ''' </summary>
-    Private _ip As IPAddress = IPAddress.Any
+    Private _ip As IPAddress = New IPAddress(0) ' IPAddress.Any no es serializable en Mono
 
     ''' <summary>
     ''' Máscara Ip del equipo 
     ''' </summary>
-    Private _mask As IPAddress = IPAddress.Any
+    Private _mask As IPAddress = New IPAddress(0)
 
     ''' <summary>
     ''' Dirección IP de la puerta de enlace del equipo
     ''' </summary>
-    Private _gateway As IPAddress = IPAddress.Any
+    Private _gateway As IPAddress = New IPAddress(0)
 
     ''' <summary>
     ''' Modo de trabajo. El RCP puede estar Online(Conectado al sistema) u Offline (No conectado)

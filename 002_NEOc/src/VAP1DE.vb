@@ -52,17 +52,17 @@ Public Class VAP1DE
     ''' <summary>
     ''' Dirección IP del equipo 
     ''' </summary>
-    Private _ip As System.Net.IPAddress = System.Net.IPAddress.Any
+    Private _ip As System.Net.IPAddress = New System.Net.IPAddress(0) ' IPAddress.Any no es serializable en Mono
     
     ''' <summary>
     ''' Máscara Ip del equipo 
     ''' </summary>
-    Private _mask As System.Net.IPAddress = System.Net.IPAddress.Any
+    Private _mask As System.Net.IPAddress = New System.Net.IPAddress(0)
     
     ''' <summary>
     ''' Dirección IP de la puerta de enlace del equipo
     ''' </summary>
-    Private _gateway As System.Net.IPAddress = System.Net.IPAddress.Any
+    Private _gateway As System.Net.IPAddress = New System.Net.IPAddress(0)
     
     ''' <summary>
     ''' Modo de trabajo. El equipo puede estar Online(Conectado al sistema) u Offline (No conectado)

@@ -46,7 +46,7 @@ Public Class VCC
     ''' <summary>
     ''' Dirección IP del equipo 
     ''' </summary>
-    Private _ip As System.Net.IPAddress = System.Net.IPAddress.Any
+    Private _ip As System.Net.IPAddress = New System.Net.IPAddress(0) ' IPAddress.Any no es serializable en Mono
     
     ''' <summary>
     ''' Zona del equipo 

@@ -268,7 +268,7 @@ Public Class clsProject
         _save = True
     End Sub
     Private Sub SaveSystem()
-        Dim _filename As String = _path & "\" & _name
+        Dim _filename As String = Path.Combine(_path, _name) ' la ruta que queda en Proyectos recientes, igual a la de abrir
         Dim _formatter As IFormatter = New BinaryFormatter
         Dim _stream As Stream = New FileStream(_filename, _
                               FileMode.Create)
@@ -334,6 +334,7 @@ Public Class clsProject
         If File.Exists(_filename) Then
             _stream = New FileStream(_filename, FileMode.Open, FileAccess.Read)
             _NEOcSys = CType(_formatter.Deserialize(_stream), Sys)
+            _NEOcSys.pUpdateSysCtrls() ' como en OpenSystem: sin ello no tiene controlador y el proyecto se ve siempre cambiado
             _oStreamMem1 = New MemoryStream
             _oStreamMem2 = New MemoryStream
             _stream.Close()

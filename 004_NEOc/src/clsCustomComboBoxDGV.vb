@@ -100,8 +100,8 @@ Public Class clsCustomComboBoxDGVCell
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
         ''sets the value of the editing control to the current cell value
         Dim sVal As String = Me.Value
-        '' call the base class method
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        '' call the base class method (Mono's text box cell would put its own text box in place of the combo box)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
         Me.Style.Font = CustomFont.GetInstance(9, FontStyle.Regular)
         ctl = CType(DataGridView.EditingControl, clsFilteredComboBox)
         ' A handler is added at every edit. DetachEditingControl removes it, so the editing

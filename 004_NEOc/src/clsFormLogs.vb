@@ -334,9 +334,8 @@ Public Class clsFormLogs
         Dim id As Integer = listLogFiles.Count + 1
         logFile.id = id
         If IsNothing(logFile.description) Then
-            ' Without a description, the name after the last backslash is used, e.g.
-            ' "C:\logs\a.log" gives "a.log".
-            logFile.description = f.Split("\")(f.Split("\").Length - 1)
+            ' Without a description, the file name is used, e.g. "C:\logs\a.log" gives "a.log".
+            logFile.description = IO.Path.GetFileName(f)
         End If
         If Not listLogFiles.Contains(logFile) Then
             listLogFiles.Add(logFile)
@@ -427,10 +426,10 @@ Public Class clsFormLogs
             If (sfd.FilterIndex = 2) Then
                 ' Keeping the folder of the saved file makes the file list below show the folder
                 ' just written to.
-                _logDir = sfd.FileName.Remove(sfd.FileName.LastIndexOf("\"))
+                _logDir = IO.Path.GetDirectoryName(sfd.FileName)
                 neoLog.Log2Json(f)
             ElseIf (sfd.FilterIndex = 1) Then
-                _logDir = sfd.FileName.Remove(sfd.FileName.LastIndexOf("\"))
+                _logDir = IO.Path.GetDirectoryName(sfd.FileName)
                 neoLog.Log2Txt(f)
             End If
 

@@ -21,6 +21,7 @@ Public Class clsFrmDialog
     Private _type As Type = Type.Yes
     Private _heightWithOption As Integer
     Private _heightWithoutOption As Integer
+    Private _btnBottom As Integer
 
 #Region " INIT "
     Public Sub New()
@@ -38,6 +39,7 @@ Public Class clsFrmDialog
         ' height, which is 250 - 39 = 211 with the designer sizes.
         _heightWithOption = Size.Height
         _heightWithoutOption = Size.Height - lblOption.Height
+        _btnBottom = pnlMain.Height - btn1.Bottom
     End Sub
 
 #End Region
@@ -344,6 +346,8 @@ Public Class clsFrmDialog
         End Select
 
         Me.Height = dialogHeight
+        ' Mono does not move (Anchor) a hidden button when the height changes: they are put back at the bottom here.
+        For Each b As Button In {btn1, btn2, btn3} : b.Top = pnlMain.Height - _btnBottom - b.Height : Next
 
         ' Wait is modeless. Show returns at once with OK, and the caller must hide the form later.
         ' fbIsWaiting reports this state.
@@ -364,6 +368,9 @@ Public Class clsFrmDialog
                 CenterToScreen()
             End If
 
+            ' Mono disables every form shown before when a modal window opens, hidden ones too (this
+            ' one after a Wait), and refuses to show a disabled form modally.
+            Me.Enabled = True
             If clsNEOcGUI.frmMain IsNot Nothing Then
                 ' With frmMain as owner, the dialog stays above the main window.
                 Return MyBase.ShowDialog(clsNEOcGUI.frmMain)

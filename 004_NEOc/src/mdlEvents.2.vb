@@ -120,7 +120,7 @@ Partial Module mdlEvents
                 ElseIf MyCondEnabled.Length = oNeo.DLLReference.NeoConfig.events.cCount Then
 
                     oRequest = oNeo.DLLReference.foSetClearAllConditions()
-                    If oRequest.Item("state") = API_RESULT.OK Then
+                    If oRequest.Item("state") = NEO240EN.NEO_RESULT.OK Then
                         clsNEOcGUI.frmMain.viewProps.viewConditionList.pNeedDataRefresh(False)
                     End If
                     pShowErrorDialog(oRequest, "")
@@ -147,7 +147,7 @@ Partial Module mdlEvents
                     If oDialogResult = DialogResult.Yes Then
                         For i As Integer = 0 To MyCondEnabled.Length - 1
                             oRequest = oNeo.DLLReference.foSetClearCondition(MyCondEnabled(i))
-                            If oRequest.Item("state") = API_RESULT.OK Then
+                            If oRequest.Item("state") = NEO240EN.NEO_RESULT.OK Then
                                 clsNEOcGUI.frmMain.viewProps.viewConditionList.pNeedDataRefresh(False)
                             Else
                                 pShowErrorDialog(oRequest, "")
@@ -200,7 +200,7 @@ Partial Module mdlEvents
                 desc = fsValidateStringForNEO(desc)
 
                 oResult = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEditCondition(CByte(id), expr, name, desc, True)
-                If oResult.Item("state") = API_RESULT.OK Then
+                If oResult.Item("state") = NEO240EN.NEO_RESULT.OK Then
                     clsNEOcGUI.frmMain.viewProps.viewConditionList.pNeedDataRefresh(False)
                     If clsNEOcGUI.frmMain.viewProps.viewConditionList.fbConditionEditorIsVisible Then
                         clsNEOcGUI.frmMain.viewProps.viewConditionList.frmConditionEditor.pCloseWindow()
@@ -290,7 +290,7 @@ Partial Module mdlEvents
                 ElseIf MyActEnabled.Length = oNeo.DLLReference.NeoConfig.events.aCount Then
 
                     oRequest = oNeo.DLLReference.foSetClearAllActions()
-                    If oRequest.Item("state") = API_RESULT.OK Then
+                    If oRequest.Item("state") = NEO240EN.NEO_RESULT.OK Then
                         clsNEOcGUI.frmMain.viewProps.viewActionList.pNeedDataRefresh(False)
                     End If
                     pShowErrorDialog(oRequest, "")
@@ -328,7 +328,7 @@ Partial Module mdlEvents
                     If oDialogResult = DialogResult.Yes Then
                         For i As Integer = 0 To MyActEnabled.Length - 1
                             oRequest = oNeo.DLLReference.foSetClearAction(MyActEnabled(i))
-                            If oRequest.Item("state") = API_RESULT.OK Then
+                            If oRequest.Item("state") = NEO240EN.NEO_RESULT.OK Then
                                 clsNEOcGUI.frmMain.viewProps.viewActionList.pNeedDataRefresh(False)
                             Else
                                 pShowErrorDialog(oRequest, "")

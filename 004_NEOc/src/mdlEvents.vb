@@ -96,7 +96,7 @@ Partial Module mdlEvents
                                                                                                  ev.undoChanges, ev.vaEvent, ev.evacSequence, ev.rememberTrig,
                                                                                                  ev.repetitions, ev.to_min, ev.to_sec, ev.actions, ev.name, ev.desc, ev.enabled)
                 '
-                If result("state") = API_RESULT.OK Then
+                If result("state") = NEO240EN.NEO_RESULT.OK Then
                     '
                     frmMain.viewProps.viewEventList.pNeedDataRefresh()
                     ' The editor closes only when the master accepted the change. On failure it
@@ -215,7 +215,7 @@ Partial Module mdlEvents
             foShowOkDialog(My.Resources.StringResources.AvisoEventosNoSePuedenBorrarElementosSeleccionados, STR_APP_NAME, clsFrmDialog.Image.Warning)
         ElseIf trCodesToDel.Length = masterNEO.DLLReference.NeoConfig.events.tCount Then
             result = masterNEO.DLLReference.foSetClearAllTriggers()
-            If result("state") = API_RESULT.OK Then
+            If result("state") = NEO240EN.NEO_RESULT.OK Then
                 frmMain.viewProps.viewTriggerList.pNeedDataRefresh()
             End If
             pShowErrorDialog(result)
@@ -238,7 +238,7 @@ Partial Module mdlEvents
                 ' the list is refreshed after each success.
                 For i = 0 To trCodesToDel.Length - 1
                     result = masterNEO.DLLReference.foSetClearTrigger(trCodesToDel(i))
-                    If result("state") = API_RESULT.OK Then
+                    If result("state") = NEO240EN.NEO_RESULT.OK Then
                         frmMain.viewProps.viewTriggerList.pNeedDataRefresh()
                     Else
                         pShowErrorDialog(result)
@@ -614,7 +614,7 @@ Partial Module mdlEvents
         '
         If id = String.Empty OrElse CByte(id) = 0 Then
             result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetAddTrigger(codeTrigger, name, desc, buildData)
-            If result("state") = API_RESULT.OK Then
+            If result("state") = NEO240EN.NEO_RESULT.OK Then
                 ' A successful add refreshes with True. A failed add refreshes without it.
                 frmMain.viewProps.viewTriggerList.pNeedDataRefresh(True)
             Else

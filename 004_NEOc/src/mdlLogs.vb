@@ -25,7 +25,7 @@ Module mdlLogs
     Private numberOfDaysSelected As Boolean = False
 
     ''' <summary>Notifica que finaliza con éxito la descarga del log</summary>
-    Friend Sub hLog_LogDownloaded()
+    Friend Sub hLog_LogDownloaded() Handles neoLog.FileDownloadFinished
         ' Device event handlers only set a finish status under the mutex; the status timer turns
         ' it into a result and closes the wait dialog.
         mutFileTransfer.WaitOne()
@@ -35,7 +35,7 @@ Module mdlLogs
     End Sub
 
     ''' <summary>Notifica que la descarga finaliza por error</summary>
-    Friend Sub hLog_LogDownloadError()
+    Friend Sub hLog_LogDownloadError() Handles neoLog.FileDownloadError
         mutFileTransfer.WaitOne()
         logTransferStatus = mdlFileTransfers.TransferStatusType.finishError
         mutFileTransfer.ReleaseMutex()
@@ -46,7 +46,7 @@ Module mdlLogs
     ''' <remarks>La descarga debe haberse iniciado previamente por el equipo.
     ''' Para iniciar la descarga de un log, es necesario que éste lo nofifique. MELDAREL no regula el inicio
     ''' de la descarga, por tanto NO existe fbLogRespondDownload.</remarks>
-    Friend Sub hLog_LogDownloadAborted()
+    Friend Sub hLog_LogDownloadAborted() Handles neoLog.FileDownloadAborted
         mutFileTransfer.WaitOne()
         logTransferStatus = mdlFileTransfers.TransferStatusType.finishAborted
         mutFileTransfer.ReleaseMutex()
@@ -57,7 +57,7 @@ Module mdlLogs
     ''' <remarks>La descarga debe haberse iniciado previamente por el equipo.
     ''' Para iniciar la descarga de un log, es necesario que éste lo notifique. MELDAREL no regula el inicio
     ''' de la descarga, por tanto NO existe fbLogRespondDownload.</remarks>
-    Friend Sub hLog_LogDownloadDenied()
+    Friend Sub hLog_LogDownloadDenied() Handles neoLog.FileDownloadDenied
         mutFileTransfer.WaitOne()
         logTransferStatus = mdlFileTransfers.TransferStatusType.finishDenied
         mutFileTransfer.ReleaseMutex()

@@ -87,10 +87,10 @@ Module mdlVAConfigGeneral
                 If clsNEOcGUI.frmMain.viewProps.viewVAConfigGeneral.fbIsVisible Then
                     Dim neoref As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
-                    ' Or evaluates both sides. While either condition holds, the pass only flags a
-                    ' refresh. Rows are rebuilt on a later pass, once the data is not on date and
-                    ' the controller is linked.
-                    If neoref.DLLReference.OnDate(NEO_DATA_VERSIONS.NEOC) Or General.Sistema.SysStatus.SysCtrlLinked = 0 Then
+                    ' Or evaluates both sides. While the controller is linked and its data is not on
+                    ' date, the pass only flags a refresh. Rows are rebuilt once the data is on date
+                    ' or the controller is not linked.
+                    If Not (neoref.DLLReference.OnDate(NEO_DATA_VERSIONS.NEOC) Or General.Sistema.SysStatus.SysCtrlLinked = 0) Then
                         clsNEOcGUI.frmMain.viewProps.viewVAConfigGeneral.pNeedDataRefresh()
                     Else
 

@@ -168,8 +168,18 @@ Namespace MELDAREL.Device
             Return If(b, "ON", "OFF")
         End Function
 
-        ''' <summary>The action of an installed action as its structure (sT_Action_*), with the text to show in info.</summary>
+        ''' <summary>The action of an installed action as its structure (sT_Action_*), with the text to show in info
+        ''' and the installed action's name and description.</summary>
         Public Shared Function fDecodeAction(a As sT_ACTION) As Object
+            Dim x As Object = foDecodeActionArgs(a)
+            If x IsNot Nothing Then
+                x.name = a.name
+                x.desc = a.desc
+            End If
+            Return x
+        End Function
+
+        Private Shared Function foDecodeActionArgs(a As sT_ACTION) As Object
             If a.action Is Nothing OrElse a.action.Length = 0 Then Return Nothing
             Using r As New BinaryReader(New MemoryStream(a.action))
                 Select Case CType(r.ReadByte(), ACT)
@@ -246,11 +256,27 @@ Namespace MELDAREL.Device
 #End Region
 
 #Region "Triggers: byte form"
-        ''' <summary>"code" = the trigger's kind letter (the id is added when installed), "data" = its arguments.</summary>
-        Private Shared Function fcTrigger(code As String, ParamArray parts As Object()) As Collection
+        ''' <summary>"code" = the trigger's kind letter (the id is added when installed), "data" = the kind, then each
+        ''' value it was built with, its type code first (fDecodeTrigger gives them back).</summary>
+        Private Shared Function fcTrigger(code As String, ParamArray values As Object()) As Collection
             Dim c As New Collection
             c.Add(code, "code")
-            c.Add(fbPack(CByte(AscW(code)), parts), "data")
+            Using ms As New MemoryStream, w As New BinaryWriter(ms)
+                w.Write(CByte(AscW(code)))
+                For Each v As Object In values
+                    w.Write(CByte(Type.GetTypeCode(v.GetType())))
+                    If TypeOf v Is Byte() Then
+                        w.Write(CType(v, Byte()).Length)
+                        w.Write(CType(v, Byte()))
+                    ElseIf TypeOf v Is Date Then
+                        w.Write(CDate(v).ToBinary())
+                    Else
+                        w.Write(v)
+                    End If
+                Next
+                w.Flush()
+                c.Add(ms.ToArray(), "data")
+            End Using
             Return c
         End Function
 
@@ -260,64 +286,68 @@ Namespace MELDAREL.Device
         Public Shared Function fBuildTriggerCondition(condition As Byte) As Collection
             Return fcTrigger("C", condition)
         End Function
+        ''' <summary>cmd: the text (ASCII) or the bytes (HEX) to receive.</summary>
         Public Shared Function fBuildTriggerUDP(cmd As Object) As Collection
-            Dim b As Byte() = If(TypeOf cmd Is Byte(), CType(cmd, Byte()), Text.Encoding.ASCII.GetBytes(CStr(cmd)))
-            Return fcTrigger("U", b)
+            Return fcTrigger("U", cmd)
         End Function
         Public Shared Function fBuildTriggerRS485(cmd As Object, Optional portVa As Boolean = False) As Collection
-            Dim b As Byte() = If(TypeOf cmd Is Byte(), CType(cmd, Byte()), Text.Encoding.ASCII.GetBytes(CStr(cmd)))
-            Return fcTrigger(If(portVa, "r", "R"), Sub(w) w.Write(b))
+            Return fcTrigger(If(portVa, "r", "R"), cmd)
         End Function
         Public Shared Function fBuildTriggerDateDOW(days As Byte()) As Collection
-            Return fcTrigger("D", CByte(0), days)
+            If days Is Nothing Then Return Nothing
+            Return fcTrigger("D", days)
         End Function
         Public Shared Function fBuildTriggerDateSingle(d As Date, everyYear As Boolean, everyMonth As Boolean, Optional unused As Boolean = False) As Collection
-            Return fcTrigger("D", CByte(1), d.ToBinary(), everyYear, everyMonth)
+            Return fcTrigger("D", d, everyYear, everyMonth)
         End Function
         Public Shared Function fBuildTriggerDatePeriod(first As Date, last As Date, everyYear As Boolean, everyMonth As Boolean, Optional unused As Boolean = False) As Collection
-            Return fcTrigger("D", CByte(2), first.ToBinary(), last.ToBinary(), everyYear, everyMonth)
+            Return fcTrigger("D", first, last, everyYear, everyMonth)
         End Function
         Public Shared Function fBuildTriggerECI(input As UShort) As Collection
-            Return fcTrigger("E", input)
+            Return fcTrigger("e", input)
         End Function
+        ''' <summary>E: the end of the event's execution; V: its other states.</summary>
         Public Shared Function fBuildTriggerEvent(eventId As Byte, type As Byte) As Collection
-            Return fcTrigger("e", eventId, type)
+            Return fcTrigger(If(type = ACTION_EVENT_TYPES.Finalitza_execucio, "E", "V"), eventId, type)
         End Function
         Public Shared Function fBuildTriggerGPIO(gpio As UShort, high As Boolean) As Collection
             Return fcTrigger("G", gpio, high)
         End Function
         Public Shared Function fBuildTriggerTime(h As Byte, m As Byte, s As Byte, Optional h2 As Byte = 0, Optional m2 As Byte = 0, Optional s2 As Byte = 0) As Collection
-            Return fcTrigger("T", {h, m, s, h2, m2, s2})
+            Return fcTrigger("T", h, m, s, h2, m2, s2)
         End Function
         Public Shared Function fBuildTriggerZALROVIO(type As Byte, mic As Byte, button As Byte) As Collection
-            Return fcTrigger("A", {type, mic, button})
+            Return fcTrigger("A", type, mic, button)
         End Function
         Public Shared Function fBuildTriggerSYS(sys As TRIGGER_SYS_TYPES, state As TRIGGER_ACTIVATION_TYPES) As Collection
-            Return fcTrigger("S", {CByte(sys), CByte(state)})
+            Return fcTrigger("S", CByte(sys), CByte(state))
         End Function
 #End Region
 
-        ''' <summary>An installed trigger described: its kind and arguments as text (info).</summary>
+        ''' <summary>An installed trigger described: the values it was built with and its kind and values as text (info).</summary>
         Public Shared Function fDecodeTrigger(t As sT_TRIGGER) As Object
-            Dim d As Byte() = If(t.data, New Byte() {})
-            Dim args As String = If(d.Length > 1, BitConverter.ToString(d, 1).Replace("-", " "), "")
-            Dim kind As String
-            Select Case If(d.Length > 0, ChrW(d(0)), " "c)
-                Case "I"c : kind = "INPUT"
-                Case "C"c : kind = "CONDITION"
-                Case "U"c : kind = "UDP"
-                Case "R"c : kind = "RS485 PA"
-                Case "r"c : kind = "RS485 VA"
-                Case "D"c : kind = "DATE"
-                Case "E"c : kind = "ECI"
-                Case "e"c : kind = "EVENT"
-                Case "G"c : kind = "GPIO"
-                Case "T"c : kind = "TIME"
-                Case "A"c : kind = "ZALROVIO"
-                Case "S"c : kind = "SYS"
-                Case Else : kind = "?"
-            End Select
-            Return New sT_TRIGGER_INFO With {.info = kind & " " & args}
+            Dim values As New List(Of Object)
+            Dim kind As Char = " "c
+            If t.data IsNot Nothing AndAlso t.data.Length > 0 Then
+                Using r As New BinaryReader(New MemoryStream(t.data))
+                    kind = ChrW(r.ReadByte())
+                    Do While r.BaseStream.Position < r.BaseStream.Length
+                        Select Case CType(r.ReadByte(), TypeCode)
+                            Case TypeCode.Boolean : values.Add(r.ReadBoolean())
+                            Case TypeCode.Byte : values.Add(r.ReadByte())
+                            Case TypeCode.SByte : values.Add(r.ReadSByte())
+                            Case TypeCode.UInt16 : values.Add(r.ReadUInt16())
+                            Case TypeCode.DateTime : values.Add(Date.FromBinary(r.ReadInt64()))
+                            Case TypeCode.String : values.Add(r.ReadString())
+                            Case Else : values.Add(r.ReadBytes(r.ReadInt32()))
+                        End Select
+                    Loop
+                End Using
+            End If
+            Dim names As String() = {"INPUT", "CONDITION", "UDP", "RS485 PA", "RS485 VA", "DATE", "EVENT END", "EVENT", "ECI", "GPIO", "TIME", "ZALROVIO", "SYS"}
+            Dim k As Integer = "ICURrDEVeGTAS".IndexOf(kind)
+            Dim text As IEnumerable(Of String) = values.Select(Function(v) If(TypeOf v Is Byte(), BitConverter.ToString(CType(v, Byte())), If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), CStr(v))))
+            Return New sT_TRIGGER_INFO With {.info = If(k < 0, "?", names(k)) & " " & String.Join(" ", text), .values = values.ToArray()}
         End Function
 
 #Region "Installing triggers, conditions, actions, events"

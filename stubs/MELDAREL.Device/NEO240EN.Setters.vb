@@ -4,13 +4,18 @@
 Namespace MELDAREL.Device
     Partial Public Class NEO240EN
 
-        Friend Const GAIN_MIN As Integer = -80, GAIN_MAX As Integer = 12
+        Friend Const GAIN_MIN As Integer = -100, GAIN_MAX As Integer = 12
 
 #Region "Helpers"
         ''' <summary>Applies a change (Nothing: a command only) and hands it to the unit when on line.</summary>
         Private Function fcSet(change As Action, item As String) As Collection
             If _online AndAlso Not Connected Then Return Result(NEO_RESULT.CONN_ERR)
             If change IsNot Nothing Then change()
+            ' A zone's size is the number of outputs in it, as the unit counts them.
+            For k As Integer = 0 To NeoConfig.zm.zones.Length - 1
+                Dim id As UShort = NeoConfig.zm.zones(k).id
+                NeoConfig.zm.zones(k).size = CUShort(NeoConfig.zm.outputs.Count(Function(o) o.zone = id))
+            Next
             If Not _online Then Return Result(NEO_RESULT.OK)
             If fbNote(item) AndAlso pWriteRemote(CONFIG_FILE, fbSerialize(NeoConfig), Nothing) = ST_OK Then Return Result(NEO_RESULT.OK)
             _onDate = False       ' read back from the unit when it answers again
@@ -334,7 +339,7 @@ Namespace MELDAREL.Device
         End Function
 
         ''' <summary>Band of the equalizer of an input (kind 1) or output (kind 2); bar is 1-based.</summary>
-        Public Function foSetEqBar(kind As Byte, chId As UShort, bar As Byte, enable As Boolean, type As Byte, freq As UInteger, boost As Short, gain As Short, q As Single, save As Boolean, coef As Single()) As Collection
+        Public Function foSetEqBar(kind As Byte, chId As UShort, bar As Byte, enable As Boolean, type As Byte, freq As UInteger, gain As Short, boost As Short, q As Single, save As Boolean, coef As Single()) As Collection
             Dim bars As sNEO240EN_EQ_BAR()
             If kind = 1 AndAlso fiSrc(chId) >= 0 Then
                 bars = NeoConfig.adau.inProc(fiSrc(chId)).eq_bar
@@ -347,7 +352,7 @@ Namespace MELDAREL.Device
             Dim c As Single() = If(coef IsNot Nothing, CType(coef.Clone(), Single()), Nothing)
             If c Is Nothing AndAlso enable AndAlso Not foSetCoefEq(type, freq, gain, boost, q, c) Then Return fcBad()
             Return fcSet(Sub()
-                             bars(bar - 1) = New sNEO240EN_EQ_BAR With {.enable = enable, .type = type, .freq = freq, .boost = boost, .gain = gain, .Q_Slope = q, .coef = If(c, New Single() {})}
+                             bars(bar - 1) = New sNEO240EN_EQ_BAR With {.enable = enable, .type = type, .freq = freq, .boost = boost, .gain = gain, .Q_Slope = q, .coef = c}
                          End Sub, If(kind = 1, "audio_input_xeq ", "out_amp_xeq ") & chId)
         End Function
 

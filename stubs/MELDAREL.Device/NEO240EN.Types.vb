@@ -255,19 +255,20 @@ Namespace MELDAREL.Device
             Detingut = 3
         End Enum
 
+        ''' <summary>Ids of the VA general options (the rows of the VA page, 1 to 5).</summary>
         Public Enum VA_CONFIG_GENERAL_CMD
-            MIC_PA = 0
-            SRC_PA = 1
-            SRC_PA_BATT = 2
-            PORT_X_AUDIO_EMG = 3
-            PORT_X_DATA_EMG = 4
+            MIC_PA = 1
+            SRC_PA = 2
+            SRC_PA_BATT = 3
+            PORT_X_AUDIO_EMG = 4
+            PORT_X_DATA_EMG = 5
         End Enum
 
         Public Enum ZALROVIO_BUS_MODES As Byte
-            AUTO_DETECTION = 0
-            ZALROVIO_BUS_MODE_ACSINET = 1
-            ZALROVIO_BUS_MODE_ZALROVIO2_SECONDARY = 2
-            AMCP_1 = 3
+            AUTO_DETECTION = 0          ' the values are the options of the bus mode combo: auto, version 1, version 2
+            AMCP_1 = 1
+            ZALROVIO_BUS_MODE_ACSINET = 2
+            ZALROVIO_BUS_MODE_ZALROVIO2_SECONDARY = 3
             ZALROVIO2_COMPATIBLE_MODE = 4
             NO_DEFINED = 255
         End Enum
@@ -300,9 +301,9 @@ Namespace MELDAREL.Device
             EOL_FAULT = 1
         End Enum
 
-        Public Enum SERIAL_MODES As Byte
-            DISABLED = 0
-            ENABLED = 1
+        Public Enum SERIAL_MODES As Byte   ' the options of the port mode combo
+            RS232 = 0
+            RS485 = 1
         End Enum
         Public Enum SERIAL_BAUD_RATES As Byte
             BR_9600 = 0
@@ -317,8 +318,8 @@ Namespace MELDAREL.Device
             EVEN = 2
         End Enum
         Public Enum SERIAL_STOP_BITS As Byte
-            ONE = 0
-            TWO = 1
+            ONE = 1
+            TWO = 2
         End Enum
 
         Public Enum UDP_TRANSFER_DENIED_REASONS
@@ -793,7 +794,7 @@ Namespace MELDAREL.Device
             Public eCount As Byte
             Public tCount As Byte
             Public cActive As Byte()
-            Public tActive As Byte()
+            Public tActive As String()
         End Structure
 
         Public Structure sT_ACTION
@@ -813,9 +814,10 @@ Namespace MELDAREL.Device
             Public expr As String
         End Structure
 
-        ''' <summary>A trigger as fDecodeTrigger gives it: info is the text shown.</summary>
+        ''' <summary>A trigger as fDecodeTrigger gives it: info is the text shown, values the arguments it was built with.</summary>
         Public Structure sT_TRIGGER_INFO
             Public info As String
+            Public values As Object()
         End Structure
 
         Public Structure sT_TRIGGER
@@ -850,10 +852,11 @@ Namespace MELDAREL.Device
             Public lastExecution As Date
         End Structure
 
-        ' Decoded actions (fDecodeAction): one structure per action type, "info" is the text shown.
+        ' Decoded actions (fDecodeAction): one structure per action type, "info" is the text shown, name and desc the installed action's.
         Public Structure sT_Action_Volume
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public vol As Short
             Public sources As UShort()
             Public zones As UShort()
@@ -861,6 +864,7 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_Volume_Incr
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public vol_incr As Short
             Public sources As UShort()
             Public zones As UShort()
@@ -868,6 +872,7 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_Mute
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public mute As Boolean
             Public sources As UShort()
             Public zones As UShort()
@@ -875,6 +880,7 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_Command_RS485
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public is_text_cmd As Boolean
             Public cmd_text As String
             Public cmd_bin As Byte()
@@ -883,6 +889,7 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_Command_UDP
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public is_text_cmd As Boolean
             Public cmd_text As String
             Public cmd_bin As Byte()
@@ -892,6 +899,7 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_GPIO
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public value As Boolean
             Public gpio As UShort()
             Public override As UShort()
@@ -899,12 +907,14 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_Set_External_Fault
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public enable As Boolean
             Public errors As UShort()
         End Structure
         Public Structure sT_Action_Play_Msg
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public msgId As String
             Public repetitions As UShort
             Public loopMode As Boolean
@@ -913,17 +923,20 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_Route
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public source As UShort
             Public zones As UShort()
         End Structure
         Public Structure sT_Action_Execute_Other_Actions
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public actions As UShort()
         End Structure
         Public Structure sT_Action_Delay
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public action As Byte()
             Public hours As Byte
             Public minutes As Byte
@@ -932,30 +945,36 @@ Namespace MELDAREL.Device
         Public Structure sT_Action_Enter_EMG
             Public id As Byte
             Public info As String
+            Public name, desc As String
         End Structure
         Public Structure sT_Action_Exit_EMG
             Public id As Byte
             Public info As String
+            Public name, desc As String
         End Structure
         Public Structure sT_Action_Undo_Changes
             Public id As Byte
             Public info As String
+            Public name, desc As String
         End Structure
         Public Structure sT_Action_Evac_Zone
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public enable As Boolean
             Public zones As UShort()
         End Structure
         Public Structure sT_Action_Alert_Zone
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public enable As Boolean
             Public zones As UShort()
         End Structure
         Public Structure sT_Action_Set_Zone_EMG
             Public id As Byte
             Public info As String
+            Public name, desc As String
             Public enable As Boolean
             Public zones As UShort()
         End Structure

@@ -6,8 +6,9 @@
 Imports System.Threading
 
 Namespace MELDAREL.Device
+    <Serializable()>
     Partial Public Class NEO240EN
-        Implements IDisposable
+        Implements IDisposable, Runtime.Serialization.ISerializable
 
         ''' <summary>The configuration of the unit (offline: the project's values).</summary>
         Public NeoConfig As sNEO240EN_NEO_CONFIG
@@ -35,7 +36,8 @@ Namespace MELDAREL.Device
         Public Event evUploadOfflineValuesFirmwareErrorFlexnet()
 
         Private ReadOnly _model As NEO_DEVICE_MODELS
-        Private ReadOnly _sync As SynchronizationContext = SynchronizationContext.Current
+        Private Shared _uiSync As SynchronizationContext
+        Private ReadOnly _sync As SynchronizationContext = fUiSync()
         Private _online As Boolean
         Private _onDate As Boolean
         Private _offlineCopy As Byte()          ' project values kept while online
@@ -52,6 +54,23 @@ Namespace MELDAREL.Device
             _model = model
             pSetDefaultOfflineValues()
         End Sub
+
+        ''' <summary>The project file (BinaryFormatter) keeps the model and the configuration, as the unit's config file.</summary>
+        Protected Sub New(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+            _model = CType(info.GetInt32("model"), NEO_DEVICE_MODELS)
+            NeoConfig = fDeserialize(CType(info.GetValue("config", GetType(Byte())), Byte()))
+        End Sub
+
+        Public Sub GetObjectData(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext) Implements Runtime.Serialization.ISerializable.GetObjectData
+            info.AddValue("model", CInt(_model))
+            info.AddValue("config", fbSerialize(NeoConfig))
+        End Sub
+
+        ''' <summary>The UI thread's context; an instance read from a project file on another thread takes it too.</summary>
+        Private Shared Function fUiSync() As SynchronizationContext
+            If SynchronizationContext.Current IsNot Nothing Then _uiSync = SynchronizationContext.Current
+            Return _uiSync
+        End Function
 
 #Region "Results"
         Friend Shared Function Result(state As Integer) As Collection
@@ -237,9 +256,10 @@ Namespace MELDAREL.Device
 #End Region
 
 #Region "Offline values"
-        ''' <summary>Sets the factory values of this instance's model as the (offline) configuration.</summary>
-        Public Sub pSetDefaultOfflineValues(Optional a As Boolean = False, Optional b As Boolean = False, Optional c As Boolean = False, Optional etxFw As Integer = 0)
-            NeoConfig = fDefaultConfig(_model)
+        ''' <summary>Sets the factory values of this instance's model as the (offline) configuration; a project
+        ''' being opened (a = False) keeps its own configuration.</summary>
+        Public Sub pSetDefaultOfflineValues(Optional a As Boolean = True, Optional b As Boolean = True, Optional c As Boolean = True, Optional etxFw As Integer = 0)
+            If a OrElse NeoConfig.deviceInfo.outputsCount = 0 Then NeoConfig = fDefaultConfig(_model)
             If etxFw > 0 Then NeoConfig.deviceInfo.etxFwVer = CUShort(etxFw)
         End Sub
 
@@ -275,6 +295,8 @@ Namespace MELDAREL.Device
                 .masterBkpConfig.MainMasterIP = New Byte(3) {}
                 .masterBkpConfig.BackupMasterIP = New Byte(3) {}
             End With
+            c.serialPorts.PA.stopBits = SERIAL_STOP_BITS.ONE
+            c.serialPorts.VA.stopBits = SERIAL_STOP_BITS.ONE
             c.ethConfig = New sNEO240EN_ETHERNET_CONFIG With {.ip = {192, 168, 1, 100}, .mask = {255, 255, 255, 0}, .gateway = {192, 168, 1, 1}, .dns = {192, 168, 1, 1}}
             c.eci.zonalEnable = New Boolean(n - 1) {}
             c.eci.zonalFltEnable = New Boolean(n - 1) {}
@@ -322,7 +344,7 @@ Namespace MELDAREL.Device
                 .zHWMax = 2000
             End With
             c.ioPins.gpio = New sNEO240EN_GPIO(GPIO_COUNT - 1) {}
-            c.events = New sNEO240EN_EVENTS_STATUS With {.aInstalled = New sT_ACTION() {}, .cInstalled = New sT_CONDITION() {}, .eInstalled = New sT_EVENT() {}, .tInstalled = New sT_TRIGGER() {}, .cActive = New Byte() {}, .tActive = New Byte() {}}
+            c.events = New sNEO240EN_EVENTS_STATUS With {.aInstalled = New sT_ACTION() {}, .cInstalled = New sT_CONDITION() {}, .eInstalled = New sT_EVENT() {}, .tInstalled = New sT_TRIGGER() {}, .cActive = New Byte() {}, .tActive = New String() {}}
             c.presets = New sT_PRESET() {}
             c.audioRecords = New sT_AUDIO_RECORD() {}
             c.flexnetSlaves = New sNEO240EN_FLEXNET_SLAVE() {}
@@ -339,7 +361,6 @@ Namespace MELDAREL.Device
             For i As Integer = 0 To EQ_BARS - 1
                 eq(i).freq = CUInt(31 * Math.Pow(2, i))
                 eq(i).Q_Slope = 1.0F
-                eq(i).coef = New Single() {}
             Next
             Return eq
         End Function

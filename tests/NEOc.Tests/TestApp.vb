@@ -75,6 +75,8 @@ Friend Module TestApp
                     If d.fbIsWaiting() Then Continue For
                     Dim res As DialogResult = Nothing
                     SyncLock seen
+                        ' A progress dialog (Cancel only) runs until its job hides it, unless a Cancel is queued.
+                        If answers.Count = 0 AndAlso {d.btn1, d.btn2, d.btn3}.Where(Function(x) x.Visible).All(Function(x) x.DialogResult = DialogResult.Cancel) Then Continue For
                         seen.Add(d.lblDialogText.Text & d.tbxDialogLongText.Text)
                         If answers.Count > 0 Then res = answers.Dequeue()
                     End SyncLock
