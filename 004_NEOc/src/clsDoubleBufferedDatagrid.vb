@@ -14,7 +14,6 @@ Public Class clsDoubleBufferedDatagrid : Inherits DataGridView
     Private _rowAddPresent As Boolean
     Private _cursorPressed As Boolean
     Private _beginEdit As Boolean
-    Private _committing As Boolean
 
     Public Property editNext() As Boolean
         Get
@@ -117,11 +116,11 @@ NoEditMode:
         Try
             ' Committing at once makes a check-box change take effect without leaving the cell.
             ' Exceptions here, including those from ValueChanged handlers, are discarded.
-            ' Mono raises CellValueChanged again from inside EndEdit, with the cell still in edit mode:
-            ' _committing stops that recursion (a stack overflow otherwise).
-            If Not _committing AndAlso CurrentCell IsNot Nothing AndAlso CurrentCell.GetType Is GetType(DataGridViewCheckBoxCell) AndAlso CurrentCell.IsInEditMode Then
-                _committing = True
-                Try : Me.EndEdit() : Finally : _committing = False : End Try
+            ' Mono raises CellValueChanged from inside its own EndEdit, with the cell still in edit mode,
+            ' and fails on a nested EndEdit (endless recursion, then a NullReference): the edit is
+            ' ended once the running call is over.
+            If CurrentCell IsNot Nothing AndAlso CurrentCell.GetType Is GetType(DataGridViewCheckBoxCell) AndAlso CurrentCell.IsInEditMode Then
+                Me.BeginInvoke(New MethodInvoker(Sub() If CurrentCell IsNot Nothing AndAlso CurrentCell.IsInEditMode Then Me.EndEdit()))
             End If
             MyBase.OnCellValueChanged(e)
         Catch ex As Exception

@@ -224,6 +224,9 @@ Implements IDisposable
 
             _frmWindow.pnlContent.Controls.Add(_lblMeldarelEmail)
 
+            ' Windows keeps a form at its MinimumSize when its height is taken down; Mono doesn't.
+            .Height = Math.Max(.Height, .MinimumSize.Height)
+
             'Aceptar button
             _btnAceptar = New Button()
             With _btnAceptar

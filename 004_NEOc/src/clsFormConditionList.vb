@@ -223,6 +223,8 @@ Public Class clsFormConditionList
 
         'Anyadimos el datagrid para editar una condicion
         frmConditionEditDatagrid = New clsFrmDatagridTemplate
+        ' Under Mono the scroll bar shows only after the grid's first layout; the splitter is set again then.
+        AddHandler frmConditionEditDatagrid.dgvShowInfo.Controls.OfType(Of HScrollBar).Single().VisibleChanged, AddressOf hFrmConditionPanelResize
         frmConditionEditDatagrid.TopLevel = False
         frmConditionEditDatagrid.Dock = DockStyle.Top
         frmConditionEditDatagrid.Show()

@@ -394,6 +394,8 @@ Public Class clsFormEventList : Implements IDisposable
 
         'Tabla para introducir la Fila nueva. 
         frmEventEditDatagrid = New clsFrmDatagridTemplate
+        ' Under Mono the scroll bar shows only after the grid's first layout; the splitter is set again then.
+        AddHandler frmEventEditDatagrid.dgvShowInfo.Controls.OfType(Of HScrollBar).Single().VisibleChanged, AddressOf hFrmEventsPanelResize
         With frmEventEditDatagrid
             .TopLevel = False
             .Dock = DockStyle.Top

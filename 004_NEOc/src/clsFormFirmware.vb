@@ -1452,12 +1452,12 @@ Public Class clsFormFirmware
                     fwFile.File = fileName
 
                     ' Firmware is a Structure, so Add stores a copy, and reusing fwFile for the
-                    ' next file leaves earlier entries unchanged. The grid shows only the part
-                    ' after the last backslash, so ...\fw\a.nfw shows as a.nfw.
+                    ' next file leaves earlier entries unchanged. The grid shows only the file
+                    ' name, so ...\fw\a.nfw shows as a.nfw.
                     listFirmwareFiles.Add(fwFile)
 
                     '' añadimos fila al dgv
-                    _frmFirmwareFilesFoundLocal.dgvShowInfoRowsAdd(New Object() {fwFile.id, fileName.Split("\")(fileName.Split("\").Length - 1)})
+                    _frmFirmwareFilesFoundLocal.dgvShowInfoRowsAdd(New Object() {fwFile.id, IO.Path.GetFileName(fileName)})
 
                     fwCounterId += 1
 

@@ -269,6 +269,8 @@ Public Class clsFormTriggerList : Implements IDisposable
             .TopLevel = False,
             .Dock = DockStyle.Top
         }
+        ' Under Mono the scroll bar shows only after the grid's first layout; the splitter is set again then.
+        AddHandler frmTriggerEditDatagrid.dgvShowInfo.Controls.OfType(Of HScrollBar).Single().VisibleChanged, AddressOf hFrmTriggerPanelResize
         frmTriggerEditDatagrid.Show()
         frmTriggerEditDatagrid.lblTopBarTitle.Text = My.Resources.StringResources.NuevoDisparador
         frmTriggerEditDatagrid.pnlTopBar.Height = 25

@@ -88,10 +88,16 @@ Public Class clsFormWelcome : Implements IDisposable
 
     Public Sub pShowWindow()
         _frmWindow.ShowDialog(clsNEOcGUI.frmMain)
+        Dispose()
     End Sub
 
+    ''' <summary>
+    ''' Hides the window; it is disposed once its modal loop is over. Mono never ends the loop of a
+    ''' window disposed from its own handler when that handler then opens another modal window (an
+    ''' error on Browse Files), and the main window would never show.
+    ''' </summary>
     Public Sub pWindowClose()
-        Dispose()
+        If Not _disposed Then _frmWindow.Hide()
     End Sub
 
     Private Sub hKeyUp(sender As Object, e As KeyEventArgs) Handles _frmWelcome.KeyUp
@@ -123,7 +129,7 @@ Public Class clsFormWelcome : Implements IDisposable
     End Sub
 
     Private Sub hOpenDiscover()
-        ' This instance is already disposed when the event is raised, so its handlers must not use
+        ' This instance is already closed when the event is raised, so its handlers must not use
         ' it.
         pWindowClose()
         ' The next window opens once this one's modal loop has ended: Mono never ends a disposed

@@ -371,6 +371,9 @@ Public Class clsFrmDialog
             ' Mono disables every form shown before when a modal window opens, hidden ones too (this
             ' one after a Wait), and refuses to show a disabled form modally.
             Me.Enabled = True
+            ' Mono keeps the last answer here, so a dialog hidden by its job (Hide) would return it
+            ' instead of Cancel.
+            Me.DialogResult = DialogResult.None
             If clsNEOcGUI.frmMain IsNot Nothing Then
                 ' With frmMain as owner, the dialog stays above the main window.
                 Return MyBase.ShowDialog(clsNEOcGUI.frmMain)
@@ -469,6 +472,10 @@ Public Class clsFrmDialog
             If clsNEOcGUI.frmMain IsNot Nothing Then
                 clsNEOcGUI.frmMain.pSetEnabled(True)
             End If
+        Else
+            ' Mono's ShowDialog disables every open form, this one too once it has been shown before
+            ' (a Wait notice is only hidden): the dialog must still take its answer.
+            Me.Enabled = True
         End If
     End Sub
 #End Region

@@ -31,12 +31,11 @@ Partial Public Class clsFrmMain
     Public frmPrintProject As clsFormReport
 
     ''' <summary>
-    ''' Color is a structure, so these fields hold Color.Empty rather than Nothing until they are
-    ''' assigned.
+    ''' Colours of the status-bar LEDs (pSetStatusLed).
     ''' </summary>
-    Public COLOR_LED_UNDEFINED As Color
-    Public COLOR_LED_OFF As Color
-    Public COLOR_LED_ON As Color
+    Public COLOR_LED_UNDEFINED As Color = Color.White
+    Public COLOR_LED_OFF As Color = Color.Gray
+    Public COLOR_LED_ON As Color = Color.LimeGreen
 
     ''' <summary>
     ''' This is a value of type MainFormStatus, so it starts at that type's default value until it

@@ -442,6 +442,7 @@ Public Class clsFrmTreeEquipment
                         tsmiAddMicrophone_PA.DropDownItems.Insert(0, tsmiAddMicrophone_PA_MPS)
                         cmsDevices.Items.Insert(3, tsmiAddAccesory)
                         tsmiAddAccesory.DropDownItems.Insert(0, tsmiAddAccesory_PAZC)
+                        cmsDevices.Show(tvEquipment, mousePos)
 
                     Case "DEVctrl"
                         'Permissions check
@@ -463,6 +464,7 @@ Public Class clsFrmTreeEquipment
                             cmsDevices.Items.Insert(2, tsmiLabelIP)
                             cmsDevices.Items.Insert(3, tsmiDeviceIP)
                         End If
+                        cmsDevices.Show(tvEquipment, mousePos)
 
                     Case "DEVacsi"
                         ' This moves tsmiAddMicrophone_E out of tsmiAddMicrophone onto the top
@@ -472,15 +474,18 @@ Public Class clsFrmTreeEquipment
                         tsmiAddMicrophone_E.DropDownItems.Insert(0, tsmiAddMicrophone_E_FP)
                         cmsDevices.Items.Insert(1, tsmiAddMicrophone_PA)
                         tsmiAddMicrophone_PA.DropDownItems.Insert(0, tsmiAddMicrophone_PA_MPS)
+                        cmsDevices.Show(tvEquipment, mousePos)
 
                     Case "DEVacc"
                         cmsDevices.Items.Insert(0, tsmiAddAccesory)
                         tsmiAddAccesory.DropDownItems.Insert(0, tsmiAddAccesory_PAZC)
+                        cmsDevices.Show(tvEquipment, mousePos)
 
                     Case "DEVaccPAZC"
                         ' This takes tsmiAddAccesory_PAZC out of tsmiAddAccesory's drop-down,
                         ' which the "DEVroot" and "DEVacc" branches put back.
                         cmsDevices.Items.Insert(0, tsmiAddAccesory_PAZC)
+                        cmsDevices.Show(tvEquipment, mousePos)
                 End Select
 
             ElseIf e.Button = System.Windows.Forms.MouseButtons.Left Then

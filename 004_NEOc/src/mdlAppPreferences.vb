@@ -588,8 +588,9 @@ Module mdlAppPreferences
                     Dim su As New clsUserObject(user.Name, user.Password, user.Profile)
                     userSetting.Users.Add(su)
                     ' The file is saved after each entry, so a failure partway keeps the entries
-                    ' already added.
-                    appSettings.Save(ConfigurationSaveMode.Modified)
+                    ' already added. Full: Mono's Modified would write the sections saved before
+                    ' without their entries.
+                    appSettings.Save(ConfigurationSaveMode.Full)
                 Next
             End If
 
@@ -600,7 +601,7 @@ Module mdlAppPreferences
                 For Each user As sAppContacts In appPrefs.Contacts
                     Dim su As New clsContactObject(user.Name, user.Company, user.Address, user.eMail, user.Telephone)
                     contactSetting.Contacts.Add(su)
-                    appSettings.Save(ConfigurationSaveMode.Modified)
+                    appSettings.Save(ConfigurationSaveMode.Full)
                 Next
             End If
         Catch ex As Exception

@@ -16,9 +16,9 @@ Module mdlContactManagement
         Try
             Dim ContactsConfig As New clsContactConfig
             Dim Config = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-            If Config.Sections(contactsConfigSectionName) Is Nothing Then
-                Config.Sections.Add(contactsConfigSectionName, ContactsConfig)
-            End If
+            ' Only a new section is saved: Mono writes a section read here, unchanged, without its entries.
+            If Config.Sections(contactsConfigSectionName) IsNot Nothing Then Exit Sub
+            Config.Sections.Add(contactsConfigSectionName, ContactsConfig)
             ContactsConfig.SectionInformation.ForceSave = True
             Config.Save(ConfigurationSaveMode.Modified)
         Catch ex As ConfigurationErrorsException

@@ -78,17 +78,22 @@ Partial Module mdlEvents
                     clsNEOcGUI.pHideWaitDialog()
                 End If
 
-                If .viewTriggerList IsNot Nothing AndAlso .viewTriggerList.fbIsVisible AndAlso .viewTriggerList.fbNeedDataRefresh Then
-                    ids = New Collection
-                    For Each t As sT_TRIGGER In If(evs.tInstalled, {})
-                        Dim a As Object() = foTriggerListArgs(t, dll)
-                        .viewTriggerList.pAddTriggerListEntry(t.id.ToString("00"), t.code, t.name, t.desc, a(0), a(1), a(2), a(3), t.in_use, True, True)
-                        ids.Add(t.id, t.id.ToString)
-                    Next
-                    .viewTriggerList.pDataRefreshed(ids)
-                    clsNEOcGUI.pHideWaitDialog()
-                End If
-                If .viewTriggerList IsNot Nothing AndAlso evs.tActive IsNot Nothing Then .viewTriggerList.pUpdateTriggersStatus(evs.tActive.Select(Function(c) CStr(c)).ToArray)
+                ' The triggers page and the trigger list of an open condition editor.
+                Dim trLists As New List(Of clsFormTriggerList) From {.viewTriggerList}
+                If .viewConditionList IsNot Nothing AndAlso .viewConditionList.fbConditionEditorIsVisible Then trLists.Add(.viewConditionList.frmConditionEditor.frmTriggerList)
+                For Each trList As clsFormTriggerList In trLists
+                    If trList IsNot Nothing AndAlso trList.fbIsVisible AndAlso trList.fbNeedDataRefresh Then
+                        ids = New Collection
+                        For Each t As sT_TRIGGER In If(evs.tInstalled, {})
+                            Dim a As Object() = foTriggerListArgs(t, dll)
+                            trList.pAddTriggerListEntry(t.id.ToString("00"), t.code, t.name, t.desc, a(0), a(1), a(2), a(3), t.in_use, True, True)
+                            ids.Add(t.id, t.id.ToString)
+                        Next
+                        trList.pDataRefreshed(ids)
+                        clsNEOcGUI.pHideWaitDialog()
+                    End If
+                    If trList IsNot Nothing Then trList.pUpdateTriggersStatus(evs.tActive)
+                Next
 
                 If .viewConditionList IsNot Nothing AndAlso .viewConditionList.fbIsVisible AndAlso .viewConditionList.fbNeedDataRefresh Then
                     ids = New Collection

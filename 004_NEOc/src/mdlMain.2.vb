@@ -299,7 +299,12 @@ Partial Module mdlMain
 
         System.Threading.Thread.Sleep(1000) 'otherwise, restart reboot java audio console
 
-        Application.Restart()
+        ' Under Mono, Application.Exit ends only the calling thread's message loop and a form may cancel it:
+        ' restart from the windows' thread, then end this process as Windows does.
+        clsNEOcGUI.frmMain.Invoke(Sub()
+                                      Application.Restart()
+                                      Environment.Exit(0)
+                                  End Sub)
     End Sub
 
 #End Region

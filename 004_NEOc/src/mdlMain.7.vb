@@ -109,6 +109,8 @@ Partial Module mdlMain
                 Return My.Resources.StringResources.ErrorNoPermitidoEnEMG
             Case NEO_RESULT.ERR_NEO240EN_INVALID_OPERANDS
                 Return My.Resources.StringResources.ErrorOperandosInvalidos
+            Case NEO_RESULT.FILE_MODEL_MISMATCH
+                Return My.Resources.StringResources.ErrorFicheroFirmwareModeloIncorrecto
             Case Else
                 Return My.Resources.StringResources.ErrorDesconocido & " (" & state.ToString & ")"
         End Select

@@ -85,6 +85,7 @@ Partial Module mdlMain
         clsNEOcGUI.frmFirmware = New clsFormFirmware
         clsNEOcGUI.frmUploadAudioFiles = New clsFormUploadAudioFiles
         clsNEOcGUI.frmMain = New clsFrmMain
+        clsNEOcGUI.frmMain.pUpdateRecentProjects(RECENT_PRJS)
     End Sub
 
     ' Tablas de opciones de los combos y modelos reconocidos en la búsqueda de equipos

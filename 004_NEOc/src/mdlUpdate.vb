@@ -60,8 +60,8 @@ Module mdlUpdate
             Dim buffer As Byte()
             Dim version As String
 
-            ' Create a new request to the version file url.
-            request = System.Net.HttpWebRequest.Create(neocvUrl.ToString())
+            ' Create a new request to the version file url (appSettings neocvUrl: here a local stand-in, see README).
+            request = System.Net.HttpWebRequest.Create(ConfigurationManager.AppSettings("neocvUrl"))
 
             ' Get the response.
             response = request.GetResponse()

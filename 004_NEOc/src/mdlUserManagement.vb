@@ -11,7 +11,9 @@ Module mdlUserManagement
         Try
             Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
             Dim usersSection As New clsUserConfig
-            If config.Sections(usersConfigSectionName) Is Nothing Then config.Sections.Add(usersConfigSectionName, usersSection)
+            ' Only a new section is saved: Mono writes a section read here, unchanged, without its entries.
+            If config.Sections(usersConfigSectionName) IsNot Nothing Then Exit Sub
+            config.Sections.Add(usersConfigSectionName, usersSection)
             usersSection.SectionInformation.ForceSave = True
             config.Save(ConfigurationSaveMode.Modified)
         Catch ex As ConfigurationErrorsException

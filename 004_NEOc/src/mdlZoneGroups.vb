@@ -116,7 +116,7 @@ Module mdlZoneGroups
         On Error GoTo errHandle
         ' Waits at most 100 ms for the mutex. If another operation holds it, this pass is skipped.
         If mutProcessingOther.WaitOne(100) Then
-            If fcCheckNeoMasterAvailable("")("state") = API_RESULT.OK Then
+            If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
                 If clsNEOcGUI.frmMain.viewProps.viewZoneGroupList IsNot Nothing AndAlso clsNEOcGUI.frmMain.viewProps.viewZoneGroupList.fbIsVisible Then
                     Dim eq As NEO = General.Sistema.getEquipmentNEO
 

@@ -256,9 +256,10 @@ Namespace MELDAREL.Device
                          End Sub, "out_amp_reserve_no " & id)
         End Function
 
+        ''' <summary>Assigns override output ov (1-based) to a zone (0: none); an extension's zones are the master's.</summary>
         Public Function foSetOvZoneAssignation(ov As Byte, zoneId As UShort) As Collection
-            If ov >= NeoConfig.ioPins.ov.Length OrElse (zoneId <> 0 AndAlso fiZone(zoneId) < 0) Then Return fcBad()
-            Return fcSet(Sub() NeoConfig.ioPins.ov(ov).zoneId = zoneId, "override_config " & ov)
+            If ov < 1 OrElse ov > NeoConfig.ioPins.ov.Length Then Return fcBad()
+            Return fcSet(Sub() NeoConfig.ioPins.ov(ov - 1).zoneId = zoneId, "override_config " & ov)
         End Function
 
         Public Function foSetOutputPrioConfig(ch As Byte, app As Boolean, muteOverride As Boolean, volOverride As Boolean, volOffset As Boolean, gain As SByte) As Collection
@@ -506,9 +507,10 @@ Namespace MELDAREL.Device
             Return fcSet(Sub() NeoConfig.eci.avoidVaMsgCutMode = enable, "in_eci avoidcut " & enable)
         End Function
 
+        ''' <summary>x: the zone's input, 1 to the number of outputs.</summary>
         Private Function fcZonalEci(arr As Boolean(), value As Boolean, x As Integer, what As String) As Collection
-            If x < 0 OrElse x >= arr.Length Then Return fcBad()
-            Return fcSet(Sub() arr(x) = value, "in_eci_zonal " & what & " " & (x + 1) & " " & value)
+            If x < 1 OrElse x > arr.Length Then Return fcBad()
+            Return fcSet(Sub() arr(x - 1) = value, "in_eci_zonal " & what & " " & x & " " & value)
         End Function
         Public Function foSetEciZonalEnable(enable As Boolean, x As Integer) As Collection
             Return fcZonalEci(NeoConfig.eci.zonalEnable, enable, x, "enable")
@@ -825,11 +827,21 @@ Namespace MELDAREL.Device
             If b Is Nothing OrElse NeoConfig.flexnetSlaves.Any(Function(s) s.IP IsNot Nothing AndAlso s.IP.SequenceEqual(b)) Then Return fcBad()
             Return fcSet(Sub()
                              Dim l As List(Of sNEO240EN_FLEXNET_SLAVE) = NeoConfig.flexnetSlaves.ToList()
-                             Dim id As Integer = 1
+                             Dim id As Integer = 2       ' 1 is the controller's (and its backup's)
                              Do While l.Any(Function(s) s.id = id) : id += 1 : Loop
                              Dim first As Integer = NeoConfig.deviceInfo.outputsCount + l.Sum(Function(s) CInt(s.outputsCount)) + 1
                              l.Add(New sNEO240EN_FLEXNET_SLAVE With {.id = CByte(id), .IP = b, .modelCode = model, .outputsCount = CByte(fiOutputsCount(model)), .firstOutputId = CUShort(first)})
                              NeoConfig.flexnetSlaves = l.ToArray()
+                             ' The controller's zone manager holds every output of the system by its global id: the
+                             ' extension's outputs follow, each in a new zone of its own (as in a unit's default config).
+                             Dim o As List(Of sT_OUTPUT_STATUS) = NeoConfig.zm.outputs.ToList(), z As List(Of sT_ZONE_STATUS) = NeoConfig.zm.zones.ToList()
+                             For k As Integer = 0 To fiOutputsCount(model) - 1
+                                 Dim zid As Integer = If(z.Count = 0, 1, z.Max(Function(x) x.id) + 1)
+                                 z.Add(New sT_ZONE_STATUS With {.id = CUShort(zid), .name = "Z" & zid.ToString("00"), .desc = String.Empty, .size = 1})
+                                 o.Add(New sT_OUTPUT_STATUS With {.id = CUShort(first + k), .name = "O" & (first + k).ToString("00"), .desc = String.Empty, .zone = CUShort(zid)})
+                             Next
+                             NeoConfig.zm.outputs = o.ToArray()
+                             NeoConfig.zm.zones = z.ToArray()
                          End Sub, "flexnet add " & ip)
         End Function
         Public Function foSetUnlinkFlexnetDevice(id As Byte) As Collection

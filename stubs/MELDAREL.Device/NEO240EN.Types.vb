@@ -109,11 +109,11 @@ Namespace MELDAREL.Device
             Unknown2 = 5
         End Enum
 
-        Public Enum ECI_STATUS_OUT_FLTDIS_MODES
-            FLT_steady_DIS_off = 0
-            FLT_steady_DIS_blink = 1
-            DIS_steady_FLT_off = 2
-            DIS_steady_FLT_blink = 3
+        Public Enum ECI_STATUS_OUT_FLTDIS_MODES   ' codes 0 to 3 as the program's mode texts (fsGetStatusOutConfig)
+            DIS_steady_FLT_blink = 0
+            DIS_steady_FLT_off = 1
+            FLT_steady_DIS_blink = 2
+            FLT_steady_DIS_off = 3
             STATUS_OUT_PORT_A_TO_G_STATUS = 4
         End Enum
 

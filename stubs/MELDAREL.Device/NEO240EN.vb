@@ -204,7 +204,7 @@ Namespace MELDAREL.Device
                     Dim data As Byte() = fbSerialize(NeoConfig)
                     Dim st As Byte = pWriteRemote(CONFIG_FILE, data, Sub(p) _uploadProgress = p)
                     If st = ST_OK Then
-                        _onDate = True
+                        _onDate = False     ' read back: the values sent, with the unit's own identity (firmware, serial, MAC)
                         Raise(Sub() RaiseEvent evUploadOfflineValuesFinished())
                     ElseIf Not Connected Then
                         Raise(Sub() RaiseEvent evUploadOfflineValuesConnectionLost())
@@ -297,7 +297,7 @@ Namespace MELDAREL.Device
             End With
             c.serialPorts.PA.stopBits = SERIAL_STOP_BITS.ONE
             c.serialPorts.VA.stopBits = SERIAL_STOP_BITS.ONE
-            c.ethConfig = New sNEO240EN_ETHERNET_CONFIG With {.ip = {192, 168, 1, 100}, .mask = {255, 255, 255, 0}, .gateway = {192, 168, 1, 1}, .dns = {192, 168, 1, 1}}
+            c.ethConfig = New sNEO240EN_ETHERNET_CONFIG With {.ip = {192, 168, 1, 100}, .mask = {255, 255, 255, 0}, .gateway = {192, 168, 1, 1}, .dns = {192, 168, 1, 1}, .vlan_datos = 1, .vlan_audio = 1}
             c.eci.zonalEnable = New Boolean(n - 1) {}
             c.eci.zonalFltEnable = New Boolean(n - 1) {}
             c.eci.zonalNCMode = New Boolean(n - 1) {}
