@@ -1905,13 +1905,7 @@ Public Class clsFormActionList
                     ' Replacing the cell drops its Tag, so the action object is kept here and put
                     ' back on the new cell.
                     objTagAnt = sender(COLS_EDIT.ARGUMENT, e.RowIndex).Tag
-                    ' Mono's BeginEdit goes on with the cell it started with: a cell that is not yet a time
-                    ' picker is replaced and the edit starts again on the new one.
-                    If Not TypeOf sender(COLS_EDIT.ARGUMENT, e.RowIndex) Is CalendarCell Then
-                        sender(COLS_EDIT.ARGUMENT, e.RowIndex) = New CalendarCell(CalendarCell.CalendarCellFormat.TimeHMS, False)
-                        e.Cancel = True
-                        sender.BeginInvoke(New MethodInvoker(Sub() sender.BeginEdit(True)))
-                    End If
+                    sender(COLS_EDIT.ARGUMENT, e.RowIndex) = New CalendarCell(CalendarCell.CalendarCellFormat.TimeHMS, False)
 
                     ' Each part is padded to two digits, so hours 1, minutes 5 and seconds 0 give
                     ' "01:05:00", the form Date.ParseExact expects in pCellEndEdit.
@@ -1933,13 +1927,7 @@ Public Class clsFormActionList
                     Dim objTagAnt As Object = Nothing
 
                     objTagAnt = sender(COLS.ARGUMENT, e.RowIndex).Tag
-                    ' Mono's BeginEdit goes on with the cell it started with: a cell that is not yet a time
-                    ' picker is replaced and the edit starts again on the new one.
-                    If Not TypeOf sender(COLS.ARGUMENT, e.RowIndex) Is CalendarCell Then
-                        sender(COLS.ARGUMENT, e.RowIndex) = New CalendarCell(CalendarCell.CalendarCellFormat.TimeHMS, False)
-                        e.Cancel = True
-                        sender.BeginInvoke(New MethodInvoker(Sub() sender.BeginEdit(True)))
-                    End If
+                    sender(COLS.ARGUMENT, e.RowIndex) = New CalendarCell(CalendarCell.CalendarCellFormat.TimeHMS, False)
 
                     sender(COLS.ARGUMENT, e.RowIndex).Value = String.Format("{0:00}", objTagAnt.hours) + ":" + String.Format("{0:00}", objTagAnt.minutes) + ":" + String.Format("{0:00}", objTagAnt.seconds)
                     sender(COLS.ARGUMENT, e.RowIndex).Tag = objTagAnt

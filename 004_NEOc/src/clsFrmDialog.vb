@@ -374,12 +374,19 @@ Public Class clsFrmDialog
             ' Mono keeps the last answer here, so a dialog hidden by its job (Hide) would return it
             ' instead of Cancel.
             Me.DialogResult = DialogResult.None
-            If clsNEOcGUI.frmMain IsNot Nothing Then
-                ' With frmMain as owner, the dialog stays above the main window.
-                Return MyBase.ShowDialog(clsNEOcGUI.frmMain)
-            Else
-                Return MyBase.ShowDialog()
-            End If
+            ' Mono enables again the forms it disabled only when the dialog is closed, not when its job
+            ' hides it.
+            Dim enabledForms As Form() = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Enabled).ToArray()
+            Try
+                If clsNEOcGUI.frmMain IsNot Nothing Then
+                    ' With frmMain as owner, the dialog stays above the main window.
+                    Return MyBase.ShowDialog(clsNEOcGUI.frmMain)
+                Else
+                    Return MyBase.ShowDialog()
+                End If
+            Finally
+                For Each f As Form In enabledForms : f.Enabled = True : Next
+            End Try
         End If
     End Function
 

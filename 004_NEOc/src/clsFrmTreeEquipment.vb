@@ -386,6 +386,11 @@ Public Class clsFrmTreeEquipment
 
                 'Hide and clear context menu
                 cmsDevices.Hide()
+                ' Under Mono, Clear leaves a hosted box out of the menu when it is inserted again, and a box left
+                ' out and still shown fails to paint: the boxes leave the menu one by one, the IP box hidden.
+                cmsDevices.Items.Remove(tsmiComboNeoExtensionModels)
+                cmsDevices.Items.Remove(tsmiDeviceIP)
+                tsmiDeviceIP.Control.Hide()
                 ' Clear only detaches the items; the same ToolStripItem instances are reused on
                 ' every right-click, so they must stay undisposed.
                 cmsDevices.Items.Clear()
@@ -463,6 +468,7 @@ Public Class clsFrmTreeEquipment
                             cmsDevices.Items.Insert(1, tsmiComboNeoExtensionModels)
                             cmsDevices.Items.Insert(2, tsmiLabelIP)
                             cmsDevices.Items.Insert(3, tsmiDeviceIP)
+                            tsmiDeviceIP.Control.Show()
                         End If
                         cmsDevices.Show(tvEquipment, mousePos)
 
@@ -659,7 +665,8 @@ Public Class clsFrmTreeEquipment
         Dim nodeArray() As TreeNode = tvEquipment.Nodes.Find(key, True)
 
         For i As Integer = 0 To nodeArray.Length - 1
-            tvEquipment.Nodes.Remove(nodeArray(i))
+            ' The node itself leaves its parent (Mono's Nodes.Remove only takes root nodes).
+            nodeArray(i).Remove()
         Next
 
         If _lastSelectedKey = key Then _lastSelectedKey = String.Empty

@@ -473,7 +473,8 @@ Module mdlAudioMessages
         Finally
             ' This runs alike after success, an abort or any exception.
             frmDialog.pSetProgress(100, My.Resources.StringResources.Procesando & " " & index.ToString & " " & My.Resources.StringResources.deX & " " & total.ToString & " " & My.Resources.StringResources.Archivos.ToLower, String.Empty)
-            frmDialog.Hide()
+            ' Hidden on the dialog's own thread: Mono ends the modal dialog only there.
+            frmDialog.Invoke(New MethodInvoker(AddressOf frmDialog.Hide))
         End Try
     End Sub
 
@@ -678,7 +679,7 @@ Module mdlAudioMessages
 
         Finally
 
-            frmDialog.Hide()
+            frmDialog.Invoke(New MethodInvoker(AddressOf frmDialog.Hide))
 
         End Try
 

@@ -171,9 +171,10 @@ Module mdlDatagridUtils
                         End If
                         If CStr(e.Value).Length > 0 Then
                             ' One range per character, so MeasureCharacterRanges returns one
-                            ' region per character, in order.
-                            Dim ranges(CStr(e.Value).Length - 1) As CharacterRange
-                            For i As Integer = 0 To CStr(e.Value).Length - 1
+                            ' region per character, in order. GDI+ takes at most 32 ranges, so a
+                            ' longer header is measured on its first 32 characters.
+                            Dim ranges(Math.Min(CStr(e.Value).Length, 32) - 1) As CharacterRange
+                            For i As Integer = 0 To ranges.Length - 1
                                 ranges(i) = New CharacterRange(i, 1)
                             Next
                             stringFormat.SetMeasurableCharacterRanges(ranges)
@@ -200,7 +201,7 @@ Module mdlDatagridUtils
                             ' font drawn above. Icon and arrow positions match the text only while
                             ' both fonts have the same metrics.
                             Dim regions() As Region = e.Graphics.MeasureCharacterRanges(CStr(e.Value), CustomFont.GetInstance(9, FontStyle.Regular), rectBk, stringFormat)
-                            For i As Integer = 0 To CStr(e.Value).Length - 1
+                            For i As Integer = 0 To regions.Length - 1
                                 If regions(i).GetBounds(e.Graphics).Left < xRange1 And regions(i).GetBounds(e.Graphics).Width > 0 Then
                                     xRange1 = regions(i).GetBounds(e.Graphics).Left
                                 End If

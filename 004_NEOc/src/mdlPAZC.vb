@@ -223,14 +223,13 @@ Module mdlPAZC
 										' Si estamos editando el listview, refrescar al salir del editor...
 										Dim editing As Boolean = frmMain.viewProps.viewPAZClist.fbIsInEditMode
 
-										' If the configuration check fires or the system is
-										' unlinked, the list is only flagged and gets rebuilt on a
-										' later tick.
+										' While linked and the controller's data is not on date, the
+										' list is only flagged and gets rebuilt on a later tick.
 										neoMaster = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
 
 
 										' Shall we update config ?
-										If neoMaster.DLLReference.OnDate(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.NEO_PAZC_CFG) Or (General.Sistema.SysStatus.SysCtrlLinked = False) Then
+										If Not (neoMaster.DLLReference.OnDate(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.NEO_PAZC_CFG) Or (General.Sistema.SysStatus.SysCtrlLinked = False)) Then
 
 												' Indicate that next time dialog must be refreshed
 												frmMain.viewProps.viewPAZClist.pNeedDataRefresh()

@@ -1702,7 +1702,8 @@ ErrExit:
                                                                               String.Empty, False, String.Empty, False, False, String.Empty, False, False, False, False,
                                                                               String.Empty, String.Empty, rt, rs, False, False, String.Empty, String.Empty, String.Empty,
                                                                               rd, Rec.isEvacFile, Rec.isAlertFile, False, False, False, False)
-                                    items.Add(recId, recId)
+                                    ' pDataRefreshed looks numeric ids up unpadded ("1" for "01").
+                                    items.Add(recId, If(IsNumeric(recId), CInt(recId).ToString, recId))
                                 Next
                                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pShowMessageStorageValues(1996800, recSizeTotal, Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
                             End If
@@ -1733,7 +1734,7 @@ ErrExit:
                                     ' Extension records go to the backup message list and to
                                     ' itemsZone, which is reported under the BACKUP_CONTROLLER target.
                                     clsNEOcGUI.frmMain.viewProps.viewZoneList.pAddMsgBackupListEntry(recId, rr, description, rt, rs, rd, Rec.isEvacFile, Rec.isAlertFile)
-                                    itemsZone.Add(recId, recId)
+                                    itemsZone.Add(recId, If(IsNumeric(recId), CInt(recId).ToString, recId))
                                 Next
                                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pShowMessageStorageValues(1996800, recSizeTotal, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
                             End If

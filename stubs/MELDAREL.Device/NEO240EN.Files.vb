@@ -80,11 +80,30 @@ Namespace MELDAREL.Device
                                           End Function)
         End Function
 
-        ''' <summary>Sends a PC file to the unit's SD card (same name).</summary>
+        ''' <summary>Sends a PC file to the unit's SD card (same name); a preset file (*.pre, as exported) becomes a new preset.</summary>
         Public Function foUdpFileWriteToETXSD(localFile As String) As Collection
             If Not File.Exists(localFile) Then Return Result(NEO_RESULT.WARNING_ERR_INVALID_FILE_PATH)
             Dim data As Byte() = File.ReadAllBytes(localFile)
-            Return fcStartTransfer(True, Function(progress) pWriteRemote(Path.GetFileName(localFile), data, progress, Function() _abort))
+            Dim name As String = Path.GetFileName(localFile), onOk As Action = Nothing
+            If Path.GetExtension(name).ToLowerInvariant() = ".pre" Then
+                If Not fbIsConfig(data) Then Return Result(NEO_RESULT.ERR_NEO240EN_COMM_NOT_ALLOWED_FORMAT)
+                Dim pid As SByte = 1
+                Do While NeoConfig.presets.Any(Function(p) p.id = pid) : pid = CSByte(pid + 1) : Loop
+                Dim pname As String = Path.GetFileNameWithoutExtension(name)
+                If pname.Length > 31 Then pname = pname.Substring(0, 31)
+                name = fsPresetFile(pid)
+                onOk = Sub() fcSet(Sub() NeoConfig.presets = NeoConfig.presets.Concat({New sT_PRESET With {.id = pid, .name = pname, .desc = String.Empty, .dt = Now}}).ToArray(), "preset import " & pid)
+            End If
+            Return fcStartTransfer(True, Function(progress) pWriteRemote(name, data, progress, Function() _abort), onOk)
+        End Function
+
+        Private Shared Function fbIsConfig(data As Byte()) As Boolean
+            Try
+                fDeserialize(data)
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
         End Function
 
         ''' <summary>Copies a file of the unit's SD card to localPath\localFile.</summary>
@@ -371,8 +390,9 @@ Namespace MELDAREL.Device
             Return Result(NEO_RESULT.OK)
         End Function
 
+        ''' <summary>A record by id; numeric ids match in any padding ("1", "01", "0001").</summary>
         Private Function fiRecord(id As String) As Integer
-            Return fiFind(NeoConfig.audioRecords, Function(r) r.id = id)
+            Return fiFind(NeoConfig.audioRecords, Function(r) r.id = id OrElse (IsNumeric(r.id) AndAlso IsNumeric(id) AndAlso CInt(r.id) = CInt(id)))
         End Function
 
         Public Function foClearAudioRecordFile(ids As String(), save As Boolean) As Collection

@@ -8,8 +8,11 @@ Namespace MELDAREL.Device
 
 #Region "Helpers"
         ''' <summary>Applies a change (Nothing: a command only) and hands it to the unit when on line.</summary>
+        Private _changes As Integer     ' setters run, so that a read from the unit does not undo one
+
         Private Function fcSet(change As Action, item As String) As Collection
             If _online AndAlso Not Connected Then Return Result(NEO_RESULT.CONN_ERR)
+            _changes += 1
             If change IsNot Nothing Then change()
             ' A zone's size is the number of outputs in it, as the unit counts them.
             For k As Integer = 0 To NeoConfig.zm.zones.Length - 1
@@ -17,9 +20,9 @@ Namespace MELDAREL.Device
                 NeoConfig.zm.zones(k).size = CUShort(NeoConfig.zm.outputs.Count(Function(o) o.zone = id))
             Next
             If Not _online Then Return Result(NEO_RESULT.OK)
-            If fbNote(item) AndAlso pWriteRemote(CONFIG_FILE, fbSerialize(NeoConfig), Nothing) = ST_OK Then Return Result(NEO_RESULT.OK)
-            _onDate = False       ' read back from the unit when it answers again
-            Return Result(NEO_RESULT.CONN_ERR)
+            Dim ok As Boolean = fbNote(item) AndAlso pWriteRemote(CONFIG_FILE, fbSerialize(NeoConfig), Nothing) = ST_OK
+            _onDate = False       ' the unit's data changed: read back from it (then data_On_Date), as the program expects
+            Return Result(If(ok, NEO_RESULT.OK, NEO_RESULT.CONN_ERR))
         End Function
 
         Private Shared Function fcBad() As Collection
@@ -425,18 +428,22 @@ Namespace MELDAREL.Device
             Return fcSet(Sub() NeoConfig.zm.sources_cn = NeoConfig.zm.sources_cn.Where(Function(s) s.id <> id).ToArray(), "in_audio_cobranet_delete " & id)
         End Function
 
-        Public Function foAddAESCustomStream(ip As String, port As UShort, bundle As UShort, port2 As UShort) As Collection
-            Dim a As Net.IPAddress = Nothing
-            If Not Net.IPAddress.TryParse(ip, a) OrElse bundle = 0 Then Return fcBad()
+        ''' <summary>Takes a stream by its multicast address: gives the bundle of the unit's streams at that address
+        ''' (239.69.x.y, as fbGetAesStreamInfo) and its port; another address gets no bundle (0) but its port.</summary>
+        Public Function foAddAESCustomStream(ip As String, port As UShort, ByRef bundle As UShort, ByRef port2 As UShort) As Collection
+            Dim a As Byte() = fbIp(ip)
+            If a Is Nothing OrElse a(0) < 224 OrElse a(0) > 239 OrElse port = 0 Then Return fcBad()
+            bundle = If(a(0) = 239 AndAlso a(1) = 69, CUShort(a(2) * 256 + a(3)), 0US)
+            port2 = port
             Return fcSet(Nothing, "in_audio_aes67_custom_streams " & bundle & " " & ip & ":" & port)
         End Function
 
-        Private Function fcBroadcast(enable As Boolean, permanent As Boolean, privateMode As Boolean, encrypt As Boolean, sap As Boolean, bundle As UShort, disabled As Byte()) As Collection
+        Private Function fcBroadcast(enable As Boolean, dinamic As Boolean, privateMode As Boolean, encrypt As Boolean, sap As Boolean, bundle As UShort, disabled As Byte()) As Collection
             If enable AndAlso bundle = 0 Then Return fcBad()
             Return fcSet(Sub()
                              With NeoConfig.zm.cnBroadcast
                                  .enable = enable
-                                 .dinamic = Not permanent
+                                 .dinamic = dinamic
                                  .privateMode = privateMode
                                  .encryptAudio = encrypt
                                  .sapAnnouncement = sap
@@ -446,12 +453,12 @@ Namespace MELDAREL.Device
                          End Sub, "in_audio_cobranet_bundle_number " & bundle)
         End Function
 
-        Public Function foSetSourcesBroacast(enable As Boolean, permanent As Boolean, privateMode As Boolean, bundle As UShort, disabled As Byte()) As Collection
-            Return fcBroadcast(enable, permanent, privateMode, False, False, bundle, disabled)
+        Public Function foSetSourcesBroacast(enable As Boolean, dinamic As Boolean, privateMode As Boolean, bundle As UShort, disabled As Byte()) As Collection
+            Return fcBroadcast(enable, dinamic, privateMode, False, False, bundle, disabled)
         End Function
 
-        Public Function foSetSourcesBroacastAdv(enable As Boolean, permanent As Boolean, privateMode As Boolean, encrypt As Boolean, sap As Boolean, bundle As UShort, disabled As Byte()) As Collection
-            Return fcBroadcast(enable, permanent, privateMode, encrypt, sap, bundle, disabled)
+        Public Function foSetSourcesBroacastAdv(enable As Boolean, dinamic As Boolean, privateMode As Boolean, encrypt As Boolean, sap As Boolean, bundle As UShort, disabled As Byte()) As Collection
+            Return fcBroadcast(enable, dinamic, privateMode, encrypt, sap, bundle, disabled)
         End Function
 
         Public Function foSetLiveSourcesTxConfiguration(bundle As UShort, privateMode As Boolean, disabled As Byte()) As Collection
@@ -547,11 +554,37 @@ Namespace MELDAREL.Device
 #Region "Speaker lines, amplifier supervision"
         Public ampSupervisionData As New sAMP_SUPERVISION_DATA With {.ch = New sAMP_SUPERVISION_CH() {}}
 
-        ''' <summary>Measures of the lines as the unit reports them: none measured on the stand-in.</summary>
+        ''' <summary>Measures of the lines as the unit reports them: the loads on its lines (ohms; the unit's file
+        ''' lines.txt, one speaker line per text line; a line without a load is not measured). Flags: 0x80 within the
+        ''' tolerances of the nominal impedance, 0x20 above (open), 0x40 below (short).</summary>
         Public Function foGetAmpSupervisionData(what As Integer) As Collection
             If Not Connected Then Return Result(NEO_RESULT.CONN_ERR)
-            ampSupervisionData.ch = New sAMP_SUPERVISION_CH(NeoConfig.deviceInfo.outputsCount - 1) {}
+            Dim z As Integer() = fiLineLoads()
+            ampSupervisionData.ch = New sAMP_SUPERVISION_CH(z.Length - 1) {}
+            With NeoConfig.ampSupervisionConfig
+                For i As Integer = 0 To z.Length - 1
+                    If z(i) <= 0 Then Continue For
+                    Dim flags As UShort = &H80
+                    If .zNominal(i) > 0 AndAlso z(i) * 100 > CInt(.zNominal(i)) * (100 + .zUpperTolerance) Then flags = &H20
+                    If .zNominal(i) > 0 AndAlso z(i) * 100 < CInt(.zNominal(i)) * (100 - .zLowerTolerance) Then flags = &H40
+                    ampSupervisionData.ch(i) = New sAMP_SUPERVISION_CH With {.accuracy = 100, .statusFlags = flags, .zSense_mean = CUShort(Math.Min(z(i), UShort.MaxValue))}
+                Next
+            End With
             Return Result(NEO_RESULT.OK)
+        End Function
+
+        Friend Const LINES_FILE As String = "lines.txt"
+
+        Private Function fiLineLoads() As Integer()
+            Dim z(NeoConfig.deviceInfo.outputsCount - 1) As Integer
+            Dim data As Byte() = pReadRemote(LINES_FILE, Nothing)
+            If data IsNot Nothing Then
+                Dim l As String() = Text.Encoding.ASCII.GetString(data).Split(ControlChars.Lf)
+                For i As Integer = 0 To Math.Min(l.Length, z.Length) - 1
+                    Integer.TryParse(l(i).Trim(), z(i))
+                Next
+            End If
+            Return z
         End Function
 
         Public Function foSetAmpChSupervisionEnable(enable As Boolean, ch As Byte, save As Boolean) As Collection
@@ -605,13 +638,24 @@ Namespace MELDAREL.Device
         Public Function foSetNominalImpedanceB(line As Byte, imp As String) As Collection
             Return fcNominal(NeoConfig.ampSupervisionConfig.zNominalB, line, imp, "impedance_nominal_B")
         End Function
-        ''' <summary>Calibrates the given lines (1-based numbers): they take their measure as nominal.</summary>
+        ''' <summary>Calibrates the given lines (1-based numbers): on line each takes its measure as nominal
+        ''' (state 8 done, 7 measure out of the hardware range); off line they wait (state 1).</summary>
         Public Function foSetCalibrateLines(lines As Byte()) As Collection
             If lines Is Nothing OrElse lines.Any(Function(l) Not fbLine(l)) Then Return fcBad()
+            Dim z As Integer() = If(_online AndAlso Connected, fiLineLoads(), Nothing)
             Return fcSet(Sub()
-                             For Each l As Byte In lines
-                                 NeoConfig.ampSupervisionConfig.zCalibrationState(l - 1) = 1
-                             Next
+                             With NeoConfig.ampSupervisionConfig
+                                 For Each l As Byte In lines
+                                     If z Is Nothing Then
+                                         .zCalibrationState(l - 1) = 1
+                                     ElseIf z(l - 1) >= .zHWMin AndAlso z(l - 1) <= .zHWMax Then
+                                         .zNominal(l - 1) = CUShort(z(l - 1))
+                                         .zCalibrationState(l - 1) = 8
+                                     Else
+                                         .zCalibrationState(l - 1) = 7
+                                     End If
+                                 Next
+                             End With
                          End Sub, "impedance_main calibration " & String.Join(",", lines))
         End Function
         Public Function foSetOrderCalibration() As Collection
@@ -832,29 +876,41 @@ Namespace MELDAREL.Device
                              Dim first As Integer = NeoConfig.deviceInfo.outputsCount + l.Sum(Function(s) CInt(s.outputsCount)) + 1
                              l.Add(New sNEO240EN_FLEXNET_SLAVE With {.id = CByte(id), .IP = b, .modelCode = model, .outputsCount = CByte(fiOutputsCount(model)), .firstOutputId = CUShort(first)})
                              NeoConfig.flexnetSlaves = l.ToArray()
-                             ' The controller's zone manager holds every output of the system by its global id: the
-                             ' extension's outputs follow, each in a new zone of its own (as in a unit's default config).
-                             Dim o As List(Of sT_OUTPUT_STATUS) = NeoConfig.zm.outputs.ToList(), z As List(Of sT_ZONE_STATUS) = NeoConfig.zm.zones.ToList()
-                             For k As Integer = 0 To fiOutputsCount(model) - 1
-                                 Dim zid As Integer = If(z.Count = 0, 1, z.Max(Function(x) x.id) + 1)
-                                 z.Add(New sT_ZONE_STATUS With {.id = CUShort(zid), .name = "Z" & zid.ToString("00"), .desc = String.Empty, .size = 1})
-                                 o.Add(New sT_OUTPUT_STATUS With {.id = CUShort(first + k), .name = "O" & (first + k).ToString("00"), .desc = String.Empty, .zone = CUShort(zid)})
-                             Next
-                             NeoConfig.zm.outputs = o.ToArray()
-                             NeoConfig.zm.zones = z.ToArray()
+                             pUpdateSystemOutputs()
                          End Sub, "flexnet add " & ip)
         End Function
         Public Function foSetUnlinkFlexnetDevice(id As Byte) As Collection
             If Not NeoConfig.flexnetSlaves.Any(Function(s) s.id = id) Then Return fcBad()
-            Return fcSet(Sub() NeoConfig.flexnetSlaves = NeoConfig.flexnetSlaves.Where(Function(s) s.id <> id).ToArray(), "flexnet unlink " & id)
+            Return foSetUnlinkFlexnetDevice(New Byte() {id})
         End Function
         Public Function foSetUnlinkFlexnetDevice(ids As Byte()) As Collection
             If ids Is Nothing Then Return fcBad()
-            Return fcSet(Sub() NeoConfig.flexnetSlaves = NeoConfig.flexnetSlaves.Where(Function(s) Not ids.Contains(s.id)).ToArray(), "flexnet unlink " & String.Join(",", ids))
+            Return fcSet(Sub()
+                             NeoConfig.flexnetSlaves = NeoConfig.flexnetSlaves.Where(Function(s) Not ids.Contains(s.id)).ToArray()
+                             pUpdateSystemOutputs()
+                         End Sub, "flexnet unlink " & String.Join(",", ids))
         End Function
         Public Function foSetUnlinkAllFlexnetDevices() As Collection
-            Return fcSet(Sub() NeoConfig.flexnetSlaves = New sNEO240EN_FLEXNET_SLAVE() {}, "flexnet unlink all")
+            Return foSetUnlinkFlexnetDevice(NeoConfig.flexnetSlaves.Select(Function(s) s.id).ToArray())
         End Function
+
+        ''' <summary>The controller's output table holds the outputs of the system: its own, then each extension's
+        ''' numbered on (an extension keeps its outputs' values when the ones before it go).</summary>
+        Private Sub pUpdateSystemOutputs()
+            Dim own As Integer = NeoConfig.deviceInfo.outputsCount
+            Dim l As New List(Of sT_OUTPUT_STATUS)(NeoConfig.zm.outputs.Take(own))
+            For k As Integer = 0 To NeoConfig.flexnetSlaves.Length - 1
+                Dim first As Integer = NeoConfig.flexnetSlaves(k).firstOutputId, nextId As Integer = l.Count + 1
+                For j As Integer = 0 To NeoConfig.flexnetSlaves(k).outputsCount - 1
+                    Dim i As Integer = fiOut(first + j)
+                    Dim o As sT_OUTPUT_STATUS = If(i >= own, NeoConfig.zm.outputs(i), New sT_OUTPUT_STATUS With {.name = "O" & (nextId + j).ToString("00"), .desc = String.Empty})
+                    o.id = CUShort(nextId + j)
+                    l.Add(o)
+                Next
+                NeoConfig.flexnetSlaves(k).firstOutputId = CUShort(nextId)
+            Next
+            NeoConfig.zm.outputs = l.ToArray()
+        End Sub
         Public Function foSetUnlinkNeoExtension() As Collection
             Return fcSet(Sub() NeoConfig.flexnetSlaveConfig = New sNEO240EN_FLEXNET_SLAVE_CONFIG, "flexnet unlink from controller")
         End Function
@@ -963,7 +1019,7 @@ Namespace MELDAREL.Device
         End Function
 
         Public Function foSetConfigVCC(addr As Byte, zone As UShort, info As String, save As Boolean) As Collection
-            If addr < 1 OrElse (zone <> 0 AndAlso fiZone(zone) < 0) Then Return fcBad()
+            If addr > 7 OrElse (zone <> 0 AndAlso fiZone(zone) < 0) Then Return fcBad()     ' VCC addresses 0 to 7
             Return fcSet(Sub()
                              Dim l As List(Of sNEO240EN_VCC) = NeoConfig.vcc.Where(Function(v) v.addr <> addr).ToList()
                              l.Add(New sNEO240EN_VCC With {.addr = addr, .zoneId = zone, .info = info})

@@ -47,10 +47,10 @@ Namespace MELDAREL.Device
             SYSTEM_EXTENDER_4250_L = 8
             NEO_8_STANDARD = 9
             NEO_8_INTERNAL_NETWORK = 10
-            NeoExtension4 = 11
-            NeoExtension4X = 12
-            NeoExtension4CN = 13
-            NeoExtensionOEM = 14
+            NeoExtension4 = SYSTEM_EXTENDER_4250        ' the 4-output extensions under the names the page filters use
+            NeoExtension4X = SYSTEM_EXTENDER_4500
+            NeoExtension4CN = SYSTEM_EXTENDER_4500_L
+            NeoExtensionOEM = SYSTEM_EXTENDER_4250_L
             NEO_2011_REV3 = 15
             NEO_3040_4Z = 16
             NEO_3040_8Z = 17

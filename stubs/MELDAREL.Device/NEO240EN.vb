@@ -220,6 +220,7 @@ Namespace MELDAREL.Device
 
         ''' <summary>Reads the unit's configuration into NeoConfig (the link thread calls it once connected).</summary>
         Private Sub pReadOnlineValues()
+            Dim changes As Integer = _changes
             Dim data As Byte() = pReadRemote(CONFIG_FILE, Nothing)
             Dim cfg As sNEO240EN_NEO_CONFIG
             If data IsNot Nothing AndAlso data.Length > 0 Then
@@ -229,9 +230,12 @@ Namespace MELDAREL.Device
                 cfg = fDefaultConfig(CType(_unitModel, NEO_DEVICE_MODELS))
             End If
             cfg.deviceInfo.serial = _unitSerial
+            cfg.deviceInfo.modelo = _unitModelName
             cfg.deviceInfo.ap_ver = _unitFw
             cfg.deviceInfo.etxFwVer = fiVersionNumber(_unitFw)
             cfg.deviceInfo.mac = fbParseMac(_unitMac)
+            cfg.deviceInfo.modelo = _unitModelName
+            If changes <> _changes Then Return     ' a setter ran meanwhile: read again, so its change is not lost
             NeoConfig = cfg
             _onDate = True
             Raise(Sub() RaiseEvent data_On_Date())
@@ -350,7 +354,7 @@ Namespace MELDAREL.Device
             c.flexnetSlaves = New sNEO240EN_FLEXNET_SLAVE() {}
             c.vcc = New sNEO240EN_VCC() {}
             c.zalrovio = New sNEO240EN_ZALROVIO With {.busConfiguredMode = ZALROVIO_BUS_MODES.AUTO_DETECTION, .devices = New sNEO240EN_ZALROVIO_DEVICE() {}, .devicesV2 = New sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO() {}, .discovered = New sNEO240EN_ZALROVIO_DISCOVERED() {}}
-            c.acsinetConfig = New stACSINET_CONFIG With {.domainName = String.Empty, .senderUIDList = New UInteger() {}, .senderCfgFlagsList = New Byte() {}}
+            c.acsinetConfig = New stACSINET_CONFIG With {.domainName = String.Empty, .senderUIDList = New UInteger(127) {}, .senderCfgFlagsList = New Byte(127) {}}
             c.acsinetRuntime.acsinetSenderStatusList = New stACSINET_SENDER_STATUS() {}
             c.reles = New Boolean(1) {}
             Return c
