@@ -75,8 +75,9 @@ Public Class NumericUpDownCell : Inherits System.Windows.Forms.DataGridViewTextB
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As [Object],
         ByVal dataGridViewCellStyle As DataGridViewCellStyle)
 
-        ' Set the value of the editing control to the current cell value.
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        ' Set the value of the editing control to the current cell value (Mono's text box cell would
+        ' put its own text box in place of the numeric editor).
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
 
         'Assign a reference to our edit control
         Me.editCtl = CType(Me.DataGridView.EditingControl, NumericUpDownEditingControl)

@@ -348,6 +348,8 @@ Public Class clsFrmDialog
         Me.Height = dialogHeight
         ' Mono does not move (Anchor) a hidden button when the height changes: they are put back at the bottom here.
         For Each b As Button In {btn1, btn2, btn3} : b.Top = pnlMain.Height - _btnBottom - b.Height : Next
+        ' Nor does it shrink the hidden option text (anchored top and bottom), which then grows over the buttons.
+        lblOption.Height = _heightWithOption - _heightWithoutOption
 
         ' Wait is modeless. Show returns at once with OK, and the caller must hide the form later.
         ' fbIsWaiting reports this state.

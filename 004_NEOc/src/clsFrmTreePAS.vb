@@ -193,7 +193,7 @@ Public Class clsFrmTreePAS
         Dim nodes() As TreeNode = tvPAS.Nodes.Find(key, True)
         Dim l As Integer = nodes.Length - 1
         For i As Integer = 0 To l
-            tvPAS.Nodes.Remove(nodes(i))
+            nodes(i).Remove()
         Next
         If _lastSelectedKey = key Then _lastSelectedKey = String.Empty
     End Sub

@@ -222,7 +222,7 @@ Public Class clsFrmTreePAVA
         Dim arTNC() As TreeNode
         arTNC = tvPAVA.Nodes.Find(key, True)
         For i As Integer = 0 To arTNC.Length - 1
-            tvPAVA.Nodes.Remove(arTNC(i))
+            arTNC(i).Remove()
         Next
         If _lastSelectedKey = key Then
             _lastSelectedKey = String.Empty

@@ -203,7 +203,7 @@ Public Class clsFrmTreeVAS
         searchTemp = Me.tvVAS.Nodes.Find(key, True)
 
         For i As Integer = 0 To searchTemp.Length - 1
-            tvVAS.Nodes.Remove(searchTemp(i))
+            searchTemp(i).Remove()
         Next
 
         ' Si el nodo borrado era el seleccionado anteriormente,

@@ -473,9 +473,20 @@ Module mdlAudioMessages
         Finally
             ' This runs alike after success, an abort or any exception.
             frmDialog.pSetProgress(100, My.Resources.StringResources.Procesando & " " & index.ToString & " " & My.Resources.StringResources.deX & " " & total.ToString & " " & My.Resources.StringResources.Archivos.ToLower, String.Empty)
-            ' Hidden on the dialog's own thread: Mono ends the modal dialog only there.
-            frmDialog.Invoke(New MethodInvoker(AddressOf frmDialog.Hide))
+            pHideProgressDialog()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Hides the progress dialog from a worker once it is on screen (a quick job may end before), on the
+    ''' dialog's own thread: Mono ends a modal dialog only there.
+    ''' </summary>
+    Private Sub pHideProgressDialog()
+        Dim until As Date = Now.AddSeconds(5)
+        Do Until (frmDialog.IsHandleCreated AndAlso frmDialog.Visible) OrElse Now > until
+            Thread.Sleep(50)
+        Loop
+        If frmDialog.IsHandleCreated Then frmDialog.Invoke(New MethodInvoker(AddressOf frmDialog.Hide))
     End Sub
 
     ''' <summary>
@@ -679,7 +690,7 @@ Module mdlAudioMessages
 
         Finally
 
-            frmDialog.Invoke(New MethodInvoker(AddressOf frmDialog.Hide))
+            pHideProgressDialog()
 
         End Try
 

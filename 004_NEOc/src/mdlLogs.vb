@@ -216,6 +216,8 @@ Module mdlLogs
                 logTransferStatus = mdlFileTransfers.TransferStatusType.Running
 
                 'Inicialización el chequeo del estado de la transferencia
+                ' The timer of an earlier download is only ever stopped through this field: it goes first.
+                If tmrLogDownloadStatusCheck IsNot Nothing Then tmrLogDownloadStatusCheck.Dispose()
                 tmrLogDownloadStatusCheck = New Timer
                 ' Kept stopped until the handler is attached; the 1000 ms interval gives one
                 ' status check per second.

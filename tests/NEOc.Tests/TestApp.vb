@@ -9,6 +9,7 @@ Imports NEOc
 
 Friend Module TestApp
     Private started As Boolean
+    Private uiContext As SynchronizationContext
 
     ''' <summary>Texts of the dialogs answered since the last call of Answered().</summary>
     Private ReadOnly seen As New List(Of String)
@@ -19,7 +20,8 @@ Friend Module TestApp
 
     ''' <summary>Starts the program once: settings, tables, GUI objects, timers, main window.</summary>
     Friend Sub Start()
-        If started Then Return
+        ' xunit gives each test a context of its own: the program's objects (device events) post to the window thread's.
+        If started Then SynchronizationContext.SetSynchronizationContext(uiContext) : Return
         started = True
         ' An exception in a window's handler fails the test instead of opening the program's error report.
         Application.SetUnhandledExceptionMode(UnhandledExceptionMode.ThrowException)
@@ -31,6 +33,8 @@ Friend Module TestApp
         Dim answerer As New Thread(AddressOf pAnswerDialogs) With {.IsBackground = True}
         answerer.Start()
         clsNEOcGUI.frmMain.Show()
+        uiContext = New WindowsFormsSynchronizationContext()
+        SynchronizationContext.SetSynchronizationContext(uiContext)
         Pump(2000)
     End Sub
 
