@@ -262,7 +262,7 @@ Module mdlNeoAdvanced
                                         ' Extensions are updated only after the master or NEO unit
                                         ' accepted the change. An extension edited on its own
                                         ' (singleEquipment False) never triggers propagation.
-                                        If col("state") = API_RESULT.OK And singleEquipment Then
+                                        If col("state") = NEO_RESULT.OK And singleEquipment Then
                                             ' hay que comprobar que en el sistema no haya equipos NEOminus
                                             For Each eq In General.Sistema.Equipment
                                                 If eq.GetType = GetType(NEOExtension) Then
@@ -281,7 +281,7 @@ Module mdlNeoAdvanced
                                                             ' the loop it holds the last extension's result.
                                                             ' Failures are collected in textoError instead.
                                                             col = CType(eq, NEOExtension).DLLReference.foSetAudioLinkSupervisionEnable(activado, False)
-                                                            If col("state") <> API_RESULT.OK Then
+                                                            If col("state") <> NEO_RESULT.OK Then
                                                                 ' Builds one header, then a blank line before each
                                                                 ' failed extension. Example: "<header>:", blank
                                                                 ' line, "007 <model> : <error text>". A FlexnetId of

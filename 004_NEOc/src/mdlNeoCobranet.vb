@@ -86,7 +86,7 @@ Module mdlNeoCobranet
                     ' y una vez tenemos el stream (bien el indicado o el reservado) realizamos el enlace a la fuente.
                     result = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foAddAESCustomStream(ipAddr, CUShort(port), bundleId, port2)
                     state = result
-                    If state.Item("state") = API_RESULT.OK Then
+                    If state.Item("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                         If bundleId > 0 Then
                             state = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foAddAESAudioSource(bundleId, CByte(channel), False, name, desc, False)
                         Else
@@ -371,6 +371,8 @@ Module mdlNeoCobranet
     End Sub
 
     Friend Sub hGui_NeoCobranetStopRefresh()
+        ' The sources and broadcast pages share this timer; the page shown next is already visible.
+        If clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList.fbIsVisible() OrElse clsNEOcGUI.frmMain.viewProps.viewNeoCnBroadcast.fbIsVisible() Then Return
         tmrNEOCobranetDataRetrieval.Stop()
     End Sub
 

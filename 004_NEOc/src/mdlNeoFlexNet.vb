@@ -339,6 +339,8 @@ Module mdlNeoFlexNet
     ''' </summary>
     ''' <remarks></remarks>
     Friend Sub hGui_NeoFlexNetStopRefresh()
+        ' The FlexNet and master/backup pages share this timer; the page shown next is already visible.
+        If CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fbIsVisible() OrElse CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fbIsVisible() Then Return
         tmrNEOFlexNetDataRetrieval.Stop()
     End Sub
 

@@ -276,6 +276,8 @@ Module mdlZalrovioDevices
     End Sub
 
     Friend Sub hGui_ZalrovioDevsStopRefresh()
+        ' The mics and ZALROVIO-Net domain pages share this timer; the page shown next is already visible.
+        If frmMain.viewProps.viewZalrovioMicsList.fbIsVisible OrElse frmMain.viewProps.viewNeoPlusZALROVIONetDomain.fbIsVisible Then Return
         tmrZalrovioDevsDataRetrieval.Stop()
     End Sub
 

@@ -230,7 +230,6 @@ Namespace MELDAREL.Device
                 cfg = fDefaultConfig(CType(_unitModel, NEO_DEVICE_MODELS))
             End If
             cfg.deviceInfo.serial = _unitSerial
-            cfg.deviceInfo.modelo = _unitModelName
             cfg.deviceInfo.ap_ver = _unitFw
             cfg.deviceInfo.etxFwVer = fiVersionNumber(_unitFw)
             cfg.deviceInfo.mac = fbParseMac(_unitMac)

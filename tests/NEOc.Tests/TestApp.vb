@@ -101,6 +101,8 @@ Friend Module TestApp
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "neounit-test-" & ip & "-" & Guid.NewGuid().ToString("N"))
         Dim p = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --ip {1} --dir ""{2}"" --model {3} --name {4}", exe, ip, dir, model, name)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         p.StandardOutput.ReadLine()   ' the stand-in prints one line once it listens
+        Dim drain As New Thread(Sub() p.StandardOutput.ReadToEnd()) With {.IsBackground = True}
+        drain.Start()
         Return p
     End Function
 End Module
