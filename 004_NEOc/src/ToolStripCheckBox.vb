@@ -11,6 +11,9 @@ Public Class ToolStripCheckBox
     Public Sub New()
         MyBase.New(New CheckBox())
         DirectCast(Me.Control, CheckBox).BackColor = Color.Transparent
+        ' Disposed with its tool strip. Mono's finalizer would dispose the hosted control once the
+        ' display is gone, and throw.
+        GC.SuppressFinalize(Me)
     End Sub
 
     Protected Overrides Sub OnSubscribeControlEvents(ByVal control As Control)

@@ -15,6 +15,9 @@ Public Class ToolStripNumericUpDown
     ''' </summary>
     Public Sub New()
         MyBase.New(New NumericUpDown())
+        ' Disposed with its tool strip. Mono's finalizer would dispose the hosted control once the
+        ' display is gone, and throw.
+        GC.SuppressFinalize(Me)
 
     End Sub
 

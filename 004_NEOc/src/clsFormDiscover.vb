@@ -836,14 +836,14 @@ Public Class clsFormDiscover
 
     ''' <summary>
     ''' Merges one discovery reply into the live grid and _liveDevices, then passes it to the
-    ''' project grid. Invoke runs the body on the thread that owns _frmLiveDevices and blocks
+    ''' project grid. Invoke runs the body on the thread that owns the windows and blocks
     ''' the caller until it ends. Every exception inside is swallowed, so a failing reply leaves
     ''' the grids as far as the update got.
     ''' </summary>
     Public Sub pUpdateLiveDevices(ByVal discoveredDevice As clsDiscover.sDISCOVERED_DEVICE)
 
-        ' if _frmLiveDevices should be created on the same thread as the caller. Otherwise, it will throw an exception.
-        _frmLiveDevices.Invoke(New MethodInvoker(Sub()
+        ' On frmMain: while this window opens, Mono runs Invoke on the calling thread for a control whose handle it is still making.
+        clsNEOcGUI.frmMain.Invoke(New MethodInvoker(Sub()
 
                                                      ' One timestamp per reply, used for the 5 second
                                                      ' test and for the COL_KEY tag of new rows. The

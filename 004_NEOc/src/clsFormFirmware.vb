@@ -780,9 +780,9 @@ Public Class clsFormFirmware
 
     Public Sub pUpdateLiveDevice(ByVal discoveredDevice As clsDiscover.sDISCOVERED_DEVICE)
 
-        ' Invoke runs the body on the thread that owns the grid and waits for it to finish, so
+        ' Invoke runs the body on the thread that owns the windows and waits for it to finish, so
         ' discovery reports may arrive from another thread.
-        _frmLiveDevices.Invoke(New MethodInvoker(Sub()
+        clsNEOcGUI.frmMain.Invoke(New MethodInvoker(Sub()
                                                      '' indica si la línea ya existía
                                                      Dim fbFirstRowFound As Boolean = False
 

@@ -87,7 +87,10 @@ Public Class clsFormWelcome : Implements IDisposable
     End Sub
 
     Public Sub pShowWindow()
+        ' Mono enables again the forms a modal window disabled only when it is closed, and this one is hidden.
+        Dim enabledForms As Form() = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Enabled).ToArray()
         _frmWindow.ShowDialog(clsNEOcGUI.frmMain)
+        For Each f As Form In enabledForms : f.Enabled = True : Next
         Dispose()
     End Sub
 

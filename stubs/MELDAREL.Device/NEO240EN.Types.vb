@@ -38,9 +38,9 @@ Namespace MELDAREL.Device
         Public Enum NEO_DEVICE_MODELS
             UNCONFIGURED = 0
             SYSTEM_CONTROLLER_8060 = 1
-            SYSTEM_CONTROLLER_8060_STAND_ALONE = 2
+            SYSTEM_EXTENDER_8250 = 2               ' 2 and 3: the 8-output extensions, as NEOExtension and Sys count them
             SYSTEM_EXTENDER_8120 = 3
-            SYSTEM_EXTENDER_8250 = 4
+            SYSTEM_CONTROLLER_8060_STAND_ALONE = 4
             SYSTEM_EXTENDER_4250 = 5
             SYSTEM_EXTENDER_4500 = 6
             SYSTEM_EXTENDER_4500_L = 7

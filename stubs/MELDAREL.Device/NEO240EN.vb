@@ -131,7 +131,7 @@ Namespace MELDAREL.Device
             Return 0
         End Function
 
-        Private Shared ReadOnly MODEL_TAGS As String() = {"", "8060", "8060S", "8120", "8250", "4250", "4500", "4500L", "4250L"}
+        Private Shared ReadOnly MODEL_TAGS As String() = {"", "8060", "8250", "8120", "8060S", "4250", "4500", "4500L", "4250L"}
 
         ''' <summary>Model from a firmware version text "tag-version" (e.g. "8250-3.04").</summary>
         Public Shared Function foGetNeoModelCodeFromApVer(apVer As String, ByRef model As NEO_DEVICE_MODELS) As Collection

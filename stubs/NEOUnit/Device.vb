@@ -15,7 +15,7 @@ Partial Public Class UnitServer
 
     ''' <summary>Per value of Model (see ModelNames): the model in firmware texts, and the device library's model code.</summary>
     Public Shared ReadOnly ModelTags As String() = {"8060", "8060", "8120", "8250", "8250", "4250", "4250", "4500", "4500", "4500L", "4500L"}
-    Private Shared ReadOnly ModelCodes As Integer() = {1, 1, 3, 4, 4, 5, 5, 6, 6, 7, 7}
+    Private Shared ReadOnly ModelCodes As Integer() = {1, 1, 3, 2, 2, 5, 5, 6, 6, 7, 7}
 
     ''' <summary>The unit's logs: file per kind (user.log is text, the others records).</summary>
     Public Enum LogKind

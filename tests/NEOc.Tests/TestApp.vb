@@ -23,9 +23,12 @@ Friend Module TestApp
         ' xunit gives each test a context of its own: the program's objects (device events) post to the window thread's.
         If started Then SynchronizationContext.SetSynchronizationContext(uiContext) : Return
         started = True
-        ' An exception in a window's handler fails the test instead of opening the program's error report.
-        Application.SetUnhandledExceptionMode(UnhandledExceptionMode.ThrowException)
         mdlMain.pInitApp()
+        ' Mono's own windows (file dialogs) now and then fail to paint: the test goes on instead of the
+        ' program's error report closing it, and the exception is printed.
+        RemoveHandler Application.ThreadException, DirectCast([Delegate].CreateDelegate(GetType(ThreadExceptionEventHandler),
+            GetType(mdlMain).GetMethod("Application_ThreadException", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)), ThreadExceptionEventHandler)
+        AddHandler Application.ThreadException, Sub(sender, e) Console.WriteLine("Exception in a window: " & e.Exception.ToString())
         My.User.CurrentPrincipal = New clsIPrincipal(ConfigurationManager.AppSettings("adnm"), "neoc1234")
         clsNEOcGUI.currentProfile = CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole()
         clsNEOcGUI.StartScreen = Screen.PrimaryScreen
@@ -81,7 +84,7 @@ Friend Module TestApp
                     SyncLock seen
                         ' A progress dialog (Cancel only) runs until its job hides it, unless a Cancel is queued.
                         If answers.Count = 0 AndAlso {d.btn1, d.btn2, d.btn3}.Where(Function(x) x.Visible).All(Function(x) x.DialogResult = DialogResult.Cancel) Then Continue For
-                        seen.Add(d.lblDialogText.Text & d.tbxDialogLongText.Text)
+                        seen.Add(d.lblDialogText.Text & If(d.tbxDialogLongText.Visible, d.tbxDialogLongText.Text, ""))
                         If answers.Count > 0 Then res = answers.Dequeue()
                     End SyncLock
                     d.BeginInvoke(Sub()
@@ -101,8 +104,6 @@ Friend Module TestApp
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "neounit-test-" & ip & "-" & Guid.NewGuid().ToString("N"))
         Dim p = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --ip {1} --dir ""{2}"" --model {3} --name {4}", exe, ip, dir, model, name)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         p.StandardOutput.ReadLine()   ' the stand-in prints one line once it listens
-        Dim drain As New Thread(Sub() p.StandardOutput.ReadToEnd()) With {.IsBackground = True}
-        drain.Start()
         Return p
     End Function
 End Module

@@ -1,0 +1,237 @@
+Imports NEOc
+Imports MELDAREL.Device
+Imports Txt = NEOc.My.Resources.StringResources
+
+''' <summary>Device pages, part 2 (helpers in DevicePageTests.vb).</summary>
+Public Class DevicePage2Tests
+    <Fact>
+    Public Sub SpeakerLinesPageNominalImpedanceIsSavedAndCalibrationOnlineShowsTheUnitsImpedances()
+        Dim units As Process() = Nothing
+        Try
+            Dim key = NewSystem().Key
+            OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_SPKLN)
+            hGui_SpeakerLineChangeNomImp(key, "1", "40", 0)
+            hGui_CalibrateSpeakerLinesImpedance(key, {"1"})
+            Assert.True(Said(Txt.SistemaNoEnlazado))
+            TestApp.Pump(1200)
+            Assert.Contains("40", Row("0001"))
+            Reopen()
+            Assert.Equal(40US, Ctrl().DLLReference.NeoConfig.ampSupervisionConfig.zNominal(0))
+            units = GoOnline()
+            IO.File.WriteAllText(IO.Path.Combine(UnitDir(units(0)), "lines.txt"), "50" & vbLf & "8" & vbLf)
+            OpenPage(Ctrl().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_SPKLN)
+            hGui_CalibrateSpeakerLinesImpedance(Ctrl().Key, {"1"})
+            TestApp.Pump(2500)
+            Assert.Contains("50 Ω", Row("0001"))
+            Assert.Contains(Txt.CalibracionResultado & ":" & vbCrLf & Txt.CalibracionLineaOK, Row("0001"))
+            Assert.Contains("8 Ω", Row("0002"))
+            Assert.Equal(50US, ReadBack(CtrlIp).ampSupervisionConfig.zNominal(0))
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CobranetSourcesPageAddEditRemoveIsSavedReachesTheUnitAndAMissingBundleIsRefused()
+        Dim units As Process() = Nothing
+        Try
+            Dim key = NewSystem().Key
+            OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_COBRANET_SOURCES)
+            hGui_NeoCobranetAddSource("Radio", "", Nothing, "1", "", "")
+            Assert.True(Said(Txt.ErrorBundleNoEspecificado))
+            hGui_NeoCobranetAddSource("Radio", "", "100", "1", "", "")
+            hGui_NeoCobranetAddSource("Music", "", "101", "2", "", "")
+            Dim src = Ctrl().DLLReference.NeoConfig.zm.sources_cn
+            hGui_NeoCobranetEditSource(src(0).id.ToString, "120", "3", False)
+            hGui_NeoCobranetRemoveSource(src(1).id.ToString)
+            TestApp.Pump(1200)
+            Assert.Contains("Radio", Shown())
+            Assert.DoesNotContain("Music", Shown())
+            Reopen()
+            Assert.Equal(120, Ctrl().DLLReference.NeoConfig.zm.sources_cn.Single().cn_bundle)
+            units = GoOnline()
+            hGui_NeoCobranetAddSource("Live", "", "130", "1", "", "")
+            Assert.Equal(130, ReadBack(CtrlIp).zm.sources_cn.Single().cn_bundle)
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Aes67SourcesPageTakesAStreamByItsMulticastAddressAndRefusesAnotherAddress()
+        Try
+            Dim key = NewSystem(STR_SYS_EXT_8250_PLUS, True).Key
+            OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_AES67_SOURCES)
+            hGui_NeoCobranetAddSource("Stream", "", "-1", "1", "10.0.0.1", "5004")
+            Assert.True(Said(Txt.ErrorDireccionIpNoValida))
+            hGui_NeoCobranetAddSource("Stream", "", "-1", "1", "239.1.1.1", "5004")
+            Assert.True(Said(Txt.ErrorDireccionIpNoValida))
+            hGui_NeoCobranetAddSource("Stream", "", "-1", "1", "239.69.0.10", "5004")
+            Assert.Equal(10, Ctrl().DLLReference.NeoConfig.zm.sources_cn.Single().cn_bundle)
+            Dim info As String = Nothing
+            hGui_GetAES67StreamInfo(10, info)
+            Assert.Contains("239.69.0.10", info)
+            TestApp.Pump(1200)
+            Assert.Contains("Stream", Shown())
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CobranetBroadcastPageIsSavedAndReachesTheUnit()
+        Dim units As Process() = Nothing
+        Try
+            Dim key = NewSystem().Key
+            OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_COBRANET_BROADCAST)
+            hGui_NeoCobranetEditBroadcastValues(key, Txt.HabilitacionPermanente, "200", Txt.Habilitado, {Txt.Deshabilitado, Txt.Habilitado}, Nothing, Nothing)
+            TestApp.Pump(1200)
+            Assert.Contains("200", Shown())
+            Reopen()
+            With Ctrl().DLLReference.NeoConfig.zm.cnBroadcast
+                Assert.Equal({"True", "False", "200", "1"}, {CStr(.enable), CStr(.dinamic), CStr(.bundle), String.Join(",", .disabledSources)})
+            End With
+            units = GoOnline()
+            hGui_NeoCobranetEditBroadcastValues(key, Txt.Deshabilitado, "200", Txt.Habilitado, Nothing, Nothing, Nothing)
+            Assert.False(ReadBack(CtrlIp).zm.cnBroadcast.enable)
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    ''' <summary>The output delays editor: four delays, Apply.</summary>
+    Private Shared Sub Delays(ParamArray ms As Integer())
+        InEditor(AddressOf clsNEOcGUI.frmMain.viewProps.viewNeoOutputDelays.pOpenOutputDelaysEditor,
+                 Sub(f)
+                     For i As Integer = 0 To 3
+                         Ctl(Of NumericUpDown)(f, "nudDelay" & (i + 1)).Value = ms(i)
+                     Next
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OutputDelaysPageOfA4CNExtensionIsSavedReachesTheUnitAndTooLongADelayIsRefused()
+        Dim units As Process() = Nothing
+        Try
+            NewSystem(STR_SYS_EXT_4500_L)
+            OpenPage(Ext().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_OUTCH_DELAYS)
+            Delays(24, 48, 100, 0)
+            TestApp.Pump(1200)
+            Assert.Equal({24, 48, 0, 0}, Ext().DLLReference.NeoConfig.adau.outputDelay.valueMs.Select(Function(b) CInt(b)))
+            Assert.Contains("48", Row("0010"))
+            Reopen()
+            Assert.Equal(48, Ext().DLLReference.NeoConfig.adau.outputDelay.valueMs(1))
+            units = GoOnline(True, 9)
+            OpenPage(Ext().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_OUTCH_DELAYS)
+            Delays(0, 0, 0, 72)
+            Assert.Equal(72, ReadBack(ExtIp).adau.outputDelay.valueMs(3))
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PriorityAndLiveSourcesPagesOfA4CNExtensionAreSavedAndReachTheUnit()
+        Dim units As Process() = Nothing
+        Try
+            NewSystem(STR_SYS_EXT_4500_L)
+            Dim key = Ext().Key
+            OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_PRIO_INPUT)
+            hGui_NeoSetInputPrioGain(key, -6)
+            hGui_NeoSetOutChPrioConfig(key, Ext().FirstOutputChannelId.ToString, "-10", True, False, False)
+            TestApp.Pump(1200)
+            Assert.Contains("-10 dB", Row(Ext().FirstOutputChannelId.ToString("0000")))
+            OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_LIVE_SOURCES)
+            hGui_SetLiveSourceConfiguration(key, "2", "3", True, "-5")
+            TestApp.Pump(1200)
+            Assert.Contains("-5", Row("0002"))
+            Reopen()
+            With Ext().DLLReference.NeoConfig.zm_ex
+                Assert.Equal({-6, -10, 3}, {CInt(.prioInVol), CInt(.outputs(0).prio_gain), CInt(.liveSources(1).prioLevel)})
+            End With
+            units = GoOnline(True, 9)
+            hGui_SetLiveSourceConfiguration(Ext().Key, "1", "4", False, "0")
+            hGui_NeoSetInputPrioGain(Ext().Key, -3)
+            With ReadBack(ExtIp).zm_ex
+                Assert.Equal({4, -3}, {CInt(.liveSources(0).prioLevel), CInt(.prioInVol)})
+            End With
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ZalrovioDevicesPageAddsAndDeletesMicsChecksAddressesIsSavedAndReachesTheUnit()
+        Dim units As Process() = Nothing
+        Try
+            NewSystem()
+            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+            hGui_ZalrovioDevAdd("x", clsFormZalrovioMicsList.ZalrovioModel.MPS)
+            Assert.True(Said(Txt.ErrorDireccionACSIincorrecta))
+            hGui_ZalrovioDevAdd("3", clsFormZalrovioMicsList.ZalrovioModel.MPS)
+            hGui_ZalrovioDevAdd("5", clsFormZalrovioMicsList.ZalrovioModel.MPS)
+            hGui_ZalrovioDevAdd("3", clsFormZalrovioMicsList.ZalrovioModel.MPS)
+            Assert.True(Said(Txt.DireccionACSIocupada))
+            hGui_Zalrovio2DevDelete(5)
+            TestApp.Pump(1200)
+            Dim mic = General.Sistema.Equipment.OfType(Of MPS).Single()
+            Assert.Contains(mic.Name, Shown())
+            Reopen()
+            Assert.Equal({"3"}, {General.Sistema.Equipment.OfType(Of MPS).Single().Address})
+            Assert.Equal(3, Ctrl().DLLReference.NeoConfig.zalrovio.devicesV2.Single().addr)
+            units = GoOnline()
+            hGui_ZalrovioDevAdd("4", clsFormZalrovioMicsList.ZalrovioModel.MPS)
+            Assert.Contains(4, ReadBack(CtrlIp).zalrovio.devicesV2.Select(Function(d) CInt(d.addr)))
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ZalrovioNetDomainPageNameAndLockingAreSavedAndReachTheUnit()
+        Dim units As Process() = Nothing
+        Try
+            NewSystem(STR_SYS_EXT_8250_PLUS, True)
+            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_ACSINET_DOMAIN_GENERAL)
+            Dim cfg = Ctrl().DLLReference.NeoConfig.acsinetConfig.Clone()
+            cfg.domainName = "Planta1"
+            hGui_Zalrovio2SetConfig(Nothing, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, cfg)
+            hGui_ZALROVIONetDeviceLocking(True, {2}, {"00A1B2C3"})
+            TestApp.Pump(1200)
+            Assert.Contains("Planta1", Shown())
+            Reopen()
+            Assert.Equal(&HA1B2C3UI, Ctrl().DLLReference.NeoConfig.acsinetConfig.senderUIDList(1))
+            units = GoOnline()
+            hGui_ZALROVIONetDeviceLocking(True, {3}, {"0000BEEF"})
+            Assert.Equal(&HBEEFUI, ReadBack(CtrlIp).acsinetConfig.senderUIDList(2))
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PazcPageAddsEditsControllersChecksAddressesIsSavedAndReachesTheUnit()
+        Dim units As Process() = Nothing
+        Try
+            NewSystem()
+            OpenPage("DEVaccPAZC", clsFrmPropertyFiltersView.FILTER_DEV_PAZC_CONFIG)
+            hGui_PAZCconfig("x", "1", "Hall", True)
+            Assert.True(Said(Txt.ErrorDireccionVCCincorrecta))
+            hGui_PAZCconfig("0", "3", "Hall", True)
+            hGui_PAZCconfig("0", "4", "Hall", True)
+            Assert.True(Said(Txt.ErrorDireccionVCCocupada))
+            TestApp.Pump(1200)
+            Assert.Contains("Hall", Shown())
+            hGui_PAZCconfig("0", "2", "Lobby", False)
+            Reopen()
+            With Ctrl().DLLReference.NeoConfig.vcc.Single()
+                Assert.Equal({"0", "2", "Lobby"}, {CStr(.addr), CStr(.zoneId), .info})
+            End With
+            units = GoOnline()
+            hGui_PAZCconfig("5", "1", "Bar", True)
+            Assert.Contains(5, ReadBack(CtrlIp).vcc.Select(Function(v) CInt(v.addr)))
+        Finally
+            Close(units)
+        End Try
+    End Sub
+End Class

@@ -1,0 +1,99 @@
+Imports NEOc
+Imports Txt = NEOc.My.Resources.StringResources
+
+''' <summary>Equipment added and removed by hand from the Equipment tree's context menu (C5), and the reset of a
+''' unit's software (C6), on 127.0.12.x.</summary>
+Public Class DeviceTests
+    Private Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+
+    ''' <summary>Right-clicks the tree node with this name: the items of the menu the program shows.</summary>
+    Private Shared Function Menu(name As String) As ToolStripItemCollection
+        Dim tree = clsNEOcGUI.frmMain.viewEquipment
+        Dim node = tree.tvEquipment.Nodes.Find(name, True)(0)
+        GetType(TreeView).GetMethod("OnNodeMouseClick", Flags).Invoke(tree.tvEquipment, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Right, 1, node.Bounds.X + 5, node.Bounds.Y + 5)})
+        TestApp.Pump(300)
+        Dim menuStrip = CType(GetType(clsFrmTreeEquipment).GetField("cmsDevices", Flags).GetValue(tree), ContextMenuStrip)
+        Assert.True(menuStrip.Visible)
+        Return menuStrip.Items
+    End Function
+
+    Private Shared Function All(items As ToolStripItemCollection) As IEnumerable(Of ToolStripItem)
+        Return items.Cast(Of ToolStripItem).SelectMany(Function(i) {i}.Concat(If(TypeOf i Is ToolStripMenuItem, All(CType(i, ToolStripMenuItem).DropDownItems), {})))
+    End Function
+
+    ''' <summary>Clicks the command (not a sub-menu) with this text.</summary>
+    Private Shared Sub Click(items As ToolStripItemCollection, text As String)
+        All(items).Last(Function(i) i.Text = text).PerformClick()
+    End Sub
+
+    Private Shared Sub TypeIp(text As String)
+        Menu("DEVext").OfType(Of ToolStripTextBox).Single().Text = text
+    End Sub
+
+    <Fact>
+    Public Sub TreeMenuAddsAndRemovesEquipmentWithTheProgramsChecks()
+        TestApp.Start()
+        hGui_NewProject()
+        TestApp.Answered()
+        Try
+            Click(Menu("DEVext"), Txt.AñadirExtension)
+            Assert.Contains(Txt.ErrorExtensionSinControlador, TestApp.Answered())
+            TypeIp("127.0.12.9")
+            Click(Menu("DEVroot"), Txt.AñadirControlador)
+            Dim main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            Assert.Equal("127.0.12.9", main.IP)
+            TypeIp("127.0.12.8")
+            Click(Menu("DEVroot"), Txt.AñadirControlador)
+            Assert.Contains(Txt.NMaxNEOMaster, TestApp.Answered())
+            TypeIp("127.0.12.300")
+            Click(Menu("DEVext"), Txt.AñadirExtension)
+            Assert.Contains(Txt.ErrorDireccionIpNoValida, TestApp.Answered())
+
+            TypeIp("127.0.12.7")
+            Click(Menu("DEVext"), Txt.AñadirExtension)
+            Click(Menu("DEVroot"), Txt.AñadirMicrofonoPA)
+            Assert.Empty(TestApp.Answered())
+            Dim ext = General.Sistema.Equipment.OfType(Of NEOExtension).Single(), mic = General.Sistema.Equipment.OfType(Of MPS).Single()
+            Assert.Equal("127.0.12.7", String.Join(".", main.DLLReference.NeoConfig.flexnetSlaves.Single().IP))
+
+            Click(Menu(ext.Key), Txt.EliminarEquipo)
+            Assert.Empty(main.DLLReference.NeoConfig.flexnetSlaves)
+            hGui_RemoveEquipment(mic.Key)                   ' a microphone's node has no menu
+            TestApp.Answer(DialogResult.Yes)
+            Click(Menu(main.Key), Txt.EliminarEquipo)
+            Assert.Contains(Txt.AvisoEliminarControladorDelSistema, TestApp.Answered())
+            Assert.Empty(General.Sistema.Equipment)
+            For Each key In {ext.Key, mic.Key, main.Key}
+                Assert.Empty(clsNEOcGUI.frmMain.viewEquipment.tvEquipment.Nodes.Find(key, True))
+            Next
+        Finally
+            hGui_CloseProject(False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ResetsTheSoftwareOfAUnitOnlyOnline()
+        TestApp.Start()
+        Dim unit = TestApp.StartUnit("127.0.12.3")
+        Try
+            hGui_NewProject()
+            hGui_AddNewEquipment("neomaster", "127.0.12.3", STR_SYS_CTRL_8060, True)     ' as the discovery window adds a unit
+            Dim main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            Dim t = Date.Now.AddSeconds(10)
+            Do Until main.DLLReference.Connected OrElse Date.Now > t
+                TestApp.Pump(100)
+            Loop
+            TestApp.Answered()
+            Assert.False(All(Menu(main.Key)).First(Function(i) i.Text = Txt.ResetSoftware).Enabled)
+            hGui_ResetNEOdevice(main.Key)
+            Assert.Contains(Txt.ErrorControladorSistemaNoEnlazado, TestApp.Answered())
+
+            hGui_ChangeSystemLinkState(False, False)
+            Click(Menu(main.Key), Txt.ResetSoftware)
+            Assert.Empty(TestApp.Answered())
+            Assert.Contains("software reset", DiscoverTests.UnitLog(unit))
+        Finally
+            DiscoverTests.Close(unit)
+        End Try
+    End Sub
+End Class

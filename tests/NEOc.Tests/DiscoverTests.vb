@@ -1,0 +1,138 @@
+Imports NEOc
+Imports Txt = NEOc.My.Resources.StringResources
+
+''' <summary>Search System Devices (C4) on 127.0.12.x: the program's own search, whose DataArrival parses each unit
+''' stand-in's reply, and what the discovery window does with a found unit.</summary>
+Public Class DiscoverTests
+    Private Const Ctrl As String = "127.0.12.1", Ext As String = "127.0.12.2"
+
+    ''' <summary>The last reply of each unit that the search parsed (clsDiscover.addDiscovered, also handled by
+    ''' the program; the MELDAREL poll's sightings, which carry no key, left out).</summary>
+    Private Shared ReadOnly replies As New Concurrent.ConcurrentDictionary(Of String, clsDiscover.sDISCOVERED_DEVICE)
+
+    Private Shared Sub Replied(d As clsDiscover.sDISCOVERED_DEVICE)
+        If Not d.ldadisc Then replies(d.ip) = d
+    End Sub
+
+    ''' <summary>A new project; the replies of the search are listened to.</summary>
+    Private Shared Sub NewProject()
+        TestApp.Start()
+        hGui_NewProject()
+        AddHandler appDiscover.addDiscovered, AddressOf Replied
+    End Sub
+
+    ''' <summary>The last reply of the unit at ip (ip Nothing when none came in time).</summary>
+    Private Shared Function Seen(ip As String, Optional secs As Integer = 8, Optional notKey As String = Nothing) As clsDiscover.sDISCOVERED_DEVICE
+        Dim t = Date.Now.AddSeconds(secs), d As clsDiscover.sDISCOVERED_DEVICE
+        Do Until replies.TryGetValue(ip, d) AndAlso d.key <> notKey
+            If Date.Now > t Then Return Nothing
+            TestApp.Pump(100)
+        Loop
+        Return d
+    End Function
+
+    Friend Shared Function UnitLog(unit As Process) As String
+        Dim a = unit.StartInfo.Arguments
+        Return IO.File.ReadAllText(IO.Path.Combine(a.Substring(a.IndexOf("--dir """) + 7).Split(""""c)(0), "user.log"))
+    End Function
+
+    Friend Shared Sub Close(ParamArray units As Process())
+        RemoveHandler appDiscover.addDiscovered, AddressOf Replied
+        replies.Clear()
+        If General.Sistema IsNot Nothing AndAlso General.Sistema.WorkMode = Sys.WorkingMode.Online Then hGui_UnlinkSystemFromProject()
+        hGui_DeviceDiscoverStop()
+        hGui_CloseProject(False)
+        TestApp.Answered()
+        For Each u In units
+            u.Kill()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FindsUnitsByOneAddressByRangeAndAllWithWhatEachReports()
+        Dim units = {TestApp.StartUnit(Ctrl, 0, "Hall"), TestApp.StartUnit(Ext, 3), TestApp.StartUnit("127.0.12.4")}
+        Try
+            NewProject()
+            hGui_DiscoverThis(Ctrl)
+            replies.Clear()
+            Dim d = Seen(Ctrl)
+            Assert.Equal({"neomaster", STR_SYS_CTRL_8060, "00:1E:C0:00:0C:01", "NEO012001", "8060-3.04", "Hall"}, {d.type, d.model, d.mac, d.serial, d.versionFW, d.location})
+            Assert.Matches("^[0-9a-f]{8}-[0-9a-f-]{27}$", d.key)        ' the unit had none: the program gave it one
+            Assert.Equal(Ctrl, ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None).AppSettings.Settings("DiscoverRemoteIp2").Value)
+            Assert.Null(Seen(Ext, 3).ip)
+
+            hGui_DiscoverFromHereToThere("127.0.12.3", Ctrl)
+            replies.Clear()
+            Assert.Equal({"neoextension", STR_SYS_EXT_8250}, {Seen(Ext).type, Seen(Ext).model})
+            Assert.Null(Seen("127.0.12.4", 3).ip)
+
+            hGui_DiscoverAll()
+            Assert.Equal(STR_SYS_CTRL_8060, Seen("127.0.12.4").model)
+        Finally
+            Close(units)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IdentifiesMovesAndFactoryResetsAFoundUnit()
+        Dim unit = TestApp.StartUnit("127.0.12.5", 3)
+        Try
+            NewProject()
+            hGui_DiscoverFromHereToThere("127.0.12.5", "127.0.12.6")
+            Dim d = Seen("127.0.12.5")
+            hGui_IdentifyDevice(d.mac, d.ip)
+            Dim said = unit.StandardOutput.ReadLineAsync()      ' what the unit stand-in prints
+            Do While said.Wait(5000) AndAlso Not said.Result.StartsWith("IDENTIFY")
+                said = unit.StandardOutput.ReadLineAsync()
+            Loop
+            Assert.True(said.IsCompleted)
+            TestApp.Answered()
+
+            TestApp.Answer(DialogResult.Yes)
+            hGui_ChangeDeviceIP(d.mac, d.ip, "127.0.12.6")
+            Assert.Contains(String.Format(Txt.AvisoDiscoverCambiarIP, d.ip, "127.0.12.6"), TestApp.Answered())
+            Assert.Equal(d.mac, Seen("127.0.12.6").mac)
+
+            TestApp.Answer(DialogResult.Yes)
+            hGui_DiscoverFactoryReset(d.mac, "127.0.12.6")
+            Assert.Equal(d.mac, Seen("127.0.12.6", notKey:=d.key).mac)  ' without a key after the reset: given a new one
+        Finally
+            Close(unit)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImportsAControllerAddsAnExtensionAndAssignsUnitsToTheProject()
+        Dim units = {TestApp.StartUnit(Ctrl), TestApp.StartUnit(Ext, 3)}
+        Try
+            NewProject()
+            hGui_DiscoverFromHereToThere(Ctrl, Ext)
+            Dim dc = Seen(Ctrl), de = Seen(Ext)
+            TestApp.Answered()
+            hGui_ImportSystemFromDevice(dc)                 ' joins the project, which is then linked to read its unit
+            Dim main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            Assert.Equal({Ctrl, dc.key, dc.serial}, {main.IP, main.Key, main.DLLReference.NeoConfig.deviceInfo.serial})
+            Assert.Equal(Sys.WorkingMode.Online, General.Sistema.WorkMode)
+
+            hGui_AddNewLiveEquipment(de)
+            Dim extension = General.Sistema.Equipment.OfType(Of NEOExtension).Single()
+            Assert.Equal(de.key, extension.Key)
+            Assert.NotEmpty(clsNEOcGUI.frmMain.viewEquipment.tvEquipment.Nodes.Find(extension.Key, True))
+            Assert.Equal(Ext, String.Join(".", DevicePages.ReadBack(Ctrl).flexnetSlaves.Single().IP))
+
+            hGui_UnassignLiveEquipment(main.Key)
+            Assert.False(main.Linked)
+            Assert.Equal(Ctrl, String.Join(".", main.DLLReference.NeoConfig.ethConfig.ip))   ' set when it was added
+            TestApp.Pump(1500)                              ' the wait notice of going off line goes
+            TestApp.Answer(DialogResult.Yes)
+            hGui_AssignLiveEquipment(dc, main.Key)
+            Assert.Equal({dc.key, dc.serial}, {main.Key, main.DLLReference.NeoConfig.deviceInfo.serial})    ' the serial: set by the assignment
+            Assert.True(main.Linked)
+
+            hGui_UnlinkExtension(Ext)
+            Assert.Contains("flexnet unlink from controller", UnitLog(units(1)))
+        Finally
+            Close(units)
+        End Try
+    End Sub
+End Class
