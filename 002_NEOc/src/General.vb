@@ -10,10 +10,15 @@ Public Module General
     Public WithEvents Sistema As Sys
 
     ''' <summary>
-    ''' Clave nueva y única de equipo: un GUID ("xxxxxxxx-xxxx-xxxx-xxxx-xxxxxxxxxxxx").
+    ''' Clave nueva y única de equipo: un GUID ("xxxxxxxx-xxxx-xxxx-xxxx-xxxxxxxxxxxx"),
+    ''' registrada en las claves del Sistema abierto (Sys.removeEquipment la quita de ellas).
     ''' </summary>
     Public Function GenerateKey() As String
-        Return Guid.NewGuid().ToString()
+        Dim key As String
+        Do
+            key = Guid.NewGuid().ToString()
+        Loop Until Sistema Is Nothing OrElse Sistema.addKey(key)
+        Return key
     End Function
 
 End Module

@@ -245,6 +245,7 @@ Public Class clsFormNeoFlexNet
 
                 Case ROWS.FLEXNET_SUBNET_BROADCAST
                     .Cells(COLS.VALUE).ReadOnly = False
+                    .Cells(COLS.VALUE).Value = CBool(value)     ' a checkbox cell: Mono draws the text "True" unchecked
 
             End Select
 

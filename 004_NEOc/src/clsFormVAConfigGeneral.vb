@@ -206,7 +206,7 @@ Public Class clsFormVAConfigGeneral
         With dgvRow
             .Cells(COLS.ID).Value = id
             .Cells(COLS.NAME).Value = paramName
-            .Cells(COLS.VALUE).Value = paramValue
+            .Cells(COLS.VALUE).Value = CBool(paramValue)     ' a checkbox cell: Mono draws the text "True" unchecked
             .Cells(COLS.FILL).Value = String.Empty
         End With
 

@@ -64,7 +64,7 @@ Module mdlContactManagement
 
         ' The change is only in memory until the save below writes it to the file.
         ContactsConfig.Contacts.Remove(contactName)
-        mainConfig.Save(ConfigurationSaveMode.Modified)
+        mainConfig.Save(ConfigurationSaveMode.Full)     ' Mono writes a removal alone only with Full
     End Sub
 
     Public Sub appContactAdd(ByVal contactName As String, ByVal company As String, ByVal address As String, ByVal email As String, ByVal telephone As String)

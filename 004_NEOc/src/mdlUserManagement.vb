@@ -129,7 +129,7 @@ Module mdlUserManagement
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
         Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
         userSectionGroup.Users.Remove(userName)
-        config.Save(ConfigurationSaveMode.Modified)
+        config.Save(ConfigurationSaveMode.Full)     ' Mono writes a removal alone only with Full
     End Sub
 
     Public Sub appUserAdd(ByVal userName As String, ByVal userPass As String, ByVal userProfile As clsUserProfile.appUserProfiles)

@@ -19,6 +19,12 @@ Namespace MELDAREL.Device
                 Dim id As UShort = NeoConfig.zm.zones(k).id
                 NeoConfig.zm.zones(k).size = CUShort(NeoConfig.zm.outputs.Count(Function(o) o.zone = id))
             Next
+            ' An output's level (gain) is its own (localGain) plus its zone's (zoneGain), as the unit keeps them.
+            For k As Integer = 0 To NeoConfig.zm.outputs.Length - 1
+                Dim z As Integer = fiZone(NeoConfig.zm.outputs(k).zone)
+                NeoConfig.zm.outputs(k).zoneGain = If(z < 0, CSByte(0), NeoConfig.zm.zones(z).gain)
+                NeoConfig.zm.outputs(k).gain = CSByte(Math.Max(-128, Math.Min(127, CInt(NeoConfig.zm.outputs(k).localGain) + NeoConfig.zm.outputs(k).zoneGain)))
+            Next
             If Not _online Then Return Result(NEO_RESULT.OK)
             Dim ok As Boolean = fbNote(item) AndAlso pWriteRemote(CONFIG_FILE, fbSerialize(NeoConfig), Nothing) = ST_OK
             _onDate = False       ' the unit's data changed: read back from it (then data_On_Date), as the program expects
@@ -202,7 +208,7 @@ Namespace MELDAREL.Device
         Public Function foSetOutputVolume(id As UShort, gain As SByte, save As Boolean) As Collection
             Dim i As Integer = fiOut(id)
             If i < 0 OrElse Not fbGain(gain) Then Return fcBad()
-            Return fcSet(Sub() NeoConfig.zm.outputs(i).gain = gain, "out_amp_volume " & id)
+            Return fcSet(Sub() NeoConfig.zm.outputs(i).localGain = CSByte(gain - NeoConfig.zm.outputs(i).zoneGain), "out_amp_volume " & id)
         End Function
 
         Public Function foSetOutputLoudness(id As UShort, loudness As Boolean, save As Boolean) As Collection

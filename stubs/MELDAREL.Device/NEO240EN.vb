@@ -166,9 +166,10 @@ Namespace MELDAREL.Device
             Return Result(NEO_RESULT.OK)
         End Function
 
-        ''' <summary>Goes off line; copyOn2Off keeps the values read from the unit as the project's.</summary>
+        ''' <summary>Goes off line. The values read from the unit stay the project's when they are on date (the program
+        ''' warns before unlinking or saving data that is not) or with copyOn2Off; else the project's own come back.</summary>
         Public Sub pSetOffline(Optional copyOn2Off As Boolean = False)
-            If _online AndAlso Not copyOn2Off AndAlso _offlineCopy IsNot Nothing Then NeoConfig = fDeserialize(_offlineCopy)
+            If _online AndAlso Not copyOn2Off AndAlso Not _onDate AndAlso _offlineCopy IsNot Nothing Then NeoConfig = fDeserialize(_offlineCopy)
             _online = False
             _onDate = False
             _offlineCopy = Nothing
@@ -226,8 +227,9 @@ Namespace MELDAREL.Device
             If data IsNot Nothing AndAlso data.Length > 0 Then
                 cfg = fDeserialize(data)
             Else
-                ' A unit never configured: its factory values.
+                ' A unit never configured: its factory values, at the address it answers on.
                 cfg = fDefaultConfig(CType(_unitModel, NEO_DEVICE_MODELS))
+                cfg.ethConfig.ip = _linkAddress
             End If
             cfg.deviceInfo.serial = _unitSerial
             cfg.deviceInfo.ap_ver = _unitFw
@@ -355,7 +357,7 @@ Namespace MELDAREL.Device
             c.zalrovio = New sNEO240EN_ZALROVIO With {.busConfiguredMode = ZALROVIO_BUS_MODES.AUTO_DETECTION, .devices = New sNEO240EN_ZALROVIO_DEVICE() {}, .devicesV2 = New sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO() {}, .discovered = New sNEO240EN_ZALROVIO_DISCOVERED() {}}
             c.acsinetConfig = New stACSINET_CONFIG With {.domainName = String.Empty, .senderUIDList = New UInteger(127) {}, .senderCfgFlagsList = New Byte(127) {}}
             c.acsinetRuntime.acsinetSenderStatusList = New stACSINET_SENDER_STATUS() {}
-            c.reles = New Boolean(1) {}
+            c.reles = New Boolean(n - 1) {}     ' one relay per override output (ioPins.ov)
             Return c
         End Function
 

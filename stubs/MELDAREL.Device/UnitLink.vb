@@ -20,6 +20,7 @@ Namespace MELDAREL.Device
         Private Shared ReadOnly MAGIC As Byte() = Encoding.ASCII.GetBytes("NDEV")
 
         Private _link As UdpClient
+        Private _linkAddress As Byte()
         Private _linkThread As Thread
         Private ReadOnly _linkLock As New Object
         Private _seq As UShort
@@ -44,6 +45,7 @@ Namespace MELDAREL.Device
         Private Sub pOpenLink(ep As IPEndPoint, tag As String)
             pCloseLink()
             _tag = If(tag, String.Empty)
+            _linkAddress = ep.Address.GetAddressBytes()
             Dim u As New UdpClient(ep.AddressFamily)
             u.Client.ReceiveTimeout = 400
             u.Connect(ep)

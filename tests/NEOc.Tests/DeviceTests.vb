@@ -66,6 +66,9 @@ Public Class DeviceTests
             For Each key In {ext.Key, mic.Key, main.Key}
                 Assert.Empty(clsNEOcGUI.frmMain.viewEquipment.tvEquipment.Nodes.Find(key, True))
             Next
+            TypeIp("127.0.12.9")
+            Click(Menu("DEVroot"), Txt.AñadirControlador)        ' the removed controller's address is free again
+            Assert.Single(General.Sistema.Equipment)
         Finally
             hGui_CloseProject(False)
         End Try

@@ -109,6 +109,9 @@ Public Class DiscoverTests
             hGui_DiscoverFromHereToThere(Ctrl, Ext)
             Dim dc = Seen(Ctrl), de = Seen(Ext)
             TestApp.Answered()
+            ' a unit found is the project's device of its kind, whose words are the program's language (the window's "Link")
+            Assert.True(fvCheckNeoDescriptions(dc.description, Txt.Controller) AndAlso fvCheckNeoDescriptions(de.description, Txt.Extension))
+            Assert.False(fvCheckNeoDescriptions(dc.description, Txt.Extension))
             hGui_ImportSystemFromDevice(dc)                 ' joins the project, which is then linked to read its unit
             Dim main = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
             Assert.Equal({Ctrl, dc.key, dc.serial}, {main.IP, main.Key, main.DLLReference.NeoConfig.deviceInfo.serial})

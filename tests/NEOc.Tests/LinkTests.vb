@@ -89,18 +89,21 @@ Public Class LinkTests
     End Sub
 
     <Fact>
-    Public Sub UnlinkKeepsLaterEditsInTheProjectOnly()
+    Public Sub UnlinkKeepsTheValuesOnDateAndLaterEditsStayInTheProjectOnly()
         Dim unit = TestApp.StartUnit("127.0.13.4")
         Try
             Dim main = NewProject("127.0.13.4")
             hGui_ImportSystemFromProject()
+            hGui_NeoInfoEditPlace(main.Key, "Hall")
+            TestApp.Pump(1500)
 
             hGui_UnlinkSystemFromProject()
+            Assert.Equal("Hall", main.DLLReference.NeoConfig.deviceInfo.place)
             hGui_NeoInfoEditPlace(main.Key, "Stage")
 
             Assert.Equal(Sys.WorkingMode.Offline, General.Sistema.WorkMode)
             Assert.Equal("Stage", main.DLLReference.NeoConfig.deviceInfo.place)
-            Assert.Equal("", DevicePages.ReadBack("127.0.13.4").deviceInfo.place)
+            Assert.Equal("Hall", DevicePages.ReadBack("127.0.13.4").deviceInfo.place)
         Finally
             CloseProject(unit)
         End Try

@@ -71,7 +71,7 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
-    Public Sub AUserWithAnEmptyOrATakenNameIsRefusedWithTheProgramsMessage()
+    Public Sub AUserWithAnEmptyOrATakenNameIsRefusedWithTheProgramsMessageAndADeletedUserNoLongerSignsIn()
         WithSettings(Sub()
                          PreferencesView(SR.Usuarios)
                          clsNEOcGUI.raisePrefsAddUser("", SR.Operador, "a", "a")
@@ -80,6 +80,10 @@ Public Class PreferencesTests
                          clsNEOcGUI.raisePrefsAddUser("oper1", SR.Informador, "b", "b")
                          Assert.Contains(SR.ErrorNombreUsuarioYaExiste, TestApp.Answered())
                          Assert.Equal("a", mdlUserManagement.appUserGetPassword("oper1"))
+                         TestApp.Answer(DialogResult.Yes)
+                         clsNEOcGUI.raisePrefsDeleteUser("oper1")
+                         mdlUserManagement.appUsersInit()        ' as the next start does
+                         Assert.False(New clsIPrincipal("oper1", "a").Identity.IsAuthenticated)
                      End Sub)
     End Sub
 

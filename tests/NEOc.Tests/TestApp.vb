@@ -33,6 +33,7 @@ Friend Module TestApp
         clsNEOcGUI.currentProfile = CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole()
         clsNEOcGUI.StartScreen = Screen.PrimaryScreen
         mdlMain.pCreateMainWindows()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() pKeepFromFinalizers()
         Dim answerer As New Thread(AddressOf pAnswerDialogs) With {.IsBackground = True}
         answerer.Start()
         clsNEOcGUI.frmMain.Show()
@@ -97,6 +98,49 @@ Friend Module TestApp
             End Try
         Loop
     End Sub
+
+    ''' <summary>At the end of the run Mono finalizes the windows the program still holds, in no order and off their
+    ''' thread (a tool-strip host lays out its control, whose font is gone, and the unload times out): what the
+    ''' program holds is left to the process's end.</summary>
+    Private ReadOnly Kept As String() = {"NEOc", "LOG", "MELDAREL.Device", "System.Windows.Forms", "System.Drawing"}
+    Private Sub pKeepFromFinalizers()
+        Dim seen As New HashSet(Of Object)(New SameObject), todo As New Stack(Of Object)
+        Const Fields = Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.DeclaredOnly
+        ' From what the program's main modules hold, through its own, the windows' and the device library's objects
+        ' (other types lead to the whole runtime; a static field of another module may start that module now).
+        For Each t In {GetType(mdlMain), GetType(clsNEOcGUI)}
+            For Each f In t.GetFields(Fields Or Reflection.BindingFlags.Static).Where(Function(x) Not x.IsLiteral)
+                todo.Push(f.GetValue(Nothing))
+            Next
+        Next
+        Do While todo.Count > 0
+            Dim o = todo.Pop()
+            If o Is Nothing OrElse Not Kept.Contains(o.GetType().Assembly.GetName().Name) AndAlso Not TypeOf o Is Array AndAlso Not TypeOf o Is ICollection OrElse o.GetType().IsPrimitive OrElse Not seen.Add(o) Then Continue Do
+            GC.SuppressFinalize(o)
+            If TypeOf o Is Array Then
+                If Not o.GetType().GetElementType().IsPrimitive Then
+                    For Each x In CType(o, Array) : todo.Push(x) : Next
+                End If
+                Continue Do
+            End If
+            Dim t = o.GetType()
+            Do While t IsNot Nothing
+                For Each f In t.GetFields(Fields Or Reflection.BindingFlags.Instance).Where(Function(x) Not x.FieldType.IsPrimitive)
+                    todo.Push(f.GetValue(o))
+                Next
+                t = t.BaseType
+            Loop
+        Loop
+    End Sub
+
+    Private Class SameObject : Implements IEqualityComparer(Of Object)
+        Public Overloads Function Equals(x As Object, y As Object) As Boolean Implements IEqualityComparer(Of Object).Equals
+            Return x Is y
+        End Function
+        Public Overloads Function GetHashCode(o As Object) As Integer Implements IEqualityComparer(Of Object).GetHashCode
+            Return Runtime.CompilerServices.RuntimeHelpers.GetHashCode(o)
+        End Function
+    End Class
 
     ''' <summary>Starts a unit stand-in on ip:60000 with a fresh folder; dispose to stop it.</summary>
     Friend Function StartUnit(ip As String, Optional model As Integer = 0, Optional name As String = "NEO") As Process

@@ -279,7 +279,8 @@ Public Class ZoneTests
         Assert.Equal("-100..0", edit("0001", -4))
         ShowList(T.Zone)
         Assert.Equal("-100..100", edit("0001", -12))
-        Assert.Equal({-3, -4, -12}, {CInt(ctrl.DLLReference.NeoConfig.zm.sources(0).gain), CInt(ctrl.DLLReference.NeoConfig.zm.outputs(0).gain), CInt(ctrl.DLLReference.NeoConfig.zm.zones(0).gain)})
+        ' output 1 is in zone 1: its level is its own plus the zone's
+        Assert.Equal({-3, -4, -16, -12}, {CInt(ctrl.DLLReference.NeoConfig.zm.sources(0).gain), CInt(ctrl.DLLReference.NeoConfig.zm.outputs(0).localGain), CInt(ctrl.DLLReference.NeoConfig.zm.outputs(0).gain), CInt(ctrl.DLLReference.NeoConfig.zm.zones(0).gain)})
         edit("0001", 50)
         Assert.Equal(R.ErrorOperandosInvalidos, TestApp.Answered().Single())
         Assert.Equal(-12, ctrl.DLLReference.NeoConfig.zm.zones(0).gain)
