@@ -188,6 +188,20 @@ Public Class DevicePage2Tests
     End Sub
 
     <Fact>
+    Public Sub EachCellOfTheMicsListStandsInItsColumnForTheBusEditor()
+        Try
+            NewSystem()
+            Dim l As New clsFormZalrovioMicsList
+            Dim r = l.frmListDatagrid.dgvShowInfo.Rows(l.pAddZalrovioMicListEntry("", 0, "", "", "", "d", 3, "", 0, "", "", "", "", STR_SCREEN_SYS_MIC_PA, 0, 0, installed:=True))
+            Assert.IsType(Of clsCustomComboBoxDGVCell)(r.Cells(clsFormZalrovioMicsList.COLS.DEVICE))     ' the editor's device list
+            Assert.IsType(Of NumericUpDownCell)(r.Cells(clsFormZalrovioMicsList.COLS.VA_VOL))
+            Assert.IsType(Of DataGridViewCheckBoxCell)(r.Cells(clsFormZalrovioMicsList.COLS.INSTALLED))
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ZalrovioNetDomainPageNameAndLockingAreSavedAndReachTheUnit()
         Dim units As Process() = Nothing
         Try
