@@ -301,7 +301,8 @@ Public Class clsFormNeoFlexNet
 
             .Columns(COLS.ID).ReadOnly = True
             .Columns(COLS.PARAMETER).ReadOnly = True
-            .Columns(COLS.VALUE).ReadOnly = True
+            ' The value cells are made read-only one by one (pAddNeoFlexNetConfigEntry): Mono keeps a read-only
+            ' column's cells read-only even where a cell is set editable, as the broadcast checkbox is.
             .Columns(COLS.FILL).ReadOnly = True
 
         End With

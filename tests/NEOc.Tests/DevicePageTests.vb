@@ -244,6 +244,13 @@ Public Class DevicePageTests
             OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_FLEXNET)
             Vlan(30, 40)
             Assert.Equal(30, ReadBack(CtrlIp).ethConfig.vlan_datos)
+            Dim g = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.frmDatagrid.dgvShowInfo        ' a click on the subnet broadcast box
+            Dim box = g.Rows.Cast(Of DataGridViewRow).First(Function(x) CStr(x.Cells(0).Value) = "03").Cells(2)
+            g.CurrentCell = box
+            GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(2, box.RowIndex)})
+            GetType(DataGridViewCell).GetMethod("OnContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New DataGridViewCellEventArgs(2, box.RowIndex)})
+            g.CurrentCell = box.OwningRow.Cells(1)
+            Assert.True(ReadBack(CtrlIp).deviceInfo.enableFlexnetSubnetBroadcast)
         Finally
             Close(units)
         End Try
