@@ -4,13 +4,6 @@ Imports Res = NEOc.My.Resources.Resources
 ''' <summary>Firmware update of units found by the firmware window's search (unit stand-in on 127.0.17.3).</summary>
 Public Class FirmwareTests
 
-    Private Shared Sub Wait(done As Func(Of Boolean), Optional seconds As Integer = 15)
-        Dim t = Date.Now.AddSeconds(seconds)
-        Do Until done() OrElse Date.Now > t
-            TestApp.Pump(100)
-        Loop
-    End Sub
-
     ''' <summary>A firmware file: its first line, then size bytes of image.</summary>
     Private Shared Function FwFile(header As String, Optional size As Integer = 100000) As String
         Dim f = IO.Path.Combine(IO.Path.GetTempPath(), "fwtest-" & Guid.NewGuid().ToString("N") & ".nfw")

@@ -30,13 +30,6 @@ Public Class LinkTests
         Return Not clsNEOcGUI.frmDialog.Visible
     End Function
 
-    Private Shared Sub Wait(done As Func(Of Boolean), Optional seconds As Integer = 10)
-        Dim t = Date.Now.AddSeconds(seconds)
-        Do Until done() OrElse Date.Now > t
-            TestApp.Pump(100)
-        Loop
-    End Sub
-
     <Fact>
     Public Sub ExportUploadsTheProjectToEveryUnitAndLogsEachResult()
         Dim units = {TestApp.StartUnit("127.0.13.1"), TestApp.StartUnit("127.0.13.2", 3)}

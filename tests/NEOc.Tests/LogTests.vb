@@ -4,13 +4,6 @@ Imports Txt = NEOc.My.Resources.StringResources
 ''' <summary>Logs of the units: the viewer, and the LOG rules it rests on (unit stand-ins on 127.0.17.1-2).</summary>
 Public Class LogTests
 
-    Private Shared Sub Wait(done As Func(Of Boolean), Optional seconds As Integer = 15)
-        Dim t = Date.Now.AddSeconds(seconds)
-        Do Until done() OrElse Date.Now > t
-            TestApp.Pump(100)
-        Loop
-    End Sub
-
     ''' <summary>Opens the viewer of a log of the unit for n days; look runs once its download is over, then it closes.</summary>
     Private Shared Sub View(t As LOG.LogType, n As Integer, key As String, look As Action(Of Form, DataGridView))
         Dim hang = Date.Now.AddSeconds(60)

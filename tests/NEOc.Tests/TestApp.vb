@@ -51,6 +51,14 @@ Friend Module TestApp
         Loop
     End Sub
 
+    ''' <summary>Runs the message loop until done, for seconds at most.</summary>
+    Friend Sub Wait(done As Func(Of Boolean), Optional seconds As Integer = 15)
+        Dim t = Date.Now.AddSeconds(seconds)
+        Do Until done() OrElse Date.Now > t
+            Pump(100)
+        Loop
+    End Sub
+
     ''' <summary>Answers the next dialogs with these results (default: the dialog's first button).</summary>
     Friend Sub Answer(ParamArray results As DialogResult())
         SyncLock seen
