@@ -155,7 +155,7 @@ Friend Module TestApp
         Dim exe = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "NEOUnit", "bin", "Debug", "NEOUnit.exe"))
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "neounit-test-" & ip & "-" & Guid.NewGuid().ToString("N"))
         Dim p = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --ip {1} --dir ""{2}"" --model {3} --name {4}", exe, ip, dir, model, name)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        p.StandardOutput.ReadLine()   ' the stand-in prints one line once it listens
+        p.StandardOutput.ReadLineAsync().Wait(10000)   ' the stand-in prints one line once it listens (now and then the line never comes)
         Return p
     End Function
 End Module
