@@ -892,9 +892,9 @@ Public Class clsFormZalrovioMicsList
 
             End If
         Else
-            ' With a specific mic chosen, its own bus address is used. If reading the address
-            ' fails, 0 is used.
-            If General.Sistema.getEquipment(Me._showMicKey).IsZALROVIO() Then
+            ' With a specific mic chosen, its own bus address is used. If the mic is no longer in
+            ' the project (deleted since it was shown) or reading the address fails, 0 is used.
+            If General.Sistema.getEquipment(Me._showMicKey)?.IsZALROVIO() Then
                 ' Only the ZALROVIO device classes have Address, so it is read late-bound.
                 Dim mic As Object = General.Sistema.getEquipment(Me._showMicKey)
                 Try

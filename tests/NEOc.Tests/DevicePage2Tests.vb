@@ -224,6 +224,28 @@ Public Class DevicePage2Tests
     End Sub
 
     <Fact>
+    Public Sub DomainEditorOpensAfterTheMicShownLastIsDeleted()
+        Dim opened As Boolean
+        Try
+            NewSystem(STR_SYS_EXT_8250_PLUS, True)
+            hGui_ZalrovioDevAdd("3", clsFormZalrovioMicsList.ZalrovioModel.MPS)
+            pSys2GUIviews()
+            OpenPage(General.Sistema.Equipment.OfType(Of MPS).Single().Key, clsFrmPropertyFiltersView.FILTER_PAVA_MPS_CONFIG)
+            hGui_Zalrovio2DevDelete(3)
+            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_ACSINET_DOMAIN_GENERAL)
+            TestApp.OnWindow = Sub(f)
+                                   opened = True
+                                   f.Close()
+                               End Sub
+            clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.pOpenZalrovioMicsEditor(clsFormZalrovioMicsEditor.ACSINET_ZALROVIO_EDITOR_TAB.ACSINET_DOMAIN)
+            Assert.True(opened)
+        Finally
+            TestApp.OnWindow = Nothing
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PazcPageAddsEditsControllersChecksAddressesIsSavedAndReachesTheUnit()
         Dim units As Process() = Nothing
         Try
