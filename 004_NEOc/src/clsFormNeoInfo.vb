@@ -559,8 +559,12 @@ Public Class clsFormNeoInfo : Implements IDisposable
       If (isConfig) Then
 
         ' The toolbar is rebuilt on every show. Extension mode adds discovery, IP range and unlink
-        ' controls, while controller mode gets only add, model, IP and remove.
-        frmNeoInfoDatagrid.tsToolBar.Items.Clear()
+        ' controls, while controller mode gets only add, model, IP and remove. The items leave one
+        ' by one: Mono's Clear lays the toolbar out while they are still in it, which leaves the
+        ' hosted boxes (model, IP, IP range) out of the toolbar when they are added again.
+        Do While frmNeoInfoDatagrid.tsToolBar.Items.Count > 0
+          frmNeoInfoDatagrid.tsToolBar.Items.RemoveAt(0)
+        Loop
 
         If (isExt) Then
           frmNeoInfoDatagrid.tsToolBar.Items.AddRange(

@@ -246,6 +246,22 @@ Public Class DevicePage2Tests
     End Sub
 
     <Fact>
+    Public Sub NeoInfoToolbarKeepsItsBoxesEachTimeItIsShown()
+        Try
+            NewSystem()
+            OpenPage("DEVext", clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_CONFIG)
+            OpenPage("DEVctrl", clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_CONFIG)
+            OpenPage("DEVext", clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_CONFIG)
+            Dim bar = clsNEOcGUI.frmMain.viewProps.viewNeoInfo.frmNeoInfoDatagrid.tsToolBar
+            Dim boxes = bar.Items.OfType(Of ToolStripControlHost).ToArray()
+            Assert.Equal(5, boxes.Length)      ' model, IP, range check box, range from and to
+            Assert.All(boxes, Sub(b) Assert.Same(bar, b.Control.Parent))
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PazcPageAddsEditsControllersChecksAddressesIsSavedAndReachesTheUnit()
         Dim units As Process() = Nothing
         Try
