@@ -72,9 +72,10 @@ Public Class clsFormZalrovioMicsList
         All = 0
         MPS = 1
         VAP = 2
-        ' Bus models that hGui_ZalrovioDevAdd can add besides the two shown as list filters.
-        MPSplus = 3
-        v1fes = 4
+        ' Bus models that hGui_ZalrovioDevAdd can add besides the two shown as list filters. A device
+        ' table's type is cast to this enum, so the values are the table's codes (mdlMain.pCheckZALROVIO).
+        MPSplus = 7
+        v1fes = 6
     End Enum
 
 #End Region

@@ -172,7 +172,7 @@ Partial Module mdlMain
                 Dim neoDllRef As MELDAREL.Device.NEO240EN = neoEQ_toWork.DLLReference
                 dllError = neoDllRef.foSetUnlinkFlexnetDevice(CType(eqToRemove, NEOExtension).FlexnetId)
                 ' If unlinking fails, an error is shown and the extension stays in the repository.
-                If dllError("state") <> API_RESULT.OK Then
+                If dllError("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                     Call pShowErrorDialog(dllError, "")
                     mutEquipment.ReleaseMutex()
                     Exit Sub

@@ -380,12 +380,15 @@ Namespace MELDAREL.Device
             Return Result(NEO_RESULT.OK)
         End Function
 
-        ''' <summary>Removes finished entries from the queue (those of the given uids, or all when Nothing).</summary>
+        ''' <summary>Removes finished entries from the queue: those in the flagged statuses, or with no flag any finished
+        ''' one, of the given uids (no uid, Nothing or empty, is all uids; with no flag it is none).</summary>
         Public Function foCleanAudioTxQueue(failed As Boolean, aborted As Boolean, succeeded As Boolean, uids As UInt32()) As Collection
+            Dim allUids As Boolean = uids Is Nothing OrElse uids.Length = 0, noFlag As Boolean = Not (failed OrElse aborted OrElse succeeded)
             SyncLock _audioQueue
-                _audioQueue.RemoveAll(Function(q) (uids Is Nothing OrElse uids.Contains(q.uid)) AndAlso
+                _audioQueue.RemoveAll(Function(q) (allUids OrElse uids.Contains(q.uid)) AndAlso
                     ((failed AndAlso (q.status = AUDIO_RECORD_TX_STATUS.COMPLETED_ERR_FORMAT OrElse q.status = AUDIO_RECORD_TX_STATUS.COMPLETED_ERR_UNKNOWN)) OrElse
-                     (aborted AndAlso q.status = AUDIO_RECORD_TX_STATUS.ABORTED) OrElse (succeeded AndAlso q.status = AUDIO_RECORD_TX_STATUS.COMPLETED_OK)))
+                     (aborted AndAlso q.status = AUDIO_RECORD_TX_STATUS.ABORTED) OrElse (succeeded AndAlso q.status = AUDIO_RECORD_TX_STATUS.COMPLETED_OK) OrElse
+                     (noFlag AndAlso Not allUids AndAlso Not fbActive(q.status))))
             End SyncLock
             Return Result(NEO_RESULT.OK)
         End Function

@@ -62,7 +62,7 @@ Namespace MELDAREL.Device
 
         Public Enum MELDAREL_DEVICE_MODELS
             MIC_PA = 1
-            MIC_E = 3
+            MIC_E = 2
         End Enum
 
         Public Enum NEO_DATA_VERSIONS
@@ -273,13 +273,13 @@ Namespace MELDAREL.Device
             NO_DEFINED = 255
         End Enum
 
-        Public Enum ZALROVIO_DEVICE_TYPES As Byte
+        Public Enum ZALROVIO_DEVICE_TYPES As Byte        ' 1, 2, 6, 7: the codes the program reads in a table (mdlMain.pCheckZALROVIO)
             NON_DEFINED = 0
             MICROPHONE_PA = 1
-            MICROPHONE_PA_PLUS = 2
-            MICROPHONE_E = 3
-            NEO_VIRTUAL_C2 = 4
+            MICROPHONE_E = 2
             NEX0 = 5
+            NEO_VIRTUAL_C2 = 6
+            MICROPHONE_PA_PLUS = 7
         End Enum
 
         Public Enum ZM_GROUP_TYPES As Byte

@@ -1,4 +1,5 @@
 Imports NEOc
+Imports MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES
 Imports Txt = NEOc.My.Resources.StringResources
 
 ''' <summary>Equipment added and removed by hand from the Equipment tree's context menu (C5), and the reset of a
@@ -58,6 +59,7 @@ Public Class DeviceTests
 
             Click(Menu(ext.Key), Txt.EliminarEquipo)
             Assert.Empty(main.DLLReference.NeoConfig.flexnetSlaves)
+            Assert.Empty(General.Sistema.Equipment.OfType(Of NEOExtension))
             hGui_RemoveEquipment(mic.Key)                   ' a microphone's node has no menu
             TestApp.Answer(DialogResult.Yes)
             Click(Menu(main.Key), Txt.EliminarEquipo)
@@ -71,6 +73,25 @@ Public Class DeviceTests
             Assert.Single(General.Sistema.Equipment)
         Finally
             hGui_CloseProject(False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BusMicrophonesKeepTheirTypeWhenTheTableIsMadeAgainOrReadBack()
+        Dim units As Process() = Nothing
+        Try
+            NewSystem(plus:=True)
+            Dim table = {MICROPHONE_PA, MICROPHONE_PA_PLUS, MICROPHONE_E, NEO_VIRTUAL_C2}.Select(Function(t, i) New MELDAREL.Device.NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {
+                .addr = CByte(i + 1), .type = t, .installed = True, .description = "", .btnAssignation = {}, .btnInGroupMode = {}}).ToArray()
+            Dim types = Function() Enumerable.Range(1, 4).Select(Function(a) General.Sistema.getEquipment(Ctrl().GetZALROVIOKeyByAddress(CByte(a))).GetType()).ToArray()
+            hGui_Zalrovio2SetConfig(table, Nothing, False, Nothing)        ' as the bus editor applies it: the mics are made again from the table
+            Assert.Equal({GetType(MPS), GetType(MPSplus), GetType(FPMic), GetType(VAP1DE)}, types())
+            units = GoOnline(True)
+            For Each a In {1, 2, 3, 4} : hGui_RemoveEquipment(Ctrl().GetZALROVIOKeyByAddress(CByte(a)), True) : Next
+            pCheckZALROVIO(True)                                            ' the unit's table read back
+            Assert.Equal({GetType(MPS), GetType(MPSplus), GetType(FPMic), GetType(VAP1DE)}, types())
+        Finally
+            Close(units)
         End Try
     End Sub
 

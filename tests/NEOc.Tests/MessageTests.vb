@@ -22,12 +22,15 @@ Public Class MessageTests
         Return IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "h14-" & Guid.NewGuid.ToString("N"))).FullName
     End Function
 
+    Private Shared Function UploadGrid() As DataGridView
+        Dim up = clsNEOcGUI.frmUploadAudioFiles
+        Return CType(up.GetType.GetProperty("_frmUploadFileList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(up), clsFrmDatagridTemplate).dgvShowInfo
+    End Function
+
     ''' <summary>Rows of the upload window: file name and status.</summary>
     Private Shared Function Uploads() As String()
         pUpdateUploadingFilesStatus()
-        Dim up = clsNEOcGUI.frmUploadAudioFiles
-        Dim g = CType(up.GetType.GetProperty("_frmUploadFileList", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(up), clsFrmDatagridTemplate).dgvShowInfo
-        Return g.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(2).Value & ": " & r.Cells(6).Value)).ToArray()
+        Return UploadGrid().Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(2).Value & ": " & r.Cells(6).Value)).ToArray()
     End Function
 
     <Fact>
@@ -98,6 +101,40 @@ Public Class MessageTests
             hGui_AudioMsgClearFromQueue(TGT.MAIN_CONTROLLER, False, False, True, False, {1UI, 3UI}, {TGT.MAIN_CONTROLLER, TGT.MAIN_CONTROLLER})
             Assert.Equal({"Big2.wav: " & R.Completado}, Uploads())
             Assert.Equal(3, ctrl.DLLReference.NeoConfig.audioRecords.Length)
+            hGui_CloseProject(False)
+        Finally
+            unit.Kill()
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ''' <summary>Chooses in the upload window's Quitar menu (Seleccionados: after selecting the row of that file).</summary>
+    Private Shared Function Quitar(choice As String, Optional file As String = Nothing) As String()
+        Dim g = UploadGrid(), up = clsNEOcGUI.frmUploadAudioFiles
+        g.ClearSelection()
+        If file IsNot Nothing Then g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(2).Value) = file).Selected = True
+        CType(up.GetType.GetField("ddbClear", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(up), ToolStripDropDownButton).DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = choice).PerformClick()
+        Return Uploads()
+    End Function
+
+    <Fact>
+    Public Sub EachQuitarChoiceRemovesJustItsEntriesFromTheUploadWindow()
+        TestApp.Start()
+        Dim unit = TestApp.StartUnit("127.0.14.2")
+        Dim dir = TempDir()
+        Try
+            Dim ctrl = NewProject("127.0.14.2", True)
+            Dim gone = Wav(dir, "Gone", 1)
+            hGui_AudioMsgUploadList({Wav(dir, "Big1", 120), Wav(dir, "Big2", 120), gone, Wav(dir, "Stop", 1), Wav(dir, "Done", 1)}, TGT.MAIN_CONTROLLER)
+            IO.File.Delete(gone)                                ' sent after the big ones: it fails
+            hGui_AudioMsgAbortList({4UI}, {TGT.MAIN_CONTROLLER})
+            TestApp.Wait(Function() ctrl.DLLReference.AudioRecordsTxActiveCount = 0, 30)
+            Dim ok = {"Big1.wav: " & R.Completado, "Big2.wav: " & R.Completado}, done = "Done.wav: " & R.Completado
+            Assert.Equal(ok.Concat({"Gone.wav: " & R.ErrorDesconocido, "Stop.wav: " & R.Abortado, done}), Uploads())
+            Assert.Equal(ok.Concat({"Stop.wav: " & R.Abortado, done}), Quitar(R.Fallidos))
+            Assert.Equal(ok.Concat({done}), Quitar(R.Abortados))
+            Assert.Equal(ok, Quitar(R.Seleccionados, "Done.wav"))
+            Assert.Empty(Quitar(R.Completados))
             hGui_CloseProject(False)
         Finally
             unit.Kill()
