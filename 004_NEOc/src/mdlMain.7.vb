@@ -103,10 +103,26 @@ Partial Module mdlMain
                 Return My.Resources.StringResources.ErrorMasterBackupSinExtensions
             Case API_RESULT.ERROR_VLAN_AUDIO_AND_DATA_CANT_BE_EQUAL
                 Return My.Resources.StringResources.VlanErrorDatosAudioRepetido
-            Case NEO_RESULT.ERR_NEO240EN_COMM_NO_COMMUNICATION
+            Case NEO_RESULT.ERR_NEO240EN_COMM_NO_COMMUNICATION, NEO_RESULT.CONN_ERR
                 Return My.Resources.StringResources.ErrorEquipoNoConexion
-            Case NEO_RESULT.ERR_NEO240EN_FW_EMG
+            Case NEO_RESULT.NEO_TCP_NODATA
+                Return My.Resources.StringResources.ErrorEquipoNoResponde
+            Case NEO_RESULT.ERR_NEO240EN_FW_EMG, NEO_RESULT.EMERGENCY_MODE, NEO_RESULT.ERROR_command_denied_in_sys_emg, NEO_RESULT.ERROR_unavilable_in_sys_emg
                 Return My.Resources.StringResources.ErrorNoPermitidoEnEMG
+            Case NEO_RESULT.FUNC_NOT_AVAIL_BASE_DEVICE, NEO_RESULT.ERROR_command_denied_in_sys_fault
+                Return My.Resources.StringResources.OperacionNoPermitida
+            Case NEO_RESULT.EQK_NOT_RECOGNIZED
+                Return My.Resources.StringResources.ErrorDispositivoNoExiste
+            Case NEO_RESULT.cancelled
+                Return My.Resources.StringResources.Cancelado
+            Case NEO_RESULT.API_RESULT_NO_FILE
+                Return My.Resources.StringResources.ErrorFicheroNoExiste
+            Case NEO_RESULT.ERR_NEO240EN_COMM_NOT_ALLOWED_FORMAT, NEO_RESULT.WARNING_ERR_INVALID_FILE_PATH
+                Return My.Resources.StringResources.ErrorFicheroNoValido
+            Case NEO_RESULT.WARNING_ERR_INVALID_NAME_TOO_LONG
+                Return My.Resources.StringResources.ErrorNombreMuyLargo
+            Case NEO_RESULT.WARNING_ERR_INVALID_DESCRIPTION_TOO_LONG
+                Return My.Resources.StringResources.ErrorDescripcionMuyLarga
             Case NEO_RESULT.ERR_NEO240EN_INVALID_OPERANDS
                 Return My.Resources.StringResources.ErrorOperandosInvalidos
             Case NEO_RESULT.FILE_MODEL_MISMATCH

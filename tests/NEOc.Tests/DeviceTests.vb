@@ -99,4 +99,43 @@ Public Class DeviceTests
             DiscoverTests.Close(unit)
         End Try
     End Sub
+
+    ''' <summary>Results shown through fsGetErrorText: a stopped unit in the export log and at its reset, a name too long,
+    ''' an events file in a format the unit does not take.</summary>
+    <Fact>
+    Public Sub ResultsTheProgramMeetsShowTheirOwnTextsNotTheUnknownError()
+        TestApp.Start()
+        Dim unit = TestApp.StartUnit("127.0.12.5"), events = IO.Path.GetTempFileName(), log As String = Nothing
+        Dim ready = Function() Not clsNEOcGUI.frmDialog.Visible      ' no wait notice up (it would take the message's place)
+        Try
+            hGui_NewProject()
+            hGui_AddNewEquipment("neomaster", "127.0.12.5", STR_SYS_CTRL_8060, True)
+            hGui_AddNewEquipment("neoextension", "127.0.12.6", COMBO_OPS_SYS_EXT_MODELS(0))      ' its unit is stopped
+            TestApp.Wait(Function() General.Sistema.getEquipmentNEO().DLLReference.Connected AndAlso ready())
+            TestApp.OnWindow = Sub(f)
+                                   log = String.Join(vbLf, DevicePages.Controls(f).OfType(Of RichTextBox).Select(Function(r) r.Text))
+                                   f.Close()
+                               End Sub
+            TestApp.Answer(DialogResult.Yes, DialogResult.Yes, DialogResult.Yes)   ' export (with factory reset) though a unit is off; stay online after the error
+            hGui_ExportSystemFromProject()
+            Dim lines = log.Split(CChar(vbLf)).Select(Function(l) l.Trim()).ToList()
+            Assert.Equal(Txt.ErrorEquipoNoConexion, lines(lines.FindIndex(Function(l) l.StartsWith("- 127.0.12.6")) + 1))
+            TestApp.Wait(ready)
+            TestApp.Answered()
+            hGui_ResetNEOdevice(General.Sistema.Equipment.OfType(Of NEOExtension).Single().Key)
+            Assert.Contains(Txt.ErrorEquipoNoConexion, TestApp.Answered())
+            TestApp.Wait(ready)
+            hGui_ZoneEditNameDesc("1", New String("Z"c, 40), "")
+            Assert.Contains(Txt.ErrorNombreMuyLargo, TestApp.Answered())
+            IO.File.WriteAllText(events, "not an events file")
+            TestApp.OnWindow = Sub(f) PageHelp.AnswerFileDialog(f, events)
+            TestApp.Wait(ready)
+            mdlEvents.hGui_EventsImportFromFile()
+            Assert.Contains(Txt.ErrorFicheroNoValido, TestApp.Answered())
+        Finally
+            TestApp.OnWindow = Nothing
+            DiscoverTests.Close(unit)
+            IO.File.Delete(events)
+        End Try
+    End Sub
 End Class
