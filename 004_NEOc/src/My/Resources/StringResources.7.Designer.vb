@@ -224,7 +224,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Vumetro.
+        '''  Looks up a localized string similar to Volumen VA.
         '''</summary>
         Public Shared ReadOnly Property VolumenVA() As String
             Get
