@@ -149,6 +149,7 @@ Partial Module mdlPrintProject
 
         ' Callers read the outcome through the "state" key.
         Dim returnCollection As New Microsoft.VisualBasic.Collection
+        Dim pdfStream As FileStream = Nothing
 
         Try
 
@@ -173,7 +174,8 @@ Partial Module mdlPrintProject
             End If
 
             ' Write to disk...
-            pdfFileWriter = PdfWriter.GetInstance(pdfFile, New FileStream(filePath, FileMode.Create))
+            pdfStream = New FileStream(filePath, FileMode.Create)
+            pdfFileWriter = PdfWriter.GetInstance(pdfFile, pdfStream)
 
             '###########################################################################################################################
             ' PdfPageEvent helps to determine when a page starts and ends,
@@ -208,8 +210,8 @@ Partial Module mdlPrintProject
 
         Catch ex As Exception
 
-            ' Every exception is reported as REPORT_FILE_ERROR with no detail. Closing an opened
-            ' document releases the output file.
+            ' Every exception is reported as REPORT_FILE_ERROR with no detail. An opened document is
+            ' closed; Finally releases the output file.
             If pdfFile.IsOpen Then
                 pdfFile.Close()
             End If
@@ -218,6 +220,9 @@ Partial Module mdlPrintProject
             returnCollection.Add(API_RESULT.REPORT_FILE_ERROR, "state")
             Return returnCollection
 
+        Finally
+            ' Closing the document leaves the stream given to PdfWriter open.
+            If pdfStream IsNot Nothing Then pdfStream.Close()
         End Try
 
     End Function

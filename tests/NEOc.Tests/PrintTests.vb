@@ -43,6 +43,29 @@ Public Class PrintTests
     End Sub
 
     <Fact>
+    Public Sub PrintingToFileOverTheProjectsOwnFileThenSavingKeepsTheProjectSaved()
+        TestApp.Start()
+        Dim prj = IO.Path.Combine(IO.Path.GetTempPath(), "informe" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".neoc")
+        Try
+            hGui_NewProject()
+            hGui_AddNewEquipment("neomaster", "127.0.10.5", COMBO_OPS_SYS_CTRL_MODELS(0))
+            TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, prj)
+            hGui_SaveAsProject()
+            TestApp.OnWindow = Sub(f) If f.GetType().Name = "MessageBoxForm" Then f.DialogResult = DialogResult.OK Else ProjectTests.SaveAs(f, prj)
+            mdlPrintProject.hGui_PrintProject(True)         ' over the project's own file (Mono's question: overwrite)
+            TestApp.OnWindow = Nothing
+            hGui_SaveProject()
+            hGui_CloseProject(False)
+            hGui_OpenProject(prj)
+            Assert.Equal("127.0.10.5", General.Sistema.getEquipmentNEO().IP)
+        Finally
+            TestApp.OnWindow = Nothing
+            hGui_CloseProject(False)
+            IO.File.Delete(prj)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PrintingAProjectWithoutControllerGivesTheProgramsMessage()
         TestApp.Start()
         hGui_NewProject()
