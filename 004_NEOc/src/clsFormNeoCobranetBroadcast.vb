@@ -316,6 +316,9 @@ Public Class clsFormNeoCobranetBroadcast
 
     Public Sub pClearList()
         'dejar solo la fila "añadir"
+        ' The current cell is let go first: Mono moves it row by row onto the hidden add row and keeps a
+        ' cell no longer in the grid, which the next click fails on.
+        frmDatagrid.dgvShowInfo.CurrentCell = Nothing
         While (frmDatagrid.dgvShowInfo.Rows.Count > 1)
             frmDatagrid.dgvShowInfo.Rows.RemoveAt(frmDatagrid.dgvShowInfo.Rows.Count - 1)
         End While

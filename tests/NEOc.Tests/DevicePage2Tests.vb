@@ -248,4 +248,21 @@ Public Class DevicePage2Tests
             Close(units)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Aes67TransmissionPageOfTheControllerTakesAClickAndAnEditAfterTheExtensionsPage()
+        Try
+            NewSystem(STR_SYS_EXT_4500_L_PLUS, True)
+            OpenPage(Ext().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_AES67_TRANSMISSION)
+            OpenPage(Ctrl().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_AES67_TRANSMISSION)   ' the extension's rows go
+            Dim g = clsNEOcGUI.frmMain.viewProps.viewNeoCnBroadcast.frmDatagrid.dgvShowInfo
+            g.CurrentCell = g.Rows(2).Cells(2)      ' a click on private mode's value
+            g.BeginEdit(True)
+            CType(g.EditingControl, ComboBox).SelectedIndex = 0     ' Habilitado
+            g.CurrentCell = g.Rows(6).Cells(1)      ' a click elsewhere
+            Assert.True(Ctrl().DLLReference.NeoConfig.zm.cnBroadcast.privateMode)
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
 End Class
