@@ -128,6 +128,13 @@ NoEditMode:
         End Try
     End Sub
 
+    Protected Overrides Sub OnCellContentClick(ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+        MyBase.OnCellContentClick(e)
+        ' Mono toggles a check box here (click or space) but never raises CurrentCellDirtyStateChanged, whose
+        ' handler commits the toggle at once (clsFrmDatagridTemplate): it is raised here, as .NET raises it.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso TypeOf CurrentCell Is DataGridViewCheckBoxCell AndAlso IsCurrentCellInEditMode Then OnCurrentCellDirtyStateChanged(EventArgs.Empty)
+    End Sub
+
     Protected Overrides Sub OnCellValidating(ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs)
         With Me
             If .Item(e.ColumnIndex, e.RowIndex).GetType Is GetType(CalendarCell) AndAlso .EditingPanel IsNot Nothing Then .EditingPanel.Select()

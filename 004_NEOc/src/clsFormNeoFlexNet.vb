@@ -244,8 +244,10 @@ Public Class clsFormNeoFlexNet
                     .Cells(COLS.VALUE).ReadOnly = True
 
                 Case ROWS.FLEXNET_SUBNET_BROADCAST
+                    ' A checkbox cell: Mono draws the text "True" unchecked, and raises CellStateChanged on each ReadOnly
+                    ' set, whose handler (clsFrmDatagridTemplate) fails on the text: the value is made a Boolean first.
+                    .Cells(COLS.VALUE).Value = CBool(value)
                     .Cells(COLS.VALUE).ReadOnly = False
-                    .Cells(COLS.VALUE).Value = CBool(value)     ' a checkbox cell: Mono draws the text "True" unchecked
 
             End Select
 

@@ -128,6 +128,15 @@ Friend Module DevicePages
         Return c.Controls.Cast(Of Control).Where(Function(x) x.Visible).SelectMany(Function(x) If(TypeOf x Is DataGridView, {CType(x, DataGridView)}, Grids(x)))
     End Function
 
+    ''' <summary>A left click on a grid cell, as the grid's window gets it: button down, then up, at its centre.</summary>
+    Friend Sub ClickCell(g As DataGridView, col As Integer, row As Integer)
+        Dim r = g.GetCellDisplayRectangle(col, row, False), wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each msg In {&H201, &H202}      ' WM_LBUTTONDOWN, WM_LBUTTONUP
+            wndProc.Invoke(g, {Message.Create(g.Handle, msg, New IntPtr(If(msg = &H201, 1, 0)), New IntPtr((r.Y + r.Height \ 2) << 16 Or (r.X + r.Width \ 2)))})
+        Next
+        TestApp.Pump(1500)
+    End Sub
+
     ''' <summary>True when a message that starts with this text was shown since the last check.</summary>
     Friend Function Said(text As String) As Boolean
         Return TestApp.Answered().Any(Function(a) a.StartsWith(text))
@@ -244,13 +253,14 @@ Public Class DevicePageTests
             OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_FLEXNET)
             Vlan(30, 40)
             Assert.Equal(30, ReadBack(CtrlIp).ethConfig.vlan_datos)
-            Dim g = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.frmDatagrid.dgvShowInfo        ' a click on the subnet broadcast box
+            Dim g = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.frmDatagrid.dgvShowInfo        ' clicks on the subnet broadcast box
             Dim box = g.Rows.Cast(Of DataGridViewRow).First(Function(x) CStr(x.Cells(0).Value) = "03").Cells(2)
-            g.CurrentCell = box
-            GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(2, box.RowIndex)})
-            GetType(DataGridViewCell).GetMethod("OnContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New DataGridViewCellEventArgs(2, box.RowIndex)})
-            g.CurrentCell = box.OwningRow.Cells(1)
+            ClickCell(g, 2, box.RowIndex)
             Assert.True(ReadBack(CtrlIp).deviceInfo.enableFlexnetSubnetBroadcast)
+            ClickCell(g, 2, box.RowIndex)
+            Assert.False(ReadBack(CtrlIp).deviceInfo.enableFlexnetSubnetBroadcast)
+            ClickCell(g, 1, box.RowIndex)       ' leaving the cell sends nothing more
+            Assert.Equal(2, IO.File.ReadAllLines(IO.Path.Combine(UnitDir(units(0)), "user.log")).Count(Function(l) l.Contains("flexnet subnet broadcast")))
         Finally
             Close(units)
         End Try
@@ -353,8 +363,13 @@ Public Class DevicePageTests
             Assert.True(Ext().DLLReference.NeoConfig.eci.zonalEnable(7))
             Assert.Equal(NEO240EN.ECI_STATUS_OUT_FLTDIS_MODES.DIS_steady_FLT_blink, Ext().DLLReference.NeoConfig.eci.statusOutFLTDISMode)
             units = GoOnline(True)
-            hGui_StatusInputEnable(Ext().Key, Txt.Zona.ToUpper & " 1", True)
+            OpenPage(Ext().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_STATUS_INPUTS)
+            Dim g = clsNEOcGUI.frmMain.viewProps.viewStatusInputList.frmStatusInputsListDatagrid.dgvShowInfo     ' a click on ZONA 1's box
+            Dim zone1 = g.Rows.Cast(Of DataGridViewRow).First(Function(x) CStr(x.Cells(1).Value) = Txt.Zona.ToUpper & " 1").Index
+            ClickCell(g, 4, zone1)
             Assert.True(ReadBack(ExtIp).eci.zonalEnable(0))
+            ClickCell(g, 1, zone1)      ' leaving the cell sends nothing more
+            Assert.Equal(1, IO.File.ReadAllLines(IO.Path.Combine(UnitDir(units(1)), "user.log")).Count(Function(l) l.Contains("in_eci_zonal enable 1")))
         Finally
             Close(units)
         End Try
