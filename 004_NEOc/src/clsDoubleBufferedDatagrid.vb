@@ -163,8 +163,9 @@ NoEditMode:
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessage" (ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wp As IntPtr, ByVal lp As IntPtr) As IntPtr
     ''' <summary>
     ''' Mono's DataGridViewCellCollection inserts a cell assigned by index (row.Cells(i) = cell) instead
-    ''' of replacing the old one. On Mono the extra cells are dropped when a row is added, and a cell
-    ''' assigned in a row of the grid replaces the old one.
+    ''' of replacing the old one. On Mono a cell assigned in a row of the grid, or in a row whose cells
+    ''' were made from the grid (Mono's CreateCells asks Rows.Contains first), replaces the old one;
+    ''' other extra cells are dropped when a row is added.
     ''' </summary>
     Protected Overrides Function CreateRowsInstance() As DataGridViewRowCollection
         If Environment.OSVersion.Platform = PlatformID.Win32NT Then Return MyBase.CreateRowsInstance()
@@ -183,17 +184,25 @@ NoEditMode:
             pTrimCells(row)
             MyBase.Insert(rowIndex, row)
         End Sub
+        Public Overrides Function Contains(row As DataGridViewRow) As Boolean
+            If row IsNot Nothing AndAlso row.DataGridView Is Nothing Then pWatchCells(row)
+            Return MyBase.Contains(row)
+        End Function
         Private Sub pTrimCells(row As DataGridViewRow)
             While row.Cells.Count > DataGridView.Columns.Count
                 row.Cells.RemoveAt(row.Cells.Count - 1)
             End While
+            pWatchCells(row)
+        End Sub
+        Private Sub pWatchCells(row As DataGridViewRow)
+            RemoveHandler row.Cells.CollectionChanged, AddressOf hCellAssigned
             AddHandler row.Cells.CollectionChanged, AddressOf hCellAssigned
         End Sub
         Private Sub hCellAssigned(sender As Object, e As System.ComponentModel.CollectionChangeEventArgs)
             Dim cells As DataGridViewCellCollection = sender
             Dim cell As DataGridViewCell = TryCast(e.Element, DataGridViewCell)
-            If e.Action = System.ComponentModel.CollectionChangeAction.Add AndAlso cell IsNot Nothing AndAlso cell.DataGridView IsNot Nothing AndAlso
-               cells.Count > cell.DataGridView.Columns.Count Then cells.RemoveAt(cells.IndexOf(cell) + 1)
+            If e.Action = System.ComponentModel.CollectionChangeAction.Add AndAlso cell IsNot Nothing AndAlso
+               cells.Count > DataGridView.Columns.Count AndAlso cells.IndexOf(cell) < cells.Count - 1 Then cells.RemoveAt(cells.IndexOf(cell) + 1)
         End Sub
     End Class
 End Class

@@ -873,8 +873,6 @@ Public Class clsFormEventList : Implements IDisposable
         If needAdd Then
             targetRow = New DataGridViewRow
             targetRow.CreateCells(frmEventStatusListDatagrid.dgvShowInfo)
-            ' Mono inserts a cell assigned by index in a row that is not in a grid yet: the row is added first.
-            frmEventStatusListDatagrid.dgvShowInfoRowsAdd(targetRow)
             targetRow.Cells(4) = New DataGridViewCheckBoxCell
             CType(targetRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             targetRow.Cells(5) = New DataGridViewCheckBoxCell
@@ -930,6 +928,10 @@ Public Class clsFormEventList : Implements IDisposable
             targetRow.ReadOnly = True
         Else
             targetRow.ReadOnly = False
+        End If
+
+        If needAdd Then
+            frmEventStatusListDatagrid.dgvShowInfoRowsAdd(targetRow)
         End If
 
         frmEventsPanel.ResumeLayout()
@@ -1165,8 +1167,6 @@ Public Class clsFormEventList : Implements IDisposable
         If frmEventEditDatagrid.dgvShowInfo.Rows.Count = 0 Then
             Dim targetRow As New DataGridViewRow
             targetRow.CreateCells(frmEventEditDatagrid.dgvShowInfo)
-            ' Mono inserts a cell assigned by index in a row that is not in a grid yet: the row is added first.
-            frmEventEditDatagrid.dgvShowInfo.Rows.Insert(0, targetRow)
             ' The single row is frozen at index 0. Every handler reads the new event from Rows(0).
             targetRow.Frozen = True
             targetRow.Cells(0).Tag = Nothing
@@ -1196,6 +1196,7 @@ Public Class clsFormEventList : Implements IDisposable
                 targetRow.Cells(9).Value = 50
             End If
             targetRow.DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
+            frmEventEditDatagrid.dgvShowInfo.Rows.Insert(0, targetRow)
             frmEventEditDatagrid.rowAddPresent = True
             frmEventEditDatagrid.dgvShowInfo.ClearSelection()
         End If

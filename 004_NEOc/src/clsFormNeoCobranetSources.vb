@@ -516,9 +516,6 @@ Public Class clsFormNeoCobranetSources
         rowAdd.Cells(CInt(COLS_EDIT.NAME)).ReadOnly = False
         rowAdd.Cells(CInt(COLS_EDIT.DESCRIPTION)).Value = String.Empty
         rowAdd.Cells(CInt(COLS_EDIT.DESCRIPTION)).ReadOnly = False
-        ' Cells are replaced in column order: Mono inserts a cell assigned by index, and the extra
-        ' cells are dropped from the end when the row is added.
-        rowAdd.Cells(CInt(COLS_EDIT.STREAM_PORT)) = New NumericUpDownCell(1024, 65535, 0, 1, 1, "")
         ' This runs from the constructor, before pShowList has set _isNeoPlus, so the range starts
         ' as the CobraNet one until pShowList calls pSetParams.
         If _isNeoPlus Then
@@ -531,6 +528,7 @@ Public Class clsFormNeoCobranetSources
         rowAdd.Cells(CInt(COLS_EDIT.CHANNEL)).ReadOnly = False
         rowAdd.Cells(CInt(COLS_EDIT.STREAM_IP)).ReadOnly = False
         rowAdd.Cells(CInt(COLS_EDIT.STREAM_IP)).Value = "232.1.1.1"
+        rowAdd.Cells(CInt(COLS_EDIT.STREAM_PORT)) = New NumericUpDownCell(1024, 65535, 0, 1, 1, "")
         rowAdd.Cells(CInt(COLS_EDIT.STREAM_PORT)).ReadOnly = False
         rowAdd.Cells(CInt(COLS_EDIT.STREAM_PORT)).Value = CUShort(5004)
         rowAdd.Cells(CInt(COLS_EDIT.DETAILS)).ReadOnly = True

@@ -511,14 +511,6 @@ Public Class clsFormZalrovioMicsList
     ''' Values are shown as given, except that present colours the row. Permissions decide which
     ''' cells may be edited.
     ''' </summary>
-    ''' <summary>Puts the cell in the row at that column. Mono's Cells(index) = cell inserts it there instead, and the
-    ''' cell it replaces is then taken out.</summary>
-    Private Shared Sub pSetCell(row As DataGridViewRow, index As Integer, cell As DataGridViewCell)
-        Dim count As Integer = row.Cells.Count
-        row.Cells(index) = cell
-        If row.Cells.Count > count Then row.Cells.RemoveAt(index + 1)
-    End Sub
-
     Function pAddZalrovioMicListEntry(ByVal key As String, ByVal id As String, ByVal board As String, ByVal zoneId As String, ByVal name As String, ByVal desc As String, ByVal ACSIdir As String, ByVal ACSIprio As String, ByVal CustomPrio As String, ByVal status As String, ByVal token As String, ByVal fw As String, ByVal update As String, ByVal device As String, ByVal volPA As String, ByVal volVA As String, Optional ByVal present As Boolean = False, Optional ByVal micSuperv As Boolean = False, Optional ByVal btnZone As Boolean = False, Optional ByVal btnGroup As Boolean = False, Optional ByVal installed As Boolean = False, Optional ByVal profileId As String = "") As Integer
 
         Dim dgvMicRow As DataGridViewRow = Nothing
@@ -541,19 +533,19 @@ Public Class clsFormZalrovioMicsList
             'INIT CUSTOM CELLS
 
             '   ZALROVIO DIR CELL
-            pSetCell(dgvMicRow, COLS.ZALROVIO_DIR, New NumericUpDownCell(1, 32, 0, 1, 0))
+            dgvMicRow.Cells(COLS.ZALROVIO_DIR) = New NumericUpDownCell(1, 32, 0, 1, 0)
 
             '   ZALROVIO_PRIO CELL
-            pSetCell(dgvMicRow, COLS.ZALROVIO_PRIO, New NumericUpDownCell(1, 32, 0, 1, 0))
+            dgvMicRow.Cells(COLS.ZALROVIO_PRIO) = New NumericUpDownCell(1, 32, 0, 1, 0)
 
             ' CUSTOM PRIORITY CELL 
-            pSetCell(dgvMicRow, COLS.CUSTOM_PRIO, New NumericUpDownCell(0, 100, 0, 1, 0))
+            dgvMicRow.Cells(COLS.CUSTOM_PRIO) = New NumericUpDownCell(0, 100, 0, 1, 0)
 
             ' PA VOLUME
-            pSetCell(dgvMicRow, COLS.PA_VOL, New NumericUpDownCell(-100, 10, 0, 1, 0, StringResources.DecibeliosAbr))
+            dgvMicRow.Cells(COLS.PA_VOL) = New NumericUpDownCell(-100, 10, 0, 1, 0, StringResources.DecibeliosAbr)
 
             ' VA VOLUME
-            pSetCell(dgvMicRow, COLS.VA_VOL, New NumericUpDownCell(-100, 10, 0, 1, 0, StringResources.DecibeliosAbr))
+            dgvMicRow.Cells(COLS.VA_VOL) = New NumericUpDownCell(-100, 10, 0, 1, 0, StringResources.DecibeliosAbr)
 
         End If
 

@@ -14,7 +14,7 @@ Public Class DevicePage2Tests
             hGui_CalibrateSpeakerLinesImpedance(key, {"1"})
             Assert.True(Said(Txt.SistemaNoEnlazado))
             TestApp.Pump(1200)
-            Assert.Contains("40", Row("0001"))
+            Assert.Contains("40 Ω", Row("0001"))
             Reopen()
             Assert.Equal(40US, Ctrl().DLLReference.NeoConfig.ampSupervisionConfig.zNominal(0))
             units = GoOnline()
@@ -144,7 +144,7 @@ Public Class DevicePage2Tests
             OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_LIVE_SOURCES)
             hGui_SetLiveSourceConfiguration(key, "2", "3", True, "-5")
             TestApp.Pump(1200)
-            Assert.Contains("-5", Row("0002"))
+            Assert.Contains("-5 dB", Row("0002"))
             Reopen()
             With Ext().DLLReference.NeoConfig.zm_ex
                 Assert.Equal({-6, -10, 3}, {CInt(.prioInVol), CInt(.outputs(0).prio_gain), CInt(.liveSources(1).prioLevel)})
@@ -196,6 +196,32 @@ Public Class DevicePage2Tests
             Assert.IsType(Of clsCustomComboBoxDGVCell)(r.Cells(clsFormZalrovioMicsList.COLS.DEVICE))     ' the editor's device list
             Assert.IsType(Of NumericUpDownCell)(r.Cells(clsFormZalrovioMicsList.COLS.VA_VOL))
             Assert.IsType(Of DataGridViewCheckBoxCell)(r.Cells(clsFormZalrovioMicsList.COLS.INSTALLED))
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SpeakerLinesPageSupervisionModeAndProtectionStandInTheirColumns()
+        Try
+            OpenPage(NewSystem().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_SPKLN)
+            Dim r = clsNEOcGUI.frmMain.viewProps.viewSpeakerLinesList.frmSpeakerLinesDatagrid.dgvShowInfo.Rows(0)
+            Assert.IsType(Of clsCustomComboBoxDGVCell)(r.Cells(5))          ' supervision mode
+            Assert.IsType(Of DataGridViewCheckBoxCell)(r.Cells(6))          ' protection
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CobranetSourcesPagePreLinkIsACheckBox()
+        Try
+            OpenPage(NewSystem(STR_SYS_EXT_8250_PLUS, True).Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_AES67_SOURCES)
+            hGui_NeoCobranetAddSource("Radio", "", "100", "1", "", "")
+            TestApp.Pump(1200)
+            Dim page = clsNEOcGUI.frmMain.viewProps.viewNeoCobranetSourcesList
+            Assert.IsType(Of DataGridViewCheckBoxCell)(page.frmListDatagrid.dgvShowInfo.Rows(0).Cells(5))      ' pre-link
+            Assert.IsType(Of NumericUpDownCell)(page.frmEditDatagrid.dgvShowInfo.Rows(0).Cells(3))             ' the new source's port
         Finally
             Close(Nothing)
         End Try

@@ -148,6 +148,26 @@ Public Class EventTests
     End Sub
 
     <Fact>
+    Public Sub SelectingAnEventRowEnablesItsButtons()
+        TestApp.Start()
+        NewProject("127.0.16.1")
+        Try
+            Page(F.FILTER_VAS_EVENTS_CONFIG)
+            EnterEdit()
+            AddEvent()
+            Dim grid = Page(F.FILTER_VAS_EVENTS_CONFIG)
+            grid.ClearSelection()
+            grid.Rows(0).Selected = True
+            Dim l = clsNEOcGUI.frmMain.viewProps.viewEventList
+            Assert.Equal(1, grid.Rows.Count)
+            Assert.True(l.btnDeleteSelectedEvent.Enabled AndAlso l.btnDuplicateSelectedEvent.Enabled AndAlso l.ddbEnableEvents.Enabled AndAlso
+                        l.btnEditSelectedEventConditions.Enabled AndAlso l.btnEditSelectedEventActions.Enabled)
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EventConfirmedOnlineIsKeptOnTheUnitAndATriggerInUseIsNotDeleted()
         TestApp.Start()
         Dim unit = TestApp.StartUnit("127.0.16.2")
