@@ -91,7 +91,7 @@ Public Class MessageTests
         Dim dir = TempDir()
         Try
             Dim ctrl = NewProject("127.0.14.2", True)
-            hGui_AudioMsgUploadList({Wav(dir, "Big1", 120), Wav(dir, "Big2", 120), Wav(dir, "Last", 1)}, TGT.MAIN_CONTROLLER)
+            hGui_AudioMsgUploadList({Wav(dir, "Big1", 340), Wav(dir, "Big2", 340), Wav(dir, "Last", 1)}, TGT.MAIN_CONTROLLER)
             hGui_AudioMsgAbortList({3UI}, {TGT.MAIN_CONTROLLER})
             Assert.Contains("Last.wav: " & R.Abortado, Uploads())
             hGui_AudioMsgRetryList({3UI}, {TGT.MAIN_CONTROLLER})
@@ -125,7 +125,7 @@ Public Class MessageTests
         Try
             Dim ctrl = NewProject("127.0.14.2", True)
             Dim gone = Wav(dir, "Gone", 1)
-            hGui_AudioMsgUploadList({Wav(dir, "Big1", 120), Wav(dir, "Big2", 120), gone, Wav(dir, "Stop", 1), Wav(dir, "Done", 1)}, TGT.MAIN_CONTROLLER)
+            hGui_AudioMsgUploadList({Wav(dir, "Big1", 340), Wav(dir, "Big2", 340), gone, Wav(dir, "Stop", 1), Wav(dir, "Done", 1)}, TGT.MAIN_CONTROLLER)
             IO.File.Delete(gone)                                ' sent after the big ones: it fails
             hGui_AudioMsgAbortList({4UI}, {TGT.MAIN_CONTROLLER})
             TestApp.Wait(Function() ctrl.DLLReference.AudioRecordsTxActiveCount = 0, 30)
