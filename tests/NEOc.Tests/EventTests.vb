@@ -23,13 +23,7 @@ Public Class EventTests
 
     ''' <summary>The unit's events, read as another program would read them.</summary>
     Private Shared Function OnUnit(ip As String) As NEO240EN.sNEO240EN_EVENTS_STATUS
-        Using d As New NEO240EN()
-            d.foConnect(ip, 60000, False, "h16")
-            d.pSetOnline(False)
-            Dim t0 = Date.Now
-            Do While Not d.OnDate AndAlso Date.Now - t0 < TimeSpan.FromSeconds(5) : TestApp.Pump(100) : Loop
-            Return d.NeoConfig.events
-        End Using
+        Return ZoneTests.ReadBack(ip).events
     End Function
 
     ''' <summary>Runs a job that asks for a file in Mono's file dialog, answering it with path.</summary>

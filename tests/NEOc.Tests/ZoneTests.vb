@@ -38,8 +38,7 @@ Public MustInherit Class PageHelp
         Using d As New MELDAREL.Device.NEO240EN()
             d.foConnect(ip, 60000, False, "test")
             d.pSetOnline(False)
-            Dim t0 = Date.Now
-            Do While Not d.OnDate AndAlso Date.Now - t0 < TimeSpan.FromSeconds(5) : TestApp.Pump(100) : Loop
+            TestApp.Wait(Function() d.OnDate)
             Return d.NeoConfig
         End Using
     End Function
@@ -104,6 +103,7 @@ Public Class ZoneTests
             hGui_ZoneEditDisarm("0009", True)
             hGui_MultiZoneEditRouting({"0001", "0009"}, "2:S02")
             hGui_DeleteZones({"0008"})
+            TestApp.Wait(Function() Cells("0009", C.STATUS)(0) = R.Desarmada)     ' the state comes with the unit's next status
             Assert.Equal({"Hall", "Main hall", "-10 dB", "True", "-20 dB", "True", R.Desarmada, "2:S02"},
                          Cells("0009", C.NAME, C.DESC, C.GAIN, C.USE_GAIN_VA, C.GAIN_VA, C.MUTE, C.STATUS, C.SOURCE))
             Assert.Equal("2:S02", Cells("0001", C.SOURCE)(0))
