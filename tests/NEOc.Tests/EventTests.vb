@@ -11,14 +11,7 @@ Public Class EventTests
 
     ''' <summary>New project with one controller at ip; online: linked, reading the unit's values.</summary>
     Private Shared Sub NewProject(ip As String, Optional online As Boolean = False)
-        hGui_NewProject()
-        hGui_AddNewEquipment("neomaster", ip, STR_SYS_CTRL_8060)
-        If online Then
-            General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER).Linked = True
-            hGui_ImportSystemFromProject()
-        End If
-        TestApp.Pump(1500)
-        TestApp.Answered()
+        ZoneTests.NewProject(ip, online)
     End Sub
 
     ''' <summary>The unit's events, read as another program would read them.</summary>

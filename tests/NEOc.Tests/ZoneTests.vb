@@ -11,10 +11,12 @@ Public MustInherit Class PageHelp
         hGui_NewProject()
         hGui_AddNewEquipment("neomaster", ip, STR_SYS_CTRL_8060)
         TestApp.Pump(1000)      ' the page shown refreshes; its wait notice would refuse the link's question
+        TestApp.Wait(Function() Not clsNEOcGUI.frmDialog.Visible)
         Dim ctrl = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
         If online Then
             ctrl.Linked = True
             hGui_ImportSystemFromProject()
+            TestApp.Wait(Function() General.Sistema.WorkMode = Sys.WorkingMode.Online)
             TestApp.Pump(1500)
         End If
         TestApp.Answered()
