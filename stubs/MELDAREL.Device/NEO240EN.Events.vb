@@ -515,8 +515,9 @@ Namespace MELDAREL.Device
         Public Function foSetAddEvent(prio As Byte, condIn As Byte, condOut As Byte, ret As Byte, partialEvent As Boolean, undoChanges As Boolean, vaEvent As Boolean, evacSequence As Boolean, rememberTrig As Boolean, repetitions As Byte, toMin As Byte, toSec As Byte, actions As Byte(), name As String, desc As String, enabled As Boolean) As Collection
             If Not fbEventArgsOk(condIn, condOut, actions) OrElse toSec > 59 Then Return fcBad()
             Dim id As Byte = fbFreeId(NeoConfig.events.eInstalled.Select(Function(e) e.id))
+            ' An event is in use while it runs (the program deletes none that is); this stand-in runs none.
             Dim ev As New sT_EVENT With {.id = id, .uiid = id, .prio = prio, .cond_in = condIn, .cond_out = condOut, .ret = ret, .partialEvent = partialEvent, .undoChanges = undoChanges, .vaEvent = vaEvent, .evacSequence = evacSequence,
-                .rememberTrig = rememberTrig, .repetitions = repetitions, .to_min = toMin, .to_sec = toSec, .actions = CType(actions.Clone(), Byte()), .name = name, .desc = desc, .enabled = enabled, .in_use = True}
+                .rememberTrig = rememberTrig, .repetitions = repetitions, .to_min = toMin, .to_sec = toSec, .actions = CType(actions.Clone(), Byte()), .name = name, .desc = desc, .enabled = enabled}
             Return fcIdResult(fcEvents(Sub()
                                            NeoConfig.events.eInstalled = NeoConfig.events.eInstalled.Concat({ev}).ToArray()
                                            pMarkUse()
@@ -527,7 +528,7 @@ Namespace MELDAREL.Device
             Dim i As Integer = fiFind(NeoConfig.events.eInstalled, Function(e) e.id = id)
             If i < 0 OrElse Not fbEventArgsOk(condIn, condOut, actions) OrElse toSec > 59 Then Return fcBad()
             Dim ev As New sT_EVENT With {.id = id, .uiid = NeoConfig.events.eInstalled(i).uiid, .prio = prio, .cond_in = condIn, .cond_out = condOut, .ret = ret, .partialEvent = partialEvent, .undoChanges = undoChanges, .vaEvent = vaEvent, .evacSequence = evacSequence,
-                .rememberTrig = rememberTrig, .repetitions = repetitions, .to_min = toMin, .to_sec = toSec, .actions = CType(actions.Clone(), Byte()), .name = name, .desc = desc, .enabled = enabled, .in_use = True}
+                .rememberTrig = rememberTrig, .repetitions = repetitions, .to_min = toMin, .to_sec = toSec, .actions = CType(actions.Clone(), Byte()), .name = name, .desc = desc, .enabled = enabled, .in_use = NeoConfig.events.eInstalled(i).in_use}
             Return fcEvents(Sub()
                                 NeoConfig.events.eInstalled(i) = ev
                                 pMarkUse()

@@ -155,7 +155,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub EventConfirmedOnlineIsKeptOnTheUnitAndATriggerInUseIsNotDeleted()
+    Public Sub EventConfirmedOnlineIsKeptOnTheUnitATriggerInUseIsNotDeletedAndAnEventNotRunningIs()
         TestApp.Start()
         Dim unit = TestApp.StartUnit("127.0.16.2")
         Try
@@ -183,6 +183,13 @@ Public Class EventTests
             hGui_EventsAddTrigger("", "t3", "", R.ECIentrada, 4, Nothing, Nothing)
             hGui_ExitEventsEditMode(False)
             Assert.Single(OnUnit("127.0.16.2").tInstalled)
+
+            ' An event that is not running (in use) is deleted.
+            EnterEdit()
+            Settle()
+            hGui_EventsDeleteEvent({"1"})
+            hGui_ExitEventsEditMode(True)
+            Assert.Empty(OnUnit("127.0.16.2").eInstalled)
         Finally
             Close()
             unit.Kill()
