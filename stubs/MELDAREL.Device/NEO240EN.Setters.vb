@@ -880,10 +880,25 @@ Namespace MELDAREL.Device
                              Dim id As Integer = 2       ' 1 is the controller's (and its backup's)
                              Do While l.Any(Function(s) s.id = id) : id += 1 : Loop
                              Dim first As Integer = NeoConfig.deviceInfo.outputsCount + l.Sum(Function(s) CInt(s.outputsCount)) + 1
-                             l.Add(New sNEO240EN_FLEXNET_SLAVE With {.id = CByte(id), .IP = b, .modelCode = model, .outputsCount = CByte(fiOutputsCount(model)), .firstOutputId = CUShort(first)})
+                             l.Add(New sNEO240EN_FLEXNET_SLAVE With {.id = CByte(id), .IP = b, .modelCode = model, .meldarelDeviceCode = fbFlexnetDeviceCode(ip), .outputsCount = CByte(fiOutputsCount(model)), .firstOutputId = CUShort(first)})
                              NeoConfig.flexnetSlaves = l.ToArray()
                              pUpdateSystemOutputs()
                          End Sub, "flexnet add " & ip)
+        End Function
+
+        ''' <summary>The device code of the extension at ip, from what it reports of itself over the link (its model, a plus
+        ''' one when its model name ends in "+"); 0 while it does not answer. The codes are invented, like the stand-in's other
+        ''' codes: the extension models in the enum's order from 11, the plus ones from 18 (the program takes 11-16 and 18-21).</summary>
+        Private Shared Function fbFlexnetDeviceCode(ip As String) As Byte
+            Using ext As New NEO240EN
+                ext.foConnect(ip, 60000, False, "flexnet")
+                Dim t As Date = Now.AddSeconds(1)
+                Do Until ext.Connected OrElse Now > t : Threading.Thread.Sleep(20) : Loop
+                If Not ext.Connected Then Return 0
+                Dim m As NEO_DEVICE_MODELS = CType(ext._unitModel, NEO_DEVICE_MODELS)
+                If ext._unitModelName.EndsWith("+") Then Return CByte(18 + Array.IndexOf({NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500_L}, m))
+                Return CByte(11 + Array.IndexOf({NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8120, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500_L, NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250_L}, m))
+            End Using
         End Function
         Public Function foSetUnlinkFlexnetDevice(id As Byte) As Collection
             If Not NeoConfig.flexnetSlaves.Any(Function(s) s.id = id) Then Return fcBad()

@@ -355,7 +355,7 @@ Namespace MELDAREL.Device
             c.flexnetSlaves = New sNEO240EN_FLEXNET_SLAVE() {}
             c.vcc = New sNEO240EN_VCC() {}
             c.zalrovio = New sNEO240EN_ZALROVIO With {.busConfiguredMode = ZALROVIO_BUS_MODES.AUTO_DETECTION, .devices = New sNEO240EN_ZALROVIO_DEVICE() {}, .devicesV2 = New sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO() {}, .discovered = New sNEO240EN_ZALROVIO_DISCOVERED() {}}
-            c.acsinetConfig = New stACSINET_CONFIG With {.domainName = String.Empty, .senderUIDList = New UInteger(127) {}, .senderCfgFlagsList = New Byte(127) {}}
+            c.acsinetConfig = New stACSINET_CONFIG With {.domainName = String.Empty, .concurrency = 1, .senderUIDList = New UInteger(127) {}, .senderCfgFlagsList = New Byte(127) {}}
             c.acsinetRuntime.acsinetSenderStatusList = New stACSINET_SENDER_STATUS() {}
             c.reles = New Boolean(n - 1) {}     ' one relay per override output (ioPins.ov)
             Return c

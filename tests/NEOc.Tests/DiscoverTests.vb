@@ -138,4 +138,25 @@ Public Class DiscoverTests
             Close(units)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ImportsANeoPlusSystemWithItsPlusExtension()
+        Dim units = {TestApp.StartUnit("127.0.12.10", 1), TestApp.StartUnit("127.0.12.11", 4)}     ' NEO8060+, NEO8250+
+        Try
+            NewProject()
+            hGui_DiscoverFromHereToThere("127.0.12.10", "127.0.12.11")
+            Dim dc = Seen("127.0.12.10"), de = Seen("127.0.12.11")
+            hGui_ImportSystemFromDevice(dc)
+            hGui_AddNewLiveEquipment(de)                    ' the controller's FlexNet table takes it
+            hGui_CloseProject(False)
+            hGui_NewProject()                               ' a new project imports the system again: with its extension
+            replies.Clear()
+            hGui_DiscoverThis("127.0.12.10")
+            hGui_ImportSystemFromDevice(Seen("127.0.12.10"))
+            TestApp.Wait(Function() General.Sistema.Equipment.OfType(Of NEOExtension).Any())
+            Assert.Equal({"127.0.12.11", "neoextensionplus"}, General.Sistema.Equipment.OfType(Of NEOExtension).Select(Function(x) {x.IP, x.Type}).Single())
+        Finally
+            Close(units)
+        End Try
+    End Sub
 End Class
