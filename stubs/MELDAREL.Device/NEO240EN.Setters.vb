@@ -562,8 +562,10 @@ Namespace MELDAREL.Device
 
         ''' <summary>Measures of the lines as the unit reports them: the loads on its lines (ohms; the unit's file
         ''' lines.txt, one speaker line per text line; a line without a load is not measured). Flags: 0x80 within the
-        ''' tolerances of the nominal impedance, 0x20 above (open), 0x40 below (short).</summary>
+        ''' tolerances of the nominal impedance, 0x20 above (open), 0x40 below (short). The data holds one entry per
+        ''' output line, also when the unit can't be reached (the last measures, or none).</summary>
         Public Function foGetAmpSupervisionData(what As Integer) As Collection
+            If ampSupervisionData.ch.Length <> NeoConfig.deviceInfo.outputsCount Then ampSupervisionData.ch = New sAMP_SUPERVISION_CH(NeoConfig.deviceInfo.outputsCount - 1) {}
             If Not Connected Then Return Result(NEO_RESULT.CONN_ERR)
             Dim z As Integer() = fiLineLoads()
             ampSupervisionData.ch = New sAMP_SUPERVISION_CH(z.Length - 1) {}
@@ -613,7 +615,7 @@ Namespace MELDAREL.Device
             If Not fbLine(line) OrElse mode > 3 Then Return fcBad()
             Return fcSet(Sub()
                              With NeoConfig.ampSupervisionConfig
-                                 .lineZmeasEnable(line - 1) = mode = 1
+                                 .lineZmeasEnable(line - 1) = mode > 0     ' the A/B and class A modes measure the impedance too
                                  .lineAbModeEnable(line - 1) = mode = 2
                                  .lineClassAModeEnable(line - 1) = mode = 3
                              End With
@@ -877,8 +879,7 @@ Namespace MELDAREL.Device
             If b Is Nothing OrElse NeoConfig.flexnetSlaves.Any(Function(s) s.IP IsNot Nothing AndAlso s.IP.SequenceEqual(b)) Then Return fcBad()
             Return fcSet(Sub()
                              Dim l As List(Of sNEO240EN_FLEXNET_SLAVE) = NeoConfig.flexnetSlaves.ToList()
-                             Dim id As Integer = 2       ' 1 is the controller's (and its backup's)
-                             Do While l.Any(Function(s) s.id = id) : id += 1 : Loop
+                             Dim id As Integer = l.Count + 2     ' 1 is the controller's (and its backup's); ids run on from 2
                              Dim first As Integer = NeoConfig.deviceInfo.outputsCount + l.Sum(Function(s) CInt(s.outputsCount)) + 1
                              l.Add(New sNEO240EN_FLEXNET_SLAVE With {.id = CByte(id), .IP = b, .modelCode = model, .meldarelDeviceCode = fbFlexnetDeviceCode(ip), .outputsCount = CByte(fiOutputsCount(model)), .firstOutputId = CUShort(first)})
                              NeoConfig.flexnetSlaves = l.ToArray()
@@ -916,7 +917,8 @@ Namespace MELDAREL.Device
         End Function
 
         ''' <summary>The controller's output table holds the outputs of the system: its own, then each extension's
-        ''' numbered on (an extension keeps its outputs' values when the ones before it go).</summary>
+        ''' numbered on (an extension keeps its outputs' values when the ones before it go). The extensions' FlexNet ids
+        ''' run on from 2 in the table's order, so they shift down when one before them goes.</summary>
         Private Sub pUpdateSystemOutputs()
             Dim own As Integer = NeoConfig.deviceInfo.outputsCount
             Dim l As New List(Of sT_OUTPUT_STATUS)(NeoConfig.zm.outputs.Take(own))
@@ -929,6 +931,7 @@ Namespace MELDAREL.Device
                     l.Add(o)
                 Next
                 NeoConfig.flexnetSlaves(k).firstOutputId = CUShort(nextId)
+                NeoConfig.flexnetSlaves(k).id = CByte(k + 2)
             Next
             NeoConfig.zm.outputs = l.ToArray()
         End Sub
