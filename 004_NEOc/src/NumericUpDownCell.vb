@@ -381,6 +381,13 @@ Class NumericUpDownEditingControl : Inherits NumericUpDown : Implements IDataGri
         MyBase.OnTextBoxTextChanged(source, e)
     End Sub
 
+    ' Mono's UpdateEditText leaves ChangingText set when it writes the text already shown (no TextChanged clears it),
+    ' and the next typed text is then not taken as the user's: Value keeps the old number. Windows clears it each time.
+    Protected Overrides Sub UpdateEditText()
+        MyBase.UpdateEditText()
+        ChangingText = False
+    End Sub
+
     Protected Overrides Function ProcessKeyEventArgs(ByRef m As Message) As Boolean
         Dim tb As System.Windows.Forms.TextBox = CType(Me.Controls(1), System.Windows.Forms.TextBox)
         If tb IsNot Nothing Then

@@ -329,4 +329,32 @@ Public Class DevicePage2Tests
             Close(Nothing)
         End Try
     End Sub
+
+    ''' <summary>Keys typed into the cell's editor, as its text box gets them from the window system.</summary>
+    Private Shared Sub TypeKeys(g As DataGridView, text As String)
+        Dim tb = g.EditingControl.Controls.OfType(Of TextBox).First(), wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each ch In text
+            For Each msg In {&H100, &H102, &H101}      ' WM_KEYDOWN, WM_CHAR, WM_KEYUP
+                wndProc.Invoke(tb, {Message.Create(tb.Handle, msg, New IntPtr(AscW(ch)), IntPtr.Zero)})
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Aes67TransmissionPageOfTheControllerTakesATypedStreamId()
+        Try
+            NewSystem(STR_SYS_EXT_4500_L_PLUS, True)
+            TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)      ' the page opens editable
+            OpenPage(Ctrl().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_AES67_TRANSMISSION)
+            Dim g = clsNEOcGUI.frmMain.viewProps.viewNeoCnBroadcast.frmDatagrid.dgvShowInfo
+            g.CurrentCell = g.Rows(3).Cells(2)      ' a double click on the stream id's value (1, the least)
+            g.BeginEdit(True)
+            TypeKeys(g, "7")
+            ClickCell(g, 1, 6)                      ' a click elsewhere
+            Assert.Equal(7US, Ctrl().DLLReference.NeoConfig.zm.cnBroadcast.bundle)
+            Assert.Contains("7", Row(Txt.AES67IdStreamTransmision))
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
 End Class
