@@ -37,7 +37,7 @@ Namespace MELDAREL.Device
 
         Private ReadOnly _model As NEO_DEVICE_MODELS
         Private Shared _uiSync As SynchronizationContext
-        Private ReadOnly _sync As SynchronizationContext = fUiSync()
+        Private _sync As SynchronizationContext = fUiSync()
         Private _online As Boolean
         Private _onDate As Boolean
         Private _offlineCopy As Byte()          ' project values kept while online
@@ -66,7 +66,8 @@ Namespace MELDAREL.Device
             info.AddValue("config", fbSerialize(NeoConfig))
         End Sub
 
-        ''' <summary>The UI thread's context; an instance read from a project file on another thread takes it too.</summary>
+        ''' <summary>The UI thread's context; an instance read from a project file on another thread takes it too, or, when
+        ''' none was made on the UI thread before, takes it when the program sets it on line (pSetOnline, on the UI thread).</summary>
         Private Shared Function fUiSync() As SynchronizationContext
             If SynchronizationContext.Current IsNot Nothing Then _uiSync = SynchronizationContext.Current
             Return _uiSync
@@ -151,6 +152,7 @@ Namespace MELDAREL.Device
         ''' <summary>Goes on line. With update, uploads these (offline) values to the unit, else reads the unit's.</summary>
         Public Function pSetOnline(Optional update As Boolean = False, Optional etxFwMin As Integer = 0, Optional unused As Integer = 0, Optional etxFwExpected As Integer = 0) As Collection
             If _link Is Nothing Then Return Result(NEO_RESULT.CONN_ERR)
+            If _sync Is Nothing Then _sync = fUiSync()
             If Not _online Then _offlineCopy = fbSerialize(NeoConfig)
             _online = True
             If update Then
