@@ -238,10 +238,22 @@ Public Class NumericUpDownCell : Inherits System.Windows.Forms.DataGridViewTextB
     End Function
 End Class
 
+''' <summary>
+''' NumericUpDown that takes a typed number under Mono. Mono's UpdateEditText leaves ChangingText set when it
+''' writes the text already shown (no TextChanged clears it), and the next typed text is then not taken as the
+''' user's: Value keeps the old number. Windows clears it each time.
+''' </summary>
+Public Class clsNumericUpDown : Inherits NumericUpDown
+    Protected Overrides Sub UpdateEditText()
+        MyBase.UpdateEditText()
+        ChangingText = False
+    End Sub
+End Class
+
 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 ' The editing control must implement the IDataGridViewEditingControl
 ' interface.
-Class NumericUpDownEditingControl : Inherits NumericUpDown : Implements IDataGridViewEditingControl
+Class NumericUpDownEditingControl : Inherits clsNumericUpDown : Implements IDataGridViewEditingControl
     Private dataGridViewControl As DataGridView
     Private valueIsChanged As Boolean = False
     Private rowIndexNum As Integer
@@ -379,13 +391,6 @@ Class NumericUpDownEditingControl : Inherits NumericUpDown : Implements IDataGri
 
     Protected Overrides Sub OnTextBoxTextChanged(ByVal source As Object, ByVal e As EventArgs)
         MyBase.OnTextBoxTextChanged(source, e)
-    End Sub
-
-    ' Mono's UpdateEditText leaves ChangingText set when it writes the text already shown (no TextChanged clears it),
-    ' and the next typed text is then not taken as the user's: Value keeps the old number. Windows clears it each time.
-    Protected Overrides Sub UpdateEditText()
-        MyBase.UpdateEditText()
-        ChangingText = False
     End Sub
 
     Protected Overrides Function ProcessKeyEventArgs(ByRef m As Message) As Boolean

@@ -145,7 +145,7 @@ Public Class clsFormPrioConfig
          End With
          .Controls.Add(lblPrioInputGain)
 
-         nudPrioInputGain = New NumericUpDown
+         nudPrioInputGain = New clsNumericUpDown
          ' Range is -100 to 12. pSetPrioInputGain ignores values outside it.
          nudPrioInputGain.Maximum = 12
          nudPrioInputGain.Minimum = -100

@@ -33,7 +33,7 @@ Partial Class clsFrmDialog
         Me.lblProgressTextUnder = New System.Windows.Forms.Label()
         Me.lblProgressTextOver = New System.Windows.Forms.Label()
         Me.lblNudValue = New System.Windows.Forms.Label()
-        Me.nudValue = New System.Windows.Forms.NumericUpDown()
+        Me.nudValue = New clsNumericUpDown()
         Me.pnlProgressBarContainer = New System.Windows.Forms.Panel()
         Me.pnlProgressBar = New System.Windows.Forms.Panel()
         Me.cbxOption = New System.Windows.Forms.CheckBox()

@@ -131,6 +131,23 @@ Public Class DevicePage2Tests
     End Sub
 
     <Fact>
+    Public Sub OutputDelaysEditorTakesADelayTypedAsOneKey()
+        Try
+            NewSystem(STR_SYS_EXT_4500_L)
+            OpenPage(Ext().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOEXT_OUTCH_DELAYS)
+            InEditor(AddressOf clsNEOcGUI.frmMain.viewProps.viewNeoOutputDelays.pOpenOutputDelaysEditor,
+                     Sub(f)
+                         Dim nud = Ctl(Of NumericUpDown)(f, "nudDelay1")
+                         nud.Controls.OfType(Of TextBox).First().SelectAll()
+                         TypeKeys(nud, "5")         ' the delay at 0 becomes 5
+                     End Sub)
+            Assert.Equal(5, Ext().DLLReference.NeoConfig.adau.outputDelay.valueMs(0))
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PriorityAndLiveSourcesPagesOfA4CNExtensionAreSavedAndReachTheUnit()
         Dim units As Process() = Nothing
         Try
@@ -330,9 +347,9 @@ Public Class DevicePage2Tests
         End Try
     End Sub
 
-    ''' <summary>Keys typed into the cell's editor, as its text box gets them from the window system.</summary>
-    Private Shared Sub TypeKeys(g As DataGridView, text As String)
-        Dim tb = g.EditingControl.Controls.OfType(Of TextBox).First(), wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+    ''' <summary>Keys typed into a numeric box (a cell's editor or a window's), as its text box gets them from the window system.</summary>
+    Private Shared Sub TypeKeys(nud As Control, text As String)
+        Dim tb = nud.Controls.OfType(Of TextBox).First(), wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         For Each ch In text
             For Each msg In {&H100, &H102, &H101}      ' WM_KEYDOWN, WM_CHAR, WM_KEYUP
                 wndProc.Invoke(tb, {Message.Create(tb.Handle, msg, New IntPtr(AscW(ch)), IntPtr.Zero)})
@@ -349,7 +366,7 @@ Public Class DevicePage2Tests
             Dim g = clsNEOcGUI.frmMain.viewProps.viewNeoCnBroadcast.frmDatagrid.dgvShowInfo
             g.CurrentCell = g.Rows(3).Cells(2)      ' a double click on the stream id's value (1, the least)
             g.BeginEdit(True)
-            TypeKeys(g, "7")
+            TypeKeys(g.EditingControl, "7")
             ClickCell(g, 1, 6)                      ' a click elsewhere
             Assert.Equal(7US, Ctrl().DLLReference.NeoConfig.zm.cnBroadcast.bundle)
             Assert.Contains("7", Row(Txt.AES67IdStreamTransmision))
