@@ -204,7 +204,7 @@ Public Class clsActionEditor : Implements IDisposable
 
     Private Function foAddNumeric(text As String, min As Integer, max As Integer) As NumericUpDown
         foAddLabel(text)
-        Dim nud As New NumericUpDown With {.Minimum = min, .Maximum = max, .Width = 70}
+        Dim nud As New clsNumericUpDown With {.Minimum = min, .Maximum = max, .Width = 70}
         _pnlValues.Controls.Add(nud)
         Return nud
     End Function

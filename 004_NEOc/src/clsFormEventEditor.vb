@@ -454,7 +454,7 @@ Public Class clsFormEventEditor : Implements IDisposable
         _frmEventItems.pnlTopBar.Controls.Add(_lblText1)
 
         '## Valor
-        _nudValue = New NumericUpDown With {
+        _nudValue = New clsNumericUpDown With {
                     .Top = 3,
                     .Left = _lblText1.Right + 5,
                     .Maximum = 100,

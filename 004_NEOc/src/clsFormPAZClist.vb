@@ -132,7 +132,7 @@ Public Class clsFormPAZClist
                 .TextAlign = ContentAlignment.MiddleCenter
                 .Padding = New Padding(0, 4, 8, 0)
             End With
-            nudAddr = New NumericUpDown
+            nudAddr = New clsNumericUpDown
             With nudAddr
                 .Width = 35
                 ' Addresses that can be picked for a new controller run from 0 to 7.
@@ -148,7 +148,7 @@ Public Class clsFormPAZClist
                 .TextAlign = ContentAlignment.MiddleCenter
                 .Padding = New Padding(0, 4, 8, 0)
             End With
-            nudZone = New NumericUpDown
+            nudZone = New clsNumericUpDown
             With nudZone
                 .Width = 35
                 ' This is only a placeholder range. hNudZoneGotFocus resets Maximum to the

@@ -226,7 +226,7 @@ Public Class clsFormSpeakerLinesList
                 End With
                 .Controls.Add(lblImpLowerTolerance)
 
-                nudImpLowerTolerance = New NumericUpDown
+                nudImpLowerTolerance = New clsNumericUpDown
                 With nudImpLowerTolerance
                     .Maximum = 12
                     .Minimum = -100
@@ -256,7 +256,7 @@ Public Class clsFormSpeakerLinesList
                 End With
                 .Controls.Add(lblImpUpperTolerance)
 
-                nudImpUpperTolerance = New NumericUpDown
+                nudImpUpperTolerance = New clsNumericUpDown
                 With nudImpUpperTolerance
                     .Maximum = 12
                     .Minimum = -100
