@@ -238,7 +238,7 @@ Public Class NumericUpDownTypeEditor
             End If
             Dim attr As MinMaxAttribute = context.PropertyDescriptor.Attributes(GetType(MinMaxAttribute))
             If attr IsNot Nothing Then
-                Dim nud As New clsNumericUpDown()
+                Dim nud As New System.Windows.Forms.NumericUpDown()
                 nud.Size = New Size(60, 120)
                 nud.Minimum = attr.Min
                 nud.Maximum = attr.Max
