@@ -879,9 +879,8 @@ Namespace MELDAREL.Device
             If b Is Nothing OrElse NeoConfig.flexnetSlaves.Any(Function(s) s.IP IsNot Nothing AndAlso s.IP.SequenceEqual(b)) Then Return fcBad()
             Return fcSet(Sub()
                              Dim l As List(Of sNEO240EN_FLEXNET_SLAVE) = NeoConfig.flexnetSlaves.ToList()
-                             Dim id As Integer = l.Count + 2     ' 1 is the controller's (and its backup's); ids run on from 2
                              Dim first As Integer = NeoConfig.deviceInfo.outputsCount + l.Sum(Function(s) CInt(s.outputsCount)) + 1
-                             l.Add(New sNEO240EN_FLEXNET_SLAVE With {.id = CByte(id), .IP = b, .modelCode = model, .meldarelDeviceCode = fbFlexnetDeviceCode(ip), .outputsCount = CByte(fiOutputsCount(model)), .firstOutputId = CUShort(first)})
+                             l.Add(New sNEO240EN_FLEXNET_SLAVE With {.IP = b, .modelCode = model, .meldarelDeviceCode = fbFlexnetDeviceCode(ip), .outputsCount = CByte(fiOutputsCount(model)), .firstOutputId = CUShort(first)})
                              NeoConfig.flexnetSlaves = l.ToArray()
                              pUpdateSystemOutputs()
                          End Sub, "flexnet add " & ip)
@@ -918,7 +917,8 @@ Namespace MELDAREL.Device
 
         ''' <summary>The controller's output table holds the outputs of the system: its own, then each extension's
         ''' numbered on (an extension keeps its outputs' values when the ones before it go). The extensions' FlexNet ids
-        ''' run on from 2 in the table's order, so they shift down when one before them goes.</summary>
+        ''' run on from 2 in the table's order (1 is the controller's and its backup's), so they shift down when one
+        ''' before them goes.</summary>
         Private Sub pUpdateSystemOutputs()
             Dim own As Integer = NeoConfig.deviceInfo.outputsCount
             Dim l As New List(Of sT_OUTPUT_STATUS)(NeoConfig.zm.outputs.Take(own))
