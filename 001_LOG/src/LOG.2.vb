@@ -249,11 +249,15 @@ Partial Public Class LOG
     Function LogBetweenDates(startDate as Date, endDate as Date, Optional file As String = "") As Collection
 
         ' CInt rounds TotalDays to the nearest integer, with halves going to the even value. A
-        ' 1.5-day span gives 2 and a 2.5-day span gives 2. Only the span is passed on, not the
-        ' dates themselves. An endDate earlier than startDate gives a negative count.
+        ' 1.5-day span gives 2 and a 2.5-day span gives 2. The span sets the day window of the
+        ' text output; the records returned are those of the days from startDate to endDate,
+        ' both whole days included. An endDate earlier than startDate gives a negative count.
         Dim numberOfDays As Integer = CInt((endDate - startDate).TotalDays)
 
-        Return LogOfLastNDays (numberOfDays, file)
+        LogOfLastNDays (numberOfDays, file)
+        Dim l As New List (Of LogEntry)
+        If _log IsNot Nothing Then l = _log.FindAll(Function(le As LogEntry) le.fecha >= startDate.Date And le.fecha <= endDate.Date.AddDays(1))
+        Return ListLogEntry2CollectionLogRecord (l)
 
     End function
 
@@ -317,6 +321,10 @@ Partial Public Class LOG
         ' is requested and Nothing is returned.
         If (filen IsNot Nothing) Then
             'sets transfer events
+            RemoveHandler neo.udp_file_transfer_ok, AddressOf FileTransferOk
+            RemoveHandler neo.udp_file_transfer_error, AddressOf FileTransferKo
+            RemoveHandler neo.udp_file_transfer_aborted, AddressOf FileTransferAborted
+            RemoveHandler neo.udp_file_transfer_denied, AddressOf FileTransferDenied
             AddHandler neo.udp_file_transfer_ok, AddressOf FileTransferOk
             AddHandler neo.udp_file_transfer_error, AddressOf FileTransferKo
             AddHandler neo.udp_file_transfer_aborted, AddressOf FileTransferAborted
@@ -347,6 +355,7 @@ Partial Public Class LOG
         If (File.Exists (paLogFilename)) Then
 
             reader = New StreamReader(paLogFilename)
+            Try
             line = reader.ReadLine
 
             While line IsNot Nothing
@@ -384,7 +393,9 @@ Partial Public Class LOG
                 line = reader.ReadLine
             End While
 
-            reader.Close()
+            Finally
+                reader.Close()
+            End Try
         End if
 
         Return lsResult
@@ -558,9 +569,9 @@ Partial Public Class LOG
 
     Private Sub FileTransferOk()
 
-        Try
+        Static running As Boolean = False
 
-            Static running As Boolean = False
+        Try
 
             If running Then
                 Return
@@ -578,7 +589,8 @@ Partial Public Class LOG
             running = False
 
         Catch ex As Exception
-
+            running = False
+            RaiseEvent FileDownloadError()
         End Try
 
     End Sub
