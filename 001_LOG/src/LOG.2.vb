@@ -256,7 +256,7 @@ Partial Public Class LOG
 
         LogOfLastNDays (numberOfDays, file)
         Dim l As New List (Of LogEntry)
-        If _log IsNot Nothing Then l = _log.FindAll(Function(le As LogEntry) le.fecha >= startDate.Date And le.fecha <= endDate.Date.AddDays(1))
+        If _log IsNot Nothing Then l = _log.FindAll(Function(le As LogEntry) le.fecha >= startDate.Date And le.fecha < endDate.Date.AddDays(1))
         Return ListLogEntry2CollectionLogRecord (l)
 
     End function

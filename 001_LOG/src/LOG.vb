@@ -150,7 +150,7 @@ Public Class LOG
             If (disposing) Then
                 _disposed = True
                 _id = 0
-                _log.Clear()
+                If _log IsNot Nothing Then _log.Clear()
                 _log = Nothing
                 _logBinFile = Nothing
                 _neoDeviceName = Nothing
@@ -298,17 +298,20 @@ Public Class LOG
     Public Function LogBetweenDates(startDate As DateTime, endDate As DateTime,
                                     Optional file As String = "") As Collection
         ' CInt rounds to the nearest whole number, with halves going to even, so 2.5 days becomes
-        ' 2 and 3.5 becomes 4. Only the length of the span is passed on, and LogOfLastNDays counts
-        ' it back from today.
+        ' 2 and 3.5 becomes 4. The length of the span sets the day window used by the exports,
+        ' and the returned entries are those of the days from startDate to endDate, both whole
+        ' days included, as LogOfLastNDays counts days.
         Dim c As Integer = CInt((endDate - startDate).TotalDays)
-        Return LogOfLastNDays(c, file)
+        LogOfLastNDays(c, file)
+        Dim l As New List(Of LogEntry)
+        If Not IsNothing(_log) Then l = _log.FindAll(Function(le As LogEntry) le.fecha >= startDate.Date And le.fecha < endDate.Date.AddDays(1))
+        Return ListLogEntry2CollectionLogRecord(l)
     End Function
 
 
     Public Sub Log2Json(FileName As String)
-        ' Errors are skipped statement by statement, so a failure can leave the JSON file
-        ' unwritten or partly written without telling the caller.
-        On Error Resume Next
+        ' Errors are passed on to the caller.
+        On Error GoTo 0
         Dim log As New JsonLogFile
         '' pasamos la colección a un array
         Dim c As Collection = LogOfLastNDays(_numberOfDays)
@@ -329,12 +332,13 @@ Public Class LOG
         log.logType = _logType
         log.numberOfDays = _numberOfDays
 
-        Dim file As New StreamWriter(FileName)
-        file.Write(JsonConvert.SerializeObject(log))
-        file.Close()
+        Dim json As String = JsonConvert.SerializeObject(log)
+        Using file As New StreamWriter(FileName)
+            file.Write(json)
+        End Using
     End Sub
     Public Function Json2Log(FileName As String) As JsonLogFile
-        On Error Resume Next
+        On Error GoTo 0
         Dim file As New StreamReader(FileName)
         Dim buffer As String = ""
         Dim json As String = ""
@@ -424,6 +428,10 @@ Public Class LOG
         If Not neoFileName Is Nothing Then
             ' Completion arrives through these handlers. FileTransferOk decodes the file named by
             ' logFile into _log before raising FileDownloadFinished.
+            RemoveHandler neo.udp_file_transfer_ok, AddressOf FileTransferOk
+            RemoveHandler neo.udp_file_transfer_error, AddressOf FileTransferKo
+            RemoveHandler neo.udp_file_transfer_aborted, AddressOf FileTransferAborted
+            RemoveHandler neo.udp_file_transfer_denied, AddressOf FileTransferDenied
             AddHandler neo.udp_file_transfer_ok, AddressOf FileTransferOk
             AddHandler neo.udp_file_transfer_error, AddressOf FileTransferKo
             AddHandler neo.udp_file_transfer_aborted, AddressOf FileTransferAborted
@@ -451,7 +459,7 @@ Public Class LOG
         Dim logCollection As New Collection
         If File.Exists(paLogFilename) Then
             sr = New StreamReader(paLogFilename)
-
+            Try
             Do
                 fileLine = sr.ReadLine
 
@@ -491,7 +499,9 @@ Public Class LOG
                 End If
 
             Loop
-            sr.Close()
+            Finally
+                sr.Close()
+            End Try
 
         End If
 
@@ -636,20 +646,20 @@ Public Class LOG
 #Region "Events"
     Private Sub FileTransferOk()
 
+        ' Drops a re-entrant notification while the decode is running. When decoding fails,
+        ' FileDownloadError is raised instead of FileDownloadFinished.
+        Static bInProgress As Boolean = False
+        If (bInProgress) Then Exit Sub
+        bInProgress = True
         Try
-
-            ' Drops a re-entrant notification while the decode is running. Any exception is
-            ' swallowed, so FileDownloadFinished is not raised when decoding fails.
-            Static bInProgress As Boolean = False
-            If (bInProgress) Then Exit Sub
-            bInProgress = True
             Logfile2list()
 
             RaiseEvent FileDownloadFinished()
 
-            bInProgress = False
         Catch ex As Exception
-
+            RaiseEvent FileDownloadError()
+        Finally
+            bInProgress = False
         End Try
 
     End Sub
