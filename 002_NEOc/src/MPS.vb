@@ -159,7 +159,7 @@ Public Class MPS
         Set(value As String)
             ' Stores only numeric text from 1 to 32, exactly as typed. Other values are ignored
             ' silently. The initial "0" cannot be set back once replaced.
-            If (IsNumeric(value) AndAlso (CInt(value) >= 1 And CInt(value) <= 32)) Then
+            If (IsNumeric(value) AndAlso (Math.Round(CDbl(value)) >= 1 And Math.Round(CDbl(value)) <= 32)) Then
                 _address = value
             End If
         End Set
@@ -174,7 +174,7 @@ Public Class MPS
         End Get
         Set(value As String)
             ' Applies the same 1 to 32 filter as Address.
-            If (IsNumeric(value) AndAlso (CInt(value) >= 1 And CInt(value) <= 32)) Then _priority = value
+            If (IsNumeric(value) AndAlso (Math.Round(CDbl(value)) >= 1 And Math.Round(CDbl(value)) <= 32)) Then _priority = value
         End Set
     End Property
 
