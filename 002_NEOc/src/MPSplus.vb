@@ -159,7 +159,7 @@ Public Class MPSplus
         Set(value As String)
             ' Accepts only numeric text from 1 to 32 and stores it verbatim. Anything else is
             ' ignored silently, so the starting "0" cannot be restored.
-            If (IsNumeric(value) AndAlso (CInt(value) >= 1 And CInt(value) <= 32)) Then
+            If (IsNumeric(value) AndAlso CDbl(value) >= 0 AndAlso CDbl(value) <= 33 AndAlso (CInt(value) >= 1 And CInt(value) <= 32)) Then
                 _address = value
             End If
         End Set
@@ -174,7 +174,7 @@ Public Class MPSplus
         End Get
         Set(value As String)
             ' Uses the same 1 to 32 filter as Address.
-            If (IsNumeric(value) AndAlso (CInt(value) >= 1 And CInt(value) <= 32)) Then _priority = value
+            If (IsNumeric(value) AndAlso CDbl(value) >= 0 AndAlso CDbl(value) <= 33 AndAlso (CInt(value) >= 1 And CInt(value) <= 32)) Then _priority = value
         End Set
     End Property
 
