@@ -211,10 +211,10 @@ Public Class NEXO_ZALROVIO
         Set(ByVal value As String)
             ' Valid range is 1 to 32. Anything else, or non-numeric text, is dropped without
             ' error, so the initial "0" cannot be restored through this setter. Example: "0" and
-            ' "33" are rejected, "12" is stored. "32.5" rounds to 32 in CInt and is stored as
-            ' "32.5".
-            If IsNumeric(value) Then
-                If CInt(value) >= 1 And CInt(value) <= 32 Then Me._address = value
+            ' "33" are rejected, "12" is stored. "32.5" is not a whole number and is rejected.
+            Dim n As Integer
+            If Integer.TryParse(value, n) Then
+                If n >= 1 And n <= 32 Then Me._address = value
             End If
         End Set
     End Property
@@ -228,10 +228,10 @@ Public Class NEXO_ZALROVIO
             Return Me._priority
         End Get
         Set(ByVal value As String)
-            ' Same 1 to 32 check as Address. A number beyond the Integer range, e.g. "1e20", makes
-            ' CInt throw OverflowException rather than being ignored.
+            ' Same 1 to 32 check as Address. A number beyond the Integer range, e.g. "1e20", is
+            ' ignored.
             If IsNumeric(value) Then
-                If CInt(value) >= 1 And CInt(value) <= 32 Then Me._priority = value
+                If CDbl(value) >= 1 And CDbl(value) <= 32 Then Me._priority = value
             End If
         End Set
     End Property
