@@ -125,6 +125,7 @@ Public Class RCP
         ' object is built here. If one already exists, nothing happens, so a second call never
         ' opens a second connection.
         If Me._neo Is Nothing Then
+            Me._workingMode = Sys.WorkingMode.Online
             Me._neo = New NEO240EN
             'Deshabilitar la petición automática de fecha de equipo
 
