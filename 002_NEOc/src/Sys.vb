@@ -553,6 +553,8 @@ Partial Public Class Sys
                         Me.countOutputChannels = 0
                         Me.SysStatus.SysCtrlDefined = False
                         Me._isNeoPlusProject = False
+                        Me._masterBackupEnabled = False
+                        Me.SysStatus.SysCtrlBackupDefined = False
 
                         For Each equipo As IEquipment In Me._equipment
                             If equipo.Key <> key Then
