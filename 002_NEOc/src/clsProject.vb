@@ -22,7 +22,9 @@ Public Class clsProject
         If _disposed = False Then
             If disposing = True Then
                 _disposed = True
-                General.Sistema.Dispose()
+                If Not General.Sistema Is Nothing Then
+                    General.Sistema.Dispose()
+                End If
                 General.Sistema = Nothing
             End If
         End If
@@ -272,8 +274,11 @@ Public Class clsProject
         Dim _formatter As IFormatter = New BinaryFormatter
         Dim _stream As Stream = New FileStream(_filename, _
                               FileMode.Create)
-        _formatter.Serialize(_stream, General.Sistema)
-        _stream.Close()
+        Try
+            _formatter.Serialize(_stream, General.Sistema)
+        Finally
+            _stream.Close()
+        End Try
         'If esta corriendo el Visual Studio, hay que poner Sleep(0) para que 
         'la próxima instrucción sea ejecutada
         Threading.Thread.Sleep(1)
@@ -289,8 +294,11 @@ Public Class clsProject
     Private Sub thrSaveProjectFree(ByVal fileName As String)
         Dim _formatter As IFormatter = New BinaryFormatter
         Dim _stream As Stream = New FileStream(fileName, FileMode.Create)
-        _formatter.Serialize(_stream, General.Sistema)
-        _stream.Close()
+        Try
+            _formatter.Serialize(_stream, General.Sistema)
+        Finally
+            _stream.Close()
+        End Try
         'If esta corriendo el Visual Studio, hay que poner Sleep(0) para que 
         'la próxima instrucción sea ejecutada
         Threading.Thread.Sleep(1)
@@ -333,7 +341,11 @@ Public Class clsProject
         _filename = _path & "\" & _name
         If File.Exists(_filename) Then
             _stream = New FileStream(_filename, FileMode.Open, FileAccess.Read)
-            _NEOcSys = CType(_formatter.Deserialize(_stream), Sys)
+            Try
+                _NEOcSys = CType(_formatter.Deserialize(_stream), Sys)
+            Finally
+                _stream.Close()
+            End Try
             _NEOcSys.pUpdateSysCtrls() ' como en OpenSystem: sin ello no tiene controlador y el proyecto se ve siempre cambiado
             _oStreamMem1 = New MemoryStream
             _oStreamMem2 = New MemoryStream
