@@ -119,6 +119,8 @@ Public Class CalendarCell
         ' Date.MinValue fallback inside the picker's allowed range.
         If _format = CalendarCellFormat.TimeHMS Or _format = CalendarCellFormat.TimeMS Then
             dt = New Date(ctl.MinDate.Year, ctl.MinDate.Month, ctl.MinDate.Day, dt.Hour, dt.Minute, dt.Second)
+        ElseIf dt < ctl.MinDate Then
+            dt = ctl.MinDate
         End If
 
         ' If this differs from the picker's current value, OnValueChanged runs and marks the
