@@ -30,9 +30,9 @@ Public Class CalendarColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            ' The test passes for Nothing, for CalendarCell, and for any type CalendarCell
-            ' derives from, such as DataGridViewTextBoxCell. Any other cell type throws.
-            If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(CalendarCell)) Then
+            ' The test passes for Nothing, for CalendarCell, and for any type derived
+            ' from CalendarCell. Any other cell type throws.
+            If value IsNot Nothing AndAlso Not GetType(CalendarCell).IsAssignableFrom(value.[GetType]()) Then
                 Throw New InvalidCastException("Must be a CalendarCell")
             End If
             MyBase.CellTemplate = value
