@@ -16,6 +16,7 @@ Public Class CustomLabel
     Private _borderStyle As BorderStyle = BorderStyle.None
 
     Private Declare Function CreateRoundRectRgn Lib "Gdi32.dll" (ByVal nLeftRect As Int32, ByVal nTopRect As Int32, ByVal nRightRect As Int32, ByVal nBottomRect As Int32, ByVal nWidthEllipse As Int32, ByVal nHeightEllipse As Int32) As IntPtr
+    Private Declare Function DeleteObject Lib "Gdi32.dll" (ByVal hObject As IntPtr) As Boolean
 
 #End Region
 
@@ -158,14 +159,20 @@ Public Class CustomLabel
 #Region " Métodos "
 
     Private Sub pSetRoundRegion()
+        Dim oldRegion As Region = Me.Region
+        Dim hRgn As IntPtr = IntPtr.Zero
         Try
             ' Right and bottom get +1 because the region GDI builds leaves out its right and
             ' bottom edges.
-            Me.Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, Me.ClientRectangle.Width + 1, Me.ClientRectangle.Height + 1, Me.BorderRadius, Me.BorderRadius))
+            hRgn = CreateRoundRectRgn(0, 0, Me.ClientRectangle.Width + 1, Me.ClientRectangle.Height + 1, Me._borderRadiusFinal, Me._borderRadiusFinal)
+            Me.Region = Region.FromHrgn(hRgn)
         Catch ex As Exception
             ' If the rounded region cannot be built, the label falls back to its plain client
             ' rectangle.
             Me.Region = New Region(Me.ClientRectangle)
+        Finally
+            If hRgn <> IntPtr.Zero Then DeleteObject(hRgn)
+            If oldRegion IsNot Nothing AndAlso oldRegion IsNot Me.Region Then oldRegion.Dispose()
         End Try
     End Sub
 
