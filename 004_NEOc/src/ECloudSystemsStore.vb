@@ -388,6 +388,13 @@ Friend NotInheritable Class ECloudSystemsStore
             Case "connected" : Return left.connected.CompareTo(right.connected)
             Case "enabled" : Return left.enabled.CompareTo(right.enabled)
             Case "expired" : Return left.expired.CompareTo(right.expired)
+            Case "lastconnectiondate"
+                ' Compares the cached UTC times. A missing time stays Date.MinValue and sorts first.
+                Dim leftUtc As Date
+                Dim rightUtc As Date
+                _lastConnectionUtc.TryGetValue(left.uid, leftUtc)
+                _lastConnectionUtc.TryGetValue(right.uid, rightUtc)
+                Return leftUtc.CompareTo(rightUtc)
             Case Else : Return StringComparer.CurrentCulture.Compare(SortKey(left), SortKey(right))
         End Select
     End Function
