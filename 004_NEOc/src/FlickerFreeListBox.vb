@@ -13,7 +13,9 @@ Class FlickerFreeListBox
         Dim itemRect As Rectangle
 
         ' Background is filled over the clip area first, so spaces between items are cleared.
-        e.Graphics.FillRegion(New SolidBrush(Me.BackColor), itemsRegion)
+        Using backBrush As New SolidBrush(Me.BackColor)
+            e.Graphics.FillRegion(backBrush, itemsRegion)
+        End Using
 
         If (Items.Count > 0) Then
             For i As Integer = 0 To Items.Count - 1
@@ -38,6 +40,7 @@ Class FlickerFreeListBox
             Next
         End If
 
+        itemsRegion.Dispose()
         MyBase.OnPaint(e)
     End Sub
 End Class
