@@ -218,7 +218,8 @@ Module mdlNeoSerialPorts
                 retFC.Add(API_RESULT.OK, "state")
 
                 ' execute function in the NEO Master
-                General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CTRL_NEO_1).DLLReference.foSetSerialPortConfig(portVA, CByte(indSerialMode), CByte(indBaud_rate), CByte(indParity), CByte(indStopBits + 1), False)
+                retFC = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CTRL_NEO_1).DLLReference.foSetSerialPortConfig(portVA, CByte(indSerialMode), CByte(indBaud_rate), CByte(indParity), CByte(indStopBits + 1), False)
+                pShowErrorDialog(retFC, "")
 
             End If
             ' This refresh request runs whether or not a setting was sent.
