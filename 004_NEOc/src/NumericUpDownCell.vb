@@ -65,6 +65,13 @@ Public Class NumericUpDownCell : Inherits System.Windows.Forms.DataGridViewTextB
             ' Now you can copy your properties
             dataGridViewCell.editCtl = editCtl
             dataGridViewCell.DisplayZeroAs = DisplayZeroAs
+            dataGridViewCell._min = _min
+            dataGridViewCell._max = _max
+            dataGridViewCell._gap = _gap
+            dataGridViewCell._dec = _dec
+            dataGridViewCell._default = _default
+            dataGridViewCell._unit = _unit
+            dataGridViewCell._decformat = _decformat
         End If
 
         Return dataGridViewCell
@@ -209,7 +216,7 @@ Public Class NumericUpDownCell : Inherits System.Windows.Forms.DataGridViewTextB
         ' Negative decimals count as 0. A positive count builds the format suffix; for example, 2
         ' gives ".00".
         If _dec < 0 Then _dec = 0
-        If _dec > 0 Then _decformat = "." & StrDup(_dec, "0")
+        If _dec > 0 Then _decformat = "." & StrDup(_dec, "0") Else _decformat = String.Empty
         _gap = gap
         ' The default for new rows is clamped into the range.
         If def > _max Then
