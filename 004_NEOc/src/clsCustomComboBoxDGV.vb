@@ -42,8 +42,8 @@ Public Class clsCustomComboBoxDGVCell
             Me.Value = _elems(defVal - 1)
             _selectedIndex = defVal - 1
         Else
-            ' With defVal 0 or out of range, Value stays unset and index 0 is recorded.
-            _selectedIndex = 0
+            ' With defVal 0 or out of range, Value stays unset and no index is recorded.
+            _selectedIndex = -1
         End If
     End Sub
 
