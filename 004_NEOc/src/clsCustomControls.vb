@@ -131,15 +131,22 @@ Public Class CustomLabel
     End Sub
 
     Private Sub pSetRoundRegion()
+        Dim oldRegion As Region = Region
         Try
             ' Right and bottom get +1 so the region covers the last pixel column and row of
             ' the client area.
-            Region = Region.FromHrgn(CreateRoundRectRgn(0, 0, ClientRectangle.Width + 1, ClientRectangle.Height + 1, BorderRadius, BorderRadius))
+            Dim hRgn As IntPtr = CreateRoundRectRgn(0, 0, ClientRectangle.Width + 1, ClientRectangle.Height + 1, _borderRadiusFinal, _borderRadiusFinal)
+            Try
+                Region = Region.FromHrgn(hRgn)
+            Finally
+                DeleteObject(hRgn)
+            End Try
         Catch ex As Exception
             ' If the rounded region cannot be built, a plain rectangular region keeps the
             ' label visible.
             Region = New Region(ClientRectangle)
         End Try
+        If oldRegion IsNot Nothing AndAlso oldRegion IsNot Region Then oldRegion.Dispose()
     End Sub
 
     <Runtime.InteropServices.DllImport("Gdi32.dll")>
@@ -151,6 +158,10 @@ Public Class CustomLabel
     ByVal nWidthEllipse As Integer,
     ByVal nHeightEllipse As Integer
 ) As IntPtr
+    End Function
+
+    <Runtime.InteropServices.DllImport("Gdi32.dll")>
+    Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
     End Function
 
     Private _borderSize As Integer = 0
@@ -181,7 +192,9 @@ Friend Class FlickerFreeListBox
         ' The whole clip area is filled with BackColor first, so space below the last item is
         ' also cleared.
         Dim r As Region = New Region(e.ClipRectangle)
-        e.Graphics.FillRegion(New SolidBrush(BackColor), r)
+        Using backBrush As New SolidBrush(BackColor)
+            e.Graphics.FillRegion(backBrush, r)
+        End Using
 
         If Items.Count > 0 Then
             For i As Integer = 0 To Items.Count - 1
@@ -200,6 +213,7 @@ Friend Class FlickerFreeListBox
             Next
         End If
 
+        r.Dispose()
         MyBase.OnPaint(e)
     End Sub
 End Class
