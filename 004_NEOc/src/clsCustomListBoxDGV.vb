@@ -13,9 +13,9 @@ Public Class clsCustomListBoxDGVColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            ' This accepts only Nothing, clsCustomListBoxDGVCell, or a type that cell derives
-            ' from. Anything else throws.
-            If value IsNot Nothing AndAlso Not value.GetType().IsAssignableFrom(GetType(clsCustomListBoxDGVCell)) Then
+            ' This accepts only Nothing, clsCustomListBoxDGVCell, or a type derived from that
+            ' cell. Anything else throws.
+            If value IsNot Nothing AndAlso Not GetType(clsCustomListBoxDGVCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must be a ListBoxCell")
             End If
             MyBase.CellTemplate = value
@@ -45,8 +45,9 @@ Public Class clsCustomListBoxDGVCell
         Dim tClone As clsCustomListBoxDGVCell
         tClone = CType(MyBase.Clone(), clsCustomListBoxDGVCell)
         If Not tClone Is Nothing Then
-            ' The copy shares the same editing control reference as this cell.
+            ' The copy shares the same editing control reference and item list as this cell.
             tClone.editCtl = editCtl
+            tClone._elems = _elems
         End If
         Return tClone
     End Function
@@ -148,6 +149,11 @@ Public Class clsCustomListBoxDGVCell
             ' the cell is converted from grid coordinates to form coordinates. Each parent's
             ' Location is added up to, but not including, the form. A grid placed directly on
             ' the form gets one offset.
+            Dim topForm As Control = Me.DataGridView.TopLevelControl
+            If topForm IsNot Nothing AndAlso Not topForm.Equals(editCtl.Parent) Then
+                topForm.Controls.Add(editCtl)
+                editCtl.BringToFront()
+            End If
             Dim currentLocation As Point = New Point(cellBounds.Location.X, cellBounds.Location.Y + cellBounds.Height)
             Dim parent As Control = Me.DataGridView
             Do
