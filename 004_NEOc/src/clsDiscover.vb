@@ -106,6 +106,18 @@ Partial Public Class clsDiscover
     ''' </summary>
     Private bUnicast As Boolean
 
+    ''' <summary>
+    ''' The address-change handler is attached once per instance and removed only at dispose: Mono's
+    ''' NetworkChange fails when its last handler is removed and one is added again at once.
+    ''' </summary>
+    Private bAddressChangedHandled As Boolean
+
+    ''' <summary>
+    ''' True while a restart after an address change found no usable interface; the next address
+    ''' change starts the search again.
+    ''' </summary>
+    Private bResumeOnAddressChange As Boolean
+
 #End Region ' FIN DE: VARIABLES PRIVADAS
 
 #Region "PROPIEDADES"
@@ -158,6 +170,8 @@ Partial Public Class clsDiscover
                 If Discovered IsNot Nothing AndAlso Discovered.Count > 0 Then Discovered.Clear()
 
                 If meldarelDisc IsNot Nothing Then meldarelDisc.Dispose()
+
+                RemoveHandler System.Net.NetworkInformation.NetworkChange.NetworkAddressChanged, AddressOf hAddressChangedCallback
 
                 Receiver = Nothing
 
@@ -416,7 +430,10 @@ Partial Public Class clsDiscover
                 ' Set last, because hTmrMeldarelDiscTick and hAddressChangedCallback check it.
                 Started = True
 
-                AddHandler System.Net.NetworkInformation.NetworkChange.NetworkAddressChanged, AddressOf hAddressChangedCallback
+                If Not bAddressChangedHandled Then
+                    AddHandler System.Net.NetworkInformation.NetworkChange.NetworkAddressChanged, AddressOf hAddressChangedCallback
+                    bAddressChangedHandled = True
+                End If
             End If
 
         End If
@@ -431,6 +448,8 @@ Partial Public Class clsDiscover
     Public Sub StopDiscover()
 
 #If Not PLD_MELDAREL Then
+
+        bResumeOnAddressChange = False
 
         If Started = True Then
 
@@ -945,7 +964,7 @@ Partial Public Class clsDiscover
         'devolvemos la respuesta preparada
         If Not Param Is Nothing Then
 #If __MONO__ Then
-            Dim buff(Response.Length - 1 + Param.Length - 1) As Byte
+            Dim buff(Response.Length + Param.Length - 1) As Byte
 #Else
             ' This is an upper bound, so the array holds the 6 header bytes plus Param.Length.
             Dim buff(Response.Length + Param.Length - 1) As Byte
@@ -1173,7 +1192,12 @@ errorHandler:
     End Sub
 
     Private Sub hAddressChangedCallback(ByVal sender As Object, ByVal e As EventArgs)
-        If Started Then StartDiscover(startingIpAddress, endingIpAddress)
+        If Started OrElse bResumeOnAddressChange Then
+            StopDiscover()
+            StartDiscover(startingIpAddress, endingIpAddress)
+            ' With no usable interface left, the search starts again at the next address change.
+            bResumeOnAddressChange = Not Started
+        End If
     End Sub
 
 #End Region ' FIN DE: FUNCIONES PRIVADAS
