@@ -49,7 +49,7 @@ Public Class clsDiscoverer
 
                 'close sockets
                 If SckUDP IsNot Nothing Then
-                    SckUDP.Shutdown(Net.Sockets.SocketShutdown.Both)
+                    If SckUDP.Connected Then SckUDP.Shutdown(Net.Sockets.SocketShutdown.Both)
                     SckUDP.Close()
                     SckUDP = Nothing
                 End If
@@ -180,7 +180,7 @@ Public Class clsDiscoverer
             'catch fast thread aborts
             If Receiver IsNot Nothing Then System.Threading.Thread.Sleep(5)
             If Me.SckUDP IsNot Nothing Then
-                Me.SckUDP.Shutdown(Net.Sockets.SocketShutdown.Both)
+                If Me.SckUDP.Connected Then Me.SckUDP.Shutdown(Net.Sockets.SocketShutdown.Both)
                 Me.SckUDP.Close()
                 Me.SckUDP = Nothing
             End If
@@ -195,7 +195,7 @@ Public Class clsDiscoverer
         If Me.Started Then
             If Not Me.Receiver Is Nothing Then System.Threading.Thread.Sleep(5)
             If Me.SckUDP IsNot Nothing Then
-                Me.SckUDP.Shutdown(Net.Sockets.SocketShutdown.Both)
+                If Me.SckUDP.Connected Then Me.SckUDP.Shutdown(Net.Sockets.SocketShutdown.Both)
                 Me.SckUDP.Close()
                 Me.SckUDP = Nothing
             End If
