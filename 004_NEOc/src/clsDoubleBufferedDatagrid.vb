@@ -161,6 +161,7 @@ NoEditMode:
         Try
             MyBase.OnClick(e)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Protected Overrides Sub OnEditingControlShowing(ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs)
