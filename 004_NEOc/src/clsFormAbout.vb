@@ -216,6 +216,7 @@ Implements IDisposable
                 .Left = _lblAppName.Left
                 .AutoSize = True
             End With
+            AddHandler _lblMeldarelEmail.Click, AddressOf pOpenEmail
             If _lblMeldarelEmail.Text.Trim = String.Empty Then
                 With _frmWindow
                     .Height -= _lblMeldarelEmail.Height
