@@ -1439,6 +1439,10 @@ Partial Public Class clsFormActionList
                                     newDelay.hours = CUShort(aDate.Hour)
                                     newDelay.minutes = CUShort(aDate.Minute)
                                     newDelay.seconds = CUShort(aDate.Second)
+                                    newDelay.action = MELDAREL.Device.NEO240EN.fBuildActionDelay(CByte(newDelay.hours), CByte(newDelay.minutes), CByte(newDelay.seconds))
+                                    Dim listAction As New MELDAREL.Device.NEO240EN.sT_ACTION
+                                    listAction.action = newDelay.action
+                                    newDelay.info = MELDAREL.Device.NEO240EN.fDecodeAction(listAction).info
                                     ' Update value
                                     sender(cArg, e.RowIndex).Tag = newDelay
                                 End If
