@@ -1603,20 +1603,19 @@ Public Class clsFormActionList
 
                 'Copiamos valores de nombre, descripción, tipo, subtipo y argumento
                 Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.NAME).Value = row_Name
-                ' Description, type, subtype and argument are read through _selectedRow, while the
-                ' name is read from the selected row itself. Both point at the same row as long as
-                ' pSelectionChanged keeps _selectedRow on the single selected row.
-                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.DESC).Value = .Rows(_selectedRow).Cells(COLS.DESC).Value
-                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.TYPE).Value = .Rows(_selectedRow).Cells(COLS.TYPE).Value
+                ' Description, type, subtype and argument are read from the selected row itself,
+                ' like the name.
+                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.DESC).Value = rw.Cells(COLS.DESC).Value
+                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.TYPE).Value = rw.Cells(COLS.TYPE).Value
 
                 'Actualizamos Subtipo, y argumento
                 pUpdateRowCellsArgs(Me.frmActionEditDatagrid.dgvShowInfo.Rows(0), COLS_EDIT.TYPE, True)
                 ' Subtype, argument and tag are copied only after pUpdateRowCellsArgs has run.
                 ' That call replaces the subtype cell and resets the argument and its tag for the
                 ' new type, so anything copied before it would be wiped.
-                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.SUBTYPE).Value = .Rows(_selectedRow).Cells(COLS.SUBTYPE).Value
-                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.ARGUMENT).Value = .Rows(_selectedRow).Cells(COLS.ARGUMENT).Value
-                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.ARGUMENT).Tag = .Rows(_selectedRow).Cells(COLS.ARGUMENT).Tag
+                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.SUBTYPE).Value = rw.Cells(COLS.SUBTYPE).Value
+                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.ARGUMENT).Value = rw.Cells(COLS.ARGUMENT).Value
+                Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.ARGUMENT).Tag = rw.Cells(COLS.ARGUMENT).Tag
                 pUpdateRowCellsReadOnly(Me.frmActionEditDatagrid.dgvShowInfo.Rows(0), True)
 
                 'Hacemos efecto flash
@@ -1632,21 +1631,26 @@ Public Class clsFormActionList
         ''' </summary>
         ''' <remarks></remarks>
         Try
-            Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_SELECTED
-            Me.frmActionEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(cBACKCOLOR_DGV_ROW_SELECTED)
             Threading.Thread.Sleep(100)
-            Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_ADD
-            Me.frmActionEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(cBACKCOLOR_DGV_ROW_ADD)
             Threading.Thread.Sleep(100)
-            Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_SELECTED
-            Me.frmActionEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(cBACKCOLOR_DGV_ROW_SELECTED)
             Threading.Thread.Sleep(100)
-            Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_ADD
-            Me.frmActionEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(cBACKCOLOR_DGV_ROW_ADD)
             Threading.Thread.Sleep(100)
         Catch ex As Exception
             'No hay error
         End Try
+    End Sub
+
+    Private Sub pSetAddRowBackColor(ByVal backColor As Color)
+        If Me.frmActionEditDatagrid.dgvShowInfo.InvokeRequired Then
+            Me.frmActionEditDatagrid.dgvShowInfo.Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), backColor)
+        Else
+            Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = backColor
+            Me.frmActionEditDatagrid.dgvShowInfo.Refresh()
+        End If
     End Sub
 
     Private Sub pAddNewActionMouseClick(sender As Object, e As EventArgs)
@@ -1843,14 +1847,22 @@ Public Class clsFormActionList
                         If e.ColumnIndex = colArg And sender(colType, e.RowIndex).Value = My.Resources.StringResources.Retardo Then
                             Dim retValue As Date
                             Dim retArg As MELDAREL.Device.NEO240EN.sT_Action_Delay
+                            Dim retAction As MELDAREL.Device.NEO240EN.sT_ACTION
 
                             retValue = Date.ParseExact(sender(colArg, e.RowIndex).Value, "HH:mm:ss", Nothing)
+                            retAction = New MELDAREL.Device.NEO240EN.sT_ACTION
                             retArg = CType(sender(colArg, e.RowIndex).Tag, MELDAREL.Device.NEO240EN.sT_Action_Delay)
 
                             With retArg
                                 .hours = CUShort(retValue.Hour)
                                 .minutes = CUShort(retValue.Minute)
                                 .seconds = CUShort(retValue.Second)
+
+                                'Actualizamos la acción
+                                .action = MELDAREL.Device.NEO240EN.fBuildActionDelay(.hours, .minutes, .seconds)
+
+                                retAction.action = .action
+                                .info = MELDAREL.Device.NEO240EN.fDecodeAction(retAction).info
 
                                 'actualizamos el tag
                                 sender(colArg, e.RowIndex).Tag = retArg
