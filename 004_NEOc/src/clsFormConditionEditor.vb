@@ -541,8 +541,8 @@ Public Class clsFormConditionEditor
 
             End If
 
-            ' Caret positions of 64 or more are moved to the end of the current text.
-            If currentSelectionStar >= 64 Then
+            ' Caret positions past the end of the current text are moved to its end.
+            If currentSelectionStar > _tbxCondEdit.Text.Length Then
                 currentSelectionStar = _tbxCondEdit.Text.Length
             End If
 
