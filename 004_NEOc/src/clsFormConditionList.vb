@@ -814,20 +814,21 @@ Public Class clsFormConditionList
 
     End Sub
 
+    Private Sub pSetAddRowBackColor(ByVal oColor As Color)
+        frmConditionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = oColor
+        frmConditionEditDatagrid.dgvShowInfo.Refresh()
+    End Sub
+
     Private Sub pRowBlink()
         Try
-            frmConditionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_SELECTED
             'Puede saltar una excepcio, lo dejo en blanco para que pase silenciosamente
-            frmConditionEditDatagrid.dgvShowInfo.Refresh()
+            frmConditionEditDatagrid.dgvShowInfo.Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), cBACKCOLOR_DGV_ROW_SELECTED)
             Threading.Thread.Sleep(100)
-            frmConditionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_ADD
-            frmConditionEditDatagrid.dgvShowInfo.Refresh()
+            frmConditionEditDatagrid.dgvShowInfo.Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), cBACKCOLOR_DGV_ROW_ADD)
             Threading.Thread.Sleep(100)
-            frmConditionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_SELECTED
-            frmConditionEditDatagrid.dgvShowInfo.Refresh()
+            frmConditionEditDatagrid.dgvShowInfo.Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), cBACKCOLOR_DGV_ROW_SELECTED)
             Threading.Thread.Sleep(100)
-            frmConditionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = cBACKCOLOR_DGV_ROW_ADD
-            frmConditionEditDatagrid.dgvShowInfo.Refresh()
+            frmConditionEditDatagrid.dgvShowInfo.Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), cBACKCOLOR_DGV_ROW_ADD)
             Threading.Thread.Sleep(100)
         Catch ex As Exception
 
