@@ -1020,7 +1020,7 @@ Partial Public Class clsFormDiscover
                     ' go into idCollection, which decides below between rewriting a row and adding
                     ' one.
                     equipmentKey = _frmProjectDevices.dgvShowInfo.Rows(idx).Cells(COL_KEY).Value
-                    If General.Sistema.fbFreeKey(equipmentKey) Then
+                    If General.Sistema Is Nothing OrElse General.Sistema.fbFreeKey(equipmentKey) Then
                         _frmProjectDevices.dgvShowInfo.Rows.RemoveAt(idx)
                     Else
                         idCollection.Add(equipmentKey, equipmentKey)
@@ -1039,6 +1039,9 @@ Partial Public Class clsFormDiscover
                 For Each systemDevice As IEquipment In General.Sistema.Equipment
                     source = systemDevice.Description
                     shownDescription = source
+                    tcpip = String.Empty
+                    addr = String.Empty
+                    prio = String.Empty
 
                     ' Opciones de LIVE
                     If systemDevice.Type = "neomaster" Then
@@ -1553,7 +1556,7 @@ Partial Public Class clsFormDiscover
     Private Sub hBtnAddNewDevice(sender As Object, e As EventArgs)
         ' The type follows whichever model list holds the name first, tested in this order. A name
         ' in none of them raises nothing.
-        Dim screenModel As String = cbxModelNew.Items(cbxModelNew.SelectedIndex)
+        Dim screenModel As String = cbxModelNew.Text
 
         If COMBO_OPS_SYS_CTRL_MODELS.Contains(screenModel) Then
             clsNEOcGUI.raiseAddNewEquipment("neomaster", tbxIpNew.Text, fsGetInnerModelNamesFromScreenModelNames(screenModel))
