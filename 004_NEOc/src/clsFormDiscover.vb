@@ -822,10 +822,10 @@ Public Class clsFormDiscover
 
         Try
 
-            If _frmLiveDevices IsNot Nothing Then
+            If _frmProjectDevices IsNot Nothing Then
 
                 ' clear project devices
-                Call _frmLiveDevices.dgvShowInfoRowsClear()
+                Call _frmProjectDevices.dgvShowInfoRowsClear()
 
             End If
         Catch ex As Exception
@@ -1282,7 +1282,7 @@ Public Class clsFormDiscover
                     ' updates an existing row or is appended.
                     deleteRow = _frmProjectDevices.dgvShowInfo.Rows(i).Cells(1).Value
                     ' if desn't exists any more -> then remove it from the datagrid
-                    If General.Sistema.fbFreeKey(deleteRow) Then
+                    If General.Sistema Is Nothing OrElse General.Sistema.fbFreeKey(deleteRow) Then
                         ' previously not required -> to save checkings
                         _frmProjectDevices.dgvShowInfo.Rows.RemoveAt(i)
                         ' if active list exists it
@@ -1304,6 +1304,9 @@ Public Class clsFormDiscover
             If General.Sistema IsNot Nothing Then
                 For Each eq As IEquipment In General.Sistema.Equipment
 
+                    id = String.Empty
+                    nsPort = String.Empty
+                    prio = String.Empty
                     description = eq.Description
                     ' The displayed description may gain a backup or principal suffix, while
                     ' the cell Tag keeps the plain description.
@@ -2219,13 +2222,13 @@ Public Class clsFormDiscover
     End Sub
 
     ''' <summary>
-    ''' The model comes from Items(SelectedIndex). The lists are tested in the order CTRL,
+    ''' The model comes from the combo text. The lists are tested in the order CTRL,
     ''' CTRL_PLUS, EXT, EXT_PLUS, so a name found in more than one list takes the first matching
     ''' type. A name in none raises nothing.
     ''' </summary>
     Private Sub hBtnAddNewDevice(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim model As String = cbxModelNew.Items(cbxModelNew.SelectedIndex)
+        Dim model As String = cbxModelNew.Text
 
         If COMBO_OPS_SYS_CTRL_MODELS.Contains(model) Then
             ' raise event (type + ip)
