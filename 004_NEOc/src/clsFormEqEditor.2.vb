@@ -395,6 +395,11 @@ Partial Public Class clsFormEqEditor
         If Not Me._disposed Then
             If disposing Then
                 'Dispose managed objects
+                If fswEqFolderWatcher IsNot Nothing Then
+                    fswEqFolderWatcher.EnableRaisingEvents = False
+                    fswEqFolderWatcher.Dispose()
+                    fswEqFolderWatcher = Nothing
+                End If
                 If _btnLoad IsNot Nothing Then _btnLoad.Dispose()
                 If _btnBrowse IsNot Nothing Then _btnBrowse.Dispose()
                 If _btnSaveAs IsNot Nothing Then _btnSaveAs.Dispose()
@@ -734,7 +739,7 @@ Partial Public Class clsFormEqEditor
         Dim file_read As Boolean = True
 
         Try
-            fs = File.Open(filepath, FileMode.Open)
+            fs = File.Open(filepath, FileMode.Open, FileAccess.Read)
 
             ' Reads one byte at a time and stops after 217 bytes, so anything beyond that is
             ' ignored. A shorter file leaves the rest of the fixed-size buffer at zero.
@@ -743,7 +748,7 @@ Partial Public Class clsFormEqEditor
                 If index > 216 Then Exit While
             End While
 
-            If data.Length = (7 * 31) Then
+            If index = (7 * 31) Then
 
                 'Lectura OK pasar a estructuras
                 If eqTemp Is Nothing Then
@@ -1023,6 +1028,7 @@ Partial Public Class clsFormEqEditor
             data = Nothing
 
         End If
+        dialogSaveFile.Dispose()
 
     End Sub
     Private Sub pRaiseEditZoneApply()
