@@ -338,6 +338,11 @@ Public Class clsFormEqEditor
         ' call do nothing.
         If Not _disposed Then
             If disposing Then
+                If fswEqFolderWatcher IsNot Nothing Then
+                    fswEqFolderWatcher.EnableRaisingEvents = False
+                    fswEqFolderWatcher.Dispose()
+                    fswEqFolderWatcher = Nothing
+                End If
                 If _btnLoad IsNot Nothing Then _btnLoad.Dispose()
                 If _btnBrowse IsNot Nothing Then _btnBrowse.Dispose()
                 If _btnSaveAs IsNot Nothing Then _btnSaveAs.Dispose()
@@ -669,7 +674,7 @@ Public Class clsFormEqEditor
         Dim coefA2 As Decimal
         Dim filteringIndex As String
         Try
-            fs = File.Open(filepath, FileMode.Open)
+            fs = File.Open(filepath, FileMode.Open, FileAccess.Read)
             ' Reads one byte at a time and stops after 217 bytes. Longer files are cut there;
             ' shorter ones leave the remaining bytes zero.
             While fs.Read(fileVector, i, 1) > 0
@@ -679,7 +684,7 @@ Public Class clsFormEqEditor
                 End If
             End While
 
-            If (fileVector.Length = 217) Then
+            If (i = 217) Then
                 If (eqTemp Is Nothing) Then
                     eqTemp = New Collection
                 Else
@@ -888,6 +893,7 @@ Public Class clsFormEqEditor
             ReDim eqArray(-1)
             eqArray = Nothing
         End If
+        saveDialog.Dispose()
     End Sub
 
     Private Sub pRaiseEditZoneApply()
