@@ -349,7 +349,7 @@ Public Class clsFormEventEditor : Implements IDisposable
             _dgvCheckBoxColumn.MinimumWidth = 60
             _dgvCheckBoxColumn.Width = 60
             _dgvCheckBoxColumn.FillWeight = 60
-            _dgvCheckBoxColumn.SortMode = DataGridViewColumnSortMode.Automatic
+            _dgvCheckBoxColumn.SortMode = DataGridViewColumnSortMode.NotSortable
             _dgvCheckBoxColumn.Resizable = DataGridViewTriState.False
             _dgvCheckBoxColumn.CellTemplate = New DataGridViewCheckBoxCell
             .Columns.Add(_dgvCheckBoxColumn)
@@ -666,7 +666,7 @@ Public Class clsFormEventEditor : Implements IDisposable
             _dgvCheckBoxColumn.MinimumWidth = 60
             _dgvCheckBoxColumn.Width = 60
             _dgvCheckBoxColumn.FillWeight = 60
-            _dgvCheckBoxColumn.SortMode = DataGridViewColumnSortMode.Automatic
+            _dgvCheckBoxColumn.SortMode = DataGridViewColumnSortMode.NotSortable
             _dgvCheckBoxColumn.Resizable = DataGridViewTriState.False
             _dgvCheckBoxColumn.CellTemplate = New DataGridViewCheckBoxCell
             ' The VA column is shown only when the caller asks for it.
@@ -813,12 +813,11 @@ Public Class clsFormEventEditor : Implements IDisposable
                         For k As Integer = 0 To _args(3).Length - 1 Step 1
                             If CByte(_args(2)) = CByte(_args(3)(k).id) Then
                                 _frmEventItems.dgvShowInfo.Rows.Add("O", String.Format("{0:00}", _args(3)(k).id), _args(3)(k).name, _args(3)(k).desc, ConvertCond2Text(_args(3)(k).expr), _args(4)(k))
+                                _outCond = _args(2)
                                 Exit For
                             End If
                         Next
                     End If
-
-                    _outCond = _args(2)
             End Select
 
         End If
@@ -929,9 +928,9 @@ Public Class clsFormEventEditor : Implements IDisposable
             If _frmSystemItems.dgvShowInfo.SelectedRows(0).Cells(COL_CND_SYS_ID).Value <> "V1" And
                 _frmSystemItems.dgvShowInfo.SelectedRows(0).Cells(COL_CND_SYS_ID).Value <> "V2" Then
 
-                ' Row 0 is always the entry. It is inserted the first time and overwritten after
-                ' that. "0" counts as no entry.
-                If _inCond = String.Empty Or _inCond = "0" Then
+                ' Row 0 is always the entry. It is inserted when no entry row exists yet and
+                ' overwritten after that.
+                If _frmEventItems.dgvShowInfo.Rows.Count = 0 OrElse CStr(_frmEventItems.dgvShowInfo.Rows(0).Cells(COL_CND_EV_ICO).Value) <> "I" Then
                     _frmEventItems.dgvShowInfo.Rows.Insert(0, "I",
                                                               _frmSystemItems.dgvShowInfo.SelectedRows(0).Cells(COL_CND_SYS_ID).Value,
                                                               _frmSystemItems.dgvShowInfo.SelectedRows(0).Cells(COL_CND_SYS_NAME).Value,
