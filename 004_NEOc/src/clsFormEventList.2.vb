@@ -653,6 +653,10 @@ Partial Public Class clsFormEventList
             If disposing Then
                 _disposed = True
                 Me.frmEventStatusListDatagrid.Dispose()
+                Me.frmEventEditDatagrid.Dispose()
+                Me.frmEventsPanel.Dispose()
+                Dim editor As IDisposable = TryCast(CObj(Me.frmEventEditor), IDisposable)
+                If editor IsNot Nothing Then editor.Dispose()
             End If
         End If
     End Sub
@@ -742,6 +746,7 @@ Partial Public Class clsFormEventList
     Public Sub pNeedDataRefresh(Optional resetAddRow As Boolean = False)
         If resetAddRow Then
             pAddRowAdd()
+            pClearAddRow()
         End If
         _needDataRefresh = True
     End Sub
