@@ -669,6 +669,9 @@ Public Class clsFormEventList : Implements IDisposable
                 Me._disposed = True
                 ' Liberar objetos
                 frmEventStatusListDatagrid.Dispose()
+                frmEventEditDatagrid.Dispose()
+                frmEventsPanel.Dispose()
+                If frmEventEditor IsNot Nothing Then frmEventEditor.Dispose()
             End If
         End If
     End Sub
@@ -778,10 +781,10 @@ Public Class clsFormEventList : Implements IDisposable
     ''' <param name="resetAddRow">Resetea la última fila si viene a true</param>
     ''' <remarks></remarks>
     Public Sub pNeedDataRefresh(Optional ByVal resetAddRow As Boolean = False)
-        ' Resetting only recreates the new row when it is missing. An existing row is left as it
-        ' is.
+        ' Resetting recreates the new row when it is missing and clears it to its defaults.
         If resetAddRow Then
             pAddRowAdd()
+            pClearAddRow()
         End If
         _needDataRefresh = True
 
@@ -1162,8 +1165,8 @@ Public Class clsFormEventList : Implements IDisposable
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub pAddRowAdd()
-        ' Adds the row only when the grid is empty. If the row is already there this does nothing,
-        ' so pNeedDataRefresh(True) does not reset existing input.
+        ' Adds the row only when the grid is empty. If the row is already there this does nothing;
+        ' pNeedDataRefresh(True) then clears it with pClearAddRow.
         If frmEventEditDatagrid.dgvShowInfo.Rows.Count = 0 Then
             Dim targetRow As New DataGridViewRow
             targetRow.CreateCells(frmEventEditDatagrid.dgvShowInfo)
@@ -1214,7 +1217,7 @@ Public Class clsFormEventList : Implements IDisposable
             targetRow.Cells(1).Value = Nothing
             targetRow.Cells(2).Value = Nothing
             targetRow.Cells(3).Value = False
-            targetRow.Cells(4).Value = False
+            targetRow.Cells(4).Value = _isVA
             targetRow.Cells(5).Value = False
             targetRow.Cells(6).Value = ""
             targetRow.Cells(7).Value = ""
@@ -1441,8 +1444,9 @@ Public Class clsFormEventList : Implements IDisposable
         On Error Resume Next
         If frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count = 1 Then
             With frmEventStatusListDatagrid.dgvShowInfo
-                ' Reads the row recorded by pSelectionChanged. The exactly-one check above keeps
-                ' it from being -1.
+                ' Takes the index of the one selected row now, since sorting or a refresh may have
+                ' moved it. The exactly-one check above keeps it from being -1.
+                _selectedRow = .SelectedRows(0).Index
                 Dim sourceName As String = CStr(.Rows(_selectedRow).Cells(2).Value)
                 Dim maxLength As Integer = CType(.Columns(2), DataGridViewTextBoxColumn).MaxInputLength
 
@@ -1481,22 +1485,25 @@ Public Class clsFormEventList : Implements IDisposable
     Private Sub pRowBlink()
 
         Try
-            frmEventEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED
-            frmEventEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED)
             System.Threading.Thread.Sleep(100)
-            frmEventEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
-            frmEventEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD)
             System.Threading.Thread.Sleep(100)
-            frmEventEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED
-            frmEventEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED)
             System.Threading.Thread.Sleep(100)
-            frmEventEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
-            frmEventEditDatagrid.dgvShowInfo.Refresh()
+            pSetAddRowBackColor(clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD)
             System.Threading.Thread.Sleep(100)
 
         Catch ex As Exception
 
         End Try
+    End Sub
+
+    Private Sub pSetAddRowBackColor(ByVal c As Color)
+        frmEventEditDatagrid.dgvShowInfo.Invoke(New MethodInvoker(Sub()
+                                                                      frmEventEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = c
+                                                                      frmEventEditDatagrid.dgvShowInfo.Refresh()
+                                                                  End Sub))
     End Sub
 
     Private Sub pEditCell(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
@@ -1694,11 +1701,14 @@ Public Class clsFormEventList : Implements IDisposable
 
             End If
         ElseIf sender.SelectedRows.Count > 1 Then
+            ' Delete and enable need the permission of the current mode, as for one row. VA events
+            ' selected in PA mode are left to the delete and enable handlers, which warn and skip them.
+            Dim allowed As Boolean = clsNEOcGUI.currentProfile.fbGetPermission(If(_isVA, clsUserProfile.appPermissions.VAS_Conf, clsUserProfile.appPermissions.PAS_Conf))
             btnDuplicateSelectedEvent.Enabled = False
-            btnDeleteSelectedEvent.Enabled = True
+            btnDeleteSelectedEvent.Enabled = allowed
             btnEditSelectedEventActions.Enabled = False
             btnEditSelectedEventConditions.Enabled = False
-            ddbEnableEvents.Enabled = True
+            ddbEnableEvents.Enabled = allowed
             btnReplaceEvent.Enabled = False
 
         Else
