@@ -935,8 +935,8 @@ Public Class clsFormFirmware
                                                                      For Each sCell As DataGridViewCell In row.Cells
                                                                          ' Per-cell styles take precedence over the row's
                                                                          ' DefaultCellStyle, so this also undoes the grey set
-                                                                         ' by pSetTimeoutDevices. This is the only place
-                                                                         ' where an existing row's text colour is set again.
+                                                                         ' by pSetTimeoutDevices. A keyless MAC or IP match
+                                                                         ' also clears the grey, below.
                                                                          sCell.Style.ForeColor = rowBackColor
                                                                      Next
 
@@ -965,9 +965,13 @@ Public Class clsFormFirmware
                                                                      If discoveredDevice.key = String.Empty Then
 
                                                                          ' Reached only for reports without a key, so the
-                                                                         ' row's key stays as it was. This branch leaves the
-                                                                         ' text colour unchanged.
+                                                                         ' row's key stays as it was. This branch clears the
+                                                                         ' per-cell colour so the row's cached colour shows.
                                                                          fbFirstRowFound = True
+
+                                                                         For Each sCell As DataGridViewCell In row.Cells
+                                                                             sCell.Style.ForeColor = Color.Empty
+                                                                         Next
 
                                                                          '' se pasa el lastSeen guardado en la clase
                                                                          row.Cells(COL_LASTSEEN).Value = discoveredDevice.lastSeen
@@ -1110,7 +1114,7 @@ Public Class clsFormFirmware
     ''' <summary>
     ''' Greys rows that have not been updated for more than 30 seconds, measured from the time
     ''' stamped in the last-seen cell's Tag. It runs on the UI thread from the Windows Forms timer,
-    ''' so no Invoke is needed. Only a key-matched update in pUpdateLiveDevice sets the colour back.
+    ''' so no Invoke is needed. A matching update in pUpdateLiveDevice sets the colour back.
     ''' </summary>
     Public Sub pSetTimeoutDevices()
 
@@ -1405,14 +1409,14 @@ Public Class clsFormFirmware
 
     ''' <summary>
     ''' Lists files ending in NFW or BIN, in any letter case, from the selected folder. It falls
-    ''' back to DEFAULT_APP_FILES_FULLPATH when the folder no longer exists. On Error Resume Next
-    ''' continues past any failing line.
+    ''' back to DEFAULT_APP_FILES_FULLPATH when the folder no longer exists. A failure while
+    ''' reading the folder is shown to the user.
     ''' </summary>
     Private Sub refreshFirmwareSelectedFolder()
 
         '' se comprueba si la carpeta existe por si se hubiera eliminado o similar
         '' sino se reinserta la ruta general de ficheros de la aplicación
-        On Error Resume Next
+        Try
 
         '' si la ruta no existiera se seleccionaría la ruta por defecto
         If Not IO.Directory.Exists(_selectedFolder) Then
@@ -1466,6 +1470,10 @@ Public Class clsFormFirmware
             Next
 
         End If
+
+        Catch ex As Exception
+            clsNEOcGUI.foShowOkDialog(ex.Message, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
+        End Try
 
     End Sub
 
