@@ -458,8 +458,12 @@ Public Class clsFormGpioList
 
         'Check if the row is the ADD row
         If e.RowIndex1 = 0 Or e.RowIndex2 = 0 Then
-            ' Comparisons involving row 0 are marked handled and left at the default result of 0,
-            ' so the add row is never compared by value.
+            ' Comparisons involving row 0 are marked handled and always place the add row first,
+            ' whichever the sort direction, so the add row is never compared by value.
+            If e.RowIndex1 <> e.RowIndex2 Then
+                e.SortResult = If(e.RowIndex1 = 0, -1, 1)
+                If frmGpioListDatagrid.dgvShowInfo.SortOrder = SortOrder.Descending Then e.SortResult = -e.SortResult
+            End If
             e.Handled = True
         ElseIf e.Column.Index = 0 Then
 
