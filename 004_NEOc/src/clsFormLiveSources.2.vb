@@ -359,7 +359,7 @@ Public Class clsFormLiveSources : Implements IDisposable
     Private Sub pEditCell(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
 
         'On Dobleclick captured, it goes to editing mode      
-        If e.RowIndex <> -1 AndAlso Not frmDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(e.ColumnIndex).GetType Is GetType(DataGridViewCheckBoxCell) Then
+        If e.RowIndex <> -1 AndAlso e.ColumnIndex <> -1 AndAlso Not frmDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(e.ColumnIndex).GetType Is GetType(DataGridViewCheckBoxCell) Then
             ' A double click starts editing with the cell content selected. Checkbox cells are
             ' left to the single-click handler, and RowIndex -1 is the header.
             frmDatagrid.dgvShowInfo.BeginEdit(True)
@@ -401,9 +401,13 @@ lbErr:
         ' every sorting movemente. To avoid this, I will capture the event and define a priority in sorting.
         ' Not perfect, but prevents the "flick" effect of adding and removing the "ADDING" row from view
 
-        ' Do nothing if either row is the ADDING row (ID0). Put ADD row at the end of rows to
-        ' prevent adds new rows at the end of the page. 
+        ' If either row is the ADDING row (ID0), keep the ADD row first in both directions so
+        ' that index 0 stays the ADDING row. 
         If e.RowIndex1 = 0 Or e.RowIndex2 = 0 Then
+            e.SortResult = e.RowIndex1.CompareTo(e.RowIndex2)
+            If frmDatagrid.dgvShowInfo.SortOrder = SortOrder.Descending Then
+                e.SortResult = -e.SortResult
+            End If
             e.Handled = True
             Return
         End If
