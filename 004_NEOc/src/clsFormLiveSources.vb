@@ -312,8 +312,8 @@ continueEntryCreation:
     End Sub
 
     Private Sub pEditCell(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs)
-        ' A header double-click gives RowIndex -1 and is ignored.
-        If e.RowIndex <> -1 Then
+        ' A header double-click gives RowIndex -1 (ColumnIndex -1 on a row header) and is ignored.
+        If e.RowIndex <> -1 AndAlso e.ColumnIndex <> -1 Then
             Dim row As DataGridViewRow = frmDatagrid.dgvShowInfo.Rows(e.RowIndex)
             Dim col As DataGridViewCell = row.Cells(e.ColumnIndex)
             ' Checkbox cells already enter edit on a single click in DataGridView1_CellClick.
@@ -348,12 +348,17 @@ L10:
     End Sub
 
     ''' <summary>
-    ''' Any comparison involving row 0 is marked handled with SortResult left at its default of 0.
+    ''' The add row (empty ID) is kept before every other row whatever the sort direction.
     ''' ID is compared as integers, so 9 sorts before 10 instead of after it as text would. Other
     ''' columns fall through to the grid's default comparison.
     ''' </summary>
     Private Sub pSortCompare(ByVal sender As Object, ByVal e As DataGridViewSortCompareEventArgs)
-        If e.RowIndex1 = 0 Or e.RowIndex2 = 0 Then
+        Dim bAdd1 As Boolean = fbIsRowAdd(e.RowIndex1), bAdd2 As Boolean = fbIsRowAdd(e.RowIndex2)
+        If bAdd1 Or bAdd2 Then
+            If bAdd1 <> bAdd2 Then
+                e.SortResult = If(bAdd1, -1, 1)
+                If frmDatagrid.dgvShowInfo.SortOrder = SortOrder.Descending Then e.SortResult = -e.SortResult
+            End If
             e.Handled = True
         Else
             If e.Column.Index = COLS.ID Then
@@ -371,6 +376,10 @@ L10:
             End If
         End If
     End Sub
+
+    Private Function fbIsRowAdd(ByVal rowIndex As Integer) As Boolean
+        Return String.IsNullOrEmpty(CStr(frmDatagrid.dgvShowInfo(COLS.ID, rowIndex).Value))
+    End Function
 
     ''' <summary>
     ''' The sender must be a NumericUpDown; a failed cast or raise is ignored by Resume Next.
