@@ -274,11 +274,12 @@ Public Class clsFormLogs
             Dim tyLog As String = clsFormLogsList.pLogTypeToString(logE.logType)
             Dim entradas() As String = {logE.id.ToString("0000"), mdlOEM.fsGetScreenModelNamesFromInnerModelNames(logE.device.ToString), logE.description.ToString, tyLog, _
                                         logE.numberOfDays.ToString, logE.netAddress.ToString, logE.fecha.ToString(DateFormat & " - HH:mm:ss", currentCulture)}
-            ' Any exception while building the row is swallowed. The file then stays in
-            ' listLogFiles but has no row in the grid.
+            ' If building the row fails, the file is taken out of listLogFiles and the error
+            ' is shown.
             Me._frmLogInFiles.dgvShowInfoRowsAdd(entradas)
         Catch ex As Exception
-
+            listLogFiles.Remove(logE)
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
@@ -294,7 +295,7 @@ Public Class clsFormLogs
 
     Public Sub pAddLogEntriesCollection(ByVal logEs As Collection, ByVal n As Integer, Optional ByVal isPA As Boolean = False, Optional ByVal ip As String = "")
         ' ResumeLayout is in Finally so the grid lays out again even if a record fails. Rows added
-        ' before the failure stay, and the error is not reported.
+        ' before the failure stay, and the error is passed on to the caller.
         Me._frmLogs.SuspendLayout()
         Try
             setLogPAcolumns(isPA)
@@ -306,6 +307,7 @@ Public Class clsFormLogs
             _frmLogs.dgvShowInfo.Sort(_frmLogs.dgvShowInfo.Columns(0), ListSortDirection.Descending)
             Me.pUpdateLogTitle(_logType, , _device, ip)
         Catch ex As Exception
+            Throw
         Finally
             Me._frmLogs.ResumeLayout()
         End Try
@@ -394,6 +396,7 @@ Public Class clsFormLogs
         ' format.
         Dim f() As IO.FileInfo = d.GetFiles("*." + mdlProjectManagement.EXTENSION_FILE_LOG)
         _frmLogInFiles.dgvShowInfo.Rows.Clear()
+        listLogFiles.Clear()
         _frmLogInFiles.lblTopBarTitle.Text = _logDir
         For Each fichero As IO.FileInfo In f
             leeYMuestra(fichero.FullName)
