@@ -264,8 +264,8 @@ Public Class clsFormLogsList
             ' The value is kept only if it parses as an integer of 0 or more. Otherwise the value
             ' saved in pCellBeginEdit is restored. For example "7" and "0" stay, while "-5" and
             ' "abc" go back to the old value.
-            If _oldCellVal <> oNewVal Then
-                If Integer.TryParse(oNewVal, iNewVal) Then
+            If Not Object.Equals(_oldCellVal, oNewVal) Then
+                If Integer.TryParse(Convert.ToString(oNewVal), iNewVal) Then
                     If iNewVal < 0 Then
                         row.Cells(e.ColumnIndex).Value = _oldCellVal
                     End If
