@@ -172,8 +172,8 @@ Public Class clsFormMasterBackup : Implements IDisposable
                     ' Walking from the last row down keeps the indices of rows not yet visited
                     ' valid while rows are removed.
                     For i = frmDatagrid.dgvShowInfo.Rows.Count - 1 To 0 Step -1
-                        ' Index 0 is skipped, so the first row is never removed by a refresh.
-                        If frmDatagrid.dgvShowInfo.Rows(i).Index > 0 Then
+                        ' Every row, including the first one, is checked against the refreshed ID set.
+                        If frmDatagrid.dgvShowInfo.Rows(i).Index >= 0 Then
                             ' idCol is searched by key, so it must be keyed by the ID as integer
                             ' text. CInt normalises the cell value before the lookup.
                             If Not idCol.Contains(CInt(frmDatagrid.dgvShowInfo.Rows(i).Cells(COLS.ID).Value).ToString) Then
@@ -262,9 +262,8 @@ Public Class clsFormMasterBackup : Implements IDisposable
     ' EMPTY LIST *********************************************************************************************************************************************************
     Public Sub pClearList()
         ' resets the visible windows and saves the "state" of the sorting
-        While frmDatagrid.dgvShowInfo.Rows.Count > 1
-            ' Count > 1 leaves the first row in place, so an empty or Nothing idCol still leaves
-            ' one row in the grid.
+        While frmDatagrid.dgvShowInfo.Rows.Count > 0
+            ' Count > 0 removes every row, so an empty or Nothing idCol leaves the grid empty.
             frmDatagrid.dgvShowInfo.Rows.RemoveAt(frmDatagrid.dgvShowInfo.Rows.Count - 1)
         End While
 
@@ -288,7 +287,7 @@ Public Class clsFormMasterBackup : Implements IDisposable
 
     ' OPEN MASTER BACKUP EDITOR FORM *************************************************************************************************************************************
     Public Sub pOpenMasterBackupEditor()
-        ' A failure while reading the settings is swallowed, and no editor is opened.
+        ' A failure while reading the settings is reported to the user, and no editor is opened.
         Try
             Dim freqSubscription As Boolean
             Dim mainMasterIP As String
@@ -307,6 +306,7 @@ Public Class clsFormMasterBackup : Implements IDisposable
             frmMasterBackupEditor.pShow()
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, My.Resources.StringResources.NeoPlusMasterBackup, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
