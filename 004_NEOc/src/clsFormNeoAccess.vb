@@ -335,6 +335,10 @@ Public Class clsFormNeoAccess
 
     Private Sub pEditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
         e.Control.Font = CustomFontBold.GetInstance(9.0F, FontStyle.Bold)
+        Dim editTb As TextBox = TryCast(e.Control, TextBox)
+        If editTb IsNot Nothing Then
+            RemoveHandler editTb.KeyPress, AddressOf pPinKeyPress
+        End If
         If frmNeoAccessDatagrid.dgvShowInfo.CurrentCell.ColumnIndex = COL_PIN Then
             ' The key filter is attached only when the editing control opens on the PIN column.
             AddHandler DirectCast(e.Control, TextBox).KeyPress, AddressOf pPinKeyPress
