@@ -291,14 +291,16 @@ Partial Public Class clsFormNeoCobranetSources
     End Sub
 
     ''' <summary>
-    ''' Only the list grid is disposed here. Dispose(False) leaves _disposed unset and releases
-    ''' nothing.
+    ''' The list grid, the edit grid and the panel are disposed here. Dispose(False) leaves
+    ''' _disposed unset and releases nothing.
     ''' </summary>
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
         If Not _disposed Then
             If disposing Then
                 _disposed = True
                 frmListDatagrid.Dispose()
+                frmEditDatagrid.Dispose()
+                frmPanel.Dispose()
             End If
         End If
     End Sub
@@ -318,10 +320,10 @@ Partial Public Class clsFormNeoCobranetSources
             If idCol IsNot Nothing Then
                 If idCol.Count > 0 Then
                     ' Walks backwards so that removing a row does not shift the indexes of
-                    ' rows still to be visited. Rows(i).Index > 0 means the row at index 0 is
-                    ' never removed by this pass.
+                    ' rows still to be visited. Rows(i).Index >= 0 holds for every row, so the
+                    ' row at index 0 is checked as well.
                     For i As Int32 = frmListDatagrid.dgvShowInfo.Rows.Count - 1 To 0 Step -1
-                        If frmListDatagrid.dgvShowInfo.Rows(i).Index > 0 Then
+                        If frmListDatagrid.dgvShowInfo.Rows(i).Index >= 0 Then
                             ' Collection.Contains tests keys, so idCol must be keyed by the id
                             ' as a string. CInt then ToString normalises the cell, for example
                             ' "007" becomes "7" before the lookup.
@@ -595,9 +597,9 @@ Partial Public Class clsFormNeoCobranetSources
                 clsNEOcGUI.raiseGetAES67StreamInfo(frmEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.BUNDLE).Value, details)
                 frmEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.DETAILS).Value = details
             End If
-            ' This runs after both branches, so on NeoPlus the details header always ends as
-            ' AES67DetalleStream, including in advanced mode.
-            frmEditDatagrid.dgvShowInfo.Columns(COLS_EDIT.DETAILS).HeaderText = My.Resources.StringResources.AES67DetalleStream
+            ' This runs after both branches and keeps the details header empty in advanced
+            ' mode.
+            frmEditDatagrid.dgvShowInfo.Columns(COLS_EDIT.DETAILS).HeaderText = If(_aes67advancedMode, String.Empty, My.Resources.StringResources.AES67DetalleStream)
             frmListDatagrid.dgvShowInfo.Columns(COLS.BUNDLE).HeaderText = My.Resources.StringResources.AES67IdentificadorStream
             frmListDatagrid.dgvShowInfo.Columns(COLS.DETAILS).HeaderText = My.Resources.StringResources.AES67DetalleStream
         Else
@@ -667,10 +669,10 @@ Partial Public Class clsFormNeoCobranetSources
         'If we are using the add datagrid
         '----------------------------------------------------------------------------------------------------------------
 
-        If _isNeoPlus AndAlso DirectCast(sender, clsDoubleBufferedDatagrid).Equals(frmEditDatagrid.dgvShowInfo) Then
+        If DirectCast(sender, clsDoubleBufferedDatagrid).Equals(frmEditDatagrid.dgvShowInfo) Then
             ' On the add grid nothing is sent to the device. Only a stream id change outside
             ' advanced mode triggers a details lookup for row 0.
-            If Not _aes67advancedMode AndAlso e.ColumnIndex = COLS_EDIT.BUNDLE Then
+            If _isNeoPlus AndAlso Not _aes67advancedMode AndAlso e.ColumnIndex = COLS_EDIT.BUNDLE Then
                 Dim details As String = String.Empty
                 clsNEOcGUI.raiseGetAES67StreamInfo(frmEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.BUNDLE).Value, details)
                 frmEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.DETAILS).Value = details
