@@ -293,6 +293,8 @@ Public Class clsFormNeoCobranetSources
             If disposing Then
                 Me._disposed = True
                 Me.frmListDatagrid.Dispose()
+                Me.frmEditDatagrid.Dispose()
+                Me.frmPanel.Dispose()
             End If
         End If
     End Sub
@@ -324,7 +326,7 @@ Public Class clsFormNeoCobranetSources
                     ' still to be visited.
                     For row As Integer = Me.frmListDatagrid.dgvShowInfo.Rows.Count - 1 To 0 Step -1
                         With Me.frmListDatagrid.dgvShowInfo.Rows(row)
-                            If .Index > 0 Then
+                            If .Index >= 0 Then
                                 ' IDs are normalised through Integer before the key lookup, so a
                                 ' cell holding "007" matches the key "7".
                                 If Not idCol.Contains(CInt(Me.frmListDatagrid.dgvShowInfo.Rows(row).Cells(CInt(COLS.ID)).Value).ToString) Then
@@ -565,9 +567,9 @@ Public Class clsFormNeoCobranetSources
                 Me.frmEditDatagrid.dgvShowInfo.Rows(0).Cells(CInt(COLS.DETAILS)).Value = subscriptionString
             End If
 
-            ' This is set after both branches, so in AES67 mode the details header always ends up
-            ' with the stream detail label.
-            Me.frmEditDatagrid.dgvShowInfo.Columns(CInt(COLS.DETAILS)).HeaderText = My.Resources.StringResources.AES67DetalleStream
+            ' This is set after both branches and keeps the details header empty in advanced
+            ' mode.
+            Me.frmEditDatagrid.dgvShowInfo.Columns(CInt(COLS.DETAILS)).HeaderText = If(Me._aes67advancedMode, String.Empty, My.Resources.StringResources.AES67DetalleStream)
             Me.frmListDatagrid.dgvShowInfo.Columns(COLS.BUNDLE).HeaderText = My.Resources.StringResources.AES67IdentificadorStream
             Me.frmListDatagrid.dgvShowInfo.Columns(CInt(COLS.DETAILS)).HeaderText = My.Resources.StringResources.AES67DetalleStream
         Else
@@ -620,8 +622,8 @@ Public Class clsFormNeoCobranetSources
     'Si el valor ha cambiado genera la orden de cambiar configuración y genera el comando correspondiente.
     Private Sub pCellEndEdit(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
 
-        If _isNeoPlus AndAlso CType(sender, clsDoubleBufferedDatagrid).Equals(Me.frmEditDatagrid.dgvShowInfo) Then
-            If Not Me._aes67advancedMode AndAlso e.ColumnIndex = CInt(COLS_EDIT.BUNDLE) Then
+        If CType(sender, clsDoubleBufferedDatagrid).Equals(Me.frmEditDatagrid.dgvShowInfo) Then
+            If _isNeoPlus AndAlso Not Me._aes67advancedMode AndAlso e.ColumnIndex = CInt(COLS_EDIT.BUNDLE) Then
                 'Activo el modo de trabajar con el identificador de stream.
                 Dim subscriptionString As String = String.Empty
                 clsNEOcGUI.raiseGetAES67StreamInfo(Me.frmEditDatagrid.dgvShowInfo.Rows(0).Cells(CInt(COLS_EDIT.BUNDLE)).Value, subscriptionString)
