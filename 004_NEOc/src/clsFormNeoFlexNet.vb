@@ -374,7 +374,7 @@ Public Class clsFormNeoFlexNet
                 Me.frmVlanEditor = New clsFormVlanEditor(Not evenEditMode, CStr(neoDll.NeoConfig.ethConfig.vlan_datos), CStr(neoDll.NeoConfig.ethConfig.vlan_audio))
                 Me.frmVlanEditor.pShow()
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, StringResources.VlanConfiguracion, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub
