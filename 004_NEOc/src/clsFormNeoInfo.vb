@@ -530,6 +530,7 @@ Public Class clsFormNeoInfo : Implements IDisposable
   Private _isConfig As Boolean = False
   Private _isExt As Boolean = False
   Private _isNeoBackup As Boolean = False
+  Private _onlineControlsEnabled As Boolean = True
 
   Public Sub pShowList(isExt As Boolean, isConfig As Boolean, showDeviceKey As String)
 
@@ -703,6 +704,8 @@ Public Class clsFormNeoInfo : Implements IDisposable
 
   Public Sub pEnableOnlineControls(enable As Boolean)
 
+    _onlineControlsEnabled = enable
+
     ' Unlink stays disabled when no row is selected, even when online controls are enabled.
     If (frmNeoInfoDatagrid.dgvShowInfo.SelectedRows.Count >= 1) Then
       btnExtensionUnlink.Enabled = enable
@@ -798,7 +801,7 @@ Public Class clsFormNeoInfo : Implements IDisposable
     If _isConfig Then
       If (frmNeoInfoDatagrid.dgvShowInfo.SelectedRows.Count >= 1) Then
         btnNEOremove.Enabled = True
-        btnExtensionUnlink.Enabled = True
+        btnExtensionUnlink.Enabled = _onlineControlsEnabled
       Else
         btnNEOremove.Enabled = False
         btnExtensionUnlink.Enabled = False
