@@ -259,8 +259,8 @@ Public Class clsFormOutputDelays : Implements IDisposable
     End Sub
 
     Public Sub pClearList()
-        'Remove all rows until only one row is left
-        While frmDatagrid.dgvShowInfo.Rows.Count > 1
+        'Remove all rows
+        While frmDatagrid.dgvShowInfo.Rows.Count > 0
             frmDatagrid.dgvShowInfo.Rows.RemoveAt(frmDatagrid.dgvShowInfo.Rows.Count - 1)
         End While
 
