@@ -41,6 +41,13 @@ Public Class NumericUpDownCell
             ' that the copy must keep is copied here by hand.
             dataGridViewCell.editCtl = editCtl
             dataGridViewCell.DisplayZeroAs = DisplayZeroAs
+            dataGridViewCell._min = _min
+            dataGridViewCell._max = _max
+            dataGridViewCell._gap = _gap
+            dataGridViewCell._dec = _dec
+            dataGridViewCell._default = _default
+            dataGridViewCell._unit = _unit
+            dataGridViewCell._decformat = _decformat
         End If
         Return dataGridViewCell
     End Function
@@ -196,7 +203,7 @@ Public Class NumericUpDownCell
         _dec = dec
         If _dec < 0 Then _dec = 0
         ' Three decimals give ".000", which the display pattern appends after "0".
-        If _dec > 0 Then _decformat = "." + StrDup(_dec, "0")
+        If _dec > 0 Then _decformat = "." + StrDup(_dec, "0") Else _decformat = String.Empty
 
         _gap = gap
 
@@ -656,9 +663,9 @@ Public Class clsFormOutputDelays
     Public Sub pClearList()
         With frmDatagrid.dgvShowInfo
 
-            ' The loop stops at one row, so the first row stays; the grid's current sort
+            ' The loop removes every row; the grid's current sort
             ' column and order are then kept.
-            While .Rows.Count > 1
+            While .Rows.Count > 0
                 .Rows.RemoveAt(.Rows.Count - 1)
             End While
 
