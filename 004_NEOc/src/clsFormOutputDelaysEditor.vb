@@ -55,7 +55,7 @@ Public Class clsFormOutputDelaysEditor
       _frmOutputDelaysEditor = New frmOutputDelaysEditor
       _frmOutputDelaysEditor.lblOutputDelays.Text = My.Resources.StringResources.SalidaRetardosEditar
       ' ids and delays need at least four entries. Any failure here is swallowed and leaves the
-      ' labels or values that follow unset, and fCheckValues is then skipped.
+      ' labels or values that follow unset, fCheckValues is then skipped and apply is disabled.
       Try
          Dim deviceN As String = String.Empty
          ' If the lookup or cast fails, the device label shows "model () - ip".
@@ -78,6 +78,7 @@ Public Class clsFormOutputDelaysEditor
          _frmOutputDelaysEditor.fCheckValues()
 
       Catch ex As Exception
+         _btnApply.Enabled = False
 
       End Try
 
