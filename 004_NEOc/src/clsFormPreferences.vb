@@ -62,10 +62,15 @@ Public Class clsFormPreferences
     Private _currentFilterIndex As Integer = 0
 
     ''' <summary>
-    ''' Stays -1 until Edit copies a bottom row into the edit row. It is read only on the edit path
-    ''' of Save, which runs only when the ID cell is filled.
+    ''' Stays -1 until Edit copies a bottom row into the edit row. Save takes the old name from
+    ''' _selectedEditName, since the row position can change after sorting or reloading.
     ''' </summary>
     Private _selectedEditRow As Integer = -1
+
+    ''' <summary>
+    ''' Name of the row copied by Edit, read on the edit path of Save.
+    ''' </summary>
+    Private _selectedEditName As Object = Nothing
 
     '
     ' FIXED: Lista de Perfiles seleccionables directamente desde la interfaz, dependiendo del Perfil actual.
@@ -621,11 +626,12 @@ Public Class clsFormPreferences
     ' FIXED: Arreglo del click repetido que generaba desfases de carga de informacion en el dgv del Perfil de MANTENIMIENTO.
     '
     Private Sub tvFilter_SelectedNode(node As TreeNode)
+        Dim sameView As Boolean = node.IsSelected AndAlso node.Index = _currentFilterIndex
         _currentFilterIndex = node.Index
 
-        ' Clicking the node that is already selected does nothing, so its data is not requested
+        ' Clicking the node whose view is already shown does nothing, so its data is not requested
         ' again. _currentFilterIndex is still updated before this check.
-        If (Not (node.IsSelected)) Then
+        If (Not sameView) Then
             _tvFilter.SelectedNode = node
 
             ' The grids first become visible here.
@@ -911,6 +917,7 @@ Public Class clsFormPreferences
                 Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_PASS2).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_PASS1).Value
 
                 Me._selectedEditRow = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Index
+                Me._selectedEditName = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_NAME).Value
             End If
         ElseIf fsTableSelector = My.Resources.StringResources.InformaciónDeContacto Then
             If Me._dgvBottom.dgvShowInfo.SelectedRows.Count = 1 Then
@@ -922,6 +929,7 @@ Public Class clsFormPreferences
                 Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_TEL).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_TEL).Value
 
                 Me._selectedEditRow = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Index
+                Me._selectedEditName = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_NAME).Value
             End If
         End If
     End Sub
@@ -1003,10 +1011,8 @@ Public Class clsFormPreferences
             ' A non-empty ID cell marks an edit, and only pMenuEdit fills it. New and switching
             ' views leave it Nothing, which makes Save an add.
             If Not (Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_ID).Value Is Nothing) Then
-                ' The old name is read from the bottom grid at the row index saved by Edit, and is
-                ' passed together with the new name. The index is a position in whatever rows the
-                ' bottom grid holds when Save runs.
-                clsNEOcGUI.raisePrefsEditUser(Me._dgvBottom.dgvShowInfo.Item(COL_NAME, _selectedEditRow).Value,
+                ' The old name is the one kept by Edit, and is passed together with the new name.
+                clsNEOcGUI.raisePrefsEditUser(_selectedEditName,
                                               _nombre,
                                               Me._dgvTop.dgvShowInfo.Item(COL_PROF, 0).Value,
                                               _contra1,
@@ -1021,7 +1027,7 @@ Public Class clsFormPreferences
             End If
         ElseIf _tableSelector = My.Resources.StringResources.InformaciónDeContacto Then
             If Not (Me._dgvTop.dgvShowInfo.Rows(0).Cells(0).Value Is Nothing) Then
-                clsNEOcGUI.raisePrefsEditContactInfo(Me._dgvBottom.dgvShowInfo.Item(COL_NAME, _selectedEditRow).Value,
+                clsNEOcGUI.raisePrefsEditContactInfo(_selectedEditName,
                                                      Me._dgvTop.dgvShowInfo.Item(COL_NAME, 0).Value,
                                                      Me._dgvTop.dgvShowInfo.Item(COL_COMP, 0).Value,
                                                      Me._dgvTop.dgvShowInfo.Item(COL_ADDR, 0).Value,
