@@ -452,6 +452,7 @@ Partial Public Class clsFormPresetList
                 btnReplacePreset.Enabled = False
                 btnDeletePreset.Enabled = False
                 btnLoadPreset.Enabled = False
+                btnExportToFile.Enabled = False
             End If
         End If
 
@@ -469,10 +470,11 @@ Partial Public Class clsFormPresetList
     Private Sub pCellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
     End Sub
     Private Sub pSortCompare(ByVal sender As Object, ByVal e As DataGridViewSortCompareEventArgs)
-        ' Any comparison involving the row at index 0 is marked handled with SortResult left at
-        ' its default, so the grid treats that pair as equal. All other pairs use the grid's own
-        ' comparison.
+        ' Any comparison involving the row at index 0 is marked handled so that row sorts first
+        ' in either direction. All other pairs use the grid's own comparison.
         If ((e.RowIndex1 = 0) Or (e.RowIndex2 = 0)) Then
+            e.SortResult = If(e.RowIndex1 = e.RowIndex2, 0, If(e.RowIndex1 = 0, -1, 1))
+            If CType(sender, DataGridView).SortOrder = SortOrder.Descending Then e.SortResult = -e.SortResult
             e.Handled = True
         End If
     End Sub
