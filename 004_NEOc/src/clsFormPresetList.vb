@@ -563,11 +563,12 @@ Public Class clsFormPresetList
                 End If
 
             Else
-                ' With no single selection, export and import keep their previous state.
+                ' With no single selection, import keeps its previous state.
                 btnSavePreset.Enabled = True
                 btnReplacePreset.Enabled = False
                 btnDeletePreset.Enabled = False
                 btnLoadPreset.Enabled = False
+                btnExportToFile.Enabled = False
             End If
         End If
     End Sub
@@ -585,10 +586,12 @@ Public Class clsFormPresetList
 
     End Sub
     Private Sub pSortCompare(sender As Object, e As DataGridViewSortCompareEventArgs)
-        ' Any comparison involving the row at index 0 is marked handled without setting a result,
-        ' so the grid's default comparison is skipped for that pair. All other pairs use the
-        ' default comparison.
+        ' Any comparison involving the row at index 0 is handled so that row sorts first in either
+        ' direction. All other pairs use the default comparison.
         If e.RowIndex1 = 0 Or e.RowIndex2 = 0 Then
+            Dim pin As Integer = If(e.RowIndex1 = e.RowIndex2, 0, If(e.RowIndex1 = 0, -1, 1))
+            If CType(sender, DataGridView).SortOrder = SortOrder.Descending Then pin = -pin
+            e.SortResult = pin
             e.Handled = True
         End If
     End Sub
