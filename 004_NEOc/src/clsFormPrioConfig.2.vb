@@ -388,7 +388,7 @@ Partial Public Class clsFormPrioConfig
     ''' double-clicks are ignored.
     ''' </summary>
     Private Sub pEditCell(sender As Object, e As DataGridViewCellEventArgs)
-        If e.RowIndex <> -1 Then
+        If e.RowIndex <> -1 AndAlso e.ColumnIndex <> -1 Then
             If Not frmDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(e.ColumnIndex).GetType() Is GetType(DataGridViewCheckBoxCell) Then
                 frmDatagrid.dgvShowInfo.BeginEdit(True)
             End If
@@ -432,8 +432,16 @@ fin:
     End Sub
 
     Private Sub pSortCompare(sender As Object, e As DataGridViewSortCompareEventArgs)
-        ' Any comparison involving row 0 is marked handled with a result of 0.
+        ' Any comparison involving row 0 is marked handled and keeps row 0 first in either direction.
         If e.RowIndex1 = 0 Or e.RowIndex2 = 0 Then
+            Dim firstResult As Integer = If(frmDatagrid.dgvShowInfo.SortOrder = SortOrder.Descending, 1, -1)
+            If e.RowIndex1 = e.RowIndex2 Then
+                e.SortResult = 0
+            ElseIf e.RowIndex1 = 0 Then
+                e.SortResult = firstResult
+            Else
+                e.SortResult = -firstResult
+            End If
             e.Handled = True
         ElseIf e.Column.Index = COLS.ID Then
             Dim id1 As Integer = frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex1).Value
