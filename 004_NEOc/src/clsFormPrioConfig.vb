@@ -446,7 +446,7 @@ Public Class clsFormPrioConfig
    Private Sub pEditCell(sender As Object, e As DataGridViewCellEventArgs)
       ' Header double-clicks have RowIndex -1 and are ignored. Checkbox cells are left to the
       ' single-click path.
-      If e.RowIndex <> -1 Then
+      If e.RowIndex <> -1 AndAlso e.ColumnIndex <> -1 Then
          Dim sRow As DataGridViewRow = frmDatagrid.dgvShowInfo.Rows(e.RowIndex) 'línea seleccionada
          'columnas checkbox
          If Not sRow.Cells(e.ColumnIndex).GetType Is GetType(DataGridViewCheckBoxCell) Then
@@ -507,6 +507,11 @@ L0:
       'no ordenar el 1er encabezado -- 2nd encaezado out of the row
       '----------------------------------------------------------------------
       If e.RowIndex1 = 0 Or e.RowIndex2 = 0 Then
+         ' Row 0 (the add row) is kept first in either direction.
+         If e.RowIndex1 <> e.RowIndex2 Then
+            e.SortResult = If(e.RowIndex1 = 0, -1, 1)
+            If frmDatagrid.dgvShowInfo.SortOrder = SortOrder.Descending Then e.SortResult = -e.SortResult
+         End If
          e.Handled = True
          Exit Sub
       End If
