@@ -453,11 +453,11 @@ Public Class clsFormStatusInputList : Implements IDisposable
                 cbxGeneralECIentryPoint.Items.AddRange(eciComboOptions)
             End If
         End If
-        ' Selects only when the value is in the list and not already selected. FindString picks
-        ' the first item that starts with the value, ignoring case. This selection raises
+        ' Selects only when the value is in the list and not already selected. IndexOf picks
+        ' the first item equal to the value. This selection raises
         ' SelectedIndexChanged, and so hGeneralECIentryPointValueChange runs.
         If cbxGeneralECIentryPoint.Items.Contains(value) And (cbxGeneralECIentryPoint.SelectedItem <> value) Then
-            cbxGeneralECIentryPoint.SelectedIndex = cbxGeneralECIentryPoint.FindString(value)
+            cbxGeneralECIentryPoint.SelectedIndex = cbxGeneralECIentryPoint.Items.IndexOf(value)
         End If
 
     End Sub
