@@ -151,11 +151,14 @@ Public Class clsFormSupport
     Public Sub pShowWindow()
         ' Blocks until the window closes, with the main form as owner.
         _frmWindow.ShowDialog(clsNEOcGUI.frmMain)
+        Dispose()
     End Sub
     Public Sub pWindowClose()
-        ' The OK button and the FormClosed event both come here. The _disposed flag makes any
-        ' call after the first do nothing.
-        Dispose()
+        ' The OK button and the FormClosed event both come here. Setting the result ends the
+        ' modal loop, and pShowWindow releases the window once ShowDialog returns.
+        If Not _disposed Then
+            _frmWindow.DialogResult = DialogResult.OK
+        End If
     End Sub
 
 End Class
