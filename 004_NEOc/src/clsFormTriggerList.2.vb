@@ -464,6 +464,8 @@ Partial Public Class clsFormTriggerList
             If disposing Then
                 Me._disposed = True
                 frmTriggerListDatagrid.Dispose()
+                frmTriggerEditDatagrid.Dispose()
+                frmTriggersPanel.Dispose()
             End If
         End If
     End Sub
@@ -729,6 +731,7 @@ Partial Public Class clsFormTriggerList
         If _isVA <> isVA Then
             _isVA = isVA
             pClearAddRow()
+            pUpdateAddRow(_isVA)
         End If
         _isConfig = isConfig
         If _isConfig Then
@@ -1581,7 +1584,7 @@ Partial Public Class clsFormTriggerList
         Dim config As Boolean = sender.Equals(frmTriggerEditDatagrid.dgvShowInfo)
         _oldCellVal = sender.Item(e.ColumnIndex, e.RowIndex).Value
 
-        If e.ColumnIndex = COLS.TYPE Then
+        If (config AndAlso e.ColumnIndex = COLS_EDIT.TYPE) OrElse (Not config AndAlso e.ColumnIndex = COLS.TYPE) Then
             If config Then
                 pUpdateRowCellsArgs(sender.rows(e.RowIndex), COLS_EDIT.TYPE, config)
             Else
