@@ -451,6 +451,8 @@ Public Class clsFormTriggerList : Implements IDisposable
             If disposing Then
                 _disposed = True
                 frmTriggerListDatagrid.Dispose()
+                frmTriggerEditDatagrid.Dispose()
+                frmTriggersPanel.Dispose()
             End If
         End If
     End Sub
@@ -716,6 +718,7 @@ Public Class clsFormTriggerList : Implements IDisposable
         If _isVA <> isVA Then
             _isVA = isVA
             pClearAddRow()
+            pUpdateAddRow(_isVA)
         End If
         ' _isConfig must be set before pRequestTriggerList, which reads it to decide whether the
         ' list is editable.
@@ -1390,6 +1393,7 @@ Public Class clsFormTriggerList : Implements IDisposable
             Else
                 btnDeleteSelectedTrigger.Enabled = False
                 btnReplaceTrigger.Enabled = False
+                btnDuplicateSelectedTrigger.Enabled = False
             End If
         End If
     End Sub
@@ -1482,21 +1486,23 @@ Public Class clsFormTriggerList : Implements IDisposable
     Private Sub pRowBlink()
         Try
             With frmTriggerEditDatagrid.dgvShowInfo
-                .Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED
-                .Refresh()
+                .Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED)
                 Threading.Thread.Sleep(100)
-                .Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
-                .Refresh()
+                .Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD)
                 Threading.Thread.Sleep(100)
-                .Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED
-                .Refresh()
+                .Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED)
                 Threading.Thread.Sleep(100)
-                .Rows(0).DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
-                .Refresh()
+                .Invoke(New Action(Of Color)(AddressOf pSetAddRowBackColor), clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD)
                 Threading.Thread.Sleep(100)
             End With
         Catch ex As Exception
         End Try
+    End Sub
+    Private Sub pSetAddRowBackColor(c As Color)
+        With frmTriggerEditDatagrid.dgvShowInfo
+            .Rows(0).DefaultCellStyle.BackColor = c
+            .Refresh()
+        End With
     End Sub
     ''' <summary>
     ''' Double-clicks on the header row (index -1) do not start an edit.
@@ -1604,7 +1610,7 @@ Public Class clsFormTriggerList : Implements IDisposable
         ' Stores the value before the edit. pCellEndEdit compares against it and uses it to
         ' restore an invalid hex argument.
         _oldCellVal = sender(e.ColumnIndex, e.RowIndex).Value
-        If e.ColumnIndex = COLS.TYPE Then
+        If e.ColumnIndex = If(isAddRow, CInt(COLS_EDIT.TYPE), CInt(COLS.TYPE)) Then
             If isAddRow Then
                 pUpdateRowCellsArgs(sender.rows(e.RowIndex), COLS_EDIT.TYPE, isAddRow)
             Else
