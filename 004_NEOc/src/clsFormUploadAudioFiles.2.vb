@@ -366,6 +366,7 @@ Partial Public Class clsFormUploadAudioFiles
     Private Sub _frmUploadFileList_SelectionChanged(sender As Object, e As EventArgs) Handles _frmUploadFileList.evDgvShowInfoSelectionChanged
         If _frmUploadFileList.dgvShowInfo.SelectedRows.Count = 0 Then
             btnAbortFiles.Enabled = False
+            btnRetryAbortedAndFailed.Enabled = False
             Return
         End If
 
