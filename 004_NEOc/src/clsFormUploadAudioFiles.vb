@@ -480,6 +480,7 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
     Private Sub _frmUploadFileList_SelectionChanged(sender As Object, e As EventArgs) Handles _frmUploadFileList.evDgvShowInfoSelectionChanged
         If _frmUploadFileList.dgvShowInfo.SelectedRows.Count = 0 Then
             btnAbortFiles.Enabled = False
+            btnRetryAbortedAndFailed.Enabled = False
             Exit Sub
         End If
 
