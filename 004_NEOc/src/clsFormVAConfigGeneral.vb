@@ -248,8 +248,8 @@ Public Class clsFormVAConfigGeneral
 
     Public Sub pClearList()
 
-        ' Rows are removed from the end until one is left, so the first row is always kept.
-        While frmDatagrid.dgvShowInfo.Rows.Count > 1
+        ' Rows are removed from the end until none is left.
+        While frmDatagrid.dgvShowInfo.Rows.Count > 0
             Me.frmDatagrid.dgvShowInfo.Rows.RemoveAt(frmDatagrid.dgvShowInfo.Rows.Count - 1)
         End While
 
