@@ -865,9 +865,9 @@ Public Class clsFormZALROVIONetDomain
         End If
 
         ' This runs on every selection change and after each data refresh. It sets both lock
-        ' buttons from the current selection and the DEV_Conf permission.
-        btnLockDevice.Enabled = CBool(canLock = True) And currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf)
-        btnUnlockDevice.Enabled = CBool(unlock = True) And currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf)
+        ' buttons from the current selection, the DEV_Conf permission and the system control state.
+        btnLockDevice.Enabled = CBool(canLock = True) And currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf) AndAlso General.Sistema.SysStatus.SysCtrlActive
+        btnUnlockDevice.Enabled = CBool(unlock = True) And currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf) AndAlso General.Sistema.SysStatus.SysCtrlActive
     End Sub
 
     ''' <summary>
