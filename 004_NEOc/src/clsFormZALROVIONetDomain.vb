@@ -717,10 +717,10 @@ Public Class clsFormZALROVIONetDomain
             End If
         End If
 
-        ' Recomputed on every selection change from the selection and permission only, replacing
-        ' the enabled state set in pShowList.
-        Me.btnLockDevice.Enabled = enableLock And clsNEOcGUI.currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf)
-        Me.btnUnlockDevice.Enabled = enableUnlock And clsNEOcGUI.currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf)
+        ' Recomputed on every selection change from the selection, permission and system control
+        ' state, replacing the enabled state set in pShowList.
+        Me.btnLockDevice.Enabled = enableLock And clsNEOcGUI.currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf) AndAlso General.Sistema.SysStatus.SysCtrlActive
+        Me.btnUnlockDevice.Enabled = enableUnlock And clsNEOcGUI.currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf) AndAlso General.Sistema.SysStatus.SysCtrlActive
     End Sub
 
     ''' <summary>
