@@ -295,7 +295,7 @@ Public Class clsFormZalrovioMicsList
                 .SortMode = DataGridViewColumnSortMode.Automatic
             End With
             .Columns.Add(COLS.CUSTOM_PRIO, My.Resources.StringResources.ACSIcustomPrio)
-            With .Columns(COLS.ZALROVIO_PRIO)
+            With .Columns(COLS.CUSTOM_PRIO)
                 .AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
                 .MinimumWidth = 100
                 .FillWeight = 100
@@ -383,7 +383,13 @@ Public Class clsFormZalrovioMicsList
     ''' <remarks></remarks>
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not _disposed Then '-> Es la primera vez.
-
+            If disposing Then
+                RemoveHandler frmListDatagrid.evSortCompare, AddressOf pSortCompare
+                Dim editor As IDisposable = TryCast(CObj(frmZalrovioMicsEditor), IDisposable)
+                If editor IsNot Nothing Then editor.Dispose()
+                frmZalrovioMicsEditor = Nothing
+                frmListDatagrid.Dispose()
+            End If
         End If
         _disposed = True
     End Sub
@@ -576,7 +582,7 @@ Public Class clsFormZalrovioMicsList
             If General.Sistema.isNeoPlusProject OrElse (device = mdlOEM.STR_SCREEN_SYS_MIC_PA OrElse device = mdlOEM.STR_SCREEN_SYS_MIC_PA_PLUS OrElse device = mdlOEM.STR_SCREEN_SYS_NEXO) Then
                 .Cells(COLS.PA_VOL).Value = volPA
                 .Cells(COLS.PA_VOL).ReadOnly = False
-                .Cells(COLS.PA_VOL).Style.ForeColor = Color.FromArgb(0, .DefaultCellStyle.ForeColor)
+                .Cells(COLS.PA_VOL).Style.ForeColor = Color.FromArgb(255, .DefaultCellStyle.ForeColor)
             Else
                 .Cells(COLS.PA_VOL).Value = volPA
                 .Cells(COLS.PA_VOL).ReadOnly = True
