@@ -400,7 +400,12 @@ Public Class clsFormZalrovioMicsList
 #Region "Dispose"
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me._disposed Then
-
+            If disposing Then
+                RemoveHandler frmListDatagrid.evSortCompare, AddressOf pSortCompare
+                If Me.frmZalrovioMicsEditor IsNot Nothing Then Me.frmZalrovioMicsEditor.Dispose()
+                Me.frmZalrovioMicsEditor = Nothing
+                frmListDatagrid.Dispose()
+            End If
         End If
         Me._disposed = True
     End Sub
@@ -590,7 +595,7 @@ Public Class clsFormZalrovioMicsList
             If General.Sistema.isNeoPlusProject OrElse device = mdlOEM.STR_SCREEN_SYS_MIC_PA OrElse device = mdlOEM.STR_SCREEN_SYS_MIC_PA_PLUS OrElse device = mdlOEM.STR_SCREEN_SYS_NEXO Then
                 .Cells(COLS.PA_VOL).Value = volPA
                 .Cells(COLS.PA_VOL).ReadOnly = False
-                .Cells(COLS.PA_VOL).Style.ForeColor = Color.FromArgb(0, .DefaultCellStyle.ForeColor)
+                .Cells(COLS.PA_VOL).Style.ForeColor = Color.FromArgb(255, .DefaultCellStyle.ForeColor)
             Else
                 .Cells(COLS.PA_VOL).Value = volPA
                 .Cells(COLS.PA_VOL).ReadOnly = True
