@@ -526,7 +526,7 @@ Public Class clsFormZoneGroupEditor
         For row As Integer = 0 To _dgZoneGroupsConfig.frmDatagrid.dgvShowInfo.RowCount - 1
 
             ' errorIds are UShort, so the cell value is converted before the lookup.
-            If Array.IndexOf(errorIds, CType(_dgZoneGroupsConfig.frmDatagrid.dgvShowInfo.Rows(row).Cells(COLS.ID).Value, UShort)) >= 0 Then
+            If errorIds IsNot Nothing AndAlso Array.IndexOf(errorIds, CType(_dgZoneGroupsConfig.frmDatagrid.dgvShowInfo.Rows(row).Cells(COLS.ID).Value, UShort)) >= 0 Then
                 _dgZoneGroupsConfig.frmDatagrid.dgvShowInfo.Rows(row).Cells(COLS.ID).Style.ForeColor = Color.Red
             End If
 
