@@ -1835,7 +1835,7 @@ Partial Public Class clsFormZoneList
             Me.frmAudioMsgBackup.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.Configuracion
         Else
             Me.frmZoneListDatagrid.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.Estado
-            Me.frmAudioMsgBackup.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.Configuracion
+            Me.frmAudioMsgBackup.lblTopBarTitle.Text &= " - " & My.Resources.StringResources.Estado
         End If
 
 
@@ -1983,7 +1983,9 @@ Partial Public Class clsFormZoneList
             _sortingColumn = Me.frmZoneListDatagrid.dgvShowInfo.SortedColumn
             _sortDirection = Me.frmZoneListDatagrid.dgvShowInfo.SortOrder
 
-        ElseIf target = Sys.SYSCTRL_TARGET.NEO_BACKUP OrElse target = Sys.SYSCTRL_TARGET.BOTH Then
+        End If
+
+        If target = Sys.SYSCTRL_TARGET.NEO_BACKUP OrElse target = Sys.SYSCTRL_TARGET.BOTH Then
             Me.frmAudioMsgBackup.dgvShowInfoRowsClear()
             _sortingColumnMsgBkp = Me.frmAudioMsgBackup.dgvShowInfo.SortedColumn
             _sortDirectionMsgBkp = Me.frmAudioMsgBackup.dgvShowInfo.SortOrder
@@ -2475,8 +2477,8 @@ Partial Public Class clsFormZoneList
         ElseIf e.Column.Index = COLS.SIZE Then
             ' Size cells hold text like "12 KB". The unit is stripped with the same resource that
             ' pAddZoneListEntry appended, so both places must keep using the same KB string.
-            Dim e1 As Integer = DirectCast(e.CellValue1, String).Replace(My.Resources.StringResources.KB, String.Empty).Trim()
-            Dim e2 As Integer = DirectCast(e.CellValue2, String).Replace(My.Resources.StringResources.KB, String.Empty).Trim()
+            Dim e1 As Integer = fiSizeValue(e.CellValue1)
+            Dim e2 As Integer = fiSizeValue(e.CellValue2)
 
             If (e1 > e2) Then
                 e.SortResult = 1
@@ -2572,8 +2574,8 @@ Partial Public Class clsFormZoneList
             e.Handled = True
 
         ElseIf e.Column.Index = COLS_MSGS.SIZE Then
-            Dim e1 As Integer = DirectCast(e.CellValue1, String).Replace(My.Resources.StringResources.KB, String.Empty).Trim()
-            Dim e2 As Integer = DirectCast(e.CellValue2, String).Replace(My.Resources.StringResources.KB, String.Empty).Trim()
+            Dim e1 As Integer = fiSizeValue(e.CellValue1)
+            Dim e2 As Integer = fiSizeValue(e.CellValue2)
 
             If (e1 > e2) Then
                 e.SortResult = 1
@@ -2588,6 +2590,16 @@ Partial Public Class clsFormZoneList
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Reads a size cell without its KB unit. A blank size is treated as Integer.MaxValue, as blank
+    ''' gains are.
+    ''' </summary>
+    Private Function fiSizeValue(cellValue As Object) As Integer
+        Dim s As String = DirectCast(cellValue, String).Replace(My.Resources.StringResources.KB, String.Empty).Trim()
+        If s = String.Empty Then Return Integer.MaxValue
+        Return CInt(s)
+    End Function
 
 #End Region
 
