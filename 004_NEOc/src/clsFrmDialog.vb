@@ -176,7 +176,7 @@ Public Class clsFrmDialog
             optionText = String.Empty
         End If
 
-        If Me._showFlag = "" Then
+        If showFlag = "" Then
             Me._showOption = showOptionCheck
         Else
             Me._showOption = False
@@ -306,11 +306,16 @@ Public Class clsFrmDialog
                 pnlProgressBarContainer.Show()
                 lblProgressTextOver.Show()
                 lblProgressTextUnder.Show()
-            ' Only the buttons listed in a custom case are set. The other buttons and the progress
-            ' controls keep whatever state the previous call on this instance left.
+            ' Each custom case sets its buttons and hides the unused buttons and the progress
+            ' controls.
             Case Type.CustomOneButton
                 If noShowAnymore Then Return DialogResult.Yes
                 Me.Mebtn1(True, customTxtBtn1, font, DialogResult.Yes)
+                Me.Mebtn2(False, String.Empty, font, DialogResult.None)
+                Me.Mebtn3(False, String.Empty, font, DialogResult.None)
+                pnlProgressBarContainer.Hide()
+                lblProgressTextOver.Hide()
+                lblProgressTextUnder.Hide()
             Case Type.CustomTwoButtons
                 ' When skipped, customDefaultButton picks the answer: 1 gives Yes, any other value
                 ' gives No.
@@ -324,14 +329,27 @@ Public Class clsFrmDialog
 
                 Me.Mebtn1(True, customTxtBtn1, font, DialogResult.Yes)
                 Me.Mebtn2(True, customTxtBtn2, font, DialogResult.No)
+                Me.Mebtn3(False, String.Empty, font, DialogResult.None)
+                pnlProgressBarContainer.Hide()
+                lblProgressTextOver.Hide()
+                lblProgressTextUnder.Hide()
             Case Type.CustomThreeButtons
-                If customDefaultButton = 1 Then
-                    Return DialogResult.Yes
-                ElseIf customDefaultButton = 2 Then
-                    Return DialogResult.No
-                Else
-                    Return DialogResult.Cancel
+                If noShowAnymore Then
+                    If customDefaultButton = 1 Then
+                        Return DialogResult.Yes
+                    ElseIf customDefaultButton = 2 Then
+                        Return DialogResult.No
+                    Else
+                        Return DialogResult.Cancel
+                    End If
                 End If
+
+                Me.Mebtn1(True, customTxtBtn1, font, DialogResult.Yes)
+                Me.Mebtn2(True, customTxtBtn2, font, DialogResult.No)
+                Me.Mebtn3(True, customTxtBtn3, font, DialogResult.Cancel)
+                pnlProgressBarContainer.Hide()
+                lblProgressTextOver.Hide()
+                lblProgressTextUnder.Hide()
         End Select
 
         Select Case [Image]
@@ -439,6 +457,7 @@ Public Class clsFrmDialog
                 ConfigurationManager.RefreshSection("appSettings")
             End If
         End If
+        _result = DialogResult.None
 
         ' Hiding raises VisibleChanged, which enables the main window again.
         If Me.Visible Then Me.Hide()
@@ -466,9 +485,10 @@ Public Class clsFrmDialog
 
     Private Sub pnlMain_Paint(sender As Object, e As PaintEventArgs) Handles pnlMain.Paint
         Dim p As New Pen(Color.Black)
-        e.Graphics.DrawLine(p, New Point(e.ClipRectangle.Left, e.ClipRectangle.Top), New Point(e.ClipRectangle.Left, e.ClipRectangle.Bottom))
-        e.Graphics.DrawLine(p, New Point(e.ClipRectangle.Left, e.ClipRectangle.Bottom - 1), New Point(e.ClipRectangle.Right, e.ClipRectangle.Bottom - 1))
-        e.Graphics.DrawLine(p, New Point(e.ClipRectangle.Right - 1, e.ClipRectangle.Bottom - 1), New Point(e.ClipRectangle.Right - 1, e.ClipRectangle.Top))
+        Dim r As Rectangle = pnlMain.ClientRectangle
+        e.Graphics.DrawLine(p, New Point(r.Left, r.Top), New Point(r.Left, r.Bottom))
+        e.Graphics.DrawLine(p, New Point(r.Left, r.Bottom - 1), New Point(r.Right, r.Bottom - 1))
+        e.Graphics.DrawLine(p, New Point(r.Right - 1, r.Bottom - 1), New Point(r.Right - 1, r.Top))
         p.Dispose()
     End Sub
 
