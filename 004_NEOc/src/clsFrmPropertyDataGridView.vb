@@ -100,6 +100,7 @@ Public Class clsFrmPropertyDataGridView
             gridPen.Dispose()
             splitBrush.Dispose()
             whiteBrush.Dispose()
+            columnBrush.Dispose()
         End Try
 
     End Sub
