@@ -16,6 +16,7 @@ Partial Public Class clsFrmPropertyFiltersView
     ' Load Images, treeview view parameters etc.
     Private Sub frmPropertyFiltersView_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Set Images to treeview.
+        PropsImageList.ImageSize = New Size(New Point(22, 22))
         PropsImageList.Images.Add(My.Resources.nodeImageResizer)
         ' Add order fixes the image indices: nodeImageResizer is 0 and VASIcon is 1.
         PropsImageList.Images.Add(My.Resources.VASIcon)
@@ -25,7 +26,6 @@ Partial Public Class clsFrmPropertyFiltersView
         tvFilters.ItemHeight = 25
         'Modificar el tipo de fuente
         tvFilters.Font = New Font(clsNEOcGUI.defaultFontFamily, 9)
-        tvFilters.ImageList.ImageSize = New Size(New Point(22, 22))
         'ocultamos la barra de scroll horizontal de los filters
         Me.HScroll = False
         ' Clear filter list (add view/conf categories and empty categories)
@@ -103,7 +103,7 @@ Partial Public Class clsFrmPropertyFiltersView
 
         'Si el tag que teniamos guardado no está en el treeview, pq por ejemplo se ha eliminado la categoria, lo establecemos a la primera de la lista
         If nodeFound = False AndAlso Me.currentFilterIndex >= tvFilters.Nodes.Count Then
-            currentFilterIndex = 1 'lo actualizamos a la primera de la lista
+            currentFilterIndex = If(tvFilters.Nodes.Count > 1, 1, 0) 'lo actualizamos a la primera de la lista
             If tvFilters.Nodes.Count > 0 Then
                 currentFilterText = tvFilters.Nodes(Me.currentFilterIndex).Text
             Else
