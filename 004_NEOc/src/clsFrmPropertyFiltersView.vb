@@ -419,10 +419,10 @@ Partial Public Class clsFrmPropertyFiltersView
 
                     Case FILTER_PAVA_VAP_ZBUTTONS_STATE
                         'VA Zones with Buttons State
-                        clsNEOcGUI.frmMain.viewProps.pShowViewItemList(clsFrmPropertyViewMain.viewItemList.ZALROVIO, currentKey, clsFormZalrovioMicsList.ItemTypeToShow.Button, False, clsFormZalrovioMicsList.ZalrovioModel.MPS)
+                        clsNEOcGUI.frmMain.viewProps.pShowViewItemList(clsFrmPropertyViewMain.viewItemList.ZALROVIO, currentKey, clsFormZalrovioMicsList.ItemTypeToShow.Button, False, clsFormZalrovioMicsList.ZalrovioModel.VAP)
                     Case FILTER_PAVA_VAP_ZBUTTONS_CONFIG
                         'VA Zones with Buttons
-                        clsNEOcGUI.frmMain.viewProps.pShowViewItemList(clsFrmPropertyViewMain.viewItemList.ZALROVIO, currentKey, clsFormZalrovioMicsList.ItemTypeToShow.Button, True, clsFormZalrovioMicsList.ZalrovioModel.MPS)
+                        clsNEOcGUI.frmMain.viewProps.pShowViewItemList(clsFrmPropertyViewMain.viewItemList.ZALROVIO, currentKey, clsFormZalrovioMicsList.ItemTypeToShow.Button, True, clsFormZalrovioMicsList.ZalrovioModel.VAP)
 
                     Case FILTER_DEV_MICS_STATE
                         'ZALROVIO Devices state
