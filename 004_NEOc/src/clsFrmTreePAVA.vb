@@ -408,6 +408,7 @@ Public Class CustomMenuStripRenderer
                 'dispose objects
                 b.Dispose()
                 p.Dispose()
+                bp.Dispose()
             End Try
 
         Else 'button background and border color when not selected
