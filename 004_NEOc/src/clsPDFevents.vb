@@ -10,8 +10,7 @@ Public Class clsPDFevents
     Private bfPath As String = String.Empty
     Private bf As BaseFont = Nothing
     ''' <summary>
-    ''' OnOpenDocument overwrites this with Now, so the printed date is when the document was
-    ''' opened.
+    ''' The report's print time, stamped once by mdlPrintProject before this object is made.
     ''' </summary>
     Private PrintTime As Date = mdlPrintProject.printTime
     Private _header As String
@@ -33,7 +32,6 @@ Public Class clsPDFevents
     ''' </summary>
     Public Overrides Sub OnOpenDocument(writer As PdfWriter, document As Document)
         Try
-            PrintTime = Now
             bfPath = Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "Resources" & Path.DirectorySeparatorChar, "OpenSans-B9K8.ttf")
             bf = BaseFont.CreateFont(bfPath, BaseFont.IDENTITY_H, BaseFont.EMBEDDED)
             cb = writer.DirectContent
@@ -42,7 +40,9 @@ Public Class clsPDFevents
             headerTemplate = cb.CreateTemplate(100, 100)
             footerTemplate = cb.CreateTemplate(50, 50)
         Catch de As DocumentException
+            Throw
         Catch ioe As IOException
+            Throw
         End Try
     End Sub
 
@@ -94,8 +94,8 @@ Public Class clsPDFevents
 
         Dim footerFecha As PdfPCell = New PdfPCell(New Phrase(My.Resources.StringResources.Fecha & ": " & PrintTime.ToShortDateString(), baseFontHead))
         Dim footerTipoDoc As PdfPCell = New PdfPCell(New Phrase(mdlPrintProject.currentPrintSection, baseFontHead))
-        ' The time is read again on every page, unlike the date, which stays fixed at PrintTime.
-        Dim footerHora As PdfPCell = New PdfPCell(New Phrase(My.Resources.StringResources.Hora & ": " & String.Format("{0:T}", DateTime.Now), baseFontHead))
+        ' The time, like the date, is the one stamped in PrintTime.
+        Dim footerHora As PdfPCell = New PdfPCell(New Phrase(My.Resources.StringResources.Hora & ": " & String.Format("{0:T}", PrintTime), baseFontHead))
 
         cellFooterLeft.HorizontalAlignment = Element.ALIGN_CENTER
         cellFooterCenter.HorizontalAlignment = Element.ALIGN_CENTER
