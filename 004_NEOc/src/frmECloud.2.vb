@@ -35,6 +35,12 @@ Public Class frmECloud
     ''' </summary>
     Private sem As New SemaphoreSlim(1, 1)
     Private tmrConn As New System.Timers.Timer
+    ''' <summary>
+    ''' Set when the form starts closing; the connection timer is not started again after that.
+    ''' Starts from the timer's pool thread and the dispose in FormClosing take tmrConnLock.
+    ''' </summary>
+    Private _closing As Boolean
+    Private ReadOnly tmrConnLock As New Object
 
     ''' <summary>
     ''' Last known UTC connection time and connected flag of one system.
@@ -371,7 +377,7 @@ Public Class frmECloud
 
         Me.pUpdateSystemsCount()
 
-        tmrConn.Start()
+        If Not Me._closing Then tmrConn.Start()
 
         pnlChooseConnection.Visible = False
         pnlChooseConnection.Enabled = False
@@ -1139,7 +1145,7 @@ Public Class frmECloud
         Await mdlMain.FirebaseSubscribeToUserSystems(AddressOf pUpdateUserCoreSystem)
 
         ' The form may have closed during the awaits above.
-        If Me.IsDisposed Then Exit Function
+        If Me.IsDisposed OrElse Me._closing Then Exit Function
 
         Await Me.pBindUserProfileLabelsAsync()
 
@@ -1479,7 +1485,9 @@ Public Class frmECloud
                 Me.sem.Release()
             End Try
         End If
-        tmrConn.Start()
+        SyncLock Me.tmrConnLock
+            If Not Me._closing Then tmrConn.Start()
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -1534,7 +1542,11 @@ Public Class frmECloud
     ''' early for callbacks still arriving.
     ''' </summary>
     Private Sub frmECloud_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
-        Me.tmrConn.Stop()
+        SyncLock Me.tmrConnLock
+            Me._closing = True
+            Me.tmrConn.Stop()
+            Me.tmrConn.Dispose()
+        End SyncLock
         If Me.tmrSearchDebounce IsNot Nothing Then
             Me.tmrSearchDebounce.Stop()
             Me.tmrSearchDebounce.Dispose()
