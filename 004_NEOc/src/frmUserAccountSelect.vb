@@ -271,6 +271,7 @@ Public Class frmUserAccountSelect
         If accounts Is Nothing OrElse accounts.Count = 0 Then
             'No accounts to display
             _sortColumnIndex = -1
+            pUpdateColumnHeaderSortIndicator()
         Else
             'Bind data source
             Dim defaultOrdered As List(Of UserAuth) = _accounts.
