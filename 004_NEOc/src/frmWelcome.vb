@@ -44,7 +44,9 @@ Public Class frmWelcome
         End If
         ' List items must stay in the same order as RECENT_PRJS, because the selected index picks
         ' the full path shown in the tooltip.
-        ToolTipWelcome.SetToolTip(Me.lbxRecentProjects, mdlMain.RECENT_PRJS(Me.lbxRecentProjects.SelectedIndex))
+        If Me.lbxRecentProjects.SelectedIndex >= 0 Then
+            ToolTipWelcome.SetToolTip(Me.lbxRecentProjects, mdlMain.RECENT_PRJS(Me.lbxRecentProjects.SelectedIndex))
+        End If
     End Sub
 
 End Class
