@@ -7,8 +7,8 @@ Public Class frmWindowTemplate
     Public Sub New()
         InitializeComponent()
 
-        ' Keeps a borderless form from covering the taskbar when maximized. It is read once here,
-        ' from the screen the form is on at construction.
+        ' Keeps a borderless form from covering the taskbar when maximized. It is read here and
+        ' again before maximizing, from the screen the form is on at that time.
         MaximizedBounds = Screen.GetWorkingArea(Me)
 
         mnuPrincipalWindow.Font = CustomFont.GetInstance(9)
@@ -88,6 +88,9 @@ Public Class frmWindowTemplate
                 Me.WindowState = FormWindowState.Normal
                 pUpdateWindowState()
             ElseIf Me.WindowState = FormWindowState.Normal Then
+                ' Windows takes the maximized position relative to the screen the window maximizes on.
+                Dim sc As Screen = Screen.FromControl(Me)
+                MaximizedBounds = New Rectangle(sc.WorkingArea.Left - sc.Bounds.Left, sc.WorkingArea.Top - sc.Bounds.Top, sc.WorkingArea.Width, sc.WorkingArea.Height)
                 Me.WindowState = FormWindowState.Maximized
                 pUpdateWindowState()
             End If
