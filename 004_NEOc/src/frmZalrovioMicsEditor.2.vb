@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Code half of the designer form; the split layout is built in InitializeComponent.
 ''' </summary>
-Public Class frmZalrovioMicsEditor
+Partial Public Class frmZalrovioMicsEditor
 
 End Class
