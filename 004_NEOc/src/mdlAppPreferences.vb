@@ -338,6 +338,7 @@ Module mdlAppPreferences
             mdlContactManagement.appContactEditName(currentName, name)
             currentName = name
         End If
+        mdlContactManagement.appContactDelete(currentName)
         mdlContactManagement.appContactAdd(currentName, company, address, email, telephone)
         'Recargamos los contactos
         hGui_PrefsRequestContactInfo()
@@ -586,6 +587,7 @@ Module mdlAppPreferences
             If appPrefs.Users.Length > 0 Then
                 For Each user As sAppUsers In appPrefs.Users
                     Dim su As New clsUserObject(user.Name, user.Password, user.Profile)
+                    su.Salt = user.Salt
                     userSetting.Users.Add(su)
                     ' The file is saved after each entry, so a failure partway keeps the entries
                     ' already added. Full: Mono's Modified would write the sections saved before
