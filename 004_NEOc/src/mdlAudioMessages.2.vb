@@ -212,8 +212,10 @@ Partial Module mdlAudioMessages
                     ' keeps its first 31.
                     If msgName.Length > 31 Then msgName = msgName.Substring(0, 31)
                     msgDesc = String.Empty
-                    ' FileLen throws for a missing file, and the outer Catch turns that into the
-                    ' end of the whole batch. CInt rounds half to even, so 2560 bytes (2.5) shows
+                    msgSize = String.Empty
+                    Try
+                    ' FileLen throws for a missing file; that file gets an error entry and the
+                    ' batch goes on. CInt rounds half to even, so 2560 bytes (2.5) shows
                     ' as 2 KB.
                     msgSize = CInt(FileLen(msgPath) / 1024) & " " & My.Resources.StringResources.KB
                     ' Progress reflects files already sent. With 4 files it shows 0, 25, 50 and
@@ -221,6 +223,11 @@ Partial Module mdlAudioMessages
                     proggressValue = Math.Round(((100 * (uidx - 1)) / filesLen))
                     frmDialog.pSetProgress(proggressValue, My.Resources.StringResources.Procesando & " " & uidx.ToString & " " & My.Resources.StringResources.deX & " " & filesLen.ToString & " " & My.Resources.StringResources.Archivos.ToLower, Path.GetFileName(msgPath))
                     foFunctionRet = neoEqpt.DLLReference.foSendAudioFile(msgPath, msgName, msgDesc, audioFilesSampleRate)
+                    Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
+                        frmUploadAudioFiles.pAddFileEntry(sendFilesParams.target, String.Empty, String.Empty, Path.GetFileName(msgPath), Path.GetDirectoryName(msgPath), msgSize, msgName, My.Resources.StringResources.NoValido & ": " & If(msgSize = String.Empty, My.Resources.StringResources.ErrorFicheroNoExiste, My.Resources.StringResources.ErrorDesconocido), Drawing.Color.Red)
+                        uidx += 1
+                        Continue For
+                    End Try
                     ' Evaluate return
                     If foFunctionRet("state") <> NEO_RESULT.OK Then
                         Select Case foFunctionRet("state")
@@ -245,9 +252,9 @@ Partial Module mdlAudioMessages
                             Case NEO_RESULT.ERR_INSUFFICIENT_RESOURCES
                                 strResultDesc = My.Resources.StringResources.NoValidoMuyGrande
                             Case NEO_RESULT.ERR_VOICE_REC_MAX_TOTAL_FILES_SIZE
-                                strResultDesc = My.Resources.StringResources.NoEnviado & ": " & My.Resources.StringResources.ErrorLimiteNumeroFicherosAudioCorto
-                            Case NEO_RESULT.ERR_VOICE_REC_MAX_FILES
                                 strResultDesc = My.Resources.StringResources.NoEnviado & ": " & My.Resources.StringResources.ErrorLimiteEspacioFicherosAudioCorto
+                            Case NEO_RESULT.ERR_VOICE_REC_MAX_FILES
+                                strResultDesc = My.Resources.StringResources.NoEnviado & ": " & My.Resources.StringResources.ErrorLimiteNumeroFicherosAudioCorto
                             Case Else
                                 strResultDesc = My.Resources.StringResources.NoValido & ": " & My.Resources.StringResources.ErrorDesconocido
                         End Select
