@@ -417,6 +417,8 @@ Module mdlAudioMessages
                         strPregrabado = strPregrabado.Substring(0, 31)
                     End If
                     strDescription = String.Empty
+                    strKb = String.Empty
+                    Try
                     ' CInt rounds to the nearest value with ties to even. 2560 bytes is 2.5 KB and
                     ' shows "2 KB", while 3584 bytes is 3.5 KB and shows "4 KB".
                     strKb = CInt(FileLen(filePath) / 1024).ToString & " " & My.Resources.StringResources.KB
@@ -463,6 +465,16 @@ Module mdlAudioMessages
                                                   GetFileName(filePath), GetDirectoryName(filePath),
                                                   strKb, strPregrabado, strStatus, Color.Red)
                     End If
+                    Catch ta As ThreadAbortException
+                        Throw
+                    Catch ex As Exception
+                        frmUploadAudioFiles.pAddFileEntry(parameters.target,
+                                                  String.Empty, String.Empty,
+                                                  GetFileName(filePath), GetDirectoryName(filePath),
+                                                  strKb, strPregrabado,
+                                                  My.Resources.StringResources.NoValido & ": " & My.Resources.StringResources.ErrorDesconocido,
+                                                  Color.Red)
+                    End Try
 
                     index = index + 1
 
@@ -657,7 +669,7 @@ Module mdlAudioMessages
                 If neoMirror IsNot Nothing Then totalElems = totalElems + listNEOMirror.Length
 
                 For uidIndex As Integer = 0 To listNEO.Length - 1
-                    percent = 100 * (index + 1) / totalElems
+                    percent = 100 * (index - 1) / totalElems
                     'update info UI
                     frmDialog.pSetProgress(percent, My.Resources.StringResources.Reintentando & " " & index.ToString & " " & My.Resources.StringResources.deX & " " & totalElems.ToString & " " & My.Resources.StringResources.Archivos.ToLower, "")
                     'Retry!!
@@ -668,7 +680,7 @@ Module mdlAudioMessages
                 ' All main-unit retries run before any mirror retry.
                 If neoMirror IsNot Nothing Then
                     For uidIndex As Integer = 0 To listNEOMirror.Length - 1
-                        percent = 100 * (index + 1) / totalElems
+                        percent = 100 * (index - 1) / totalElems
                         'update info UI
                         frmDialog.pSetProgress(percent, My.Resources.StringResources.Reintentando & " " & index.ToString & " " & My.Resources.StringResources.deX & " " & totalElems.ToString & " " & My.Resources.StringResources.Archivos.ToLower, "")
                         'Retry!!
