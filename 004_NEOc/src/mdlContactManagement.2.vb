@@ -48,6 +48,7 @@ Module mdlContactManagement
                 End If
             End With
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("Contacts section could not be protected: " & ex.ToString())
         End Try
     End Sub
 
