@@ -45,6 +45,7 @@ Module mdlContactManagement
                 Config.Save(ConfigurationSaveMode.Full)
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("Contacts section could not be protected: " & ex.ToString())
         End Try
     End Sub
 
