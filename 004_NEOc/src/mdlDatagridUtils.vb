@@ -35,7 +35,7 @@ Module mdlDatagridUtils
         Dim rect As New Rectangle(e.CellBounds.X + 2, e.CellBounds.Y + 2, e.CellBounds.Width - 3, e.CellBounds.Height - 2)
 
         ' Agregado
-        If (e.RowIndex >= 0) Then
+        If (e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0) Then
             ' Editable data cells get the add colour written into their style before any shade is
             ' derived from it. A cell already showing the selected colour keeps it.
             If (dataGridView.Item(e.ColumnIndex, e.RowIndex).ReadOnly = False) Then
@@ -169,7 +169,7 @@ Module mdlDatagridUtils
                             colStyle = Nothing
                             stringFormat.LineAlignment = StringAlignment.Center
                         End If
-                        If CStr(e.Value).Length > 0 Then
+                        If e.Value IsNot Nothing AndAlso CStr(e.Value).Length > 0 Then
                             ' One range per character, so MeasureCharacterRanges returns one
                             ' region per character, in order. GDI+ takes at most 32 ranges, so a
                             ' longer header is measured on its first 32 characters.
@@ -196,7 +196,7 @@ Module mdlDatagridUtils
                         ' Zero-width boxes are ignored for the left edge only.
                         Dim xRange1 As Single = Single.MaxValue
                         Dim xRange2 As Single = 0
-                        If CStr(e.Value).Length > 0 Then
+                        If e.Value IsNot Nothing AndAlso CStr(e.Value).Length > 0 Then
                             ' Glyph boxes are measured with the 9 pt CustomFont, not the header
                             ' font drawn above. Icon and arrow positions match the text only while
                             ' both fonts have the same metrics.
@@ -208,6 +208,9 @@ Module mdlDatagridUtils
                                 If regions(i).GetBounds(e.Graphics).Right > xRange2 Then
                                     xRange2 = regions(i).GetBounds(e.Graphics).Right
                                 End If
+                            Next
+                            For Each rgn As Region In regions
+                                rgn.Dispose()
                             Next
                             Try
                                 ' Moves the edit icon to 14 px left of the first glyph, relative
@@ -245,6 +248,7 @@ Module mdlDatagridUtils
                         End If
 
 
+                        stringFormat.Dispose()
                         ' Handle the painting of the cell so the default cell painting is not done
                         e.Handled = True
                         Return
@@ -403,6 +407,7 @@ Module mdlDatagridUtils
                         gradientBackBrush2.Dispose()
                         ' A 16 px icon at +3 leaves text starting at X + 20.
                         e.Graphics.DrawImage(iconColumnText, New Point(e.CellBounds.Left + 3, e.CellBounds.Top + 3))
+                        iconColumnText.Dispose()
                         If sender.Columns(e.ColumnIndex).GetType = GetType(DataGridViewDisableButtonColumn) Then
                             ' Only disabled cells of a DataGridViewDisableButtonColumn draw their
                             ' text grey.
@@ -419,6 +424,7 @@ Module mdlDatagridUtils
                         ' Width - 1 and Height - 1, because DrawRectangle also covers the right
                         ' and bottom pixel.
                         e.Graphics.DrawRectangle(strokeBackBorder2, e.CellBounds.Left, e.CellBounds.Top, e.CellBounds.Width - 1, e.CellBounds.Height - 1)
+                        strokeBackBorder2.Dispose()
                     Else
                         ' Button cells whose text matches no key get only the background; no text
                         ' is drawn.
