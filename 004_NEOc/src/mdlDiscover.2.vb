@@ -83,7 +83,7 @@ Module mdlDiscover
     Friend Sub mainSetDiscoverThis(ip As String)
         If cloudConnActive Then
             L4ToGrpcBridge.StopDiscoverDevices()
-            L4ToGrpcBridge.StartDiscoverDevices(ip, Nothing)
+            L4ToGrpcBridge.StartDiscoverDevices(ip, ip)
         Else
             appDiscover.pSetDiscoverThis(ip)
         End If
@@ -432,19 +432,24 @@ Module mdlDiscover
         Dim dispositivosEncontrados() As clsDiscover.sDISCOVERED_DEVICE = {}
         Dim sDevice As clsDiscover.sDISCOVERED_DEVICE
 
-        For Each raw_sDevice As Object In colOnlineDevices
-            If Not raw_sDevice Is Nothing Then
-                sDevice = DirectCast(raw_sDevice, clsDiscover.sDISCOVERED_DEVICE)
-            Else
-                sDevice = New clsDiscover.sDISCOVERED_DEVICE
-            End If
-            If sDevice.ip = ipAddr And sDevice.isZALROVIO = False Then
-                ' The array grows by one for each match. The result is empty when no non-ZALROVIO
-                ' device has this IP.
-                ReDim Preserve dispositivosEncontrados(dispositivosEncontrados.Length)
-                dispositivosEncontrados(dispositivosEncontrados.Length - 1) = sDevice
-            End If
-        Next
+        mutOnlineDevices.WaitOne()
+        Try
+            For Each raw_sDevice As Object In colOnlineDevices
+                If Not raw_sDevice Is Nothing Then
+                    sDevice = DirectCast(raw_sDevice, clsDiscover.sDISCOVERED_DEVICE)
+                Else
+                    sDevice = New clsDiscover.sDISCOVERED_DEVICE
+                End If
+                If sDevice.ip = ipAddr And sDevice.isZALROVIO = False Then
+                    ' The array grows by one for each match. The result is empty when no non-ZALROVIO
+                    ' device has this IP.
+                    ReDim Preserve dispositivosEncontrados(dispositivosEncontrados.Length)
+                    dispositivosEncontrados(dispositivosEncontrados.Length - 1) = sDevice
+                End If
+            Next
+        Finally
+            mutOnlineDevices.ReleaseMutex()
+        End Try
         Return dispositivosEncontrados
     End Function
 #End Region
