@@ -866,6 +866,7 @@ exit_:
         End If
         '
         '
+        wt = 0
         While Not neoMaster.OnDate() AndAlso Not isOndate
           If wt = 5 Then
             dres = frmDialog.ShowDialog(STR_APP_NAME, My.Resources.StringResources.ErrorNoOnDate + vbCrLf + My.Resources.StringResources.PreguntaDeseaIntentarloDeNuevo, clsFrmDialog.Type.YesNo, clsFrmDialog.Image.Question)
@@ -954,13 +955,18 @@ exit_:
     Dim auxDev As clsDiscover.sDISCOVERED_DEVICE
     Dim discoveredDevice() As clsDiscover.sDISCOVERED_DEVICE = {}
     '
-    For Each dev As clsDiscover.sDISCOVERED_DEVICE In colOnlineDevices
-      auxDev = CType(dev, clsDiscover.sDISCOVERED_DEVICE)
-      If auxDev.ip = ipAddr And Not auxDev.isZALROVIO Then
-        ReDim Preserve discoveredDevice(discoveredDevice.Length)
-        discoveredDevice(discoveredDevice.Length - 1) = auxDev
-      End If
-    Next
+    mutOnlineDevices.WaitOne()
+    Try
+      For Each dev As clsDiscover.sDISCOVERED_DEVICE In colOnlineDevices
+        auxDev = CType(dev, clsDiscover.sDISCOVERED_DEVICE)
+        If auxDev.ip = ipAddr And Not auxDev.isZALROVIO Then
+          ReDim Preserve discoveredDevice(discoveredDevice.Length)
+          discoveredDevice(discoveredDevice.Length - 1) = auxDev
+        End If
+      Next
+    Finally
+      mutOnlineDevices.ReleaseMutex()
+    End Try
     getOnlineDevicesByIP = discoveredDevice
     '
   End Function
