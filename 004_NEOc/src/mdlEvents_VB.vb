@@ -248,6 +248,9 @@ Partial Module mdlEvents
                         If bVAevents = False And fbEventIsVA(ids(i)) Then
                             ReDim Preserve idListVA(idListVA.Length)
                             idListVA(idListVA.Length - 1) = ids(i)
+                        ElseIf fbEventEnabled(ids(i)) Then
+                            ReDim Preserve idListEnabled(idListEnabled.Length)
+                            idListEnabled(idListEnabled.Length - 1) = ids(i)
                         Else
                             ReDim Preserve idListBasic(idListBasic.Length)
                             idListBasic(idListBasic.Length - 1) = ids(i)
