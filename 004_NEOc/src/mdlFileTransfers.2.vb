@@ -180,6 +180,21 @@ Module mdlFileTransfers
                             transferResult = TransferResultType.Ok
                             transferStatus = TransferStatusType.Idle
                             clsNEOcGUI.frmDialog.Hide()
+                        Case TransferStatusType.FinishOkRestart
+                            pRemoveTransferHandlers(tmpdev)
+                            transferResult = TransferResultType.OkRestart
+                            transferStatus = TransferStatusType.Idle
+                            clsNEOcGUI.frmDialog.Hide()
+                        Case TransferStatusType.finishFWupdateOK
+                            pRemoveTransferHandlers(tmpdev)
+                            transferResult = TransferResultType.FWok
+                            transferStatus = TransferStatusType.Idle
+                            clsNEOcGUI.frmDialog.Hide()
+                        Case TransferStatusType.finishFWupdateError
+                            pRemoveTransferHandlers(tmpdev)
+                            transferResult = TransferResultType.FWerror
+                            transferStatus = TransferStatusType.Idle
+                            clsNEOcGUI.frmDialog.Hide()
                     End Select
                 End If
                 Busy = False
