@@ -230,6 +230,7 @@ Module mdlFirmwareUpdates
                             ' Handlers are attached before the transfer starts and removed again
                             ' when the start fails.
                             mdlFileTransfers.pAddTransferHandlers(sysUpdating)
+                            RemoveHandler sysUpdating.device_reset_occurred, AddressOf hResetOccurred
                             AddHandler sysUpdating.device_reset_occurred, AddressOf hResetOccurred
 
                             ' Inicio la transferencia/actualización
@@ -543,6 +544,7 @@ Module mdlFirmwareUpdates
         Return
 
 err:
+        checkingFW = False
         ' Releases the mutex on any runtime error so the reset handler and the next tick are not
         ' blocked.
         If (mutFileTransfer IsNot Nothing) AndAlso (mutFileTransfer.SafeWaitHandle IsNot Nothing) Then
