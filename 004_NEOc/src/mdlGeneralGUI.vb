@@ -238,7 +238,7 @@ Public Class NumericUpDownTypeEditor
             End If
             Dim attr As MinMaxAttribute = context.PropertyDescriptor.Attributes(GetType(MinMaxAttribute))
             If attr IsNot Nothing Then
-                Dim nud As New System.Windows.Forms.NumericUpDown()
+                Using nud As New System.Windows.Forms.NumericUpDown()
                 nud.Size = New Size(60, 120)
                 nud.Minimum = attr.Min
                 nud.Maximum = attr.Max
@@ -252,6 +252,7 @@ Public Class NumericUpDownTypeEditor
                 context.OnComponentChanged()
                 ' nud.Value is Decimal, so it is converted back to the property's type.
                 Return Convert.ChangeType(nud.Value, context.PropertyDescriptor.PropertyType)
+                End Using
             End If
         Catch
         End Try
