@@ -121,7 +121,7 @@ Module mdlLogs
                     ' waiting for its request dialog.
                     If dllReference.AudioRecordsTxQueue.Length > 0 Then
                         Dim TxQueueFull As Boolean = False
-                        For j = 0 To General.Sistema.getEquipmentNEO(2).DLLReference.AudioRecordsTxQueue.Length - 1
+                        For j = 0 To dllReference.AudioRecordsTxQueue.Length - 1
                             If dllReference.AudioRecordsTxQueue(j).status = AUDIO_RECORD_TX_STATUS.TRANSMITTING Or dllReference.AudioRecordsTxQueue(j).status = AUDIO_RECORD_TX_STATUS.PENDING Then
                                 TxQueueFull = True
                                 Exit For
@@ -236,7 +236,7 @@ Module mdlLogs
                     ' Still Running with no result means the user cancelled mid-transfer: the UDP
                     ' transfer on the unit is aborted and no message is shown.
                     If logTransferStatus = mdlFileTransfers.TransferStatusType.Running And logTransferResult = mdlFileTransfers.TransferResultType.None Then
-                        tmrCheckFileTransfer.Stop()
+                        tmrLogDownloadStatusCheck.Stop()
                         If equipment.Type = "neoextension" OrElse equipment.Type = "neoextensionplus" Then
                             CType(equipment, NEOExtension).DLLReference.foUdpFileAbortTransfers()
                         ElseIf equipment.Type = "neomaster" OrElse equipment.Type = "neomasterplus" Then
