@@ -93,24 +93,26 @@ Partial Module mdlMain
 
 
     Friend Async Function FirebaseSubscribeToUserSystems(userSystemAction As Action(Of String, FireBaseClient.System, FirebaseEventType)) As Task(Of Boolean)
-        If dbEvacCloud Is Nothing Then Return False
-        If Not dbEvacCloud.Logged Then
+        Dim cloudClient = dbEvacCloud
+        If cloudClient Is Nothing Then Return False
+        If Not cloudClient.Logged Then
             Return False
         End If
 
-        Dim success As Boolean = Await dbEvacCloud.SubscribeToUserSystems(userSystemAction)
+        Dim success As Boolean = Await cloudClient.SubscribeToUserSystems(userSystemAction)
 
 
         Return success
     End Function
 
     Friend Async Function FirebaseSubscribeToUserSystemsStateAll(userSystemStateAction As Action(Of String, String, Object, FirebaseEventType)) As Task(Of Boolean)
-        If dbEvacCloud Is Nothing Then Return False
-        If Not dbEvacCloud.Logged Then
+        Dim cloudClient = dbEvacCloud
+        If cloudClient Is Nothing Then Return False
+        If Not cloudClient.Logged Then
             Return False
         End If
 
-        Dim success As Boolean = Await dbEvacCloud.SubscribeToUserSystemsStateAll(userSystemStateAction)
+        Dim success As Boolean = Await cloudClient.SubscribeToUserSystemsStateAll(userSystemStateAction)
 
 
         Return success
@@ -122,12 +124,13 @@ Partial Module mdlMain
     Friend Async Function FirebaseGetSystemsAsync() As Task(Of List(Of FireBaseClient.System))
 
         ' Returns Nothing when not logged in, unlike partners, which return an empty list.
-        If dbEvacCloud Is Nothing Then Return Nothing
-        If Not dbEvacCloud.Logged Then
+        Dim cloudClient = dbEvacCloud
+        If cloudClient Is Nothing Then Return Nothing
+        If Not cloudClient.Logged Then
             Return Nothing
         End If
 
-        Dim systems As List(Of FireBaseClient.System) = Await dbEvacCloud.GetSystemsAsync()
+        Dim systems As List(Of FireBaseClient.System) = Await cloudClient.GetSystemsAsync()
 
         Return systems
 
@@ -136,12 +139,13 @@ Partial Module mdlMain
 
     Friend Async Function FirebaseGetPartnersAsync() As Task(Of List(Of Partner))
 
-        If dbEvacCloud Is Nothing Then Return New List(Of Partner)
-        If Not dbEvacCloud.Logged Then
+        Dim cloudClient = dbEvacCloud
+        If cloudClient Is Nothing Then Return New List(Of Partner)
+        If Not cloudClient.Logged Then
             Return New List(Of Partner)
         End If
 
-        Dim partners As List(Of FireBaseClient.Partner) = Await dbEvacCloud.GetPartnersAsync()
+        Dim partners As List(Of FireBaseClient.Partner) = Await cloudClient.GetPartnersAsync()
         ' Callers never receive Nothing from this function.
         If partners Is Nothing Then
             partners = New List(Of FireBaseClient.Partner)
