@@ -25,8 +25,12 @@ Partial Module mdlMain
         If clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorDesconocido, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False) = DialogResult.OK Then
             Dim Logger As log4net.ILog = log4net.LogManager.GetLogger("AppLogger")
             Logger.Error("[ " + STR_APP_NAME + " v" + Application.ProductVersion + " ] -> " + e.Exception.Message + vbNewLine + e.Exception.StackTrace + vbNewLine)
-            ' The path is relative, so the folder opened depends on the current working directory.
-            Process.Start("logs\")
+            ' The path is anchored to the application folder, so the current working directory does not matter.
+            Try
+                Process.Start(Path.Combine(Application.StartupPath, "logs\"))
+            Catch ex As Exception
+
+            End Try
             'Append any other shutdown code here.  For example, you can:
             'Close data connections and temp files
             'Close any application event and recovery logs
