@@ -96,11 +96,10 @@ Partial Module mdlMain
                 Else
                     Return mdlOEM.STR_SYS_EXT_4250
                 End If
-            ' NEO_4250_L returns the 4250 name, so mapping this string back gives NEO_4250, not
-            ' NEO_4250_L.
+            ' NEO_4250_L has no plus variant.
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4250_L
                 'non c'è il plus
-                Return mdlOEM.STR_SYS_EXT_4250
+                Return mdlOEM.STR_SYS_EXT_4250_L
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4500
                 If Sistema.isNeoPlusProject = True Then
                     Return mdlOEM.STR_SYS_EXT_4500_PLUS
@@ -151,9 +150,9 @@ Partial Module mdlMain
                     Return mdlOEM.STR_SCREEN_SYS_EXT_4250
                 End If
 
-            ' As with the inner name, NEO_4250_L maps back to NEO_4250.
+            ' As with the inner name, NEO_4250_L has no plus variant.
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4250_L
-                Return mdlOEM.STR_SCREEN_SYS_EXT_4250
+                Return mdlOEM.STR_SCREEN_SYS_EXT_4250_L
 
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4500
                 If Sistema.isNeoPlusProject = True Then
@@ -176,21 +175,22 @@ Partial Module mdlMain
 
     ''' <summary>
     ''' Input is an enum member name such as the result of NEO_4250.ToString. The output is always
-    ''' the non-plus name, whatever isNeoPlusProject says. NEO_8060_STANDALONE and NEO_4250_L fall
-    ''' through to the default.
+    ''' the non-plus name, whatever isNeoPlusProject says. Unknown names give an empty string.
     ''' </summary>
     Friend Function fsTranslateToOEMModelNames(modelName As String) As String
 
         Select Case modelName
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_8060.ToString : Return mdlOEM.STR_SYS_CTRL_8060
+            Case [NEO240EN].NEO_DEVICE_MODELS.NEO_8060_STANDALONE.ToString : Return mdlOEM.STR_SYS_CTRL_8060_STANDALONE
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_8120.ToString : Return mdlOEM.STR_SYS_EXT_8120
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_8250.ToString : Return mdlOEM.STR_SYS_EXT_8250
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4250.ToString : Return mdlOEM.STR_SYS_EXT_4250
+            Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4250_L.ToString : Return mdlOEM.STR_SYS_EXT_4250_L
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4500.ToString : Return mdlOEM.STR_SYS_EXT_4500
             Case [NEO240EN].NEO_DEVICE_MODELS.NEO_4500_L.ToString : Return mdlOEM.STR_SYS_EXT_4500_L
 
             Case Else
-                Return [NEO240EN].NEO_DEVICE_MODELS.NEO_NUM_MODELS
+                Return String.Empty
 
         End Select
 
