@@ -348,7 +348,7 @@ Partial Module mdlMain
                                     ' Only state 1 counts as success. Any other result is passed
                                     ' whole to pShowErrorDialog. The unit was never added, so it
                                     ' is disposed here.
-                                    If returnValues.Item("state") = 1 Then
+                                    If returnValues IsNot Nothing AndAlso returnValues.Contains("state") AndAlso returnValues.Item("state") = 1 Then
                                         ' In online mode, the new extension is switched to offline
                                         ' before it joins the project.
                                         If General.Sistema.WorkMode = WorkingMode.online Then
