@@ -70,7 +70,7 @@ Partial Module mdlMain
                     pEquipment_SetOnlineStatus(sysNEO.Key, sysNEO.Linked, True, False, True, False)
                 ElseIf sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = True AndAlso sysNEO.IP <> String.Join(".", sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
                     pEquipment_SetOnlineStatus(sysNEO.Key, sysNEO.Linked, True, False, True, False)
-                ElseIf sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso sysNEOBck.IP <> String.Join(".", sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.BackupMasterIP) Then
+                ElseIf sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso Not sysNEOBck Is Nothing AndAlso sysNEOBck.IP <> String.Join(".", sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.BackupMasterIP) Then
                     pEquipment_SetOnlineStatus(sysNEO.Key, sysNEO.Linked, True, False, True, False)
                 ElseIf sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.iAmBackup = True Then
                     pEquipment_SetOnlineStatus(sysNEO.Key, sysNEO.Linked, True, False, True, False)
@@ -105,13 +105,13 @@ Partial Module mdlMain
                 ' give the same mismatch arguments.
                 If Not sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable Then
                     pEquipment_SetOnlineStatus(sysNEOBck.Key, True, True, False, True, False)
-                ElseIf (sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso sysNEO.IP <> String.Join(".", sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP)) Then
-                    pEquipment_SetOnlineStatus(sysNEOBck.Key, sysNEO.Linked, True, False, True, False)
+                ElseIf (sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso Not sysNEO Is Nothing AndAlso sysNEO.IP <> String.Join(".", sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP)) Then
+                    pEquipment_SetOnlineStatus(sysNEOBck.Key, sysNEOBck.Linked, True, False, True, False)
                 ElseIf (sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso sysNEOBck.IP <> String.Join(".", sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.BackupMasterIP)) Then
-                    pEquipment_SetOnlineStatus(sysNEOBck.Key, sysNEO.Linked, True, False, True, False)
+                    pEquipment_SetOnlineStatus(sysNEOBck.Key, sysNEOBck.Linked, True, False, True, False)
                 ElseIf sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.iAmBackup = False Then
-                    pEquipment_SetOnlineStatus(sysNEOBck.Key, sysNEO.Linked, True, False, True, False)
-                ElseIf Not sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.modeHibernationActive AndAlso (sysNEO.DLLReference.Connected AndAlso Not sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.modeHibernationActive) Then
+                    pEquipment_SetOnlineStatus(sysNEOBck.Key, sysNEOBck.Linked, True, False, True, False)
+                ElseIf Not sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.modeHibernationActive AndAlso (Not sysNEO Is Nothing AndAlso sysNEO.DLLReference.Connected AndAlso Not sysNEO.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.modeHibernationActive) Then
                     pEquipment_SetOnlineStatus(sysNEOBck.Key, True, True, False, True, False)
                 ElseIf sysNEOBck.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.modeHibernationActive Then
                     ' A hibernating backup is reported through the sixth argument.
@@ -469,11 +469,11 @@ Partial Module mdlMain
                     ElseIf CType(fb, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP Is Nothing Then
                         CType(fb, NEOExtension).Connected = False
                         pEquipment_SetOnlineStatus(fb.Key, True, CType(fb, NEOExtension).DLLReference.Connected, )
-                    ElseIf Not fbRef.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso String.Join(".", CType(fb, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", fbRef.DLLReference.NeoConfig.ethConfig.ip) Then
+                    ElseIf bIsSebaMuActive AndAlso Not fbRef.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso String.Join(".", CType(fb, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", fbRef.DLLReference.NeoConfig.ethConfig.ip) Then
                         CType(fb, NEOExtension).Connected = False
                         pEquipment_SetOnlineStatus(fb.Key, True,
                         CType(fb, NEOExtension).DLLReference.Connected, False, True, False)
-                    ElseIf fbRef.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso String.Join(".", CType(fb, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", fbRef.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
+                    ElseIf bIsSebaMuActive AndAlso fbRef.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable AndAlso String.Join(".", CType(fb, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", fbRef.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
                         CType(fb, NEOExtension).Connected = False
                         pEquipment_SetOnlineStatus(fb.Key, True,
                         CType(fb, NEOExtension).DLLReference.Connected, False, True, False)
@@ -675,6 +675,9 @@ Partial Module mdlMain
 ' Error path: fbRef is cleared and the mutex released, as on the normal path, so the next pass can
 ' acquire it.
 Err_:
+        If Err.Number <> 0 Then
+            log4net.LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType).Error("hAPI_CheckOnlineDevices: " & Err.Description, Err.GetException())
+        End If
         fbRef = Nothing
         mutOnlineDevices.ReleaseMutex()
     End Sub
