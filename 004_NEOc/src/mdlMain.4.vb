@@ -87,8 +87,10 @@ Partial Module mdlMain
                         neoEQ_NoWork = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                     End If
                     If Not (neoEQ_NoWork Is Nothing) Then
-                        ' NEXO_ZALROVIO has no case here, so address 0 is passed for it.
+                        ' Each device type passes its own address.
                         Select Case eqToRemove.GetType
+                            Case GetType(NEXO_ZALROVIO)
+                                DirectionOFF = (CType(eqToRemove, NEXO_ZALROVIO)).Address
                             Case GetType(FPMic)
                                 DirectionOFF = (CType(eqToRemove, FPMic)).Address
                             Case GetType(VAP1DE)
@@ -467,7 +469,7 @@ Partial Module mdlMain
                 config.Save(System.Configuration.ConfigurationSaveMode.Full)
             End If
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("appSettings section could not be protected: " & ex.ToString())
         End Try
     End Sub
 
@@ -579,7 +581,7 @@ Partial Module mdlMain
             ReDim byteArray(temp.Length / 2 - 1)
 
             Dim n As UInt16 'holds the position to convert the i-nth char into a byte (0 to 15) after each 2 chars
-            For i As UInt16 = 0 To temp.Length - 1 Step 2
+            For i As Integer = 0 To temp.Length - 1 Step 2
                 n = i / 2
                 ' High digit times 16 plus low digit, e.g. "3F" gives 3 * 16 + 15 = 63.
                 byteArray(n) = CH_EQ_Q_MAX * validchars.IndexOf(temp.Chars(i))  'First char
