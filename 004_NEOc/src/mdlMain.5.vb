@@ -82,7 +82,7 @@ Partial Module mdlMain
                     Return STR_SYS_EXT_4250
                 End If
             Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250_L
-                Return STR_SYS_EXT_4250
+                Return STR_SYS_EXT_4250_L
             Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500
                 If Sistema.isNeoPlusProject Then
                     Return STR_SYS_EXT_4500_PLUS
@@ -130,7 +130,7 @@ Partial Module mdlMain
                     Return STR_SCREEN_SYS_EXT_4250
                 End If
             Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250_L
-                Return STR_SCREEN_SYS_EXT_4250
+                Return STR_SCREEN_SYS_EXT_4250_L
             Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500
                 If Sistema.isNeoPlusProject Then
                     Return STR_SCREEN_SYS_EXT_4500_PLUS
@@ -157,10 +157,13 @@ Partial Module mdlMain
     ''' <remarks>USATO IN LOG</remarks>
     Friend Function fsTranslateToOEMModelNames(modelName As String) As String
         Select Case modelName
-            ' The input is matched against enum member names, not display strings; STANDALONE and
-            ' 4250_L names fall to Case Else.
+            ' The input is matched against enum member names, not display strings.
             Case NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060.ToString
                 Return STR_SYS_CTRL_8060
+            Case NEO_DEVICE_MODELS.SYSTEM_CONTROLLER_8060_STAND_ALONE.ToString
+                Return STR_SYS_CTRL_8060_STANDALONE
+            Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250_L.ToString
+                Return STR_SYS_EXT_4250_L
             Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8120.ToString
                 Return STR_SYS_EXT_8120
             Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250.ToString
@@ -172,7 +175,7 @@ Partial Module mdlMain
             Case NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500_L.ToString
                 Return STR_SYS_EXT_4500_L
             Case Else
-                Return NEO_DEVICE_MODELS.UNCONFIGURED
+                Return NEO_DEVICE_MODELS.UNCONFIGURED.ToString
         End Select
     End Function
 
