@@ -33,7 +33,7 @@ Partial Module mdlMain
 
     Friend Sub pUpdateMasterBackupConfig()
         ' A backup-mode instance never pushes master/backup settings.
-        If Sistema.WorkMode = Sys.WorkingMode.BACKUP Then Exit Sub
+        If Not Sistema Is Nothing AndAlso Sistema.WorkMode = Sys.WorkingMode.BACKUP Then Exit Sub
         If Not Sistema Is Nothing Then
             Dim equipoController = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MASTER)
             Dim equipoBackup = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP)
