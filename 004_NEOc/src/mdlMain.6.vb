@@ -117,15 +117,15 @@ Partial Module mdlMain
                     If sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = False Then
                         appGUI.pEquipment_SetOnlineStatus(sysCtrl_Backup.Key, True, True, False, True, False)
                     ElseIf sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = True AndAlso sysCtrl.IP <> String.Join(".", sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
-                        ' These disagreement branches pass the main controller's Linked value; the
+                        ' These disagreement branches pass the backup's own Linked value; the
                         ' other branches pass True.
-                        appGUI.pEquipment_SetOnlineStatus(sysCtrl_Backup.Key, sysCtrl.Linked, True, False, True, False)
+                        appGUI.pEquipment_SetOnlineStatus(sysCtrl_Backup.Key, sysCtrl_Backup.Linked, True, False, True, False)
                     ElseIf sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = True AndAlso sysCtrl_Backup.IP <> String.Join(".", sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.BackupMasterIP) Then
-                        appGUI.pEquipment_SetOnlineStatus(sysCtrl_Backup.Key, sysCtrl.Linked, True, False, True, False)
+                        appGUI.pEquipment_SetOnlineStatus(sysCtrl_Backup.Key, sysCtrl_Backup.Linked, True, False, True, False)
                     ElseIf sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = True AndAlso sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.iAmBackup = False Then
                         ' The test above mirrors the main controller's check: here a device that
                         ' does not report itself as backup is the disagreement.
-                        appGUI.pEquipment_SetOnlineStatus(sysCtrl_Backup.Key, sysCtrl.Linked, True, False, True, False)
+                        appGUI.pEquipment_SetOnlineStatus(sysCtrl_Backup.Key, sysCtrl_Backup.Linked, True, False, True, False)
 
                     ElseIf sysCtrl_Backup.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.modeHibernationActive = False AndAlso sysCtrl.DLLReference.Connected AndAlso sysCtrl.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.modeHibernationActive = False Then
                         ' Reached only when the backup's configuration agrees with both controller
@@ -443,13 +443,13 @@ Partial Module mdlMain
                             ' where String.Join would throw and end the pass through Err_Handler.
                             CType(eq, NEOExtension).Connected = False
                             appGUI.pEquipment_SetOnlineStatus(eq.Key, True, CType(eq, NEOExtension).DLLReference.Connected, False, False, False)
-                        ElseIf sysState.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = False AndAlso String.Join(".", CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", sysState.DLLReference.NeoConfig.ethConfig.ip) Then
+                        ElseIf FoundMain = True AndAlso sysState.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = False AndAlso String.Join(".", CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", sysState.DLLReference.NeoConfig.ethConfig.ip) Then
                             ' Without backup, the extension must point at sysState's own IP. With
                             ' backup enabled, it must point at the MainMasterIP configured in
                             ' sysState, not at the backup address.
                             CType(eq, NEOExtension).Connected = False
                             appGUI.pEquipment_SetOnlineStatus(eq.Key, True, CType(eq, NEOExtension).DLLReference.Connected, False, True, False)
-                        ElseIf sysState.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = True AndAlso String.Join(".", CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", sysState.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
+                        ElseIf FoundMain = True AndAlso sysState.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.enable = True AndAlso String.Join(".", CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.masterIP) <> String.Join(".", sysState.DLLReference.NeoConfig.deviceInfo.masterBkpConfig.MainMasterIP) Then
                             CType(eq, NEOExtension).Connected = False
                             appGUI.pEquipment_SetOnlineStatus(eq.Key, True, CType(eq, NEOExtension).DLLReference.Connected, False, True, False)
                         ElseIf Not CType(eq, NEOExtension).DLLReference.NeoConfig.flexnetSlaveConfig.linkActive Then
@@ -624,6 +624,9 @@ Partial Module mdlMain
 ' Reached both by falling through and from On Error, so the mutex taken above is released once on
 ' either path.
 Err_Handler:
+        If Err.Number <> 0 Then
+            LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType).Error("hAPI_CheckOnlineDevices: " & Err.Description, Err.GetException())
+        End If
         'Release objects
         sysState = Nothing
         ' Mutex.ReleaseMutex throws unless it is called on the thread that acquired the mutex, so
