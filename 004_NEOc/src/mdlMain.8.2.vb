@@ -276,6 +276,8 @@ Partial Module mdlMain
                                 ElseIf mt.GetType = GetType(NEOExtension) Then
                                     ip = DirectCast(mt, NEOExtension).IP
                                     port = NEO_DLL_PORT_UDP
+                                Else
+                                    Continue For
                                 End If
 
                                 ' A stream is started only when the status query succeeds and
