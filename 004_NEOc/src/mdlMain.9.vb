@@ -162,8 +162,9 @@ Partial Module mdlMain
                     Catch ex As Exception
                     End Try
                     Dim _newSessionStamp = Await FirebaseSelectUserAccountAsync(_frmSelect.SelectedAccount.userUid)
-                    ' A Nothing stamp means the switch did not take. The UI and systems are then
-                    ' left as they are, and the method returns.
+                    ' A Nothing stamp means the switch did not take. The systems are then reloaded
+                    ' under the account that is still active, which makes its session current
+                    ' again, then the UI follows, and the method returns.
                     If Not _newSessionStamp Is Nothing Then
                         pRememberLastECloudFirebaseUserUid(_frmSelect.SelectedAccount.userUid)
                         Await pSyncCloudAccountToMainFormUserUiAsync()
@@ -171,6 +172,12 @@ Partial Module mdlMain
                             Not clsNEOcGUI.frmECloud._frmECloud Is Nothing Then
                             Await clsNEOcGUI.frmECloud._frmECloud.pReloadSystemsAfterAccountChangeAsync()
                         End If
+                    Else
+                        If Not clsNEOcGUI.frmECloud Is Nothing AndAlso _
+                            Not clsNEOcGUI.frmECloud._frmECloud Is Nothing Then
+                            Await clsNEOcGUI.frmECloud._frmECloud.pReloadSystemsAfterAccountChangeAsync()
+                        End If
+                        Await pSyncCloudAccountToMainFormUserUiAsync()
                     End If
                     Return
                 Else
@@ -221,6 +228,8 @@ Partial Module mdlMain
                                 ElseIf Dev.GetType = GetType(NEOExtension) Then
                                     destinationIp = DirectCast(Dev, NEOExtension).IP
                                     destinationPort = NEO_DLL_PORT_UDP
+                                Else
+                                    Continue For
                                 End If
                                 ' bIsUdpStreamingActive is used only when the call returns True. A
                                 ' stream is restarted only when it is reported as not active.
