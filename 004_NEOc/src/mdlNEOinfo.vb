@@ -97,7 +97,7 @@ Module mdlNEOinfo
             res = neo_dev.foSetUnlinkFlexnetDevice(ids)
         End If
 
-        If res("state") = 1 Then
+        If Not res Is Nothing AndAlso res("state") = 1 Then
             'Dejar de monitorizar la extensión por la nube
             If cloudConnActive Then
                 ' This runs before removeEquipmentByFlexnetId, while the extensions are still in
