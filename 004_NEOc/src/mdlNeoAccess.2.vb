@@ -51,9 +51,9 @@ Module mdlNeoAccess
             Dim aNeo As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.CONTROLLER)
 
             If (CByte(id) = 2) Then
-                aNeo.DLLReference.foSetPassL2(pin, True)
+                aResult = aNeo.DLLReference.foSetPassL2(pin, True)
             ElseIf (CByte(id) = 3) Then
-                aNeo.DLLReference.foSetPassL3(pin, True)
+                aResult = aNeo.DLLReference.foSetPassL3(pin, True)
             End If
 
             If clsNEOcGUI.frmMain.viewProps.viewNeoAccess.fbIsVisible() Then
@@ -64,6 +64,7 @@ Module mdlNeoAccess
             End If
         End If
 
+        pShowErrorDialog(aResult, "")
     End Sub
 
     Friend Sub hGui_NeoAccessStartRefresh(waitTxt As String)
