@@ -47,20 +47,24 @@ Module mdlNeoAccess
                 clsNEOcGUI.frmMain.viewProps.viewNeoAccess.pNeedDataRefresh()
             End If
         Else
-            If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
+            Dim collRetVal As Collection = fcCheckNeoMasterAvailable()
+            If collRetVal("state") = API_RESULT.OK Then
                 Dim neoMaster As NEO
                 neoMaster = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
                 If CByte(id) = 2 Then
-                    neoMaster.DLLReference.foSetPassL2(pin, True)
+                    collRetVal = neoMaster.DLLReference.foSetPassL2(pin, True)
                 ElseIf CByte(id) = 3 Then
-                    neoMaster.DLLReference.foSetPassL3(pin, True)
+                    collRetVal = neoMaster.DLLReference.foSetPassL3(pin, True)
                 End If
+                pShowErrorDialog(collRetVal, "")
                 If clsNEOcGUI.frmMain.viewProps.viewNeoAccess.fbIsVisible Then
                     ' The wait dialog is hidden by hAPI_NeoAccessDataRetrieval once the timer has
                     ' reloaded the data.
                     clsNEOcGUI.pShowWaitDialog(My.Resources.StringResources.ActualizandoControlAcceso, STR_APP_NAME)
                     clsNEOcGUI.frmMain.viewProps.viewNeoAccess.pNeedDataRefresh()
                 End If
+            Else
+                pShowErrorDialog(collRetVal, "")
             End If
         End If
     End Sub
@@ -110,6 +114,9 @@ Module mdlNeoAccess
                                 Dim d As NEOExtension = extDevice
                                 neoDevice = d.DLLReference
                             End If
+                        End If
+                        If neoDevice Is Nothing Then
+                            neoDevice = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference
                         End If
                         Dim curConf As MELDAREL.Device.NEO240EN.sNEO240EN_NEO_CONFIG = neoDevice.NeoConfig
                         Dim byt1, byt2 As String
