@@ -125,7 +125,6 @@ Module mdlNeoAdvanced
                 Else
                     res.Clear()
                     res.Add(API_RESULT.MISSING_PARAMETERS, "state")
-                    pShowErrorDialog(res, "")
                 End If
             End If
 
