@@ -123,7 +123,6 @@ Module mdlNeoAdvanced
                     Else
                         col.Clear()
                         col.Add(API_RESULT.MISSING_PARAMETERS, "state")
-                        pShowErrorDialog(col, "")
                     End If
                 End If
             End If
