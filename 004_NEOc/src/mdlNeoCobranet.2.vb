@@ -37,13 +37,13 @@ Module mdlNeoCobranet
 
                 'NEO plus permits the addition of broadcast Technology.AES67 streams besides the Cobranet cn ones.
 
-                If CDbl(bundle) > 0 Then
+                If String.IsNullOrEmpty(bundle) OrElse CDbl(bundle) > 0 Then
 
                     'VARIANT are source without specified bundle
                     If bundle Is Nothing Then
                         foShowOkDialog(My.Resources.StringResources.ErrorBundleNoEspecificado, CStr(STR_APP_NAME), clsFrmDialog.Image.Warning, "", False)
                         Exit Sub
-                    ElseIf bundle Is String.Empty Then
+                    ElseIf bundle = String.Empty Then
                         foShowOkDialog(My.Resources.StringResources.ErrorBundleNoEspecificado, CStr(STR_APP_NAME), clsFrmDialog.Image.Warning, "", False)
                         Exit Sub
                     End If
@@ -461,10 +461,11 @@ Module mdlNeoCobranet
 
                 ' The neoUpdateOther flag is shared with the broadcast view below. When it is set,
                 ' this tick only marks the list dirty and clears the flag, and the rebuild happens
-                ' on a later tick. Because it is cleared here, the broadcast section does not see
-                ' it in the same tick when both views are visible.
+                ' on a later tick. Because it is cleared here, the broadcast view is marked dirty
+                ' here as well.
                 If neoUpdateOther Then
                     frmMain.viewProps.viewNeoCobranetSourcesList.pNeedDataRefresh()
+                    If frmMain.viewProps.viewNeoCnBroadcast IsNot Nothing Then frmMain.viewProps.viewNeoCnBroadcast.pNeedDataRefresh()
                     neoUpdateOther = False
                 Else
                     If frmMain.viewProps.viewNeoCobranetSourcesList.fbNeedDataRefresh() Then
@@ -593,6 +594,8 @@ Module mdlNeoCobranet
                         'Not update the list if it's in edit mode.
                         lNeoOs.DLLReference.get_OnDate(NEO240EN.NEO_DATA_VERSIONS.NEO_CN_TX_STS_OTHER_DATA_VERSION)
 
+                        pHideWaitDialog()
+                        mutProcessingOther.ReleaseMutex()
                         Exit Sub  'If the program user is viewing the CN list don't refresh
 
                     End If
