@@ -33,11 +33,11 @@ Module mdlNeoCobranet
 
             If General.Sistema.isNeoPlusProject Then
                 'Comprobaciones particulares para la plataforma NEO24/4
-                If CDbl(bundle) > 0 Then 'Activar solución para idoneidad, incluiremos IP y puerto solo para que vaya bien la función, pero los ignoraremos
+                If String.IsNullOrEmpty(bundle) OrElse CDbl(bundle) > 0 Then 'Activar solución para idoneidad, incluiremos IP y puerto solo para que vaya bien la función, pero los ignoraremos
                     If bundle Is Nothing Then
                         clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorBundleNoEspecificado, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
                         Return
-                    ElseIf bundle Is String.Empty Then
+                    ElseIf bundle = String.Empty Then
                         clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorBundleNoEspecificado, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
                         Return
                     End If
