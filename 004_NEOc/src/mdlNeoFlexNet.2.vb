@@ -118,7 +118,7 @@ Module mdlNeoFlexNet
                         ElseIf eq.GetType() = GetType(NEOExtension) Then
                             colResultado = DirectCast(eq, NEOExtension).DLLReference.foSetVLAN(vlanDato, vlanAudio, True)
                         End If
-                        If colResultado("state") <> 1 Then 'If the API response is not OK, the remaining devices are skipped
+                        If colResultado IsNot Nothing AndAlso colResultado.Contains("state") AndAlso colResultado("state") <> 1 Then 'If the API response is not OK, the remaining devices are skipped
                             Exit For
                         End If
                     Next
@@ -568,7 +568,7 @@ Module mdlNeoFlexNet
                             End With
 
 
-                            clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pDataRefreshed(colCAC)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pDataRefreshed(colCAC)
 
                             clsNEOcGUI.pHideWaitDialog()
 
