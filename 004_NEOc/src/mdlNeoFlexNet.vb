@@ -101,7 +101,7 @@ Module mdlNeoFlexNet
                         ElseIf eq_primary.GetType() = GetType(NEOExtension) Then
                             error_state = CType(eq_primary, NEOExtension).DLLReference.foSetVLAN(vlan_d, vlan_a, True)
                         End If
-                        If error_state("state") <> 1 Then Exit For
+                        If error_state.Contains("state") AndAlso error_state("state") <> 1 Then Exit For
                     Next
                 End If
             End If
@@ -460,7 +460,7 @@ Module mdlNeoFlexNet
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
                         End With
-                        clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pDataRefreshed(setup_data)
+                        clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pDataRefreshed(setup_data)
                         clsNEOcGUI.pHideWaitDialog()
                         setup_data.Clear()
                     End If
