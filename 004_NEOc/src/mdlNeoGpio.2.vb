@@ -46,7 +46,7 @@ Module mdlNeoGpio
 
                     If Not showEQKey Is Nothing AndAlso showEQKey <> String.Empty Then
                         sysEq = General.Sistema.getEquipment(showEQKey)
-                        If sysEq.GetType = GetType(NEOc.NEO) Then
+                        If Not sysEq Is Nothing AndAlso sysEq.GetType = GetType(NEOc.NEO) Then
                             unp = CType(sysEq, NEOc.NEO)
                         End If
                     End If
