@@ -451,30 +451,30 @@ Module mdlNeoSpeakerLines
 
                 If refDev.NeoConfig.ampSupervisionConfig.lineZmeasEnable IsNot Nothing Then
                     output_zMeas = refDev.NeoConfig.ampSupervisionConfig.lineZmeasEnable(i - 1)
-                    abort = False
                 Else
                     output_zMeas = False
+                    abort = True
                 End If
 
                 If refDev.NeoConfig.ampSupervisionConfig.lineProtectEnable IsNot Nothing Then
                     output_protect = refDev.NeoConfig.ampSupervisionConfig.lineProtectEnable(i - 1)
-                    abort = False
                 Else
                     output_protect = False
+                    abort = True
                 End If
 
                 If refDev.NeoConfig.ampSupervisionConfig.lineAbModeEnable IsNot Nothing Then
                     output_abMode = refDev.NeoConfig.ampSupervisionConfig.lineAbModeEnable(i - 1)
-                    abort = False
                 Else
                     output_abMode = False
+                    abort = True
                 End If
 
                 If refDev.NeoConfig.ampSupervisionConfig.lineClassAModeEnable IsNot Nothing Then
                     output_classAMode = refDev.NeoConfig.ampSupervisionConfig.lineClassAModeEnable(i - 1)
-                    abort = False
                 Else
                     output_classAMode = False
+                    abort = True
                 End If
 
                 ' The mode shown follows the same precedence: class A, then A and B, then single
