@@ -399,6 +399,10 @@ Module mdlOEM
             fsGetInnerModelNamesFromScreenModelNames = STR_SYS_MIC_PA
 
 
+        ElseIf sTemp = STR_SCREEN_SYS_MIC_PA_PLUS Then
+
+            fsGetInnerModelNamesFromScreenModelNames = STR_SYS_MIC_PA_PLUS
+
         ElseIf sTemp = STR_SCREEN_SYS_MIC_E Then
 
             fsGetInnerModelNamesFromScreenModelNames = STR_SYS_MIC_E
