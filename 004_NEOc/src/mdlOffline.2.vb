@@ -828,7 +828,7 @@ Module mdlOffline
                                         Dim onDateRetries As Integer = 0
                                         Dim onDateOk As Boolean = True
 
-                                        While Not neoMaster.DLLReference.OnDate AndAlso (Not neoBackup Is Nothing AndAlso Not neoBackup.DLLReference.OnDate)
+                                        While Not neoMaster.DLLReference.OnDate AndAlso (neoBackup Is Nothing OrElse Not neoBackup.DLLReference.OnDate)
                                             onDateRetries += 1
                                             If onDateRetries > 10 Then
                                                 If clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.ErrorEquipoNoResponde & " " & My.Resources.StringResources.PreguntaDeseaIntentarloDeNuevo, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = DialogResult.No Then
@@ -953,9 +953,9 @@ Module mdlOffline
                                                                     tmrUpdating.Stop()
 
                                                                     If systemUpdatingStatus.aDevicesUpdatingStatus(idevice).status = eUpdatingStatus.updatingOk Then
-                                                                        Dim newKey As String = "REPLACEME" + dev.Key
+                                                                        Dim newKey As String = "REPLACEME" + systemUpdatingStatus.aDevicesUpdatingStatus(idevice).key
                                                                         dev.Linked = True
-                                                                        General.Sistema.replaceEquipmentKey(dev.Key, newKey)
+                                                                        If dev.Key <> newKey Then General.Sistema.replaceEquipmentKey(dev.Key, newKey)
                                                                         If dev.DLLReference.foGetUpdateLog().Count = 0 Then
                                                                             systemUpdatingStatus.aDevicesUpdatingStatus(idevice).uLog = Nothing
                                                                             systemUpdatingStatus.aDevicesUpdatingStatus(idevice).updateOk = True
