@@ -866,9 +866,9 @@ Module mdlOffline
                                       ' retry pass cannot find it under the plain key any more,
                                       ' which is why the lookup above falls back to the prefixed
                                       ' key.
-                                      Dim UnlinkedSysKey As String = "REPLACEME" & dev.Key
+                                      Dim UnlinkedSysKey As String = "REPLACEME" & systemUpdatingStatus.aDevicesUpdatingStatus(i).key
                                       dev.Linked = True
-                                      Call General.Sistema.replaceEquipmentKey(dev.Key, UnlinkedSysKey)
+                                      If dev.Key <> UnlinkedSysKey Then Call General.Sistema.replaceEquipmentKey(dev.Key, UnlinkedSysKey)
                                       If dev.DLLReference.foGetUpdateLog().Count = 0 Then
                                         systemUpdatingStatus.aDevicesUpdatingStatus(i).uLog = Nothing
                                         systemUpdatingStatus.aDevicesUpdatingStatus(i).updateOk = True
