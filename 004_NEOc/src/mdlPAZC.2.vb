@@ -54,7 +54,7 @@ Module mdlPAZC
                 clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorDireccionVCCnoEspecificada, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning)
                 Exit Sub
             End If
-            If IsNumeric(addr) = False Then
+            If IsNumeric(addr) = False OrElse CDbl(addr) < 0 OrElse CDbl(addr) > 255 Then
                 clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorDireccionVCCincorrecta, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning)
                 Exit Sub
             End If
@@ -70,8 +70,8 @@ Module mdlPAZC
                 Exit Sub
             End If
             newPAZCmasterNeo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SYSCTRL_NEO)
-            ' CByte accepts only 0 to 255. A numeric string outside that range passes IsNumeric
-            ' but raises OverflowException here.
+            ' CByte accepts only 0 to 255. A numeric string outside that range is rejected by the
+            ' address check above; fractions are rounded.
             If newPAZCmasterNeo.PAZCdirIsFree(CByte(addr)) = True Then
                 newPAZC = New VCC
                 With DirectCast(newPAZC, VCC)
@@ -106,9 +106,7 @@ Module mdlPAZC
                     If fromDevice = False Then
                         dll = newPAZCmasterNeo.DLLReference
                         apiResponse = dll.foSetConfigVCC(addr, CByte(zone), desc, True)
-                        If apiResponse.Item("state") <> 1 Then
-                            clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
-                        End If
+                        clsNEOcGUI.frmMain.viewProps.viewPAZClist.pNeedDataRefresh()
                         pShowErrorDialog(apiResponse, String.Empty)
                     End If
                 End If
@@ -235,6 +233,7 @@ Module mdlPAZC
 errH:
         ' The flag must be cleared on the error path too, otherwise every later tick would exit at
         ' the guard and the list would never refresh again.
+        clsNEOcGUI.pHideWaitDialog()
         fbProcessRunning = False
     End Sub
  
