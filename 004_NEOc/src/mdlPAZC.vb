@@ -34,9 +34,9 @@ Module mdlPAZC
 								foShowOkDialog(My.Resources.StringResources.ErrorDireccionVCCnoEspecificada, STR_APP_NAME, clsFrmDialog.Image.Warning)
 								Exit Sub
 						End If
-						' IsNumeric only checks the format; the CByte calls below still throw for
-						' values outside 0 to 255 and round fractions.
-						If IsNumeric(addr) = False Then
+						' Addresses outside 0 to 255 are rejected here, since the CByte calls below
+						' would throw for them; fractions are rounded.
+						If IsNumeric(addr) = False OrElse CDbl(addr) < 0 OrElse CDbl(addr) > 255 Then
 								foShowOkDialog(My.Resources.StringResources.ErrorDireccionVCCincorrecta, STR_APP_NAME, clsFrmDialog.Image.Warning)
 								Exit Sub
 						End If
@@ -107,7 +107,7 @@ Module mdlPAZC
 								If fromDevice = False Then
 
 										voReturn = neoMaster.DLLReference.foSetConfigVCC(CByte(addr), CUShort(CByte(zone)), desc, True)
-										If voReturn("state") <> 1 Then frmMain.viewProps.viewZoneList.pNeedDataRefresh()
+										frmMain.viewProps.viewPAZClist.pNeedDataRefresh()
 										pShowErrorDialog(voReturn)
 								End If
 
@@ -207,6 +207,7 @@ Module mdlPAZC
 
 				dataRetrieval = True
 
+				Dim visible As Collection = Nothing
 				Dim voReturn As Collection
 
 				' Check if NEOmaster inizialized
@@ -238,7 +239,7 @@ Module mdlPAZC
 												' Only if list is empty or if it NEOmaster...
 												If frmMain.viewProps.viewPAZClist.fbNeedDataRefresh Then
 														' ..do refresh
-														Dim visible As New Collection
+														visible = New Collection
 
 														If Not neoMaster.DLLReference.NeoConfig.vcc Is Nothing Then
 																With neoMaster.DLLReference.NeoConfig
@@ -301,6 +302,12 @@ Module mdlPAZC
 DefaultErrHandler:
 				' Clearing the flag here matters: if it stayed True after an error, every later
 				' tick would return immediately and the list would never refresh again.
+				If Not visible Is Nothing Then
+						Dim built As Collection = visible
+						visible = Nothing
+						frmMain.viewProps.viewPAZClist.pDataRefreshed(built)
+				End If
+				pHideWaitDialog()
 				dataRetrieval = False
 		End Sub
 
