@@ -169,7 +169,11 @@ Module mdlPresets
 
                         ' Preset does not exists (bad order update).
                         ' Request new presets.
-                        clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
+                        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+                            clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
+                        Else
+                            clsNEOcGUI.frmMain.viewProps.viewPresetBackupList.pNeedDataRefresh()
+                        End If
 
                         Exit Sub
                     End If
@@ -182,7 +186,11 @@ Module mdlPresets
 
                         ' Preset does not exists (bad order update).
                         ' Request new presets.
-                        clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
+                        If target = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER Then
+                            clsNEOcGUI.frmMain.viewProps.viewPresetList.pNeedDataRefresh()
+                        Else
+                            clsNEOcGUI.frmMain.viewProps.viewPresetBackupList.pNeedDataRefresh()
+                        End If
 
                         Exit Sub
                     End If
