@@ -1555,7 +1555,7 @@ Partial Friend Module mdlPrintProject
                     ' The A and B nominal cells are only filled for AB or class A measurement.
                     If lclAmpImpOn And (lclAmpImpOnA Or lclAmpImpOnB) Then
                         lcAmpBridgeZNAText = lclNeoMaster.DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString()
-                        lcAmpBridgeZNBText = lclNeoMaster.DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString()
+                        lcAmpBridgeZNBText = lclNeoMaster.DLLReference.NeoConfig.ampSupervisionConfig.zNominalB(i - 1).ToString()
                     End If
 
                     lcAmpBridgeEOLText = COMBO_OPS_SPK_LINES_EOL_IN(lclEolLines)
@@ -2131,8 +2131,9 @@ Partial Friend Module mdlPrintProject
 
                     'Content table:
                     iRow = 0
-                    ReDim lclTableContent(lcextension.DLLReference.NeoConfig.zm_ex.liveSources.Length - 1)
+                    ReDim lclTableContent(-1)
                     If lcextension.DLLReference.NeoConfig.zm_ex.liveSources IsNot Nothing Then
+                        ReDim lclTableContent(lcextension.DLLReference.NeoConfig.zm_ex.liveSources.Length - 1)
                         For i As Integer = 0 To lcextension.DLLReference.NeoConfig.zm_ex.liveSources.Length - 1
                             lclRowData.Clear()
                             ' Live source ids are 1-based with two digits; for example, index 0
@@ -2761,7 +2762,7 @@ Partial Friend Module mdlPrintProject
                         lcAmpBridgeZNText = lcextension.DLLReference.NeoConfig.ampSupervisionConfig.zNominal(i - 1).ToString()
                         If lclAmpImpOn And (lclAmpImpOnA Or lclAmpImpOnB) Then
                             lcAmpBridgeZNAText = lcextension.DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString()
-                            lcAmpBridgeZNBText = lcextension.DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString()
+                            lcAmpBridgeZNBText = lcextension.DLLReference.NeoConfig.ampSupervisionConfig.zNominalB(i - 1).ToString()
                         End If
 
                         lcAmpBridgeEOLText = COMBO_OPS_SPK_LINES_EOL_IN(lclEolLines)
@@ -2964,7 +2965,6 @@ Partial Friend Module mdlPrintProject
         For Each mic As IEquipment In Sistema.Equipment
             If mic.Type = "mpsmic" Or mic.Type = "mpsmicplus" Then '"mpsmic" if not plus is the old APC
                 'Get an array of all the Mics
-                ReDim Preserve lclTableContent(iRow)
                 If lclNeoMaster IsNot Nothing AndAlso lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2 IsNot Nothing Then
                     Dim deviceAddress As Byte
                     For iMic As Integer = 0 To lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2.Length - 1
@@ -2978,6 +2978,7 @@ Partial Friend Module mdlPrintProject
                         ' Every devicesV2 entry with the same address adds a row, so duplicate
                         ' addresses give duplicate rows.
                         If lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(iMic).addr = deviceAddress Then
+                            ReDim Preserve lclTableContent(iRow)
                             lclRowData.Add(deviceAddress.ToString)
                             lclRowData.Add(fsGetScreenModelNamesFromInnerModelNames(mic.Model))
                             lclRowData.Add(lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(iMic).description)
@@ -3039,7 +3040,6 @@ Partial Friend Module mdlPrintProject
         For Each mic As IEquipment In Sistema.Equipment
             If mic.Type = "vapmic" Or mic.Type = "vapdemic" Then
                 'Get an array of all the Mics
-                ReDim Preserve lclTableContent(iRow)
                 If lclNeoMaster IsNot Nothing AndAlso lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2 IsNot Nothing Then
                     Dim deviceAddress As Byte
                     For iMic As Integer = 0 To lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2.Length - 1
@@ -3049,6 +3049,7 @@ Partial Friend Module mdlPrintProject
                             deviceAddress = CByte(CType(mic, VAP1DE).Address)
                         End If
                         If lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(iMic).addr = deviceAddress Then
+                            ReDim Preserve lclTableContent(iRow)
                             lclRowData.Add(deviceAddress.ToString)
                             lclRowData.Add(fsGetScreenModelNamesFromInnerModelNames(mic.Model))
                             lclRowData.Add(lclNeoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(iMic).description)
