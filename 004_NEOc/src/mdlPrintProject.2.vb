@@ -249,6 +249,8 @@ Partial Module mdlPrintProject
 
                                         list.Clear()
                                         totalrows += 1
+                                    Else
+                                        list.Clear()
                                     End If
                                 Next b
 
@@ -368,6 +370,8 @@ Partial Module mdlPrintProject
 
                                         list.Clear()
                                         totalrows += 1
+                                    Else
+                                        list.Clear()
                                     End If
                                 Next b
 
