@@ -237,6 +237,7 @@ Partial Module mdlPrintProject
                                     rowLst.Clear()
                                     rowCount = rowCount + 1
                                 End If
+                                rowLst.Clear()
 
                             Next
 
@@ -388,6 +389,7 @@ Partial Module mdlPrintProject
                                     rowLst.Clear()
                                     rowCount = rowCount + 1
                                 End If
+                                rowLst.Clear()
 
 
                             Next
