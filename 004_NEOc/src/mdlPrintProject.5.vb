@@ -159,7 +159,7 @@ Partial Module mdlPrintProject
             printTime = Date.Now
 
             ' Landscape!
-            pdfFile.PageSize.Rotate()
+            pdfFile.SetPageSize(pdfFile.PageSize.Rotate())
 
             ' Document settings...
             pdfFile.AddAuthor(STR_COMPANY_NAME)
@@ -250,7 +250,7 @@ Partial Module mdlPrintProject
         ' Write the header: Time
         pWriteCenteredText("    " & My.Resources.StringResources.Hora.ToUpper & "    ", smallFontBoldUnderlineBlack, 0, 5)
         ' "T" is the current culture's long time pattern, for example 14:05:09.
-        pWriteCenteredText(String.Format("{0:T}", Date.Now), baseFontNormalBlack, 0, 0)
+        pWriteCenteredText(String.Format("{0:T}", printTime), baseFontNormalBlack, 0, 0)
         pWriteCrLf(2)
 
         ' Write the header: User Name / Profile
