@@ -1334,7 +1334,7 @@ Partial Module mdlPrintProject
                     ' single-line mode those two cells stay blank.
                     If (tmpLocalZmeas = True And (tmpLocalAbMode = True Or tmpLocalClassMode = True)) Then
                         localDcModeAStr = tmpNEO.DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString
-                        localDcModeBStr = tmpNEO.DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString
+                        localDcModeBStr = tmpNEO.DLLReference.NeoConfig.ampSupervisionConfig.zNominalB(i - 1).ToString
                     End If
 
                     localEolConnState = COMBO_OPS_SPK_LINES_EOL_IN(tmpBitfield)
@@ -1813,9 +1813,10 @@ Partial Module mdlPrintProject
                     width = {50, 100, 100, 100}
                     COL_NAMES = {My.Resources.StringResources.Id, My.Resources.StringResources.FuentesLivePrioridadDeFuente, My.Resources.StringResources.FuentesLiveSysVolOverride, My.Resources.StringResources.Volumen}
                     iRow = 0
-                    ReDim body(tmpNEOextension.DLLReference.NeoConfig.zm_ex.liveSources.Length - 1)
+                    body = {}
 
                     If (tmpNEOextension.DLLReference.NeoConfig.zm_ex.liveSources IsNot Nothing) Then
+                        ReDim body(tmpNEOextension.DLLReference.NeoConfig.zm_ex.liveSources.Length - 1)
                         For sourceIdx As Integer = 0 To tmpNEOextension.DLLReference.NeoConfig.zm_ex.liveSources.Length - 1
                             arraySub.Clear()
                             arraySub.Add((sourceIdx + 1).ToString("00"))
@@ -2387,7 +2388,7 @@ Partial Module mdlPrintProject
                             localDcSeriesStr = .DLLReference.NeoConfig.ampSupervisionConfig.zNominal(i - 1).ToString
                             If (tmpLocalZmeas = True And (tmpLocalAbMode = True Or tmpLocalClassMode = True)) Then
                                 localDcModeAStr = .DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString
-                                localDcModeBStr = .DLLReference.NeoConfig.ampSupervisionConfig.zNominalA(i - 1).ToString
+                                localDcModeBStr = .DLLReference.NeoConfig.ampSupervisionConfig.zNominalB(i - 1).ToString
                             End If
 
                             localEolConnState = COMBO_OPS_SPK_LINES_EOL_IN(tmpBitfield)
@@ -2553,7 +2554,6 @@ Partial Module mdlPrintProject
         For Each tmpEquipment As IEquipment In General.Sistema.Equipment
             'filtro por tipo de equipamiento
             If tmpEquipment.Type = "mpsmic" Or tmpEquipment.Type = "mpsmicplus" Then
-                ReDim Preserve body(iRow)
 
                 'buscar el mic zalrovio en la lista de discovered devices
                 If (tmpNEO IsNot Nothing) AndAlso Not (tmpNEO.DLLReference.NeoConfig.zalrovio.devicesV2 Is Nothing) Then
@@ -2579,6 +2579,7 @@ Partial Module mdlPrintProject
                             arraySub.Add(tmpNEO.DLLReference.NeoConfig.zalrovio.devicesV2(i).customPrio.ToString)
                             arraySub.Add(tmpNEO.DLLReference.NeoConfig.zalrovio.devicesV2(i).volPA.ToString & " " & My.Resources.StringResources.DecibeliosAbr)
                             arraySub.Add(tmpNEO.DLLReference.NeoConfig.zalrovio.devicesV2(i).volVA.ToString & " " & My.Resources.StringResources.DecibeliosAbr)
+                            ReDim Preserve body(iRow)
                             body(iRow) = arraySub.ToArray
                             arraySub.Clear()
                             iRow += 1
@@ -2616,7 +2617,6 @@ Partial Module mdlPrintProject
             ' VA microphones use the same address match as the PA list but have no PA volume
             ' column.
             If tmpEquipment.Type = "vapmic" Or tmpEquipment.Type = "vapdemic" Then
-                ReDim Preserve body(iRow)
 
                 'buscar el mic zalrovio en la lista de discovered devices
                 If (tmpNEO IsNot Nothing) AndAlso Not (tmpNEO.DLLReference.NeoConfig.zalrovio.devicesV2 Is Nothing) Then
@@ -2637,6 +2637,7 @@ Partial Module mdlPrintProject
                             End If
                             arraySub.Add(tmpNEO.DLLReference.NeoConfig.zalrovio.devicesV2(i).customPrio.ToString)
                             arraySub.Add(tmpNEO.DLLReference.NeoConfig.zalrovio.devicesV2(i).volVA.ToString & " " & My.Resources.StringResources.DecibeliosAbr)
+                            ReDim Preserve body(iRow)
                             body(iRow) = arraySub.ToArray
                             arraySub.Clear()
                             iRow += 1
