@@ -572,9 +572,9 @@ Module mdlProjectManagement
 			If sucess Then
 				' Online mode is dropped for the save and restored right after it.
 				If currentMode = Sys.WorkingMode.Online Then pSetSystemWorkingMode(False, False, False)
-				appModel.fbSave()
+				sucess = appModel.fbSave()
 				If currentMode = Sys.WorkingMode.Online Then pSetSystemWorkingMode(True, False, False)
-                pAddRecentPrj(appModel.fsGetFilenamePath)
+                If sucess Then pAddRecentPrj(appModel.fsGetFilenamePath)
             End If
 			pHideSyncDialog()
 			Return sucess
@@ -636,14 +636,14 @@ Module mdlProjectManagement
 
 			pFixProjectInconsistencies()
 
-			appModel.fbSaveAs(dlgSaveFile.FileName)
+			Dim saved As Boolean = appModel.fbSaveAs(dlgSaveFile.FileName)
 
 			If currentMode = Sys.WorkingMode.Online Then pSetSystemWorkingMode(True, False, False)
 
-            pAddRecentPrj(appModel.fsGetFilenamePath)
+            If saved Then pAddRecentPrj(appModel.fsGetFilenamePath)
 			pHideSyncDialog()
-            appGUI.ShowProjectNameOnTop(appModel.fsGetProjectName)
-            Return True
+            If saved Then appGUI.ShowProjectNameOnTop(appModel.fsGetProjectName)
+            Return saved
         Else
             Return False
         End If
