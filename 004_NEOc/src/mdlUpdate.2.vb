@@ -73,6 +73,7 @@ Friend Module mdlUpdate
             Dim WebRes As HttpWebResponse
             WebReq = CType(WebRequest.Create(neocvUrl.ToString), HttpWebRequest)
             WebRes = CType(WebReq.GetResponse(), HttpWebResponse)
+            Using WebRes
             WebStr = WebRes.GetResponseStream()
             ' The upper bound is inclusive, so this holds 100001 bytes. Reading stops at end of
             ' stream or when the buffer is full, so longer content is cut off.
@@ -92,12 +93,14 @@ Friend Module mdlUpdate
 
             ' Relative path: the file goes to the current working directory and is overwritten on
             ' each check.
-            Dim LocalFileStream As New FileStream("version.txt", FileMode.Create, FileAccess.Write)
+            Using LocalFileStream As New FileStream("version.txt", FileMode.Create, FileAccess.Write)
 
             LocalFileStream.Write(RecByes, 0, AlreadyRead)
 
             WebStr.Close()
             LocalFileStream.Close()
+            End Using
+            End Using
 
             Dim verStream As New StreamReader("version.txt")
             Dim lineFromFile As String = verStream.ReadToEnd
