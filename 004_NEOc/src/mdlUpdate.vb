@@ -52,9 +52,9 @@ Module mdlUpdate
         End Select
     End Sub
     Private Sub thrCheckUpdate()
+        Dim response As System.Net.HttpWebResponse = Nothing
         Try
             Dim request As System.Net.HttpWebRequest
-            Dim response As System.Net.HttpWebResponse = Nothing
             Dim reader As System.IO.StreamReader
             Dim data As System.IO.Stream
             Dim buffer As Byte()
@@ -83,11 +83,12 @@ Module mdlUpdate
             End While
 
             ' Save the content to the version file.
-            Dim version_file As New System.IO.FileStream("version.txt", System.IO.FileMode.Create, System.IO.FileAccess.Write)
-            ' The file is created in the current working directory and replaced on every check.
-            version_file.Write(buffer, 0, alreadyGotDataSize)
-            data.Close()
-            version_file.Close()
+            Using version_file As New System.IO.FileStream("version.txt", System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                ' The file is created in the current working directory and replaced on every check.
+                version_file.Write(buffer, 0, alreadyGotDataSize)
+                data.Close()
+                version_file.Close()
+            End Using
 
             ' Create a new StreamReader instance
             reader = New System.IO.StreamReader("version.txt")
@@ -109,6 +110,8 @@ Module mdlUpdate
             result = checkUpdateResult.noHayConexion
         Catch ex As Exception
             result = checkUpdateResult.errorDesconocido
+        Finally
+            If response IsNot Nothing Then response.Close()
         End Try
     End Sub
 
