@@ -48,6 +48,7 @@ Module mdlUserManagement
                 config.Save(ConfigurationSaveMode.Full)
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("Users section could not be protected: " & ex.ToString())
         End Try
 
     End Sub
