@@ -250,7 +250,7 @@ Module mdlZalrovioDevices
                 foShowOkDialog(_strTitle, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
                 Exit Sub
 
-            ElseIf Not IsNumeric(zalrovioDir) Then
+            ElseIf Not IsNumeric(zalrovioDir) OrElse Math.Round(CDbl(zalrovioDir)) > Byte.MaxValue Then
                 _strTitle = My.Resources.StringResources.ErrorDireccionACSIincorrecta
                 foShowOkDialog(_strTitle, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
                 Exit Sub
