@@ -142,7 +142,7 @@ Module mdlZoneGroups
                                     For i As Integer = 0 To .groups.Length - 1
                                         id = .groups(i).id.ToString
                                         type_str = fsGetZoneGroupTypeStringName(.groups(i).type)
-                                        If .groups(i).itemIdList IsNot Nothing Then items_str = String.Join(", ", .groups(i).itemIdList)
+                                        If .groups(i).itemIdList IsNot Nothing Then items_str = String.Join(", ", .groups(i).itemIdList) Else items_str = String.Empty
                                         desc = .groups(i).desc
                                         level = .groups(i).recursivityLevel.ToString
                                         clsNEOcGUI.frmMain.viewProps.viewZoneGroupList.pAddListEntry(id, type_str, items_str, desc, level, False, True)
