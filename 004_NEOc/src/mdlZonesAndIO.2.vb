@@ -85,8 +85,8 @@ Module mdlZonesAndIO
                 Dim uids() As UInt16 = New UInt16() {}
                 For i As Integer = 0 To id.Length - 1
                     If IsNumeric(id(i)) Then
-                        ReDim Preserve uids(0 To i)
-                        uids(i) = CUShort(id(i)) '20170821
+                        ReDim Preserve uids(0 To uids.Length)
+                        uids(uids.Length - 1) = CUShort(id(i)) '20170821
                     End If
                 Next
                 ' Nothing is sent when no entry was numeric.
@@ -616,7 +616,7 @@ Module mdlZonesAndIO
                             If (Sistema.WorkMode = Sys.WorkingMode.Expand And neo.Connected) Then
                                 For Each eqV As Object In eqBands
                                     If neo.NeoConfig.deviceInfo.etxFwVer < 140 Then
-                                        eqFIdx = Array.IndexOf(COMBO_CH_IN_EQ_FILTERS, eqV(4))
+                                        eqFIdx = Array.IndexOf(COMBO_CH_OUT_EQ_FILTERS, eqV(4))
                                         If eqFIdx <= 0 Then
                                             eqF = 0
                                         Else
@@ -733,8 +733,8 @@ Module mdlZonesAndIO
     End Sub
 
     Friend Sub hGui_ChOutEditOutputVolume(ByVal id As String, ByVal vol As String)
-        ' Any error (bad text, index out of range, failing call) jumps to the end, with no dialog
-        ' and no refresh.
+        ' Any error (bad text, index out of range, failing call) jumps to the end, which refreshes
+        ' the list and reports NOT_EXECUTED.
         On Error GoTo exitFunctionOnError
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
             Dim neid As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.SelectedNeo)
@@ -746,16 +746,27 @@ Module mdlZonesAndIO
             chId = CUShort(id)
             ' The output table is indexed by channel id - 1.
             zoneId = neid.DLLReference.NeoConfig.zm.outputs(CUShort(chId) - 1).zone
-            ' The zone is taken by position zoneId - 1, so this needs zone ids to match their
-            ' 1-based position in zm.zones.
-            If zoneId <> 0 Then dBZona = neid.DLLReference.NeoConfig.zm.zones(CUShort(zoneId) - 1).gain
+            ' The zone is found by its id in zm.zones.
+            If zoneId <> 0 Then
+                For z As Integer = 0 To neid.DLLReference.NeoConfig.zm.zones.Length - 1
+                    If neid.DLLReference.NeoConfig.zm.zones(z).id = zoneId Then
+                        dBZona = neid.DLLReference.NeoConfig.zm.zones(z).gain
+                        Exit For
+                    End If
+                Next
+            End If
             ' The zone gain is added to the requested level before sending. For example, -6 dB
             ' requested on an output whose zone gain is -3 gives -9.
             Dim ret As Collection = neid.DLLReference.foSetOutputVolume(chId, (CType(dB, Integer) + CType(dBZona, Integer)), True)
             frmMain.viewProps.viewZoneList.pNeedDataRefresh()
             pShowErrorDialog(ret, "")
         End If
+        Exit Sub
 exitFunctionOnError:
+        Dim errRet As New Collection
+        errRet.Add(MELDAREL.Device.NEO240EN.NEO_RESULT.NEO_ERROR_NOT_EXECUTED, "state")
+        frmMain.viewProps.viewZoneList.pNeedDataRefresh()
+        pShowErrorDialog(errRet, "")
     End Sub
 
     'Actuacion VA NEOEN
