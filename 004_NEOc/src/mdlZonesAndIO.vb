@@ -129,8 +129,8 @@ Module mdlZonesAndIO
                 Dim newId() As UInt16 = {}
                 For i As Integer = 0 To id.Length - 1
                     If IsNumeric(id(i)) Then
-                        ReDim Preserve newId(i)
-                        newId(i) = id(i)
+                        ReDim Preserve newId(newId.Length)
+                        newId(newId.Length - 1) = id(i)
                     End If
                 Next
                 If newId.Length Then
@@ -824,7 +824,7 @@ Module mdlZonesAndIO
                                 If Sistema.WorkMode = Sys.WorkingMode.Online And equipRef.Connected Then
                                     For Each item In eqBands
                                         If equipRef.NeoConfig.deviceInfo.etxFwVer < 140 Then
-                                            auType = Array.IndexOf(COMBO_CH_IN_EQ_FILTERS, item(4))
+                                            auType = Array.IndexOf(COMBO_CH_OUT_EQ_FILTERS, item(4))
                                             If auType <= 0 Then
                                                 eqBarValue = 0
                                             Else
@@ -892,12 +892,13 @@ Module mdlZonesAndIO
             Select Case chType
                 Case clsFormZoneList.ItemTypeToShow.ChIn
                     Dim chId As Byte = fsParseChInId(id)
-                    ' For an unrecognised input key the warning dialog is shown and ret stays
-                    ' Nothing.
+                    ' For an unrecognised input key the warning dialog is shown and nothing is
+                    ' sent.
                     If chId > 0 Then
                         ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSourceExtraInfo(chId, name, desc)
                     Else
                         clsNEOcGUI.foShowOkDialog(StringResources.ErrorCanalIncorrecto, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
+                        Exit Sub
                     End If
                 Case clsFormZoneList.ItemTypeToShow.ChOut
                     ret = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetOutputExtraInfo(CUShort(id), name, desc)
@@ -940,9 +941,15 @@ Module mdlZonesAndIO
             Dim chZone As UInt16 = 0
             Dim s_id As UInt16 = CUShort(id)
             chZone = neoMain.DLLReference.NeoConfig.zm.outputs(s_id - 1).zone
-            ' zones(chZone - 1) assumes zone n sits at index n - 1, as outputs(s_id - 1) does for
-            ' channels.
-            If chZone Then zoneGain = neoMain.DLLReference.NeoConfig.zm.zones(chZone - 1).gain
+            ' The zone is found by its id, since deleted zones leave gaps in the ids.
+            If chZone Then
+                For z As Integer = 0 To neoMain.DLLReference.NeoConfig.zm.zones.Length - 1
+                    If neoMain.DLLReference.NeoConfig.zm.zones(z).id = chZone Then
+                        zoneGain = neoMain.DLLReference.NeoConfig.zm.zones(z).gain
+                        Exit For
+                    End If
+                Next
+            End If
             ' The value sent is the entered level plus the zone gain. Entering -10 on a channel in
             ' a zone with -3 dB sends -13.
             res = neoMain.DLLReference.foSetOutputVolume(s_id, CSByte(volIO + zoneGain), True)
@@ -951,9 +958,13 @@ Module mdlZonesAndIO
         End If
         Exit Sub
 
-' Any error, including a sum outside -128 to 127, ends here silently. Nothing is sent and no
-' dialog is shown.
+' Any error, including a sum outside -128 to 127, ends here. Nothing is sent; the list is
+' refreshed and the error reported.
 ErrExit:
+        Dim errRes As New Collection
+        errRes.Add(MELDAREL.Device.NEO240EN.NEO_RESULT.ERR_NEO240EN_INVALID_OPERANDS, "state")
+        clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
+        mdlMain.pShowErrorDialog(errRes, "")
     End Sub
 
     Friend Sub hGui_ChEditVolumeVA(ByVal id As String, ByVal chType As clsFormZoneList.ItemTypeToShow, ByVal enable As Boolean, ByVal vol As String)
@@ -1585,6 +1596,7 @@ ErrExit:
                                     chCount = outsZones(intZ.id.ToString)
                                 End If
                                 auSourceLvl = String.Empty
+                                source = String.Empty
                                 ' Source ids are split into ranges. 0 means none, 101 and above
                                 ' are shown as remote, 9 to 100 are looked up in sources_cn, and
                                 ' lower ids in the local sources.
