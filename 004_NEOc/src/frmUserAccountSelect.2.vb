@@ -237,6 +237,7 @@ Public Class frmUserAccountSelect
         Else
             ' -1 marks no active sort; header clicks are ignored while the list is empty.
             _sortColumnIndex = -1
+            pUpdateColumnHeaderSortIndicator()
         End If
 
         ' When selection is deferred this runs before any row is selected, so the button stays

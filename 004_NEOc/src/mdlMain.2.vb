@@ -34,9 +34,9 @@ Partial Module mdlMain
             Dim logger As log4net.ILog = log4net.LogManager.GetLogger("AppLogger")
             logger.Error("[ " + STR_APP_NAME + " v" + Application.ProductVersion + " ] -> " + e.Exception.Message + vbNewLine + e.Exception.StackTrace + vbNewLine)
 
-            ' Opens the logs folder relative to the current working directory, where a shell can.
+            ' Opens the logs folder of the application folder, where a shell can.
             Try
-                System.Diagnostics.Process.Start("logs\")
+                System.Diagnostics.Process.Start(System.IO.Path.Combine(Application.StartupPath, "logs\"))
             Catch ex As System.ComponentModel.Win32Exception
             End Try
 

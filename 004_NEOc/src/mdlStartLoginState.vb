@@ -33,6 +33,7 @@ Module mdlStartLoginState
                 config.Save(ConfigurationSaveMode.Full)
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("StartLoginState section could not be protected: " & ex.ToString())
         End Try
 
     End Sub
