@@ -193,6 +193,12 @@ Public Class clsFormPAZClist
     ' ------------------------------------------------------------------------
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not _disposed Then
+            If disposing AndAlso frmListDatagrid IsNot Nothing Then
+                RemoveHandler frmListDatagrid.dgvShowInfo.CellDoubleClick, AddressOf pEditCell
+                RemoveHandler frmListDatagrid.dgvShowInfo.CellEndEdit, AddressOf pCellEndEdit
+                RemoveHandler frmListDatagrid.dgvShowInfo.CellBeginEdit, AddressOf pCellBeginEdit
+                frmListDatagrid.Dispose()
+            End If
         End If
         _disposed = True
     End Sub
