@@ -51,7 +51,8 @@ Public Class clsFormOutputDelaysEditor
         _frmOutputDelaysEditor.lblOutputDelays.Text = My.Resources.StringResources.SalidaRetardosEditar
 
         ' If ids or delays hold fewer than four entries, or a delay lies outside a spinner's
-        ' range, the exception is swallowed and the remaining fields keep their designer values.
+        ' range, the exception is swallowed, the remaining fields keep their designer values and
+        ' apply is disabled.
         Try
 
             Dim equipmentid As String = String.Empty
@@ -78,6 +79,7 @@ Public Class clsFormOutputDelaysEditor
             _frmOutputDelaysEditor.fCheckValues()
 
         Catch ex As Exception
+            _btnApply.Enabled = False
 
         End Try
 

@@ -2511,8 +2511,8 @@ Public Class clsFormZoneList
             Dim iVal1 As Integer
             Dim iVal2 As Integer
 
-            iVal1 = CInt(crStr1)
-            iVal2 = CInt(crStr2)
+            If crStr1 = String.Empty Then iVal1 = Integer.MaxValue Else iVal1 = CInt(crStr1)
+            If crStr2 = String.Empty Then iVal2 = Integer.MaxValue Else iVal2 = CInt(crStr2)
 
             If iVal1 > iVal2 Then
                 e.SortResult = 1
@@ -2631,8 +2631,8 @@ Public Class clsFormZoneList
             Dim iVal1 As Integer
             Dim iVal2 As Integer
 
-            iVal1 = CInt(crStr1)
-            iVal2 = CInt(crStr2)
+            If crStr1 = String.Empty Then iVal1 = Integer.MaxValue Else iVal1 = CInt(crStr1)
+            If crStr2 = String.Empty Then iVal2 = Integer.MaxValue Else iVal2 = CInt(crStr2)
 
             If iVal1 > iVal2 Then
                 e.SortResult = 1

@@ -64,7 +64,7 @@ Module mdlNeoGpio
                     If key IsNot Nothing AndAlso key <> String.Empty Then
                         eqp = General.Sistema.getEquipment(key)
                         ' This is an exact type match, so a type derived from NEO is not accepted.
-                        If eqp.GetType() Is GetType(NEO) Then
+                        If eqp IsNot Nothing AndAlso eqp.GetType() Is GetType(NEO) Then
                             neo = eqp
                         End If
                     End If

@@ -50,13 +50,14 @@ Module mdlNeoSerialPorts
                 fcRes.Add(API_RESULT.OK, "state")
 
                 'si conseguimos el equipo
-                General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSerialPortConfig( _
+                fcRes = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetSerialPortConfig( _
                                     portVA, _
                                     CType(iSerialMode, MELDAREL.Device.NEO240EN.SERIAL_MODES), _
                                     CType(iBaudRate, MELDAREL.Device.NEO240EN.SERIAL_BAUD_RATES), _
                                     CType(iParity, MELDAREL.Device.NEO240EN.SERIAL_PARITY), _
                                     CType(iStopBits + 1, MELDAREL.Device.NEO240EN.SERIAL_STOP_BITS), _
                                     False)
+                pShowErrorDialog(fcRes, "")
 
 
             End If
