@@ -155,9 +155,21 @@ Module mdlFileTransfers
                             transferResult = TransferResultType.Ok
                             transferStatus = TransferStatusType.Idle
                             clsNEOcGUI.frmDialog.Hide()
-                        ' FinishOkRestart and both firmware states stay set here: the dialog stays
-                        ' shown and the handlers stay attached.
-                        Case Else
+                        Case TransferStatusType.FinishOkRestart
+                            pRemoveTransferHandlers(dev)
+                            transferResult = TransferResultType.OkRestart
+                            transferStatus = TransferStatusType.Idle
+                            clsNEOcGUI.frmDialog.Hide()
+                        Case TransferStatusType.finishFWupdateOK
+                            pRemoveTransferHandlers(dev)
+                            transferResult = TransferResultType.FWok
+                            transferStatus = TransferStatusType.Idle
+                            clsNEOcGUI.frmDialog.Hide()
+                        Case TransferStatusType.finishFWupdateError
+                            pRemoveTransferHandlers(dev)
+                            transferResult = TransferResultType.FWerror
+                            transferStatus = TransferStatusType.Idle
+                            clsNEOcGUI.frmDialog.Hide()
                     End Select
 
                 End If

@@ -228,6 +228,7 @@ Module mdlFirmwareUpdates
                                 ' event is missed. They are removed on failure, on cancel, or by
                                 ' the timer when a finish state arrives.
                                 pAddTransferHandlers(sysUpdating)
+                                RemoveHandler sysUpdating.device_reset_occurred, AddressOf hResetOccurred
                                 AddHandler sysUpdating.device_reset_occurred, AddressOf hResetOccurred
                                 Select Case devFwType
                                     Case clsFormFirmware.FirmwareDevices.NeoMasterDevice
@@ -580,6 +581,7 @@ Module mdlFirmwareUpdates
 
 errLabel:
 
+        enabled = False
         mutFileTransfer.ReleaseMutex()
 
     End Sub
