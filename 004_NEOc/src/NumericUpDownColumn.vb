@@ -13,9 +13,9 @@ Public Class NumericUpDownColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            ' Only Nothing, NumericUpDownCell, or a type NumericUpDownCell derives from is
+            ' Only Nothing, NumericUpDownCell, or a type derived from NumericUpDownCell is
             ' accepted. Other cells raise InvalidCastException.
-            If value IsNot Nothing AndAlso Not value.GetType().IsAssignableFrom(GetType(NumericUpDownCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(NumericUpDownCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must be a NumericUpDownCell")
             End If
             MyBase.CellTemplate = value
