@@ -174,4 +174,25 @@ Public Class SessionTests
             mdlProjectManagement.hGui_CloseProject(False)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub TheSystemsSortedByLastConnectionComeInTimeOrder()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")      ' dates shown day first
+        Try
+            Dim store As New ECloudSystemsStore
+            store.Upsert(New FireBaseClient.System("CORE0001", "p-inst", "Demo Installations", "Office building", "sys-office", False, "NEO", Nothing, "core", "1.0.0", "Office PA/VA", "Spain", "Main street 1", "", "2030-12-31", False, "Demo Installations"))
+            store.Upsert(New FireBaseClient.System("CORE0002", "p-main", "Demo Maintenance", "Parking", "sys-parking", False, "NEO", Nothing, "core", "1.0.0", "Parking PA", "Spain", "Ring road 5", "", "2030-12-31", False, "Demo Maintenance"))
+            store.ApplyState("sys-office", "2025-12-20T10:00:00Z", 16, Date.UtcNow)
+            store.ApplyState("sys-parking", "2026-01-05T10:00:00Z", 16, Date.UtcNow)
+            store.SortBy("lastConnectionDate", ComponentModel.ListSortDirection.Ascending)
+            store.ApplyFilter(String.Empty)
+            Assert.Equal({"sys-office", "sys-parking"}, store.VisibleItems.Select(Function(s) s.uid))
+            store.SortBy("lastConnectionDate", ComponentModel.ListSortDirection.Descending)
+            store.ApplyFilter(String.Empty)
+            Assert.Equal({"sys-parking", "sys-office"}, store.VisibleItems.Select(Function(s) s.uid))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
 End Class
