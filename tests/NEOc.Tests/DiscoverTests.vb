@@ -159,4 +159,67 @@ Public Class DiscoverTests
             Close(units)
         End Try
     End Sub
+
+    ''' <summary>Opens the discovery window, does act in it once, then closes it.</summary>
+    Private Shared Sub InWindow(act As Action(Of Form))
+        Dim done As Boolean
+        TestApp.OnWindow = Sub(f)
+                               If done Then Return
+                               done = True
+                               Try
+                                   act(f)
+                               Finally
+                                   f.Close()
+                               End Try
+                           End Sub
+        Try
+            hGui_DeviceDiscoverShowWindow()
+        Finally
+            TestApp.OnWindow = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ProjectListOfTheWindowShowsABusAddressAndPriorityOnlyForTheMicrophone()
+        Try
+            NewProject()
+            hGui_AddNewEquipment("neomaster", "127.0.12.20", STR_SYS_CTRL_8060)
+            hGui_AddNewEquipment("mpsmic", "", "")                     ' a microphone, then an extension
+            hGui_AddNewEquipment("neoextension", "127.0.12.21", STR_SYS_EXT_8250)
+            TestApp.Answered()
+            Dim keys = General.Sistema.Equipment.Cast(Of IEquipment).Select(Function(x) x.Key).ToList()
+            Dim rows As New Dictionary(Of String, String())             ' type: bus address and priority shown
+            InWindow(Sub(f)
+                         For Each r In DevicePages.Controls(f).OfType(Of DataGridView).SelectMany(Function(g) g.Rows.Cast(Of DataGridViewRow))
+                             If keys.Contains(CStr(r.Cells(1).Value)) Then rows(CStr(r.Cells(0).Value)) = {CStr(r.Cells(2).Value), CStr(r.Cells(3).Value)}
+                         Next
+                     End Sub)
+            Assert.Equal({"0", "0"}, rows("mpsmic"))
+            Assert.Equal({"", ""}, rows("neoextension"))
+            Assert.Equal({"", ""}, rows("neomaster"))
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AModelTypedInTheWindowIsAddedToTheProject()
+        Try
+            NewProject()
+            hGui_AddNewEquipment("neomaster", "127.0.12.20", STR_SYS_CTRL_8060)
+            TestApp.Answered()
+            InWindow(Sub(f)
+                         Dim add = DevicePages.Controls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).First(Function(i) i.Text = Txt.AñadirEquipo & ":")
+                         Dim model = add.Owner.Items.OfType(Of ToolStripComboBox).Single()
+                         add.Owner.Items.OfType(Of ToolStripTextBox).Single().Text = "127.0.12.21"
+                         model.SelectedIndex = -1                               ' the model is typed: no item of the list is chosen
+                         model.ComboBox.SelectedText = COMBO_OPS_SYS_EXT_MODELS(0)
+                         Assert.Equal(-1, model.SelectedIndex)
+                         add.PerformClick()
+                     End Sub)
+            Assert.Equal("127.0.12.21", General.Sistema.Equipment.OfType(Of NEOExtension).Single().IP)
+        Finally
+            Close()
+        End Try
+    End Sub
 End Class
