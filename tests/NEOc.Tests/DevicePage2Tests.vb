@@ -318,6 +318,8 @@ Public Class DevicePage2Tests
             TestApp.Pump(1200)
             Assert.Contains("Hall", Shown())
             hGui_PAZCconfig("0", "2", "Lobby", False)
+            TestApp.Pump(1200)
+            Assert.Contains("Lobby", Shown())       ' the list shows the updated controller
             Reopen()
             With Ctrl().DLLReference.NeoConfig.vcc.Single()
                 Assert.Equal({"0", "2", "Lobby"}, {CStr(.addr), CStr(.zoneId), .info})
@@ -370,6 +372,37 @@ Public Class DevicePage2Tests
             ClickCell(g, 1, 6)                      ' a click elsewhere
             Assert.Equal(7US, Ctrl().DLLReference.NeoConfig.zm.cnBroadcast.bundle)
             Assert.Contains("7", Row(Txt.AES67IdStreamTransmision))
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CobranetSourcesPageDropsTheRemovedSourceOfTheFirstRow()
+        Try
+            OpenPage(NewSystem().Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_COBRANET_SOURCES)
+            hGui_NeoCobranetAddSource("Radio", "", "100", "1", "", "")
+            hGui_NeoCobranetAddSource("Music", "", "101", "2", "", "")
+            TestApp.Pump(1200)
+            Assert.Contains("Radio", Shown())
+            hGui_NeoCobranetRemoveSource(Ctrl().DLLReference.NeoConfig.zm.sources_cn.First(Function(s) s.name = "Radio").id.ToString)
+            TestApp.Pump(1200)
+            Assert.DoesNotContain("Radio", Shown())
+            Assert.Contains("Music", Shown())
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Aes67SourcesPageRefusesAMissingStreamIdOutsideTheAdvancedMode()
+        Try
+            OpenPage(NewSystem(STR_SYS_EXT_8250_PLUS, True).Key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_AES67_SOURCES)
+            For Each streamId In {Nothing, ""}        ' the add row's identifier left empty; its hidden address and port are sent along
+                hGui_NeoCobranetAddSource("Stream", "", streamId, "1", "239.69.0.10", "5004")
+                Assert.True(Said(Txt.ErrorBundleNoEspecificado))
+            Next
+            Assert.Empty(Ctrl().DLLReference.NeoConfig.zm.sources_cn)
         Finally
             Close(Nothing)
         End Try
