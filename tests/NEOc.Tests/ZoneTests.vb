@@ -305,4 +305,46 @@ Public Class ZoneTests
         Assert.Equal("0:" & R.Ninguna, Cells("0003", C.SOURCE)(0))
         hGui_CloseProject(False)
     End Sub
+
+    <Fact>
+    Public Sub AnEqFileCutShortIsRefusedAndTheChannelKeepsItsBands()
+        TestApp.Start()
+        NewProject("127.0.14.1", False)
+        ShowList(T.ChOut)
+        Dim name = "h14eqc" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        ' only the first of the seven 31-byte bands of the binary format: peaking, 1000 Hz, Q 2, 6 dB
+        Dim band = {CByte(160)}.Concat(BitConverter.GetBytes(1000UI)).Concat(BitConverter.GetBytes(2.0F)).Concat(BitConverter.GetBytes(CShort(6))).Concat(New Byte(19) {})
+        IO.File.WriteAllBytes(IO.Path.Combine(DEFAULT_EQ_FILES_FULLPATH, name & ".eq"), band.ToArray())
+        Dim before = Bands("0006")
+        Try
+            EqEditor("0006", Sub(f)
+                                 Dim files = Ctls(Of DataGridView)(f).First(Function(x) x.ColumnCount = 3)
+                                 files.ClearSelection()
+                                 files.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = name).Selected = True
+                                 Click(f, R.Cargar)
+                                 Click(f, R.Aplicar)
+                             End Sub)
+            Assert.Equal(R.ErrorFicheroNoValido, TestApp.Answered().Single())
+            Assert.Equal(before, Bands("0006"))
+        Finally
+            IO.File.Delete(IO.Path.Combine(DEFAULT_EQ_FILES_FULLPATH, name & ".eq"))
+        End Try
+        hGui_CloseProject(False)
+    End Sub
+
+    <Fact>
+    Public Sub AnOutputVolumeTakesTheGainOfItsOwnZoneOnceAnEarlierZoneIsDeleted()
+        TestApp.Start()
+        Dim ctrl = NewProject("127.0.14.1", False)
+        ShowList(T.ChOut, ctrl.Key)
+        hGui_DeleteZones({"0001"})
+        hGui_ZoneEditVolume("0003", "-6")
+        hGui_ZoneEditVolume("0004", "-20")
+        hGui_ChOutEditOutputVolume("0003", "-10 " & R.DecibeliosAbr)
+        ' output 3 is in zone 3, now second in the unit's zone list: -10 of its own, -16 with the zone's -6
+        Dim o = ctrl.DLLReference.NeoConfig.zm.outputs(2)
+        Assert.Equal({-10, -16}, {CInt(o.localGain), CInt(o.gain)})
+        Assert.Empty(TestApp.Answered())
+        hGui_CloseProject(False)
+    End Sub
 End Class
