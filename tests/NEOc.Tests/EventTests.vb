@@ -361,4 +361,71 @@ Public Class EventTests
             Close()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ConditionsEditorPutsTheChosenEntryOverTheUnknownOneOfAnEventAndApplies()
+        TestApp.Start()
+        NewProject("127.0.16.1")
+        Try
+            EnterEdit()
+            AddEvent()
+            hGui_EventsAddCondition("I1", "c2", "")
+            ' Event 1 as stored with entry id 0: the editor shows a "?" entry row and the exit V1.
+            Dim ev = Dll().NeoConfig.events.eInstalled(0)
+            ev.cond_in = 0
+            Dim shown = 0
+            TestApp.OnWindow = Sub(f)
+                                   shown += 1
+                                   If shown > 1 Then f.Close() : Return
+                                   Dim sys = Ctls(f).OfType(Of DataGridView).First(Function(g) g.Rows.Count > 0 AndAlso CStr(g.Rows(0).Cells(0).Value) = "V1")
+                                   sys.ClearSelection()
+                                   sys.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "02").Selected = True
+                                   Dim items = Ctls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).ToList()
+                                   items.First(Function(i) i.Text = R.CondicionInicio).PerformClick()
+                                   items.First(Function(i) i.Text = R.Aplicar).PerformClick()
+                               End Sub
+            hGui_EventsEditEventStart(R.Condiciones, "1", "e1", "ed", True, False, False, "50", R.Completo, False, "00:30", ev)
+            TestApp.OnWindow = Nothing
+            Assert.Equal(1, shown)
+            Assert.Empty(TestApp.Answered())
+            Assert.Equal({2, 1}, {CInt(Dll().NeoConfig.events.eInstalled(0).cond_in), CInt(Dll().NeoConfig.events.eInstalled(0).ret)})
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConditionsEditorAddsTheChosenExitWhenTheStoredExitIsUnknownAndApplies()
+        TestApp.Start()
+        NewProject("127.0.16.1")
+        Try
+            EnterEdit()
+            AddEvent()
+            hGui_EventsAddCondition("I1", "c2", "")
+            ' Event 1 as stored with exit condition 9, which is not installed: the editor shows the entry row only.
+            Dim ev = Dll().NeoConfig.events.eInstalled(0)
+            ev.ret = 2
+            ev.cond_out = 9
+            Dim shown = 0
+            TestApp.OnWindow = Sub(f)
+                                   shown += 1
+                                   If shown > 1 Then f.Close() : Return
+                                   Dim sys = Ctls(f).OfType(Of DataGridView).First(Function(g) g.Rows.Count > 0 AndAlso CStr(g.Rows(0).Cells(0).Value) = "V1")
+                                   sys.ClearSelection()
+                                   sys.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "02").Selected = True
+                                   Dim items = Ctls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).ToList()
+                                   items.First(Function(i) i.Text = R.CondicionFin).PerformClick()
+                                   items.First(Function(i) i.Text = R.Aplicar).PerformClick()
+                               End Sub
+            hGui_EventsEditEventStart(R.Condiciones, "1", "e1", "ed", True, False, False, "50", R.Completo, False, "00:30", ev)
+            TestApp.OnWindow = Nothing
+            Assert.Equal(1, shown)
+            Assert.Empty(TestApp.Answered())
+            With Dll().NeoConfig.events.eInstalled(0)
+                Assert.Equal({1, 2, 2}, {CInt(.cond_in), CInt(.ret), CInt(.cond_out)})
+            End With
+        Finally
+            Close()
+        End Try
+    End Sub
 End Class

@@ -229,4 +229,23 @@ Public Class MessageTests
             unit.Kill()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AFileMissingFromAnUploadIsListedAsNotValidAndTheNextFileIsStillSent()
+        TestApp.Start()
+        Dim unit = TestApp.StartUnit("127.0.14.2")
+        Dim dir = TempDir()
+        Try
+            NewProject("127.0.14.2", True)
+            ShowList(T.Message)
+            hGui_AudioMsgUploadList({IO.Path.Combine(dir, "Missing.wav"), Wav(dir, "Welcome", 2)}, TGT.MAIN_CONTROLLER)
+            Assert.Equal({"Welcome"}, Cells("0001", C.NAME))
+            Assert.Contains("Missing.wav: " & R.NoValido & ": " & R.ErrorDesconocido, Uploads())
+            Assert.Contains("Welcome.wav: " & R.Completado, Uploads())
+            hGui_CloseProject(False)
+        Finally
+            unit.Kill()
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
 End Class
