@@ -74,4 +74,58 @@ Public Class PrintTests
         Assert.Contains(R.ErrorControladorSistemaNoInstalado, TestApp.Answered())
         hGui_CloseProject(False)
     End Sub
+
+    <Fact>
+    Public Sub ReportListsTheBusMicrophoneWithItsAssignedButtonsBesideAMicrophoneOnlyInTheProject()
+        TestApp.Start()
+        Dim pdf = IO.Path.Combine(IO.Path.GetTempPath(), "informe" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".pdf")
+        Try
+            hGui_NewProject()
+            hGui_AddNewEquipment("neomaster", "127.0.10.6", COMBO_OPS_SYS_CTRL_MODELS(0))
+            hGui_ZalrovioDevAdd("3", clsFormZalrovioMicsList.ZalrovioModel.MPS)
+            Dim neo = General.Sistema.getEquipmentNEO()
+            Dim mics = neo.DLLReference.NeoConfig.zalrovio.devicesV2.Select(Function(d) d.Clone()).ToArray()
+            mics(0).description = "Conserjeria"
+            mics(0).btnAssignation = {0, 7}             ' button 1 not assigned, button 2 to zone 7 (as the mic editor keeps them)
+            mics(0).btnInGroupMode = New Boolean(63) {}
+            hGui_Zalrovio2SetConfig(mics, neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode, neo.DLLReference.NeoConfig.zalrovio.discoverEnabled, Nothing)
+            hGui_AddNewEquipment("mpsmic", "", "")      ' a PA microphone of the project that is not on the bus table yet
+            TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
+            TestApp.Answered()
+            mdlPrintProject.hGui_PrintProject(True)
+            Assert.Empty(TestApp.Answered())
+            Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim text = p.StandardOutput.ReadToEnd()
+            Assert.Contains("Conserjeria", text)
+            Assert.Matches("\s2\s+7\s+" & R.Zona & "\s+3\s+3\s+" & R.Zona & "\s", text)     ' the rows of buttons 2 and 3
+        Finally
+            TestApp.OnWindow = Nothing
+            hGui_CloseProject(False)
+            IO.File.Delete(pdf)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReportShowsTheNominalImpedanceOfEachLegOfALineMeasuredInAAndBMode()
+        Dim pdf = IO.Path.Combine(IO.Path.GetTempPath(), "informe" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".pdf")
+        Try
+            Dim key = NewSystem().Key
+            OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_SPKLN)
+            hGui_SpeakerLineEnableImpSup(key, "1", R.ImpMedAyB)
+            hGui_SpeakerLineChangeNomImp(key, "1", "47", IMP_VALUE_PARAM.A)
+            hGui_SpeakerLineChangeNomImp(key, "1", "93", IMP_VALUE_PARAM.B)
+            TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
+            TestApp.Answered()
+            mdlPrintProject.hGui_PrintProject(True)
+            Assert.Empty(TestApp.Answered())
+            Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim text = p.StandardOutput.ReadToEnd()
+            Assert.Contains("47 Ω", text)
+            Assert.Contains("93 Ω", text)
+        Finally
+            TestApp.OnWindow = Nothing
+            hGui_CloseProject(False)
+            IO.File.Delete(pdf)
+        End Try
+    End Sub
 End Class
