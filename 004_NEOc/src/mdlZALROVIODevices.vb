@@ -306,7 +306,7 @@ Module mdlZalrovioDevices
 
                 Return
 
-            ElseIf Not IsNumeric(zalrovioDir) Then
+            ElseIf Not IsNumeric(zalrovioDir) OrElse Math.Round(CDbl(zalrovioDir)) > Byte.MaxValue Then
 
                 clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorDireccionACSIincorrecta, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
 
