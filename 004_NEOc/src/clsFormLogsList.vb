@@ -438,8 +438,8 @@ Public Class clsFormLogsList
             Dim n As Integer = 0
             ' A changed value is kept only if it parses as a non-negative integer. For example "7"
             ' stays, while "abc" and "-3" go back to the saved value.
-            If _oldCellVal <> v Then
-                If Not Integer.TryParse(v, n) Then
+            If Not Object.Equals(_oldCellVal, v) Then
+                If Not Integer.TryParse(Convert.ToString(v), n) Then
                     row.Cells(e.ColumnIndex).Value = _oldCellVal
                 Else
                     If n < 0 Then

@@ -261,7 +261,7 @@ Module mdlLogs
                 If logTransferStatus = mdlFileTransfers.TransferStatusType.Running _
                 And logTransferResult = mdlFileTransfers.TransferResultType.None Then
 
-                    tmrCheckFileTransfer.Stop()
+                    tmrLogDownloadStatusCheck.Stop()
                     If devPtr.Type = "neoextension" OrElse devPtr.Type = "neoextensionplus" Then
                         CType(devPtr, NEOExtension).DLLReference.foUdpFileAbortTransfers()
                     ElseIf devPtr.Type = "neomaster" OrElse devPtr.Type = "neomasterplus" Then
