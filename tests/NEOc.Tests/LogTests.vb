@@ -142,4 +142,45 @@ Public Class LogTests
             IO.Directory.Delete(dir, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AUserLogThatCantBeDecodedEndsItsDownloadWithAnErrorAndTheNextDownloadIsDecoded()
+        Dim unit = TestApp.StartUnit("127.0.17.3")
+        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "logtest-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Try
+            Using neo As New MELDAREL.Device.NEO240EN()
+                neo.foConnect("127.0.17.3", 60000, False, "logtest")
+                Wait(Function() neo.Connected)
+                neo.foSetTime()     ' the unit logs it in its own user log
+                ' A user log of more lines than a record can number (65535) on the unit's card
+                ' (short lines of three fields, each one a record).
+                Dim big = IO.Path.Combine(dir, "long.log")
+                IO.File.WriteAllLines(big, Enumerable.Repeat("x.x.x", 65536))
+                Dim sent = False
+                AddHandler neo.udp_file_transfer_ok, Sub() sent = True
+                neo.foUdpFileWriteToETXSD(big)
+                Wait(Function() sent)
+                Dim l As New LOG.LOG
+                Dim done = False, failed = False
+                AddHandler l.FileDownloadFinished, Sub() done = True
+                AddHandler l.FileDownloadError, Sub() failed = True
+                l.DownloadFile(neo, LOG.LogType.LOG_TYPE_PA, "NEO8060", "127.0.17.3", dir, "long.log")
+                Wait(Function() done OrElse failed, 30)
+                Assert.True(failed)
+                Assert.False(done)
+
+                ' The unit's own user log, downloaded next, is decoded.
+                Wait(Function() neo.Connected)      ' the link may have missed a ping during the long transfer
+                failed = False
+                l.DownloadFile(neo, LOG.LogType.LOG_TYPE_PA, "NEO8060", "127.0.17.3", dir, "")
+                Wait(Function() done OrElse failed)
+                Assert.True(done)
+                Assert.Contains(l.log.Cast(Of LOG.LogRecord), Function(r) r.text = "Hora ajustada")
+            End Using
+        Finally
+            unit.Kill()
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
 End Class

@@ -268,4 +268,46 @@ Public Class PreferencesTests
         Assert.Contains(SR.UpdateNoHayNuevaVersión, CheckUpdate((New Version(ProgramVersion()).Major - 1) & ".99.99.99"))
         Assert.Contains(SR.UpdateNoConexion, CheckUpdate(Nothing))
     End Sub
+
+    <Fact>
+    Public Sub AContactEditedInPreferencesKeepsItsNameAndShowsTheNewDetails()
+        WithSettings(Sub()
+                         PreferencesView(SR.InformaciónDeContacto)
+                         clsNEOcGUI.raisePrefsAddContactInfo("Juan Tecnico", "Instalaciones SL", "Calle Mayor 1", "juan@example.com", "600123456")
+                         clsNEOcGUI.raisePrefsEditContactInfo("Juan Tecnico", "Juan Tecnico", "Sonido SA", "Calle Mayor 1", "juan@example.com", "600999888")
+                         mdlContactManagement.appContactsInit()  ' as the next start does
+                         Dim shown = ""
+                         TestApp.OnWindow = Sub(f)
+                                                shown = Controls(f).OfType(Of RichTextBox).First().Text
+                                                f.Close()
+                                            End Sub
+                         clsNEOcGUI.frmMain.mnuPrincipalHelpSupport.PerformClick()
+                         Assert.Contains("Sonido SA", shown)
+                         Assert.Contains("600999888", shown)
+                         Assert.DoesNotContain("Instalaciones SL", shown)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AUserEditedAfterTheListIsSortedIsTheOneThatWasPicked()
+        WithSettings(Sub()
+                         PreferencesView(SR.Usuarios)
+                         clsNEOcGUI.raisePrefsAddUser("ana", SR.Operador, "a1", "a1")
+                         clsNEOcGUI.raisePrefsAddUser("zoe", SR.Operador, "z1", "z1")
+                         Dim p = clsNEOcGUI.frmMain.frmPreferences, hidden = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                         Dim Grid = Function(name As String) CType(GetType(clsFormPreferences).GetField(name, hidden).GetValue(p), clsFrmDatagridTemplate).dgvShowInfo
+                         Dim users = Grid("_dgvBottom")
+                         users.ClearSelection()
+                         users.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = "ana").Selected = True
+                         GetType(clsFormPreferences).GetMethod("pMenuEdit", hidden).Invoke(p, Nothing)
+                         ' Sorted by name, the other way round, before Save.
+                         users.Sort(users.Columns(1), ComponentModel.ListSortDirection.Descending)
+                         Grid("_dgvTop").Item(3, 0).Value = "a2"
+                         Grid("_dgvTop").Item(4, 0).Value = "a2"
+                         GetType(clsFormPreferences).GetMethod("pMenuSave", hidden).Invoke(p, Nothing)
+                         mdlUserManagement.appUsersInit()        ' as the next start does
+                         Assert.True(New clsIPrincipal("ana", "a2").Identity.IsAuthenticated)
+                         Assert.True(New clsIPrincipal("zoe", "z1").Identity.IsAuthenticated)
+                     End Sub)
+    End Sub
 End Class
