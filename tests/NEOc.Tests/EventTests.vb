@@ -362,6 +362,25 @@ Public Class EventTests
         End Try
     End Sub
 
+    ''' <summary>Opens event 1 in the conditions editor, picks condition 02 as the entry or exit (button), applies;
+    ''' returns how often the editor was shown (a window that stays open is shown again and closed).</summary>
+    Private Shared Function ChooseConditionAndApply(ev As NEO240EN.sT_EVENT, button As String) As Integer
+        Dim shown = 0
+        TestApp.OnWindow = Sub(f)
+                               shown += 1
+                               If shown > 1 Then f.Close() : Return
+                               Dim sys = Ctls(f).OfType(Of DataGridView).First(Function(g) g.Rows.Count > 0 AndAlso CStr(g.Rows(0).Cells(0).Value) = "V1")
+                               sys.ClearSelection()
+                               sys.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "02").Selected = True
+                               Dim items = Ctls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).ToList()
+                               items.First(Function(i) i.Text = button).PerformClick()
+                               items.First(Function(i) i.Text = R.Aplicar).PerformClick()
+                           End Sub
+        hGui_EventsEditEventStart(R.Condiciones, "1", "e1", "ed", True, False, False, "50", R.Completo, False, "00:30", ev)
+        TestApp.OnWindow = Nothing
+        Return shown
+    End Function
+
     <Fact>
     Public Sub ConditionsEditorPutsTheChosenEntryOverTheUnknownOneOfAnEventAndApplies()
         TestApp.Start()
@@ -373,20 +392,7 @@ Public Class EventTests
             ' Event 1 as stored with entry id 0: the editor shows a "?" entry row and the exit V1.
             Dim ev = Dll().NeoConfig.events.eInstalled(0)
             ev.cond_in = 0
-            Dim shown = 0
-            TestApp.OnWindow = Sub(f)
-                                   shown += 1
-                                   If shown > 1 Then f.Close() : Return
-                                   Dim sys = Ctls(f).OfType(Of DataGridView).First(Function(g) g.Rows.Count > 0 AndAlso CStr(g.Rows(0).Cells(0).Value) = "V1")
-                                   sys.ClearSelection()
-                                   sys.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "02").Selected = True
-                                   Dim items = Ctls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).ToList()
-                                   items.First(Function(i) i.Text = R.CondicionInicio).PerformClick()
-                                   items.First(Function(i) i.Text = R.Aplicar).PerformClick()
-                               End Sub
-            hGui_EventsEditEventStart(R.Condiciones, "1", "e1", "ed", True, False, False, "50", R.Completo, False, "00:30", ev)
-            TestApp.OnWindow = Nothing
-            Assert.Equal(1, shown)
+            Assert.Equal(1, ChooseConditionAndApply(ev, R.CondicionInicio))
             Assert.Empty(TestApp.Answered())
             Assert.Equal({2, 1}, {CInt(Dll().NeoConfig.events.eInstalled(0).cond_in), CInt(Dll().NeoConfig.events.eInstalled(0).ret)})
         Finally
@@ -406,20 +412,7 @@ Public Class EventTests
             Dim ev = Dll().NeoConfig.events.eInstalled(0)
             ev.ret = 2
             ev.cond_out = 9
-            Dim shown = 0
-            TestApp.OnWindow = Sub(f)
-                                   shown += 1
-                                   If shown > 1 Then f.Close() : Return
-                                   Dim sys = Ctls(f).OfType(Of DataGridView).First(Function(g) g.Rows.Count > 0 AndAlso CStr(g.Rows(0).Cells(0).Value) = "V1")
-                                   sys.ClearSelection()
-                                   sys.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "02").Selected = True
-                                   Dim items = Ctls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).ToList()
-                                   items.First(Function(i) i.Text = R.CondicionFin).PerformClick()
-                                   items.First(Function(i) i.Text = R.Aplicar).PerformClick()
-                               End Sub
-            hGui_EventsEditEventStart(R.Condiciones, "1", "e1", "ed", True, False, False, "50", R.Completo, False, "00:30", ev)
-            TestApp.OnWindow = Nothing
-            Assert.Equal(1, shown)
+            Assert.Equal(1, ChooseConditionAndApply(ev, R.CondicionFin))
             Assert.Empty(TestApp.Answered())
             With Dll().NeoConfig.events.eInstalled(0)
                 Assert.Equal({1, 2, 2}, {CInt(.cond_in), CInt(.ret), CInt(.cond_out)})

@@ -87,18 +87,24 @@ Public Class PreferencesTests
                      End Sub)
     End Sub
 
+    ''' <summary>The contacts text of Help ▸ Support.</summary>
+    Private Shared Function SupportText() As String
+        Dim shown = ""
+        TestApp.OnWindow = Sub(f)
+                               shown = Controls(f).OfType(Of RichTextBox).First().Text
+                               f.Close()
+                           End Sub
+        clsNEOcGUI.frmMain.mnuPrincipalHelpSupport.PerformClick()
+        Return shown
+    End Function
+
     <Fact>
     Public Sub AContactAddedInPreferencesIsShownByHelpSupport()
         WithSettings(Sub()
                          PreferencesView(SR.InformaciónDeContacto)
                          clsNEOcGUI.raisePrefsAddContactInfo("Juan Tecnico", "Instalaciones SL", "Calle Mayor 1", "juan@example.com", "600123456")
                          mdlContactManagement.appContactsInit()  ' as the next start does
-                         Dim shown = ""
-                         TestApp.OnWindow = Sub(f)
-                                                shown = Controls(f).OfType(Of RichTextBox).First().Text
-                                                f.Close()
-                                            End Sub
-                         clsNEOcGUI.frmMain.mnuPrincipalHelpSupport.PerformClick()
+                         Dim shown = SupportText()
                          Assert.Contains("Juan Tecnico", shown)
                          Assert.Contains("juan@example.com", shown)
                          Assert.Contains("600123456", shown)
@@ -276,12 +282,7 @@ Public Class PreferencesTests
                          clsNEOcGUI.raisePrefsAddContactInfo("Juan Tecnico", "Instalaciones SL", "Calle Mayor 1", "juan@example.com", "600123456")
                          clsNEOcGUI.raisePrefsEditContactInfo("Juan Tecnico", "Juan Tecnico", "Sonido SA", "Calle Mayor 1", "juan@example.com", "600999888")
                          mdlContactManagement.appContactsInit()  ' as the next start does
-                         Dim shown = ""
-                         TestApp.OnWindow = Sub(f)
-                                                shown = Controls(f).OfType(Of RichTextBox).First().Text
-                                                f.Close()
-                                            End Sub
-                         clsNEOcGUI.frmMain.mnuPrincipalHelpSupport.PerformClick()
+                         Dim shown = SupportText()
                          Assert.Contains("Sonido SA", shown)
                          Assert.Contains("600999888", shown)
                          Assert.DoesNotContain("Instalaciones SL", shown)

@@ -23,12 +23,7 @@ Public Class PrintTests
             mdlEvents.hGui_ExitEventsEditMode(True)
             TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, prj)
             hGui_SaveAsProject()
-            TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
-            TestApp.Answered()
-            mdlPrintProject.hGui_PrintProject(True)
-            Assert.Empty(TestApp.Answered())
-            Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim text = p.StandardOutput.ReadToEnd()
+            Dim text = PrintedText(pdf)
             Assert.Contains(IO.Path.GetFileName(prj), text)
             Assert.Contains("NEO8060 - 127.0.10.3", text)
             Assert.Contains("NEO8120 - 127.0.10.4", text)
@@ -75,6 +70,16 @@ Public Class PrintTests
         hGui_CloseProject(False)
     End Sub
 
+    ''' <summary>Prints the open project to the file pdf, with no message, and gives the report's text.</summary>
+    Private Shared Function PrintedText(pdf As String) As String
+        TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
+        TestApp.Answered()
+        mdlPrintProject.hGui_PrintProject(True)
+        Assert.Empty(TestApp.Answered())
+        Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Return p.StandardOutput.ReadToEnd()
+    End Function
+
     <Fact>
     Public Sub ReportListsTheBusMicrophoneWithItsAssignedButtonsBesideAMicrophoneOnlyInTheProject()
         TestApp.Start()
@@ -90,12 +95,7 @@ Public Class PrintTests
             mics(0).btnInGroupMode = New Boolean(63) {}
             hGui_Zalrovio2SetConfig(mics, neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode, neo.DLLReference.NeoConfig.zalrovio.discoverEnabled, Nothing)
             hGui_AddNewEquipment("mpsmic", "", "")      ' a PA microphone of the project that is not on the bus table yet
-            TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
-            TestApp.Answered()
-            mdlPrintProject.hGui_PrintProject(True)
-            Assert.Empty(TestApp.Answered())
-            Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim text = p.StandardOutput.ReadToEnd()
+            Dim text = PrintedText(pdf)
             Assert.Contains("Conserjeria", text)
             Assert.Matches("\s2\s+7\s+" & R.Zona & "\s+3\s+3\s+" & R.Zona & "\s", text)     ' the rows of buttons 2 and 3
         Finally
@@ -114,12 +114,7 @@ Public Class PrintTests
             hGui_SpeakerLineEnableImpSup(key, "1", R.ImpMedAyB)
             hGui_SpeakerLineChangeNomImp(key, "1", "47", IMP_VALUE_PARAM.A)
             hGui_SpeakerLineChangeNomImp(key, "1", "93", IMP_VALUE_PARAM.B)
-            TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
-            TestApp.Answered()
-            mdlPrintProject.hGui_PrintProject(True)
-            Assert.Empty(TestApp.Answered())
-            Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim text = p.StandardOutput.ReadToEnd()
+            Dim text = PrintedText(pdf)
             Assert.Contains("47 Ω", text)
             Assert.Contains("93 Ω", text)
         Finally
