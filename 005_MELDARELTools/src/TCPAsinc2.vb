@@ -22,6 +22,7 @@ Public Class TCPAsinc2
     Private tamBufferTCP As UInt16 = 0
     Private tmrDisconnect As Timers.Timer
     Private comandos As New Collection
+    Private ReadOnly comandosLock As New Object
 
     Public Event DataArrival(ByVal bytesTotal As UInt16)
     Public Event Disconnected()
@@ -81,11 +82,13 @@ Public Class TCPAsinc2
         On Error Resume Next
         Dim ascii As New ASCIIEncoding()
         Dim bytes() As Byte = ascii.GetBytes(Data)
-        ' The queue is keyed by the command text, so a command identical to one still waiting is
-        ' dropped rather than queued twice.
-        If Not comandos.Contains(Data) Then
-            comandos.Add(bytes, Data)
+        ' The queue is keyed by the hex text of the command bytes, so a command identical to one
+        ' still waiting is dropped rather than queued twice.
+        Monitor.Enter(comandosLock)
+        If Not comandos.Contains(BitConverter.ToString(bytes)) Then
+            comandos.Add(bytes, BitConverter.ToString(bytes))
         End If
+        Monitor.Exit(comandosLock)
         bytes = Nothing
         ascii = Nothing
     End Sub
@@ -95,9 +98,11 @@ Public Class TCPAsinc2
         If Not Data Is Nothing Then
             ' Byte commands are keyed by their hyphenated hex text, e.g. {1, 255} becomes "01-FF".
             ' An identical payload that is still pending is skipped.
+            Monitor.Enter(comandosLock)
             If Not comandos.Contains(BitConverter.ToString(Data)) Then
                 comandos.Add(Data, BitConverter.ToString(Data))
             End If
+            Monitor.Exit(comandosLock)
 
         End If
 
@@ -111,8 +116,8 @@ Public Class TCPAsinc2
 
     Public Sub GetData(ByRef Data() As Byte)
         On Error Resume Next
-        ' Data must already hold at least tamBufferTCP bytes. The count resets to 0, so a second
-        ' call copies nothing.
+        ' The count resets to 0, so a second call copies nothing.
+        If Data Is Nothing OrElse Data.Length < tamBufferTCP Then ReDim Data(tamBufferTCP - 1)
         Buffer.BlockCopy(BufferTCP, 0, Data, 0, tamBufferTCP)
         tamBufferTCP = 0
     End Sub
@@ -195,19 +200,19 @@ Public Class TCPAsinc2
             Thread.Sleep(1)
             If sckTCP Is Nothing Then Exit Do
             If Not sckTCP.Connected Then Exit Do
+            tamBuffer = -1
             tamBuffer = sckTCP.ReceiveFrom(buffer, EndPoint)
+            If tamBuffer = 0 Then Exit Do
             If tamBuffer > 0 Then
                 tamBufferTCP = tamBuffer
-                ' GetData reads from this same array, so read the data inside the DataArrival
-                ' handler before the next receive.
-                BufferTCP = buffer
+                BufferTCP = CType(buffer.Clone(), Byte())
                 RaiseEvent DataArrival(tamBufferTCP)
             End If
 
         Loop
         buffer = Nothing
-        ' Leaving the loop means the socket is gone or no longer connected. Disconnected follows
-        ' after the 1000 ms interval.
+        ' Leaving the loop means the socket is gone, no longer connected or closed by the peer.
+        ' Disconnected follows after the 1000 ms interval.
         If Not tmrDisconnect Is Nothing Then tmrDisconnect.Start()
     End Sub
 
@@ -216,12 +221,16 @@ Public Class TCPAsinc2
         Do
             If sckTCP IsNot Nothing Then
                 If Not sckTCP.Connected Then Exit Do
+                Monitor.Enter(comandosLock)
                 If comandos.Count > 0 Then
                     ' Collection indexes start at 1, so item 1 is the oldest queued command. It is
                     ' removed only after SendTo returns.
                     sckTCP.SendTo(comandos.Item(1), comandos.Item(1).Length, SocketFlags.None, EndPoint)
                     comandos.Remove(1)
                 End If
+                Monitor.Exit(comandosLock)
+            Else
+                Exit Do
             End If
         Loop
     End Sub
