@@ -45,6 +45,7 @@ Public Class UDPBroadcast
 
     Public Sub GetData(ByRef Data() As Byte)
         On Error Resume Next
+        If Data Is Nothing OrElse Data.Length < tamBufferUDP Then ReDim Data(tamBufferUDP - 1)
         Buffer.BlockCopy(BufferUDP, 0, Data, 0, tamBufferUDP)
         tamBufferUDP = 0
     End Sub
@@ -70,7 +71,8 @@ Public Class UDPBroadcast
         sckUDP.Close()
         sckUDP = Nothing
         sckUDP = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-        sckUDP.Bind(LocalPoint)
+        sckUDP.Bind(New IPEndPoint(IPAddress.Any, EndPoint.Port))
+        sckUDP.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, True)
     End Sub
 
     Public Sub Close()
@@ -104,7 +106,7 @@ Public Class UDPBroadcast
                         If Not isMyIP(LocalPoint.Address.ToString) Then
 
                             tamBufferUDP = tamBuffer
-                            BufferUDP = buffer
+                            BufferUDP = CType(buffer.Clone(), Byte())
                             RaiseEvent DataArrival(LocalPoint.ToString, tamBufferUDP)
                         End If
 
