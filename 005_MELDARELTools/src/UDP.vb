@@ -79,6 +79,7 @@ Public Class UDP
 
     Public Sub GetData(ByRef Data() As Byte)
         On Error Resume Next
+        If Data Is Nothing OrElse Data.Length < tamBufferUDP Then ReDim Data(tamBufferUDP - 1)
         Buffer.BlockCopy(BufferUDP, 0, Data, 0, tamBufferUDP)
         tamBufferUDP = 0
     End Sub
@@ -138,7 +139,7 @@ Public Class UDP
                     tamBuffer = sckUDP.ReceiveFrom(buffer, EndPoint)
                     If tamBuffer > 0 Then
                         tamBufferUDP = tamBuffer
-                        BufferUDP = buffer
+                        BufferUDP = CType(buffer.Clone(), Byte())
                         RaiseEvent DataArrival(tamBufferUDP)
                     End If
                 End If
