@@ -9,7 +9,6 @@ Public Class PrintTests
     Public Sub PrintToFileWritesTheDevicesZonesAndEventsOfTheSavedProject()
         TestApp.Start()
         Dim prj = IO.Path.Combine(IO.Path.GetTempPath(), "informe" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".neoc")
-        Dim pdf = IO.Path.ChangeExtension(prj, "pdf")
         Try
             hGui_NewProject()
             hGui_AddNewEquipment("neomaster", "127.0.10.3", COMBO_OPS_SYS_CTRL_MODELS(0))
@@ -23,7 +22,7 @@ Public Class PrintTests
             mdlEvents.hGui_ExitEventsEditMode(True)
             TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, prj)
             hGui_SaveAsProject()
-            Dim text = PrintedText(pdf)
+            Dim text = PrintedText()
             Assert.Contains(IO.Path.GetFileName(prj), text)
             Assert.Contains("NEO8060 - 127.0.10.3", text)
             Assert.Contains("NEO8120 - 127.0.10.4", text)
@@ -33,7 +32,6 @@ Public Class PrintTests
             TestApp.OnWindow = Nothing
             hGui_CloseProject(False)
             IO.File.Delete(prj)
-            IO.File.Delete(pdf)
         End Try
     End Sub
 
@@ -70,20 +68,25 @@ Public Class PrintTests
         hGui_CloseProject(False)
     End Sub
 
-    ''' <summary>Prints the open project to the file pdf, with no message, and gives the report's text.</summary>
-    Private Shared Function PrintedText(pdf As String) As String
-        TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
-        TestApp.Answered()
-        mdlPrintProject.hGui_PrintProject(True)
-        Assert.Empty(TestApp.Answered())
-        Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Return p.StandardOutput.ReadToEnd()
+    ''' <summary>Prints the open project to a pdf file, with no message, and gives the report's text.</summary>
+    Private Shared Function PrintedText() As String
+        Dim pdf = IO.Path.Combine(IO.Path.GetTempPath(), "informe" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".pdf")
+        Try
+            TestApp.OnWindow = Sub(f) ProjectTests.SaveAs(f, pdf)
+            TestApp.Answered()
+            mdlPrintProject.hGui_PrintProject(True)
+            Assert.Empty(TestApp.Answered())
+            Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return p.StandardOutput.ReadToEnd()
+        Finally
+            TestApp.OnWindow = Nothing
+            IO.File.Delete(pdf)
+        End Try
     End Function
 
     <Fact>
     Public Sub ReportListsTheBusMicrophoneWithItsAssignedButtonsBesideAMicrophoneOnlyInTheProject()
         TestApp.Start()
-        Dim pdf = IO.Path.Combine(IO.Path.GetTempPath(), "informe" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".pdf")
         Try
             hGui_NewProject()
             hGui_AddNewEquipment("neomaster", "127.0.10.6", COMBO_OPS_SYS_CTRL_MODELS(0))
@@ -95,32 +98,27 @@ Public Class PrintTests
             mics(0).btnInGroupMode = New Boolean(63) {}
             hGui_Zalrovio2SetConfig(mics, neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode, neo.DLLReference.NeoConfig.zalrovio.discoverEnabled, Nothing)
             hGui_AddNewEquipment("mpsmic", "", "")      ' a PA microphone of the project that is not on the bus table yet
-            Dim text = PrintedText(pdf)
+            Dim text = PrintedText()
             Assert.Contains("Conserjeria", text)
             Assert.Matches("\s2\s+7\s+" & R.Zona & "\s+3\s+3\s+" & R.Zona & "\s", text)     ' the rows of buttons 2 and 3
         Finally
-            TestApp.OnWindow = Nothing
             hGui_CloseProject(False)
-            IO.File.Delete(pdf)
         End Try
     End Sub
 
     <Fact>
     Public Sub ReportShowsTheNominalImpedanceOfEachLegOfALineMeasuredInAAndBMode()
-        Dim pdf = IO.Path.Combine(IO.Path.GetTempPath(), "informe" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".pdf")
         Try
             Dim key = NewSystem().Key
             OpenPage(key, clsFrmPropertyFiltersView.FILTER_DEV_NEOMASTER_SPKLN)
             hGui_SpeakerLineEnableImpSup(key, "1", R.ImpMedAyB)
             hGui_SpeakerLineChangeNomImp(key, "1", "47", IMP_VALUE_PARAM.A)
             hGui_SpeakerLineChangeNomImp(key, "1", "93", IMP_VALUE_PARAM.B)
-            Dim text = PrintedText(pdf)
+            Dim text = PrintedText()
             Assert.Contains("47 Ω", text)
             Assert.Contains("93 Ω", text)
         Finally
-            TestApp.OnWindow = Nothing
             hGui_CloseProject(False)
-            IO.File.Delete(pdf)
         End Try
     End Sub
 End Class

@@ -195,6 +195,15 @@ Public Class ZoneTests
         WithWindows(Sub() clsNEOcGUI.frmMain.viewProps.viewZoneList.pOpenEqEditor(ch, T.ChOut), act)
     End Sub
 
+    ''' <summary>Selects the EQ file of that name in the editor's file list, loads it and applies.</summary>
+    Private Shared Sub LoadEqFile(f As Form, name As String)
+        Dim files = Ctls(Of DataGridView)(f).First(Function(x) x.ColumnCount = 3)
+        files.ClearSelection()
+        files.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = name).Selected = True
+        Click(f, R.Cargar)
+        Click(f, R.Aplicar)
+    End Sub
+
     Private Shared Function Bands(ch As String) As String()
         Dim c As New Collection
         hGui_RequestChEqBands(ch, T.ChOut, c)
@@ -217,13 +226,7 @@ Public Class ZoneTests
                                  Click(f, R.GuardarComo & R.PuntosSuspensivos)
                                  Click(f, R.Aplicar)
                              End Sub)
-            EqEditor("0005", Sub(f)
-                                 Dim files = Ctls(Of DataGridView)(f).First(Function(x) x.ColumnCount = 3)
-                                 files.ClearSelection()
-                                 files.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = name).Selected = True
-                                 Click(f, R.Cargar)
-                                 Click(f, R.Aplicar)
-                             End Sub)
+            EqEditor("0005", Sub(f) LoadEqFile(f, name))
             Assert.StartsWith("1;" & R.EqFilterPeaking & ";1000;2;6;", Bands("0004")(0))
             Assert.StartsWith("2;" & R.EqFilterHighPass & ";", Bands("0004")(1))
             Assert.Equal(Bands("0004"), Bands("0005"))
@@ -244,13 +247,7 @@ Public Class ZoneTests
         IO.File.WriteAllText(IO.Path.Combine(DEFAULT_EQ_FILES_FULLPATH, bad & ".eq"), "100|150")
         Try
             For Each file In {bad, good}
-                EqEditor("0003", Sub(f)
-                                     Dim files = Ctls(Of DataGridView)(f).First(Function(x) x.ColumnCount = 3)
-                                     files.ClearSelection()
-                                     files.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = file).Selected = True
-                                     Click(f, R.Cargar)
-                                     Click(f, R.Aplicar)
-                                 End Sub)
+                EqEditor("0003", Sub(f) LoadEqFile(f, file))
             Next
             Assert.Equal(R.ErrorFicheroNoValido, TestApp.Answered().Single())
             Assert.Equal(Enumerable.Range(1, 7).Select(Function(i) i & ";" & R.EqFilterPeaking & ";" & (i * 100) & ";1,5;" & (i - 4)),
@@ -317,13 +314,7 @@ Public Class ZoneTests
         IO.File.WriteAllBytes(IO.Path.Combine(DEFAULT_EQ_FILES_FULLPATH, name & ".eq"), band.ToArray())
         Dim before = Bands("0006")
         Try
-            EqEditor("0006", Sub(f)
-                                 Dim files = Ctls(Of DataGridView)(f).First(Function(x) x.ColumnCount = 3)
-                                 files.ClearSelection()
-                                 files.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = name).Selected = True
-                                 Click(f, R.Cargar)
-                                 Click(f, R.Aplicar)
-                             End Sub)
+            EqEditor("0006", Sub(f) LoadEqFile(f, name))
             Assert.Equal(R.ErrorFicheroNoValido, TestApp.Answered().Single())
             Assert.Equal(before, Bands("0006"))
         Finally
