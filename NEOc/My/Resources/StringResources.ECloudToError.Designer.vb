@@ -53,6 +53,12 @@ Namespace My.Resources
             End Get
         End Property
 
+        Public Shared ReadOnly Property eCloudColumnaUbicacion() As String
+            Get
+                Return ResourceManager.GetString("eCloudColumnaUbicacion", resourceCulture)
+            End Get
+        End Property
+
         Public Shared ReadOnly Property eCloudConectandoCon() As String
             Get
                 Return ResourceManager.GetString("eCloudConectandoCon", resourceCulture)

@@ -1010,6 +1010,12 @@ Namespace My.Resources
             End Get
         End Property
 
+        Public Shared ReadOnly Property MicrofonosE() As String
+            Get
+                Return ResourceManager.GetString("MicrofonosE", resourceCulture)
+            End Get
+        End Property
+
         Public Shared ReadOnly Property MicrofonosPA() As String
             Get
                 Return ResourceManager.GetString("MicrofonosPA", resourceCulture)
