@@ -32,7 +32,7 @@ Public Class clsPDFevents
     ''' </summary>
     Public Overrides Sub OnOpenDocument(writer As PdfWriter, document As Document)
         Try
-            bfPath = Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "Resources" & Path.DirectorySeparatorChar, "OpenSans-B9K8.ttf")
+            bfPath = Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "Resources" & Path.DirectorySeparatorChar, "OpenSans-Regular.ttf")
             bf = BaseFont.CreateFont(bfPath, BaseFont.IDENTITY_H, BaseFont.EMBEDDED)
             cb = writer.DirectContent
             ' Placeholders for the total page count, which is unknown until the document closes.

@@ -10,7 +10,7 @@ Partial Module mdlPrintProject
 
 #Region "Variables"
 
-    Private bfPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Resources" & System.IO.Path.DirectorySeparatorChar, "OpenSans-B9K8.ttf")
+    Private bfPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Resources" & System.IO.Path.DirectorySeparatorChar, "OpenSans-Regular.ttf")
 
     ''' <summary>
     ''' Runs when the module is first used. If the font file is missing, CreateFont throws and the
