@@ -148,22 +148,22 @@ Partial Public Class LOG
             'keep last type as {disc,emg,flt,dbg,flt_bck,patko,paoff,pamoff}
             'so every time uses the same file for logging purposes
             lastName = type.ToString
-            ' DownloadFile1 returns Nothing while another download is running or when the type has
+            ' StartLogDownload returns Nothing while another download is running or when the type has
             ' no default file name. That Nothing overwrites logFile, and decoding later yields an
             ' empty log.
-            logFile = DownloadFile1(neo, type, filepath, localfilename)
+            logFile = StartLogDownload(neo, type, filepath, localfilename)
        Else
             'check if the log file is set by antoher nameas the log type
             If (String.IsNullOrEmpty (lastName) Or String.Equals (lastName, type.ToString)) Then
                 'download the file again to the same log file
                 'download the file
                 lastName = type.ToString
-                logFile = DownloadFile1 (neo, type, filepath, localfilename)
+                logFile = StartLogDownload (neo, type, filepath, localfilename)
             Else
                 'so the lastname is different to the actual file type, so use another filename
                 'lastName  = {disc,emg,flt,dbg,flt_bck,patko,paoff,pamoff}
                 lastName = type.ToString
-                logFile = DownloadFile1 (neo, type, filepath, localfilename)
+                logFile = StartLogDownload (neo, type, filepath, localfilename)
             End If
         End If
 
@@ -268,7 +268,7 @@ Partial Public Class LOG
     ''' <summary>
     ''' Downloads a file from the NEO device using the device library specifying a full path for the local file name
     ''' </summary>
-    private Function DownloadFile1(ByRef neo As MELDAREL.Device.NEO240EN, type as LogType, localFilePath As string, localFileName as String) As string
+    private Function StartLogDownload(ByRef neo As MELDAREL.Device.NEO240EN, type as LogType, localFilePath As string, localFileName as String) As string
 
         Static running As Boolean = False
 

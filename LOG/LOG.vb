@@ -175,19 +175,19 @@ Public Class LOG
             If String.IsNullOrEmpty(logFile) Then
                 '' No hay fichero previo
                 lastLog = type.ToString
-                logFile = DownloadFile1(neo, type, filepath, localfilename)
+                logFile = StartLogDownload(neo, type, filepath, localfilename)
 
             Else
                 If String.IsNullOrEmpty(lastLog) Or String.Equals(lastLog, type.ToString) Then
                     '' No hay log anterior, es la primera descarga
                     '' o hay descarga de un log anterior del mismo tipo
                     lastLog = type.ToString
-                    logFile = DownloadFile1(neo, type, filepath, localfilename)
+                    logFile = StartLogDownload(neo, type, filepath, localfilename)
                 Else
                     '' Hay descarga de un tipo de log distinto
                     '' Guardamos el nombre del log actual.
                     lastLog = type.ToString
-                    logFile = DownloadFile1(neo, type, filepath, localfilename)
+                    logFile = StartLogDownload(neo, type, filepath, localfilename)
                 End If
             End If
         Else
@@ -386,7 +386,7 @@ Public Class LOG
     ''' <param name="neo">Dispositivo desde el que descargar</param>
     ''' <param name="type">Tipo de Log a descargar</param>
     ''' <returns></returns>
-    Private Function DownloadFile1(ByRef neo As MELDAREL.Device.NEO240EN, type As LogType,
+    Private Function StartLogDownload(ByRef neo As MELDAREL.Device.NEO240EN, type As LogType,
                              localFilePath As String, localFileName As String) As String
         ' Static locals in an instance method belong to this instance. A second call while a
         ' download is starting returns Nothing and downloads nothing.
