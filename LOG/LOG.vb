@@ -301,8 +301,8 @@ Public Class LOG
         ' 2 and 3.5 becomes 4. The length of the span sets the day window used by the exports,
         ' and the returned entries are those of the days from startDate to endDate, both whole
         ' days included, as LogOfLastNDays counts days.
-        Dim c As Integer = CInt((endDate - startDate).TotalDays)
-        LogOfLastNDays(c, file)
+        Dim days As Integer = CInt((endDate - startDate).TotalDays)
+        LogOfLastNDays(days, file)
         Dim l As New List(Of LogEntry)
         If Not IsNothing(_log) Then l = _log.FindAll(Function(le As LogEntry) le.fecha >= startDate.Date And le.fecha < endDate.Date.AddDays(1))
         Return ListLogEntry2CollectionLogRecord(l)
