@@ -127,17 +127,17 @@ Public Class UDPBroadcast
 
     Private Function isMyIP(ByVal ip As String) As Boolean
 
-        Dim binCount As Integer
-        Dim binData() As IPAddress = Dns.GetHostEntry(Dns.GetHostName).AddressList
-        Dim binEncontro As Boolean = False
-        For binCount = 0 To binData.Length - 1
+        Dim i As Integer
+        Dim hostAddresses() As IPAddress = Dns.GetHostEntry(Dns.GetHostName).AddressList
+        Dim found As Boolean = False
+        For i = 0 To hostAddresses.Length - 1
 
-            If binData(binCount).ToString = ip Then
+            If hostAddresses(i).ToString = ip Then
 
-                binEncontro = True
+                found = True
                 Exit For
             End If
         Next
-        Return binEncontro
+        Return found
     End Function
 End Class
