@@ -660,9 +660,7 @@ Partial Public Class LOG
     End Function
 
     private Function LogRecord2LogEntry (ByVal l As LogRecord) As LogEntry
-        Dim le As LogEntry
-        le = new LogEntry ( l.fecha, l.active, l.code, l.index, l.text, l.color, l.netAddress, l.device)
-        Return le
+        Return new LogEntry ( l.fecha, l.active, l.code, l.index, l.text, l.color, l.netAddress, l.device)
     End Function
 
 
@@ -671,9 +669,7 @@ Partial Public Class LOG
 
         If (Not (IsNothing (l))) Then
             For Each le In l
-                Dim lr As LogRecord
-                lr = LogEntry2LogRecord (le)
-                c.Add (lr)
+                c.Add (LogEntry2LogRecord (le))
             Next
         End If
 
@@ -686,9 +682,7 @@ Partial Public Class LOG
         ' c must not be Nothing, and every item must be a LogRecord, or the loop throws. This
         ' applies to the log property setter too.
         For Each lr As LogRecord In c
-            Dim le As LogEntry
-            le = LogRecord2LogEntry (lr)
-            l.Add (le)
+            l.Add (LogRecord2LogEntry (lr))
         Next
 
         Return l

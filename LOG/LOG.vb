@@ -352,8 +352,7 @@ Public Class LOG
         Loop While buffer IsNot Nothing
         file.Close()
 
-        Dim log As JsonLogFile = JsonConvert.DeserializeObject(Of JsonLogFile)(json)
-        Return log
+        Return JsonConvert.DeserializeObject(Of JsonLogFile)(json)
     End Function
 
 
