@@ -224,7 +224,7 @@ Partial Public Class LOG
                 For Each item In lt2
                     ' "0000" pads to four digits, so index 7 prints as 0007. Values above 9999
                     ' print all their digits.
-                    log2string = log2string + item.index.ToString ("0000") + " , " + item.fecha.ToString ("dd/MM/yyyy HH:mm:ss").ToString + " , " + item.text + vbCrLf
+                    log2string = log2string + item.index.ToString ("0000") + " , " + item.fecha.ToString ("dd/MM/yyyy HH:mm:ss") + " , " + item.text + vbCrLf
                 Next
             End If
         End If

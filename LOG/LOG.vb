@@ -238,7 +238,7 @@ Public Class LOG
                     ' The index is a UShort, so values above 9999 print with five digits and break
                     ' the four-column alignment.
                     s = s & entry.index.ToString("0000") & " , " &
-                    entry.fecha.ToString("dd/MM/yyyy HH:mm:ss").ToString & " , " &
+                    entry.fecha.ToString("dd/MM/yyyy HH:mm:ss") & " , " &
                     entry.text & vbCrLf
                 Next
 
