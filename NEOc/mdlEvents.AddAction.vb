@@ -56,7 +56,7 @@ Partial Module mdlEvents
 							' Each element is converted to UShort on copy; a value outside 0 to
 							' 65535 throws. A missing list stays Nothing and is passed on as such.
 							ReDim v_override(action.override.length - 1)
-							For i As Object = 0 To action.override.length - 1 Step 1
+							For i As Integer = 0 To action.override.length - 1 Step 1
 								v_override(i) = action.override(i)
 							Next
 						End If
@@ -65,7 +65,7 @@ Partial Module mdlEvents
 						Dim v_gpio() As UShort = Nothing
 						If action.gpio IsNot Nothing Then
 							ReDim v_gpio(action.gpio.length - 1)
-							For i As Object = 0 To action.gpio.length - 1 Step 1
+							For i As Integer = 0 To action.gpio.length - 1 Step 1
 								v_gpio(i) = action.gpio(i)
 							Next
 						End If
@@ -86,7 +86,7 @@ Partial Module mdlEvents
 					Dim v_other() As UShort = Nothing
 					If action.actions IsNot Nothing Then
 						ReDim v_other(action.actions.length - 1)
-						For i As Object = 0 To action.actions.length - 1 Step 1
+						For i As Integer = 0 To action.actions.length - 1 Step 1
 							v_other(i) = action.actions(i)
 						Next
 					End If

@@ -786,7 +786,7 @@ Module mdlEvents
                         Dim ov() As UInt16 = Nothing
                         If action.override IsNot Nothing Then
                             ReDim ov(action.override.length - 1)
-                            Dim o As Object
+                            Dim o As Integer
                             For o = 0 To action.override.length - 1
                                 ov(o) = action.override(o)
                             Next
@@ -796,7 +796,7 @@ Module mdlEvents
                         Dim gpios() As UInt16 = Nothing
                         If action.gpio IsNot Nothing Then
                             ReDim gpios(action.gpio.length - 1)
-                            Dim g As Object
+                            Dim g As Integer
                             For g = 0 To action.gpio.length - 1
                                 gpios(g) = action.gpio(g)
                             Next
@@ -820,7 +820,7 @@ Module mdlEvents
                     Dim acts() As UInt16 = Nothing
                     If action.actions IsNot Nothing Then
                         ReDim acts(action.actions.length - 1)
-                        Dim a As Object
+                        Dim a As Integer
                         For a = 0 To action.actions.length - 1
                             acts(a) = action.actions(a)
                         Next

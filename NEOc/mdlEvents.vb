@@ -25,7 +25,7 @@ Partial Module mdlEvents
     Friend Sub hGui_EventsEditEventApply(ByVal id As String, ByVal type As String, ByVal ev As NEO240EN.sT_EVENT, ByVal args() As Object)
         Dim ok As Boolean
         Dim result As Collection
-        Dim j As Object
+        Dim j As Integer
         '
         result = fcCheckNeoMasterAvailable()
         '
