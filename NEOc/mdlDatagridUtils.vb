@@ -272,7 +272,7 @@ Module mdlDatagridUtils
                     Catch ex As Exception
                         cellBackColorAlternateHighSchemeCalculated = Color.FromArgb(cellBackColorScheme.A, cellBackColorScheme.R, cellBackColorScheme.G, cellBackColorScheme.B)
                     End Try
-                    Dim rectBKHigh As New Rectangle(CInt(e.CellBounds.Left + 2), CInt(e.CellBounds.Top + 2), CInt(e.CellBounds.Width - 3), CInt(e.CellBounds.Height - 4))
+                    Dim rectBKHigh As New Rectangle(e.CellBounds.Left + 2, e.CellBounds.Top + 2, e.CellBounds.Width - 3, e.CellBounds.Height - 4)
                     Dim textBrush As New SolidBrush(e.CellStyle.ForeColor)
                     Dim gradientBrush As New SolidBrush(cellBackColorAlternateHighSchemeCalculated)
                     Dim gradientFlashBrush As New SolidBrush(Color.Black)
@@ -286,12 +286,12 @@ Module mdlDatagridUtils
                     ' The row index is at least 0 here because header cells returned above.
                     ' Editable cells get an inner fill inset 2 px.
                     If dataGridView.Item(e.ColumnIndex, e.RowIndex).ReadOnly = False Then
-                        e.Graphics.FillRectangle(gradientBrush, CInt(e.CellBounds.Left + 2), CInt(e.CellBounds.Top + 2), CInt(e.CellBounds.Width - 3), CInt(e.CellBounds.Height - 4))
+                        e.Graphics.FillRectangle(gradientBrush, e.CellBounds.Left + 2, e.CellBounds.Top + 2, e.CellBounds.Width - 3, e.CellBounds.Height - 4)
                     End If
                     If dataGridView.CurrentCell IsNot Nothing Then
                         ' Black focus frame for the current cell in non-button columns.
                         If dataGridView.CurrentCell.RowIndex = e.RowIndex And dataGridView.CurrentCell.ColumnIndex = e.ColumnIndex Then
-                            e.Graphics.DrawRectangle(strokeFocus, CInt(e.CellBounds.Left + 2), CInt(e.CellBounds.Top + 2), CInt(e.CellBounds.Width - 3), CInt(e.CellBounds.Height - 4))
+                            e.Graphics.DrawRectangle(strokeFocus, e.CellBounds.Left + 2, e.CellBounds.Top + 2, e.CellBounds.Width - 3, e.CellBounds.Height - 4)
                         End If
                     End If
                     ' Background was painted by hand, so the grid draws only the content. Check
@@ -323,7 +323,7 @@ Module mdlDatagridUtils
                                     If isCenterCheckBoxHeader Then
                                         e.Graphics.DrawImage(My.Resources.ico_check, New Rectangle(e.CellBounds.X + CInt(e.CellBounds.Width / 2) - 6, e.CellBounds.Y + CInt(e.CellBounds.Height / 2) - 6, 12, 12))
                                     Else
-                                        e.Graphics.DrawImage(My.Resources.ico_check, New Rectangle(CInt(e.CellBounds.X + 3), e.CellBounds.Y + CInt(e.CellBounds.Height / 2) - 6, 12, 12))
+                                        e.Graphics.DrawImage(My.Resources.ico_check, New Rectangle(e.CellBounds.X + 3, e.CellBounds.Y + CInt(e.CellBounds.Height / 2) - 6, 12, 12))
                                     End If
                                 End If
                             Else
@@ -448,7 +448,7 @@ Module mdlDatagridUtils
                 If dataGridView.CurrentCell.RowIndex = e.RowIndex And dataGridView.CurrentCell.ColumnIndex = e.ColumnIndex Then
                     Dim bgBrush As SolidBrush = New SolidBrush(Color.Gray)
                     Dim bgPen As Pen = New Pen(bgBrush, 1.0)
-                    e.Graphics.DrawRectangle(bgPen, CInt(e.CellBounds.Left + 2), CInt(e.CellBounds.Top + 2), CInt(e.CellBounds.Width - 3), CInt(e.CellBounds.Height - 4))
+                    e.Graphics.DrawRectangle(bgPen, e.CellBounds.Left + 2, e.CellBounds.Top + 2, e.CellBounds.Width - 3, e.CellBounds.Height - 4)
                     bgBrush.Dispose()
                     bgPen.Dispose()
                 End If

@@ -958,7 +958,7 @@ exit_:
     mutOnlineDevices.WaitOne()
     Try
       For Each dev As clsDiscover.sDISCOVERED_DEVICE In colOnlineDevices
-        auxDev = CType(dev, clsDiscover.sDISCOVERED_DEVICE)
+        auxDev = dev
         If auxDev.ip = ipAddr And Not auxDev.isZALROVIO Then
           ReDim Preserve discoveredDevice(discoveredDevice.Length)
           discoveredDevice(discoveredDevice.Length - 1) = auxDev
@@ -993,12 +993,12 @@ exit_:
     Select Case discDev.type
       ' A microphone can only be assigned to a project entry with the same ZALROVIO address.
       Case "mpsmic"
-        If (CType(Sistema.getEquipment(projectDeviceKey), MPS).Address) <> CType(discDev.ACSIdir.ToString, String) Then
+        If (CType(Sistema.getEquipment(projectDeviceKey), MPS).Address) <> discDev.ACSIdir.ToString Then
           foShowOkDialog(My.Resources.StringResources.ErrorDireccionACSIdistinta, STR_APP_NAME, clsFrmDialog.Image.Warning)
           GoTo exit_
         End If
       Case "vapmic"
-        If (CType(Sistema.getEquipment(projectDeviceKey), FPMic).Address) <> CType(discDev.ACSIdir.ToString, String) Then
+        If (CType(Sistema.getEquipment(projectDeviceKey), FPMic).Address) <> discDev.ACSIdir.ToString Then
           foShowOkDialog(My.Resources.StringResources.ErrorDireccionACSIdistinta, STR_APP_NAME, clsFrmDialog.Image.Warning)
           GoTo exit_
         End If

@@ -492,7 +492,7 @@ Partial Module mdlEvents
                 If byteData > 20 Then
                     codeTrigger = "e"
                     byteData -= 20
-                    result2 = NEO240EN.fBuildTriggerECI(CUShort(byteData))
+                    result2 = NEO240EN.fBuildTriggerECI(byteData)
                 Else
                     result2 = NEO240EN.fBuildTriggerGPIO(CUShort(CByte(arg1.Substring(1, 2))), False)
                 End If
