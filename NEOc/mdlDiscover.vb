@@ -56,9 +56,9 @@ Module mdlDiscover
         If cloudConnActive Then
           ' The bridge stream is removed only when no project is open, or when no project
           ' equipment uses this IP. Streams that project devices depend on stay open.
-          If L4ToGrpcBridge.GetUdpDataStreamLocalPort(kvp.Key, 60000, port) Then
+          If L4ToGrpcBridge.GetUdpDataStreamLocalPort(kvp.Key, NEO_DLL_PORT_UDP, port) Then
             If (Not appModel.fbIsProjectOpen()) OrElse (appModel.fbIsProjectOpen() AndAlso Sistema.fbFreeIP(kvp.Key)) Then
-              L4ToGrpcBridge.RemoveUdpDataStream(kvp.Key, 60000, False)
+              L4ToGrpcBridge.RemoveUdpDataStream(kvp.Key, NEO_DLL_PORT_UDP, False)
             End If
           End If
         End If
@@ -340,12 +340,12 @@ Module mdlDiscover
             _neo.foSetTimeAutoUpdateEnable(False)
             If cloudConnActive Then
               _port = -1
-              If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(discoveredDevice.ip, 60000, _port) Then
-                L4ToGrpcBridge.AddUdpDataStream(discoveredDevice.ip, 60000, _port)
+              If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(discoveredDevice.ip, NEO_DLL_PORT_UDP, _port) Then
+                L4ToGrpcBridge.AddUdpDataStream(discoveredDevice.ip, NEO_DLL_PORT_UDP, _port)
               End If
               _neo.foConnect("127.0.0.1", _port, False, fsGetAppNameAndVersion())
             Else
-              _neo.foConnect(discoveredDevice.ip, 60000, False, fsGetAppNameAndVersion())
+              _neo.foConnect(discoveredDevice.ip, NEO_DLL_PORT_UDP, False, fsGetAppNameAndVersion())
             End If
             _neo.SetParameterSyncEnable(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS._timeAutoUpdateEnable, False)
             _neo.SetParameterSyncEnable(MELDAREL.Device.NEO240EN.NEO_DATA_VERSIONS.deviceInfo, True)
@@ -500,8 +500,8 @@ exit_:
 
                   If cloudConnActive Then
                     Dim port As Integer = -1
-                    If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(dd.ip, 60000, port) Then
-                      L4ToGrpcBridge.AddUdpDataStream(dd.ip, 60000, port)
+                    If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(dd.ip, NEO_DLL_PORT_UDP, port) Then
+                      L4ToGrpcBridge.AddUdpDataStream(dd.ip, NEO_DLL_PORT_UDP, port)
                     End If
                     _nx.ECloudEnabled = True
                     _nx.ECloudAddress = "127.0.0.1"
@@ -636,8 +636,8 @@ exit_:
                           nx.Name = .getOrdinalNameEquipment(fsGetScreenModelNamesFromInnerModelNames(dd.model), nx.id)
                           If cloudConnActive Then
                             Dim port As Integer = -1
-                            If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(dd.ip, 60000, port) Then
-                              L4ToGrpcBridge.AddUdpDataStream(dd.ip, 60000, port)
+                            If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(dd.ip, NEO_DLL_PORT_UDP, port) Then
+                              L4ToGrpcBridge.AddUdpDataStream(dd.ip, NEO_DLL_PORT_UDP, port)
                             End If
                             nx.ECloudEnabled = True
                             nx.ECloudAddress = "127.0.0.1"
@@ -1072,8 +1072,8 @@ exit_:
 
           If cloudConnActive Then
             Dim port As Integer = -1
-            If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(discDev.ip, 60000, port) Then
-              L4ToGrpcBridge.AddUdpDataStream(discDev.ip, 60000, port)
+            If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(discDev.ip, NEO_DLL_PORT_UDP, port) Then
+              L4ToGrpcBridge.AddUdpDataStream(discDev.ip, NEO_DLL_PORT_UDP, port)
             End If
             projectDev.ECloudEnabled = True
             projectDev.ECloudAddress = "127.0.0.1"
@@ -1081,7 +1081,7 @@ exit_:
             ' The old bridge stream is closed only if no remaining equipment uses the old IP.
             If Sistema.fbFreeIP(oldIpAddr) Then
               '
-              L4ToGrpcBridge.RemoveUdpDataStream(oldIpAddr, 60000, False)
+              L4ToGrpcBridge.RemoveUdpDataStream(oldIpAddr, NEO_DLL_PORT_UDP, False)
             End If
           End If
 
@@ -1276,12 +1276,12 @@ exit_:
 
     If cloudConnActive Then
       Dim port As Integer = -1
-      If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(deviceIP, 60000, port) Then
-        L4ToGrpcBridge.AddUdpDataStream(deviceIP, 60000, port)
+      If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(deviceIP, NEO_DLL_PORT_UDP, port) Then
+        L4ToGrpcBridge.AddUdpDataStream(deviceIP, NEO_DLL_PORT_UDP, port)
       End If
       retD = nx.foConnect("127.0.0.1", port, False, fsGetAppNameAndVersion())
     Else
-      retD = nx.foConnect(deviceIP, 60000, False, fsGetAppNameAndVersion())
+      retD = nx.foConnect(deviceIP, NEO_DLL_PORT_UDP, False, fsGetAppNameAndVersion())
     End If
 
     If retD("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
@@ -1321,7 +1321,7 @@ exit_:
     nx.pClose()
     '
     If Not appModel.fbIsProjectOpen() OrElse (appModel.fbIsProjectOpen() AndAlso Sistema.fbFreeIP(deviceIP)) Then
-      L4ToGrpcBridge.RemoveUdpDataStream(deviceIP, 60000, False)
+      L4ToGrpcBridge.RemoveUdpDataStream(deviceIP, NEO_DLL_PORT_UDP, False)
     End If
 
     pShowErrorDialog(retD)

@@ -153,12 +153,12 @@ Module mdlFirmwareUpdates
 
                     If cloudConnActive Then
                         Dim localPort As Integer = -1
-                        If L4ToGrpcBridge.GetUdpDataStreamLocalPort(ipAddress, 60000, localPort) = False Then
-                            L4ToGrpcBridge.AddUdpDataStream(ipAddress, 60000, localPort)
+                        If L4ToGrpcBridge.GetUdpDataStreamLocalPort(ipAddress, NEO_DLL_PORT_UDP, localPort) = False Then
+                            L4ToGrpcBridge.AddUdpDataStream(ipAddress, NEO_DLL_PORT_UDP, localPort)
                         End If
                         sysUpdating.foConnect("127.0.0.1", localPort, False, fsGetAppNameAndVersion(False))
                     Else
-                        sysUpdating.foConnect(ipAddress, 60000, False, fsGetAppNameAndVersion(False))
+                        sysUpdating.foConnect(ipAddress, NEO_DLL_PORT_UDP, False, fsGetAppNameAndVersion(False))
                     End If
 
                     sysUpdating.pSetOnline(False)
