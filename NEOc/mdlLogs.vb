@@ -312,14 +312,14 @@ Module mdlLogs
 
             Case "NEOMasterLog"
                 'Ambos controladores pueden tener los local logs, el resto, sólo el principal
-                equipment = General.Sistema.getEquipmentNEO(0)
+                equipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
                 If Not equipment Is Nothing Then
                     If equipment.Key <> key Then
-                        equipment = General.Sistema.getEquipmentNEO(1)
+                        equipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                     End If
                 End If
                 If Not equipment Is Nothing Then
-                    neoChassisModel = General.Sistema.getEquipmentNEO(2).Model
+                    neoChassisModel = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).Model
                     ' The label is the backup name for the backup controller, Principal when a
                     ' backup is defined, and empty for a single controller.
                     If equipment.IsBackup Then
@@ -334,7 +334,7 @@ Module mdlLogs
             Case "DEVrootLogs", "PAVArootLogs"
                 'Sólo los locales logs
                 'neo principal
-                equipment = General.Sistema.getEquipmentNEO(0)
+                equipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
                 If Not equipment Is Nothing Then
                     neoChassisModel = equipment.Model
                     neoChassisFlexnetID = 1
@@ -345,7 +345,7 @@ Module mdlLogs
                     End If
                 End If
                 'neo backup (si lo hubiera)
-                equipment = General.Sistema.getEquipmentNEO(1)
+                equipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.BACKUP_CONTROLLER)
                 If Not equipment Is Nothing Then
                     neoChassisModel = equipment.Model
                     neoChassisFlexnetID = 1
