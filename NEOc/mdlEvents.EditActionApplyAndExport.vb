@@ -275,9 +275,9 @@ Partial Module mdlEvents
                 ' overwrites that stored action on the master device, and 0 adds a new one.
                 If CByte(id) > 0 Then            'edit
                     result = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference.foSetEditAction(CByte(id), bActionCode, action.name, action.desc)
-                    ' The list is refreshed and the editor closed only when the state is 1. On any
+                    ' The list is refreshed and the editor closed only when the state is OK. On any
                     ' other state the editor stays open with the user's input.
-                    If result("state") = 1 Then
+                    If result("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                         frmMain.viewProps.viewActionList.pNeedDataRefresh(False)
                         frmMain.viewProps.viewActionList.pCloseActionEditor()
                     End If

@@ -286,9 +286,9 @@ Partial Module mdlEvents
                     ' clear-all call replaces the per-event calls.
                     If idListBasic.Length = neoMaster.DLLReference.NeoConfig.events.eCount Then
                         col = neoMaster.DLLReference.foSetClearAllEvents()
-                        ' State 1 is success. The list is refreshed only then, but the result is
+                        ' State OK is success. The list is refreshed only then, but the result is
                         ' passed to the error dialog either way.
-                        If col("state") = 1 Then
+                        If col("state") = NEO240EN.NEO_RESULT.OK Then
                             clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
                         End If
                         pShowErrorDialog(col, "")
@@ -299,7 +299,7 @@ Partial Module mdlEvents
                         Array.Reverse(idListBasic)
                         For i As Integer = 0 To idListBasic.Length - 1
                             col = neoMaster.DLLReference.foSetClearEvent(idListBasic(i))
-                            If col("state") = 1 Then
+                            If col("state") = NEO240EN.NEO_RESULT.OK Then
                                 clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
                             Else
                                 pShowErrorDialog(col, "")
@@ -353,7 +353,7 @@ Partial Module mdlEvents
 
                         If idListBasic.Length = neoMaster.DLLReference.NeoConfig.events.eCount Then
                             col = neoMaster.DLLReference.foSetClearAllEvents()
-                            If col("state") = 1 Then
+                            If col("state") = NEO240EN.NEO_RESULT.OK Then
                                 clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
                             End If
                             pShowErrorDialog(col, "")
@@ -364,7 +364,7 @@ Partial Module mdlEvents
                             ' first failure.
                             For i As Integer = 0 To idListBasic.Length - 1
                                 col = neoMaster.DLLReference.foSetClearEvent(idListBasic(i))
-                                If col("state") = 1 Then
+                                If col("state") = NEO240EN.NEO_RESULT.OK Then
                                     clsNEOcGUI.frmMain.viewProps.viewEventList.pNeedDataRefresh()
                                 Else
                                     pShowErrorDialog(col, "")

@@ -334,21 +334,21 @@ Partial Module mdlMain
                                     Dim returnValues As Collection
 
                                     ' A unit read from the device is not registered on the
-                                    ' controller bus again. A successful state of 1 is made up
+                                    ' controller bus again. A successful OK state is made up
                                     ' locally so that it follows the same path as a successful bus
                                     ' add.
                                     If fromDevice Then
                                         returnValues = New Collection
-                                        returnValues.Add(1, "state")
+                                        returnValues.Add(MELDAREL.Device.NEO240EN.NEO_RESULT.OK, "state")
                                     Else
                                         REM Añadimos el equipo al bus del neomaster
                                         returnValues = General.Sistema.getEquipmentNEO(SYSCTRL_SELECTION.MAIN_CONTROLLER).DLLReference.foSetAddFlexnetDevice(neoEquips.IP, mdlNEO)
                                     End If
 
-                                    ' Only state 1 counts as success. Any other result is passed
+                                    ' Only state OK counts as success. Any other result is passed
                                     ' whole to pShowErrorDialog. The unit was never added, so it
                                     ' is disposed here.
-                                    If returnValues IsNot Nothing AndAlso returnValues.Contains("state") AndAlso returnValues.Item("state") = 1 Then
+                                    If returnValues IsNot Nothing AndAlso returnValues.Contains("state") AndAlso returnValues.Item("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                                         ' In online mode, the new extension is switched to offline
                                         ' before it joins the project.
                                         If General.Sistema.WorkMode = WorkingMode.online Then
