@@ -237,10 +237,10 @@ Partial Module mdlMain
                                 ' with its class. A code not listed here never forces a
                                 ' replacement. On a mismatch the device is removed and added again
                                 ' with the reported model.
-                                If activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 1 And activeDev.GetType() <> GetType(MPS) OrElse
-                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 7 And activeDev.GetType() <> GetType(MPSplus) OrElse
-                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 2 And activeDev.GetType() <> GetType(FPMic) OrElse
-                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = 6 And activeDev.GetType() <> GetType(VAP1DE) Then
+                                If activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = ZALROVIO_DEVICE_TYPES.MICROPHONE_PA And activeDev.GetType() <> GetType(MPS) OrElse
+                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = ZALROVIO_DEVICE_TYPES.MICROPHONE_PA_PLUS And activeDev.GetType() <> GetType(MPSplus) OrElse
+                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = ZALROVIO_DEVICE_TYPES.MICROPHONE_E And activeDev.GetType() <> GetType(FPMic) OrElse
+                                   activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx).type = ZALROVIO_DEVICE_TYPES.NEO_VIRTUAL_C2 And activeDev.GetType() <> GetType(VAP1DE) Then
                                     hGui_RemoveEquipment(activeDev.Key, True, False)
                                     With activeNeo.DLLReference.NeoConfig.zalrovio.devicesV2(idx)
                                         mdlZalrovioDevices.hGui_ZalrovioDevAdd(addr.ToString(), CType(.type, clsFormZalrovioMicsList.ZalrovioModel), True)
