@@ -551,7 +551,7 @@ Module mdlFirmwareUpdates
                         ' Archivo transferido descomprimido. RE-Inicio
 
                         pRemoveTransferHandlers(sysUpdating)
-                        transferResult = TransferResultType.FWerror   ' 06-04-2021 BugNEO-143 (no se habia puesto transferResult)
+                        transferResult = TransferResultType.FWerror
                         transferStatus = TransferStatusType.Idle
                         processing = False
                         mainProgress = 0
