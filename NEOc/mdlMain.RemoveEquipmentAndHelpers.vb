@@ -584,7 +584,7 @@ Partial Module mdlMain
             For i As Integer = 0 To temp.Length - 1 Step 2
                 n = i / 2
                 ' High digit times 16 plus low digit, e.g. "3F" gives 3 * 16 + 15 = 63.
-                byteArray(n) = CH_EQ_Q_MAX * validchars.IndexOf(temp.Chars(i))  'First char
+                byteArray(n) = 16 * validchars.IndexOf(temp.Chars(i))  'First char
                 byteArray(n) += validchars.IndexOf(temp.Chars(i + 1))  'Second char
             Next
         End If
