@@ -951,7 +951,6 @@ exit_:
   Friend Function getOnlineDevicesByIP(ByVal ipAddr As String) As clsDiscover.sDISCOVERED_DEVICE()
     ' This is a linear scan returning every non-ZALROVIO sighting at this IP. The result grows by one
     ' element per match and is empty when none match.
-    Dim onlDevSel As Integer = colOnlineDevices.Count()
     Dim auxDev As clsDiscover.sDISCOVERED_DEVICE
     Dim discoveredDevice() As clsDiscover.sDISCOVERED_DEVICE = {}
     '

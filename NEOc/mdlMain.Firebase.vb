@@ -26,9 +26,7 @@ Partial Module mdlMain
 		' False covers both not logged in and an update the client rejected.
 		If Not dbEvacCloud.Logged Then		Return False
 		'
-		Dim result As Boolean = Await dbEvacCloud.UpdateDefaultUserUidAsync(defaultUsersChildKey, newDefaultUserUId)
-		'
-		Return result
+		Return Await dbEvacCloud.UpdateDefaultUserUidAsync(defaultUsersChildKey, newDefaultUserUId)
 	End Function
 
 	Friend Async Function FirebaseGetDefaultUserUidAsync() As Task(Of String)

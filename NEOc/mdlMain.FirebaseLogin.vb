@@ -99,10 +99,7 @@ Partial Module mdlMain
             Return False
         End If
 
-        Dim success As Boolean = Await cloudClient.SubscribeToUserSystems(userSystemAction)
-
-
-        Return success
+        Return Await cloudClient.SubscribeToUserSystems(userSystemAction)
     End Function
 
     Friend Async Function FirebaseSubscribeToUserSystemsStateAll(userSystemStateAction As Action(Of String, String, Object, FirebaseEventType)) As Task(Of Boolean)
@@ -112,10 +109,7 @@ Partial Module mdlMain
             Return False
         End If
 
-        Dim success As Boolean = Await cloudClient.SubscribeToUserSystemsStateAll(userSystemStateAction)
-
-
-        Return success
+        Return Await cloudClient.SubscribeToUserSystemsStateAll(userSystemStateAction)
 
 
     End Function
@@ -130,9 +124,7 @@ Partial Module mdlMain
             Return Nothing
         End If
 
-        Dim systems As List(Of FireBaseClient.System) = Await cloudClient.GetSystemsAsync()
-
-        Return systems
+        Return Await cloudClient.GetSystemsAsync()
 
 
     End Function

@@ -393,7 +393,6 @@ Partial Module mdlMain
     ' Functions used for programming LinkR (PAZC) following characters constraints
     Public Function fsValidateStringForNEO(ByVal inString As String) As String
         Dim result As String = String.Empty
-        Dim sbStr As StringBuilder
 
         Dim bytes() As Byte
 
@@ -402,12 +401,10 @@ Partial Module mdlMain
             If inString = String.Empty Then
                 result = inString
             Else
-                sbStr = New StringBuilder()
                 'Reproduce iso-8859-8 to treat characters like á,ü,ñ outside ASCII
                 bytes = Encoding.GetEncoding("ISO-8859-8").GetBytes(inString)
                 result = Encoding.GetEncoding("ISO-8859-8").GetString(bytes)
                 result = Regex.Replace(result, "[^\u0020-\u007F]", String.Empty)
-                sbStr.Clear()
                 bytes = Nothing
             End If
         End If
