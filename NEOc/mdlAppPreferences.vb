@@ -600,8 +600,8 @@ Module mdlAppPreferences
             ' As with users, imported contacts replace all existing ones.
             contactSetting.Contacts.Clear()
             If appPrefs.Contacts.Length > 0 Then
-                For Each user As sAppContacts In appPrefs.Contacts
-                    Dim su As New clsContactObject(user.Name, user.Company, user.Address, user.eMail, user.Telephone)
+                For Each contact As sAppContacts In appPrefs.Contacts
+                    Dim su As New clsContactObject(contact.Name, contact.Company, contact.Address, contact.eMail, contact.Telephone)
                     contactSetting.Contacts.Add(su)
                     appSettings.Save(ConfigurationSaveMode.Full)
                 Next

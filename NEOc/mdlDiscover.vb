@@ -259,7 +259,7 @@ Module mdlDiscover
 
   Friend Sub hDiscover_AddDiscovered(ByVal discoveredDevice As clsDiscover.sDISCOVERED_DEVICE)
     Dim check As Boolean = True
-    Dim ip_parts() As String = {}
+    Dim keyParts() As String = {}
     '
     Dim mac_a As String = String.Empty
     '
@@ -269,9 +269,9 @@ Module mdlDiscover
         If Not discoveredDevice.ldadisc AndAlso discoveredDevice.mac <> String.Empty AndAlso discoveredDevice.key.StartsWith("12345678-0000-0000-0000-") Then
           mac_a = discoveredDevice.mac.Replace(":", "").ToUpper()
           Try
-            ip_parts = discoveredDevice.key.Split("-")
-            ip_parts(4) = mac_a
-            mac_a = String.Join("-", ip_parts)
+            keyParts = discoveredDevice.key.Split("-")
+            keyParts(4) = mac_a
+            mac_a = String.Join("-", keyParts)
             discoveredDevice.key = mac_a
           Catch ex As Exception
           End Try

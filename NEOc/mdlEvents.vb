@@ -488,11 +488,11 @@ Partial Module mdlEvents
                 codeTrigger = "G"
                 ' Characters 1 and 2 of arg1 give the input number. Values above 20 are sent as
                 ' ECI inputs numbered from 1, so 23 becomes ECI 3.
-                Dim byteData As UInt16 = CByte(arg1.Substring(1, 2))
-                If byteData > TRIGGER_GPIO_ECI_NEO_OFFSET Then
+                Dim gpioInput As UInt16 = CByte(arg1.Substring(1, 2))
+                If gpioInput > TRIGGER_GPIO_ECI_NEO_OFFSET Then
                     codeTrigger = "e"
-                    byteData -= TRIGGER_GPIO_ECI_NEO_OFFSET
-                    result2 = NEO240EN.fBuildTriggerECI(byteData)
+                    gpioInput -= TRIGGER_GPIO_ECI_NEO_OFFSET
+                    result2 = NEO240EN.fBuildTriggerECI(gpioInput)
                 Else
                     result2 = NEO240EN.fBuildTriggerGPIO(CUShort(CByte(arg1.Substring(1, 2))), False)
                 End If

@@ -430,15 +430,15 @@ Module mdlFirmwareUpdates
 
         ' Static, so it keeps its value between ticks. It stops a tick from running the body again
         ' while an earlier tick is still inside it.
-        Static enabled As Boolean = False
+        Static checking As Boolean = False
         Static mainProgress As Byte = 0
 
         ' Waits at most 100 ms so a tick never holds the UI thread for long. If the mutex is not
         ' obtained, this tick does nothing and the next one tries again.
         If mutFileTransfer.WaitOne(100) Then
 
-            If enabled = False Then
-                enabled = True
+            If checking = False Then
+                checking = True
 
                 Select Case transferStatus
 
@@ -569,7 +569,7 @@ Module mdlFirmwareUpdates
 
                 End Select
 
-                enabled = False
+                checking = False
 
             End If
 
@@ -581,7 +581,7 @@ Module mdlFirmwareUpdates
 
 errLabel:
 
-        enabled = False
+        checking = False
         mutFileTransfer.ReleaseMutex()
 
     End Sub

@@ -198,8 +198,8 @@ Partial Module mdlMain
                    & " / " _
                    & clsNEOcGUI.frmMain.auxCoreLocation
 
-            Dim ttInfo As String
-            ttInfo = My.Resources.StringResources.eCloudTrabajandoEnModoConexionECloud _
+            Dim dialogText As String
+            dialogText = My.Resources.StringResources.eCloudTrabajandoEnModoConexionECloud _
                    & vbCrLf _
                    & vbCrLf _
                    & coreName
@@ -210,7 +210,7 @@ Partial Module mdlMain
             clsNEOcGUI.frmMain.ttMainForm.SetToolTip(clsNEOcGUI.frmMain.lblConnectionInfo, lblInfo)
             clsNEOcGUI.frmMain.pShowECloudState(cloudConnActive)
 
-            foShowOkDialog(ttInfo, STR_APP_NAME, clsFrmDialog.Image.Information, "", False)
+            foShowOkDialog(dialogText, STR_APP_NAME, clsFrmDialog.Image.Information, "", False)
 
         End Sub
 
@@ -488,27 +488,27 @@ Partial Module mdlMain
 
             clsNEOcGUI.frmMain.pShowECloudState(cloudConnActive)
 
-            Dim lblInfo As String
-            Dim ttInfo As String
+            Dim dialogText As String
+            Dim labelText As String
             If cloudConnActive Then
 
                 If L4ToGrpcBridge.CoreName Is Nothing OrElse L4ToGrpcBridge.CoreName = String.Empty Then
-                    lblInfo = "<" & L4ToGrpcBridge.CoreSerialNumber & ">"
+                    dialogText = "<" & L4ToGrpcBridge.CoreSerialNumber & ">"
                 Else
-                    lblInfo = L4ToGrpcBridge.CoreName
+                    dialogText = L4ToGrpcBridge.CoreName
                 End If
 
 
-                ttInfo = My.Resources.StringResources.eCloudConexionECloud _
+                labelText = My.Resources.StringResources.eCloudConexionECloud _
                        & " :: " _
-                       & lblInfo _
+                       & dialogText _
                        & " / " _
                        & L4ToGrpcBridge.CoreUser
 
-                lblInfo = My.Resources.StringResources.eCloudTrabajandoEnModoConexionECloud _
+                dialogText = My.Resources.StringResources.eCloudTrabajandoEnModoConexionECloud _
                        & vbCrLf _
                        & vbCrLf _
-                       & lblInfo
+                       & dialogText
 
                 AddHandler L4ToGrpcBridge.DeviceDiscovered, AddressOf mdlDiscover.hCloudDiscover_AddDiscovered
 
@@ -518,17 +518,17 @@ Partial Module mdlMain
                 ' handler.
                 appDiscover = New clsDiscover()
 
-                ttInfo = My.Resources.StringResources.eCloudConexionLocal
+                labelText = My.Resources.StringResources.eCloudConexionLocal
 
-                lblInfo = My.Resources.StringResources.eCloudTrabajandoEnModoRedLocal
+                dialogText = My.Resources.StringResources.eCloudTrabajandoEnModoRedLocal
 
                 AddHandler appDiscover.addDiscovered, AddressOf mdlDiscover.hDiscover_AddDiscovered
             End If
 
-            ' ttInfo goes to the label and its tooltip, while lblInfo is the text of the dialog.
-            clsNEOcGUI.frmMain.lblConnectionInfo.Text = ttInfo
-            clsNEOcGUI.frmMain.ttMainForm.SetToolTip(clsNEOcGUI.frmMain.lblConnectionInfo, ttInfo)
-            foShowOkDialog(lblInfo, STR_APP_NAME, clsFrmDialog.Image.Information, "", False)
+            ' labelText goes to the label and its tooltip, while dialogText is the text of the dialog.
+            clsNEOcGUI.frmMain.lblConnectionInfo.Text = labelText
+            clsNEOcGUI.frmMain.ttMainForm.SetToolTip(clsNEOcGUI.frmMain.lblConnectionInfo, labelText)
+            foShowOkDialog(dialogText, STR_APP_NAME, clsFrmDialog.Image.Information, "", False)
 
             If clsNEOcGUI.frmWelcome IsNot Nothing Then
                 clsNEOcGUI.frmWelcome.Dispose()

@@ -423,7 +423,7 @@ Partial Module mdlMain
                         ' Connected is the application's own link state for the extension,
                         ' separate from DLLReference.Connected. It is compared again after the
                         ' checks to detect a change.
-                        Dim prevLinked As Boolean = CType(eq, NEOExtension).Connected
+                        Dim prevConnected As Boolean = CType(eq, NEOExtension).Connected
                         If Not CType(eq, NEOExtension).DLLReference.Connected Then
                             CType(eq, NEOExtension).Connected = False
                             appGUI.pEquipment_SetOnlineStatus(eq.Key, True, CType(eq, NEOExtension).DLLReference.Connected, False, False, False)
@@ -461,7 +461,7 @@ Partial Module mdlMain
                         End If
                         ' The view is rebuilt and its data reloaded only when Connected flips, not
                         ' on every pass.
-                        If prevLinked <> CType(eq, NEOExtension).Connected Then
+                        If prevConnected <> CType(eq, NEOExtension).Connected Then
                             clsNEOcGUI.frmMain.UpdateCurrentMainFormView()
                             clsNEOcGUI.frmMain.viewProps.pCurrentViewNeedDataRefresh()
                         End If

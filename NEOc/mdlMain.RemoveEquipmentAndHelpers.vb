@@ -53,7 +53,7 @@ Partial Module mdlMain
         Dim eqToRemove As IEquipment
         Dim neoEQ_toWork As NEO
         Dim neoEQ_NoWork As NEO = Nothing
-        Dim DirectionOFF As Byte = 0
+        Dim zalrovioAddress As Byte = 0
         '===================================================
         On Error Resume Next
 
@@ -90,17 +90,17 @@ Partial Module mdlMain
                         ' Each device type passes its own address.
                         Select Case eqToRemove.GetType
                             Case GetType(NEXO_ZALROVIO)
-                                DirectionOFF = (CType(eqToRemove, NEXO_ZALROVIO)).Address
+                                zalrovioAddress = (CType(eqToRemove, NEXO_ZALROVIO)).Address
                             Case GetType(FPMic)
-                                DirectionOFF = (CType(eqToRemove, FPMic)).Address
+                                zalrovioAddress = (CType(eqToRemove, FPMic)).Address
                             Case GetType(VAP1DE)
-                                DirectionOFF = (CType(eqToRemove, VAP1DE)).Address
+                                zalrovioAddress = (CType(eqToRemove, VAP1DE)).Address
                             Case GetType(MPS)
-                                DirectionOFF = (CType(eqToRemove, MPS)).Address
+                                zalrovioAddress = (CType(eqToRemove, MPS)).Address
                             Case GetType(MPSplus)
-                                DirectionOFF = (CType(eqToRemove, MPSplus)).Address
+                                zalrovioAddress = (CType(eqToRemove, MPSplus)).Address
                         End Select
-                        neoEQ_NoWork.RemoveACSIdeviceByDir(DirectionOFF)
+                        neoEQ_NoWork.RemoveACSIdeviceByDir(zalrovioAddress)
                     End If
                 End If
 
@@ -532,7 +532,7 @@ Partial Module mdlMain
     ''' <summary>Convert a string with hex codes in to a byte array</summary>
     ''' <returns>Array of byte</returns>
     Friend Function ConvertHexCodes2Bytes(ByVal txt As String) As Byte()
-        Dim invalidchars As String = " ,;.:-" 'Allowed separators
+        Dim separators As String = " ,;.:-" 'Allowed separators
         Dim validchars As String = "0123456789ABCDEF"
         Dim c1 As UShort
         Dim byteArray() As Byte = Nothing
@@ -549,7 +549,7 @@ Partial Module mdlMain
         Do
             If String.IsNullOrEmpty(txt) Then Exit Do
             ' c1 is the position of the first separator, or the whole length when there is none.
-            If txt.IndexOfAny(invalidchars.ToCharArray) >= 0 Then c1 = txt.IndexOfAny(invalidchars.ToCharArray) Else c1 = txt.Length
+            If txt.IndexOfAny(separators.ToCharArray) >= 0 Then c1 = txt.IndexOfAny(separators.ToCharArray) Else c1 = txt.Length
 
             If c1 = 0 Then
                 ' Leading separators are dropped one at a time, so runs like ", " are allowed.
@@ -592,13 +592,13 @@ Partial Module mdlMain
     ''' <summary>Check that string only contains allowed characters </summary>
     ''' <returns>Boolean</returns>
     Friend Function CheckTextIsValidHexCodes(ByVal txt As String) As Boolean
-        Dim invalidchars As String = " ,;.:-0123456789abcdefABCDEF"
+        Dim allowedChars As String = " ,;.:-0123456789abcdefABCDEF"
         Dim result As Boolean = False
 
         ' Nothing and an empty string both return True.
         If txt IsNot Nothing Then
             For Each c As Char In txt
-                If invalidchars.IndexOf(c) < 0 Then
+                If allowedChars.IndexOf(c) < 0 Then
                     result = True
                 End If
             Next
