@@ -501,9 +501,9 @@ Module mdlAppPreferences
                             ' pRestartApp runs as DoWork on a thread-pool thread, so this method
                             ' returns before the restart begins. This happens only after the
                             ' imported preferences were written.
-                            Dim rrArgs As New BackgroundWorker
-                            AddHandler rrArgs.DoWork, AddressOf mdlMain.pRestartApp
-                            rrArgs.RunWorkerAsync()
+                            Dim restartWorker As New BackgroundWorker
+                            AddHandler restartWorker.DoWork, AddressOf mdlMain.pRestartApp
+                            restartWorker.RunWorkerAsync()
                         Else
                             clsNEOcGUI.foShowOkDialog(ErrorEscribiendoPreferencias, STR_APP_NAME, clsFrmDialog.Image.Warning, String.Empty, False)
                         End If

@@ -537,22 +537,22 @@ exit_:
                     ' error is ignored here.
                     Dim arrStr() As String = dd.ip.Split(CChar("."))
                     If arrStr.Length = 4 Then
-                      Dim array(3) As Byte
-                      array(0) = CByte(arrStr(0))
-                      array(1) = CByte(arrStr(1))
-                      array(2) = CByte(arrStr(2))
-                      array(3) = CByte(arrStr(3))
-                      _nx.DLLReference.foSetEthernetConfig(array, _nx.DLLReference.NeoConfig.ethConfig.mask, _nx.DLLReference.NeoConfig.ethConfig.gateway, _nx.DLLReference.NeoConfig.ethConfig.dns)
+                      Dim ipBytes(3) As Byte
+                      ipBytes(0) = CByte(arrStr(0))
+                      ipBytes(1) = CByte(arrStr(1))
+                      ipBytes(2) = CByte(arrStr(2))
+                      ipBytes(3) = CByte(arrStr(3))
+                      _nx.DLLReference.foSetEthernetConfig(ipBytes, _nx.DLLReference.NeoConfig.ethConfig.mask, _nx.DLLReference.NeoConfig.ethConfig.gateway, _nx.DLLReference.NeoConfig.ethConfig.dns)
                     End If
                   End If
                   If dd.mac IsNot Nothing Then
                     Dim arrStr() As String = dd.mac.Split(CChar(":"))
                     If arrStr.Length = 6 Then
-                      Dim arraym(5) As Byte
+                      Dim macBytes(5) As Byte
                       For i = 0 To 5
-                        arraym(i) = Convert.ToByte(arrStr(i), 16)
+                        macBytes(i) = Convert.ToByte(arrStr(i), 16)
                       Next
-                      _nx.DLLReference.foSetMac(arraym)
+                      _nx.DLLReference.foSetMac(macBytes)
                     End If
                   End If
                   ' ZALROVIO and VCC keys and IPs follow only a main master, not a backup.

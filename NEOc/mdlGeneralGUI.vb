@@ -57,7 +57,7 @@ Module mdlGeneralGUI
 
     '20180605 se agrega validacion dir ip
     Public Function fbCheckValidMulticastIp(ipText As String) As Boolean
-        Dim intTemp As Byte
+        Dim firstOctet As Byte
         Dim oIpAddress As System.Net.IPAddress = Nothing
 
         If ipText Is Nothing Then Return False
@@ -66,11 +66,11 @@ Module mdlGeneralGUI
         If octets.Length <> 4 Then
             Return False
         End If
-        If Byte.TryParse(octets(0), intTemp) = False Then
+        If Byte.TryParse(octets(0), firstOctet) = False Then
             Return False
         End If
         ' 224 to 239 is the IPv4 multicast range.
-        If intTemp < 224 Or intTemp > 239 Then
+        If firstOctet < 224 Or firstOctet > 239 Then
             Return False
         End If
         If System.Net.IPAddress.TryParse(ipText, oIpAddress) = False Then

@@ -608,15 +608,15 @@ Partial Module mdlMain
         Next
 
         If existAt > 0 Then
-            Dim k As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+            Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
             For i As Integer = existAt - 1 To 0 Step -1
                 RECENT_PRJS(i + 1) = RECENT_PRJS(i)
                 ' Setting keys are 1-based, so slot i+1 is stored as RecentPrj(i+2).
-                k.AppSettings.Settings(("RecentPrj" + (i + 2).ToString)).Value = RECENT_PRJS(i + 1)
+                config.AppSettings.Settings(("RecentPrj" + (i + 2).ToString)).Value = RECENT_PRJS(i + 1)
             Next
             RECENT_PRJS(0) = prj
-            k.AppSettings.Settings("RecentPrj1").Value = RECENT_PRJS(0)
-            k.Save(ConfigurationSaveMode.Modified)
+            config.AppSettings.Settings("RecentPrj1").Value = RECENT_PRJS(0)
+            config.Save(ConfigurationSaveMode.Modified)
             ConfigurationManager.RefreshSection("appSettings")
         End If
 
