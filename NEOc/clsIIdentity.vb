@@ -84,7 +84,7 @@ Public Class clsIIdentity
         End If
         Dim input As String
         'Checking if is preconfig user
-        If Trim(username).ToLower = CStr(ConfigurationManager.AppSettings("adnm")) Then
+        If Trim(username).ToLower = ConfigurationManager.AppSettings("adnm") Then
             input = mdlUserManagement.appUserCreateHashedPassword(salt, password)
         Else
             input = password
@@ -107,7 +107,7 @@ Public Class clsIIdentity
     ' the Applicattion Configuration file.
     Private Function GetHashedPassword(ByVal userName As String) As String
         'Checking if is preconfig user
-        If Trim(userName).ToLower = CStr(ConfigurationManager.AppSettings("adnm")) Then
+        If Trim(userName).ToLower = ConfigurationManager.AppSettings("adnm") Then
             Return ConfigurationManager.AppSettings("adpss")
         Else
             Return mdlUserManagement.appUserGetPassword(userName)

@@ -11,7 +11,7 @@ Public Class clsStartLoginStateConfig
             Return CType(Me("lastUserLogged"), String)
         End Get
         Set(value As String)
-            Me("lastUserLogged") = If(value Is Nothing, String.Empty, DirectCast(value, String))
+            Me("lastUserLogged") = If(value Is Nothing, String.Empty, value)
         End Set
     End Property
     Public Overrides Function IsReadOnly() As Boolean

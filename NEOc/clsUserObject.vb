@@ -26,7 +26,7 @@ Public Class clsUserObject
 			Return CType(Me("name"), String)
 		End Get
 		Set(value As String)
-			Me("name") = DirectCast(value, String)
+			Me("name") = value
 		End Set
 	End Property
 
@@ -50,7 +50,7 @@ Public Class clsUserObject
 			Return CType(Me("password"), String)
 		End Get
 		Set(value As String)
-			Me("password") = DirectCast(value, String)
+			Me("password") = value
 		End Set
 	End Property
 
@@ -62,7 +62,7 @@ Public Class clsUserObject
 			Return CType(Me("salt"), String)
 		End Get
 		Set(value As String)
-			Me("salt") = DirectCast(value, String)
+			Me("salt") = value
 		End Set
 	End Property
 	Public Overrides Function IsReadOnly() As Boolean
