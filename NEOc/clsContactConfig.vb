@@ -15,8 +15,7 @@ Public Class clsContactConfig
         RemoveItemName:="remove")> _
     Public ReadOnly Property Contacts() As clsContactList
         Get
-            Dim contactList As clsContactList = CType(MyBase.Item("Contacts"), clsContactList)
-            Return contactList
+            Return CType(MyBase.Item("Contacts"), clsContactList)
         End Get
     End Property
 

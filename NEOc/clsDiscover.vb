@@ -161,8 +161,7 @@ Partial Public Class clsDiscover
                 If Discoverers.Count > 0 Then
                     Dim k As Dictionary(Of String, clsDiscoverer).KeyCollection.Enumerator = Discoverers.Keys.GetEnumerator()
                     While k.MoveNext()
-                        Dim keyDiscoverers As String = k.Current
-                        Discoverers(keyDiscoverers).Dispose()
+                        Discoverers(k.Current).Dispose()
                     End While
                 End If
 
@@ -218,8 +217,7 @@ Partial Public Class clsDiscover
 
         Dim k As Dictionary(Of String, clsDiscoverer).KeyCollection.Enumerator = Discoverers.Keys.GetEnumerator()
         While k.MoveNext()
-            Dim keyDiscoverers As String = k.Current
-            Discoverers(keyDiscoverers).SendData(Data)
+            Discoverers(k.Current).SendData(Data)
         End While
 
     End Sub

@@ -281,7 +281,6 @@ Public Class clsDiscoverer
     Private Function foGetNextIP(ByVal ip As System.Net.IPAddress) As System.Net.IPAddress
         Dim bIp() As Byte
         Dim b As Byte
-        Dim ipAdd As System.Net.IPAddress
 
         bIp = ip.GetAddressBytes
         b = bIp(3)
@@ -308,8 +307,7 @@ Public Class clsDiscoverer
                 End If
             End If
         End If
-        ipAdd = New System.Net.IPAddress(bIp)
-        Return ipAdd
+        Return New System.Net.IPAddress(bIp)
     End Function
 
     Private Function fiAddressCompare(ByVal ip1 As System.Net.IPAddress, ByVal ip2 As System.Net.IPAddress) As Integer
@@ -346,7 +344,6 @@ Public Class clsDiscoverer
         Dim arrSubnet() As String
         Dim arrIP() As String
         Dim i As Integer
-        Dim strTemp As String
         Dim byte_Subnet As Integer
         Dim byte_IP As Integer
         Dim arrBC As ArrayList
@@ -362,8 +359,7 @@ Public Class clsDiscoverer
             byte_IP = Int32.Parse(arrIP(i))
             byte_Subnet = byte_Subnet Or (byte_IP Xor 255)
 
-            strTemp = byte_Subnet.ToString
-            arrBC.Add(strTemp)
+            arrBC.Add(byte_Subnet.ToString)
         Next
         Return Net.IPAddress.Parse(arrBC(0) + "." + arrBC(1) + "." + arrBC(2) + "." + arrBC(3))
     End Function
