@@ -119,7 +119,7 @@ Public Class NEO
             _zalrovioBus(i) = Nothing
         Next
 
-        For i As Int32 = 0 To 7
+        For i As Int32 = 0 To NUM_MAX_CHANNELS - 1
             _pazcDevs(i) = Nothing
         Next
 

@@ -77,12 +77,13 @@ Public Class NEOExtension
         _connectionTag = Tag
 
         Select Case model
-            ' SYSTEM_EXTENDER_8250 and code 3 give 8 output channels, and codes 5 to 7 give 4. Any other
+            ' SYSTEM_EXTENDER_8250 and SYSTEM_EXTENDER_8120 give 8 output channels, and
+            ' SYSTEM_EXTENDER_4250 to SYSTEM_EXTENDER_4500_L give 4. Any other
             ' model is replaced by SYSTEM_EXTENDER_8250 with 8 channels before the name, the code and
             ' the library object are built from it.
-            Case NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250, CType(3, NEO240EN.NEO_DEVICE_MODELS)
+            Case NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250, NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8120
                 _numOutputChannels = 8
-            Case CType(5, NEO240EN.NEO_DEVICE_MODELS) To CType(7, NEO240EN.NEO_DEVICE_MODELS)
+            Case NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4250 To NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_4500_L
                 _numOutputChannels = 4
             Case Else
                 model = NEO240EN.NEO_DEVICE_MODELS.SYSTEM_EXTENDER_8250

@@ -443,14 +443,14 @@ Partial Public Class Sys
                 If Me._isNeoPlusProject = True Then
                     IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                 Else
-                    If Me.countNEOMaster >= 1 Then
+                    If Me.countNEOMaster >= Sys.MAX_NEO_MASTER Then
                         IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                     End If
                 End If
 
             Case Sys.DEVICE_NEO_MASTER_PLUS_TYPE
                 If Me._isNeoPlusProject = True Then
-                    If Me.countNEOMaster >= 2 Then
+                    If Me.countNEOMaster >= Sys.MAX_NEO_MASTER_PLUS Then
                         IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                     End If
                 Else
@@ -474,15 +474,13 @@ Partial Public Class Sys
                 If Me._isNeoPlusProject = True Then
                     IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.DEVICE_NOT_COMPATIBLE
                 Else
-                    ' The limits in this function are literals, so changing MAX_NEO_EXTENSION,
-                    ' MAX_RCP or MAX_PAZC_DEVS does not change them.
-                    If Me.countNEOExtension >= 127 Then
+                    If Me.countNEOExtension >= Sys.MAX_NEO_EXTENSION Then
                         IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                     End If
                 End If
             Case Sys.DEVICE_NEO_EXTENSION_PLUS_TYPE
                 If Me._isNeoPlusProject = True Then
-                    If Me.countNEOExtension >= 127 Then
+                    If Me.countNEOExtension >= Sys.MAX_NEO_EXTENSION Then
                         IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                     End If
                 Else
@@ -490,12 +488,12 @@ Partial Public Class Sys
                 End If
 
             Case Sys.DEVICE_RCP_TYPE
-                If Me.countRCP >= 127 Then
+                If Me.countRCP >= Sys.MAX_RCP Then
                     IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                 End If
 
             Case Sys.DEVICE_PAZC_TYPE
-                If Me.countPAZC >= 8 Then
+                If Me.countPAZC >= Sys.MAX_PAZC_DEVS Then
                     IsPossibleAddEquipment = ADD_EQUIPMENT_RESULT.MAX_DEVICES_REACHED
                 End If
 
