@@ -349,9 +349,9 @@ Class ListBoxEditingControl
             dataGridViewControl.EndEdit()
         End If
 
-        Dim cntrls As Object = Me.Parent
-        If Not cntrls Is Nothing Then
-            cntrls.controls.remove(Me)
+        Dim parentCtl As Object = Me.Parent
+        If Not parentCtl Is Nothing Then
+            parentCtl.controls.remove(Me)
         End If
 
     End Sub

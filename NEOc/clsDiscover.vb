@@ -983,7 +983,7 @@ Partial Public Class clsDiscover
     ''' </summary>
     Private Function check_NEO240EN_CheckSum(ByVal Command() As Byte) As Boolean
         Dim sum As Long
-        Dim Response As Byte = Command(5)
+        Dim receivedCheckSum As Byte = Command(5)
         Dim dLen As UInt16 = (Command(0) * 256) + Command(1)
         sum = Command(0)
         sum += Command(1)
@@ -999,7 +999,7 @@ Partial Public Class clsDiscover
             Next
         End If
 
-        If Response = (sum Mod 256) Then
+        If receivedCheckSum = (sum Mod 256) Then
             Return True
         Else
             Return False

@@ -341,25 +341,24 @@ Public Class clsDiscoverer
 
     'at the moment only ipv4
     Private Function foCalculateBroadCastAddress(ByVal ip As System.Net.IPAddress, ByVal nm As System.Net.IPAddress) As System.Net.IPAddress
-        Dim arrSubnet() As String
-        Dim arrIP() As String
+        Dim arrAddress() As String
+        Dim arrMask() As String
         Dim i As Integer
-        Dim byte_Subnet As Integer
-        Dim byte_IP As Integer
+        Dim byte_Broadcast As Integer
+        Dim byte_Mask As Integer
         Dim arrBC As ArrayList
 
-        ' arrSubnet holds the address octets and arrIP holds the mask octets. An IPv6 address has
-        ' no dots and fails to parse.
-        arrSubnet = ip.ToString.Split(".")
-        arrIP = nm.ToString.Split(".")
+        ' An IPv6 address has no dots and fails to parse.
+        arrAddress = ip.ToString.Split(".")
+        arrMask = nm.ToString.Split(".")
         arrBC = New ArrayList
 
         For i = 0 To 3
-            byte_Subnet = Int32.Parse(arrSubnet(i))
-            byte_IP = Int32.Parse(arrIP(i))
-            byte_Subnet = byte_Subnet Or (byte_IP Xor 255)
+            byte_Broadcast = Int32.Parse(arrAddress(i))
+            byte_Mask = Int32.Parse(arrMask(i))
+            byte_Broadcast = byte_Broadcast Or (byte_Mask Xor 255)
 
-            arrBC.Add(byte_Subnet.ToString)
+            arrBC.Add(byte_Broadcast.ToString)
         Next
         Return Net.IPAddress.Parse(arrBC(0) + "." + arrBC(1) + "." + arrBC(2) + "." + arrBC(3))
     End Function
