@@ -226,7 +226,7 @@ Public Class NEO
 
     Public Function GetWorkingMode() As Sys.WorkingMode Implements IEquipment.GetWorkingMode
 
-        Return _WorkingMode
+        Return _workingMode
 
     End Function
     ' *************************************************************************************************
