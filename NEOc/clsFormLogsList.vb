@@ -93,29 +93,29 @@ Public Class clsFormLogsList
                     .SortMode = DataGridViewColumnSortMode.NotSortable
                 End With
 
-                Dim dvxxBtnColumn As New DataGridViewButtonColumn
-                dvxxBtnColumn.FlatStyle = FlatStyle.Popup
-                dvxxBtnColumn.SortMode = DataGridViewColumnSortMode.NotSortable
-                dvxxBtnColumn.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
-                dvxxBtnColumn.HeaderText = ""
+                Dim btnViewColumn As New DataGridViewButtonColumn
+                btnViewColumn.FlatStyle = FlatStyle.Popup
+                btnViewColumn.SortMode = DataGridViewColumnSortMode.NotSortable
+                btnViewColumn.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+                btnViewColumn.HeaderText = ""
 
                 ' The profile name is compared with a localized resource string, so the match
                 ' depends on the active resource language. Each row sets its own action cell
                 ' value, and the click handler decides on that value, not on this column text.
                 If clsNEOcGUI.currentProfile.fsGetProfileName = My.Resources.StringResources.Fabricante Then
-                    dvxxBtnColumn.Text = My.Resources.StringResources.Ver
+                    btnViewColumn.Text = My.Resources.StringResources.Ver
                 Else
-                    dvxxBtnColumn.Text = My.Resources.StringResources.Descargar
+                    btnViewColumn.Text = My.Resources.StringResources.Descargar
                 End If
-                dvxxBtnColumn.DataPropertyName = "btn1.DataPropertyName"
-                dvxxBtnColumn.Name = "btnView"
-                dvxxBtnColumn.Width = 100
-                dvxxBtnColumn.DefaultCellStyle.ForeColor = Color.Black
-                dvxxBtnColumn.DefaultCellStyle.SelectionForeColor = Color.Black
-                dvxxBtnColumn.DefaultCellStyle.BackColor = Color.White
-                dvxxBtnColumn.DefaultCellStyle.SelectionBackColor = Color.WhiteSmoke
+                btnViewColumn.DataPropertyName = "btn1.DataPropertyName"
+                btnViewColumn.Name = "btnView"
+                btnViewColumn.Width = 100
+                btnViewColumn.DefaultCellStyle.ForeColor = Color.Black
+                btnViewColumn.DefaultCellStyle.SelectionForeColor = Color.Black
+                btnViewColumn.DefaultCellStyle.BackColor = Color.White
+                btnViewColumn.DefaultCellStyle.SelectionBackColor = Color.WhiteSmoke
 
-                .Columns.Add(dvxxBtnColumn)
+                .Columns.Add(btnViewColumn)
                 .Columns("btnView").ReadOnly = True
 
                 .Columns.Add(CStr(COL_FILL), "")

@@ -530,12 +530,12 @@ Public Class clsFormNeoCobranetBroadcast
             If e.Column.Index = COLS.ID Then
 
                 'convertimos los valores a numero y los comparamos
-                Dim n1y2 As Integer = frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex1).Value
-                Dim n2y1 As Integer = frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex2).Value
+                Dim id1 As Integer = frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex1).Value
+                Dim id2 As Integer = frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex2).Value
 
-                If n1y2 > n2y1 Then
+                If id1 > id2 Then
                     e.SortResult = 1
-                ElseIf n2y1 > n1y2 Then
+                ElseIf id2 > id1 Then
                     e.SortResult = -1
                 Else
                     e.SortResult = 0

@@ -486,11 +486,11 @@ Public Class clsFormNeoInfo : Implements IDisposable
 
     End If
 
-    Dim _a_ As Byte() = New Byte() {0}
-    Dim _NULL_ = System.Text.Encoding.ASCII.GetChars(_a_)(0)
+    Dim nulBytes As Byte() = New Byte() {0}
+    Dim nulChar = System.Text.Encoding.ASCII.GetChars(nulBytes)(0)
     ' Cuts the place text at the first NUL character, so "Hall A" followed by NUL padding becomes
     ' "Hall A". A leading NUL gives an empty place.
-    Dim idx = place.IndexOf(_NULL_)
+    Dim idx = place.IndexOf(nulChar)
     If idx > 0 Then
       place = place.Remove(idx)
     ElseIf idx = 0 Then

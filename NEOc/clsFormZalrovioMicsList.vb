@@ -284,8 +284,8 @@ Public Class clsFormZalrovioMicsList
             .Columns.Add(zones)
 
             'ZONEBUTTON_GROUPBUTTON
-            Dim zoneGrouQpButtons As New DataGridViewCheckBoxColumn()
-            With zoneGrouQpButtons
+            Dim zoneGroupButtons As New DataGridViewCheckBoxColumn()
+            With zoneGroupButtons
                 .HeaderText = StringResources.GrupoDeZonasCorto
                 .MinimumWidth = 75
                 .Width = 75
@@ -294,10 +294,10 @@ Public Class clsFormZalrovioMicsList
                 .SortMode = DataGridViewColumnSortMode.Automatic
                 .CellTemplate = New DataGridViewCheckBoxCell
             End With
-            With zoneGrouQpButtons
+            With zoneGroupButtons
                 CType(.CellTemplate, DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             End With
-            .Columns.Add(zoneGrouQpButtons)
+            .Columns.Add(zoneGroupButtons)
 
             .Columns.Add(COLS.ZONE_ID, StringResources.ACSIidZonaGrupo)
             With .Columns(COLS.ZONE_ID)
