@@ -159,7 +159,7 @@ Public Class clsFormActionList
                 End With
                 ' Names are limited to 31 characters and descriptions to 63; the add grid uses the
                 ' same limits.
-                CType(CType(.Columns(COLS.NAME), Object), DataGridViewTextBoxColumn).MaxInputLength = 31
+                CType(.Columns(COLS.NAME), DataGridViewTextBoxColumn).MaxInputLength = 31
 
                 .Columns.Add(COLS.DESC, My.Resources.StringResources.Descripcion)
                 With .Columns(COLS.DESC)
@@ -171,7 +171,7 @@ Public Class clsFormActionList
                     .SortMode = DataGridViewColumnSortMode.Automatic
                     .DefaultCellStyle.WrapMode = DataGridViewTriState.True
                 End With
-                CType(CType(.Columns(COLS.DESC), Object), DataGridViewTextBoxColumn).MaxInputLength = 63
+                CType(.Columns(COLS.DESC), DataGridViewTextBoxColumn).MaxInputLength = 63
 
                 .Columns.Add(COLS.TYPE, My.Resources.StringResources.Tipo)
                 With .Columns(COLS.TYPE)
@@ -351,7 +351,7 @@ Public Class clsFormActionList
                     .SortMode = DataGridViewColumnSortMode.Automatic
                     .DefaultCellStyle.WrapMode = DataGridViewTriState.True
                 End With
-                CType(CType(.Columns(COLS_EDIT.NAME), Object), DataGridViewTextBoxColumn).MaxInputLength = 31
+                CType(.Columns(COLS_EDIT.NAME), DataGridViewTextBoxColumn).MaxInputLength = 31
 
                 .Columns.Add(COLS_EDIT.DESC, My.Resources.StringResources.Descripcion)
                 With .Columns(COLS_EDIT.DESC)
@@ -363,7 +363,7 @@ Public Class clsFormActionList
                     .SortMode = DataGridViewColumnSortMode.Automatic
                     .DefaultCellStyle.WrapMode = DataGridViewTriState.True
                 End With
-                CType(CType(.Columns(COLS_EDIT.DESC), Object), DataGridViewTextBoxColumn).MaxInputLength = 63
+                CType(.Columns(COLS_EDIT.DESC), DataGridViewTextBoxColumn).MaxInputLength = 63
 
                 .Columns.Add(COLS_EDIT.TYPE, My.Resources.StringResources.Tipo)
                 With .Columns(COLS_EDIT.TYPE)
@@ -1599,7 +1599,7 @@ Public Class clsFormActionList
             If .SelectedRows.Count = 1 Then
                 Dim rw As DataGridViewRow = .SelectedRows(0)
                 Dim row_Name As String = CType(rw.Cells(COLS.NAME).Value, String)
-                Dim row_Name_MaxInputLength As Integer = CType(CType(.Columns(COLS.NAME), Object), DataGridViewTextBoxColumn).MaxInputLength
+                Dim row_Name_MaxInputLength As Integer = CType(.Columns(COLS.NAME), DataGridViewTextBoxColumn).MaxInputLength
 
                 'Copiamos valores de nombre, descripción, tipo, subtipo y argumento
                 Me.frmActionEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.NAME).Value = row_Name

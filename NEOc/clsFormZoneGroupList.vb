@@ -488,8 +488,8 @@ Public Class clsFormZoneGroupList
            e.Column.Index = COLS.LEVEL Then
 
             ' Both cell values must convert to Int32.
-            Dim cellValue1 As Int32 = CType(frmDatagrid.dgvShowInfo.Rows(e.RowIndex1).Cells(CType(e.Column.Index, Integer)).Value, Int32)
-            Dim cellValue2 As Int32 = CType(frmDatagrid.dgvShowInfo.Rows(e.RowIndex2).Cells(CType(e.Column.Index, Integer)).Value, Int32)
+            Dim cellValue1 As Int32 = CType(frmDatagrid.dgvShowInfo.Rows(e.RowIndex1).Cells(e.Column.Index).Value, Int32)
+            Dim cellValue2 As Int32 = CType(frmDatagrid.dgvShowInfo.Rows(e.RowIndex2).Cells(e.Column.Index).Value, Int32)
 
             If cellValue1 > cellValue2 Then
                 e.SortResult = 1

@@ -81,7 +81,7 @@ Public Class clsFrmTreeEquipment
             .ComboBox.FlatStyle = FlatStyle.Flat
             .DropDownStyle = ComboBoxStyle.Simple
             .Items.AddRange(mdlMain.COMBO_OPS_SYS_CTRL_MODELS)
-            .ComboBox.DropDownHeight = CInt(.Items.Count)
+            .ComboBox.DropDownHeight = .Items.Count
             .SelectedIndex = 0
         End With
 
@@ -93,7 +93,7 @@ Public Class clsFrmTreeEquipment
             .ComboBox.FlatStyle = FlatStyle.Flat
             .DropDownStyle = ComboBoxStyle.Simple
             .Items.AddRange(mdlMain.COMBO_OPS_SYS_EXT_MODELS)
-            .ComboBox.DropDownHeight = CInt(.Items.Count)
+            .ComboBox.DropDownHeight = .Items.Count
             .SelectedIndex = 0
         End With
 
@@ -410,14 +410,14 @@ Public Class clsFrmTreeEquipment
                            CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole().Level = clsUserProfile.appUserProfiles.InstallerProfile Then
                             ' The device key travels in Tag to the click handler, which passes it
                             ' on as sender.tag.
-                            tsmiResetNEOdevice.Tag = CStr(node.Name)
+                            tsmiResetNEOdevice.Tag = node.Name
                             ' The reset entry is shown to these four roles in any mode but can
                             ' only be clicked while the system works on line.
                             tsmiResetNEOdevice.Enabled = (General.Sistema.WorkMode = Sys.WorkingMode.Online)
                             cmsDevices.Items.Insert(0, tsmiResetNEOdevice)
                         End If
                         If clsNEOcGUI.currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf) Then
-                            tsmiRemoveDevice.Tag = CStr(node.Name)
+                            tsmiRemoveDevice.Tag = node.Name
                             ' This is inserted at index 0 after the reset entry, so Remove appears
                             ' above Reset.
                             cmsDevices.Items.Insert(0, tsmiRemoveDevice)
@@ -427,7 +427,7 @@ Public Class clsFrmTreeEquipment
                     Case "DEVaccPAZCitem", "DEVRCPitem"
                         'Permissions check
                         If clsNEOcGUI.currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf) Then
-                            tsmiRemoveDevice.Tag = CStr(node.Name)
+                            tsmiRemoveDevice.Tag = node.Name
                             cmsDevices.Items.Insert(0, tsmiRemoveDevice)
                         End If
                         cmsDevices.Show(tvEquipment, mousePos)
@@ -455,7 +455,7 @@ Public Class clsFrmTreeEquipment
                            CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole().Level = clsUserProfile.appUserProfiles.SuperadminProfile Or
                            CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole().Level = clsUserProfile.appUserProfiles.AdministratorProfile Or
                            CType(My.User.CurrentPrincipal, clsIPrincipal).GetRole().Level = clsUserProfile.appUserProfiles.InstallerProfile Then
-                            tsmiResetNEOdevice.Tag = CStr(node.Name)
+                            tsmiResetNEOdevice.Tag = node.Name
                             tsmiResetNEOdevice.Enabled = (General.Sistema.WorkMode = Sys.WorkingMode.Online)
                             cmsDevices.Items.Insert(0, tsmiResetNEOdevice)
                         End If
