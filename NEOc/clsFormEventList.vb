@@ -863,35 +863,34 @@ Public Class clsFormEventList : Implements IDisposable
         For Each row As DataGridViewRow In frmEventStatusListDatagrid.dgvShowInfo.Rows
             ' Rows are matched by the two-digit padded id, the same "00" format written below. An
             ' existing row is updated in place instead of being duplicated.
-            If row.Cells.Item(0).Value = idStr Then
+            If row.Cells.Item(COLS.ID).Value = idStr Then
                 targetRow = row
                 needAdd = False
                 Exit For
             End If
         Next
 
-        ' Only new rows get the special cells. Checkboxes go at 4, 5, 6, 11 and 14, the override
-        ' combo at 13, the time cell at 12 and the numeric cell at 10. These indexes must stay in
-        ' line with COLS.
+        ' Only new rows get the special cells: the checkboxes, the override combo, the time cell
+        ' and the numeric priority cell.
         If needAdd Then
             targetRow = New DataGridViewRow
             targetRow.CreateCells(frmEventStatusListDatagrid.dgvShowInfo)
-            targetRow.Cells(4) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            targetRow.Cells(5) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            targetRow.Cells(6) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(6), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            targetRow.Cells(11) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(11), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            targetRow.Cells(14) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(14), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS.STATUS) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS.STATUS), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS.ISVA) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS.ISVA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS.EVAC) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS.EVAC), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS.STACK) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS.STACK), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS.INUSE) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS.INUSE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             Dim cellTe As clsCustomComboBoxDGVCell = New clsCustomComboBoxDGVCell(mdlMain.COMBO_OPS_EVENT_OVERRIDE, 0)
-            targetRow.Cells(13) = cellTe
+            targetRow.Cells(COLS.OVERRIDE) = cellTe
             Dim cell2 As CalendarCell = New CalendarCell(CalendarCell.CalendarCellFormat.TimeMS, True)
-            targetRow.Cells(12) = cell2
+            targetRow.Cells(COLS.TIMEOUT) = cell2
             Dim cellN As NumericUpDownCell = New NumericUpDownCell(1, 99, 0, 1, 50, "")
-            targetRow.Cells(10) = cellN
+            targetRow.Cells(COLS.PRIO) = cellN
 
         End If
         With targetRow
@@ -1172,31 +1171,31 @@ Public Class clsFormEventList : Implements IDisposable
             targetRow.CreateCells(frmEventEditDatagrid.dgvShowInfo)
             ' The single row is frozen at index 0. Every handler reads the new event from Rows(0).
             targetRow.Frozen = True
-            targetRow.Cells(0).Tag = Nothing
-            targetRow.Cells(1).Value = Nothing
-            targetRow.Cells(2).Value = Nothing
-            targetRow.Cells(3) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(3), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            targetRow.Cells(3).Value = False
-            targetRow.Cells(4) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS_EDIT.ID).Tag = Nothing
+            targetRow.Cells(COLS_EDIT.NAME).Value = Nothing
+            targetRow.Cells(COLS_EDIT.DESC).Value = Nothing
+            targetRow.Cells(COLS_EDIT.STATUS) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS_EDIT.STATUS), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS_EDIT.STATUS).Value = False
+            targetRow.Cells(COLS_EDIT.ISVA) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS_EDIT.ISVA), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
             ' New events default to VA in VA mode. Priority defaults to 10 in VA mode and 50
             ' otherwise.
-            targetRow.Cells(4).Value = _isVA
-            targetRow.Cells(5) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            targetRow.Cells(5).Value = False
-            targetRow.Cells(10) = New DataGridViewCheckBoxCell
-            CType(targetRow.Cells(10), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            targetRow.Cells(10).Value = False
-            targetRow.Cells(12) = New clsCustomComboBoxDGVCell(mdlMain.COMBO_OPS_EVENT_OVERRIDE, 1)
-            targetRow.Cells(11) = New CalendarCell(CalendarCell.CalendarCellFormat.TimeMS, True)
-            targetRow.Cells(11).Value = "00:00"
-            targetRow.Cells(9) = New NumericUpDownCell(1, 99, 0, 1, 1, "")
+            targetRow.Cells(COLS_EDIT.ISVA).Value = _isVA
+            targetRow.Cells(COLS_EDIT.EVAC) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS_EDIT.EVAC), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS_EDIT.EVAC).Value = False
+            targetRow.Cells(COLS_EDIT.STACK) = New DataGridViewCheckBoxCell
+            CType(targetRow.Cells(COLS_EDIT.STACK), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            targetRow.Cells(COLS_EDIT.STACK).Value = False
+            targetRow.Cells(COLS_EDIT.OVERRIDE) = New clsCustomComboBoxDGVCell(mdlMain.COMBO_OPS_EVENT_OVERRIDE, 1)
+            targetRow.Cells(COLS_EDIT.TIMEOUT) = New CalendarCell(CalendarCell.CalendarCellFormat.TimeMS, True)
+            targetRow.Cells(COLS_EDIT.TIMEOUT).Value = "00:00"
+            targetRow.Cells(COLS_EDIT.PRIO) = New NumericUpDownCell(1, 99, 0, 1, 1, "")
             If _isVA Then
-                targetRow.Cells(9).Value = 10
+                targetRow.Cells(COLS_EDIT.PRIO).Value = 10
             Else
-                targetRow.Cells(9).Value = 50
+                targetRow.Cells(COLS_EDIT.PRIO).Value = 50
             End If
             targetRow.DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
             frmEventEditDatagrid.dgvShowInfo.Rows.Insert(0, targetRow)
@@ -1212,23 +1211,23 @@ Public Class clsFormEventList : Implements IDisposable
             ' Resets the row in place instead of recreating it, so the custom cells and frozen
             ' state set in pAddRowAdd are kept.
             Dim targetRow As DataGridViewRow = frmEventEditDatagrid.dgvShowInfo.Rows(0)
-            targetRow.Cells(0).Value = ""
-            targetRow.Cells(0).Tag = Nothing
-            targetRow.Cells(1).Value = Nothing
-            targetRow.Cells(2).Value = Nothing
-            targetRow.Cells(3).Value = False
-            targetRow.Cells(4).Value = _isVA
-            targetRow.Cells(5).Value = False
-            targetRow.Cells(6).Value = ""
-            targetRow.Cells(7).Value = ""
-            targetRow.Cells(8).Value = ""
-            targetRow.Cells(10).Value = False
-            targetRow.Cells(12).Value = mdlMain.COMBO_OPS_EVENT_OVERRIDE(0)
-            targetRow.Cells(11).Value = "00:00"
+            targetRow.Cells(COLS_EDIT.ID).Value = ""
+            targetRow.Cells(COLS_EDIT.ID).Tag = Nothing
+            targetRow.Cells(COLS_EDIT.NAME).Value = Nothing
+            targetRow.Cells(COLS_EDIT.DESC).Value = Nothing
+            targetRow.Cells(COLS_EDIT.STATUS).Value = False
+            targetRow.Cells(COLS_EDIT.ISVA).Value = _isVA
+            targetRow.Cells(COLS_EDIT.EVAC).Value = False
+            targetRow.Cells(COLS_EDIT.CIN).Value = ""
+            targetRow.Cells(COLS_EDIT.COUT).Value = ""
+            targetRow.Cells(COLS_EDIT.ACTIONS).Value = ""
+            targetRow.Cells(COLS_EDIT.STACK).Value = False
+            targetRow.Cells(COLS_EDIT.OVERRIDE).Value = mdlMain.COMBO_OPS_EVENT_OVERRIDE(0)
+            targetRow.Cells(COLS_EDIT.TIMEOUT).Value = "00:00"
             If _isVA Then
-                targetRow.Cells(9).Value = 10
+                targetRow.Cells(COLS_EDIT.PRIO).Value = 10
             Else
-                targetRow.Cells(9).Value = 50
+                targetRow.Cells(COLS_EDIT.PRIO).Value = 50
             End If
 
         Catch ex As Exception
@@ -1276,7 +1275,7 @@ Public Class clsFormEventList : Implements IDisposable
             ElseIf CType(sender, ToolStripButton).Equals(btnReplaceEvent) Then
                 If frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count = 1 Then
 
-                    evId = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(0).Cells(0).Value)
+                    evId = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(0).Cells(COLS.ID).Value)
                 Else
                     Return
                 End If
@@ -1287,15 +1286,15 @@ Public Class clsFormEventList : Implements IDisposable
             ' The ID cell Tag is only set once the conditions editor has returned an event
             ' (pUpdateEditRowEvent) or a row has been duplicated. Without it, nothing is sent and
             ' the input-condition warning is shown.
-            If Not targetRow.Cells(0).Tag Is Nothing Then
+            If Not targetRow.Cells(COLS_EDIT.ID).Tag Is Nothing Then
                 ' Argument order is id, name, description, enabled, priority, override, stackable,
                 ' timeout, VA, evacuation, event object. The same order is used by the list-grid
                 ' calls in pCellEndEdit.
-                clsNEOcGUI.raiseAddEvent(evId, targetRow.Cells(1).Value, targetRow.Cells(2).Value, _
-                                         CBool(targetRow.Cells(3).Value), CStr(targetRow.Cells(9).Value), _
-                                         CStr(targetRow.Cells(12).Value), CBool(targetRow.Cells(10).Value), _
-                                         CStr(targetRow.Cells(11).Value), CBool(targetRow.Cells(4).Value), _
-                                         CBool(targetRow.Cells(5).Value), targetRow.Cells(0).Tag)
+                clsNEOcGUI.raiseAddEvent(evId, targetRow.Cells(COLS_EDIT.NAME).Value, targetRow.Cells(COLS_EDIT.DESC).Value, _
+                                         CBool(targetRow.Cells(COLS_EDIT.STATUS).Value), CStr(targetRow.Cells(COLS_EDIT.PRIO).Value), _
+                                         CStr(targetRow.Cells(COLS_EDIT.OVERRIDE).Value), CBool(targetRow.Cells(COLS_EDIT.STACK).Value), _
+                                         CStr(targetRow.Cells(COLS_EDIT.TIMEOUT).Value), CBool(targetRow.Cells(COLS_EDIT.ISVA).Value), _
+                                         CBool(targetRow.Cells(COLS_EDIT.EVAC).Value), targetRow.Cells(COLS_EDIT.ID).Tag)
             Else
                 clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorEventosCondicionEntrada, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
             End If
@@ -1319,13 +1318,13 @@ Public Class clsFormEventList : Implements IDisposable
             If frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count = 1 Then
                 Dim targetRow As DataGridViewRow = frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(0)
 
-                ' List row indexes are shifted by one from the new-row call below because of the
-                ' UID column. For example, name is cell 2 here and cell 1 there.
-                clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Condiciones, CStr(targetRow.Cells(0).Value), CStr(targetRow.Cells(2).Value), CStr(targetRow.Cells(3).Value), CBool(targetRow.Cells(4).Value), CBool(targetRow.Cells(5).Value), CBool(targetRow.Cells(6).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(13).Value), CStr(targetRow.Cells(11).Value), CStr(targetRow.Cells(12).Value), targetRow.Cells(0).Tag)
+                ' List rows are indexed by COLS and the new row below by COLS_EDIT, which has no
+                ' UID column.
+                clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Condiciones, CStr(targetRow.Cells(COLS.ID).Value), CStr(targetRow.Cells(COLS.NAME).Value), CStr(targetRow.Cells(COLS.DESC).Value), CBool(targetRow.Cells(COLS.STATUS).Value), CBool(targetRow.Cells(COLS.ISVA).Value), CBool(targetRow.Cells(COLS.EVAC).Value), CStr(targetRow.Cells(COLS.PRIO).Value), CStr(targetRow.Cells(COLS.OVERRIDE).Value), CStr(targetRow.Cells(COLS.STACK).Value), CStr(targetRow.Cells(COLS.TIMEOUT).Value), targetRow.Cells(COLS.ID).Tag)
             End If
         ElseIf CType(sender, ToolStripButton).Equals(btnEditNewEventConditions) Then
             Dim targetRow As DataGridViewRow = frmEventEditDatagrid.dgvShowInfo.Rows(0)
-            clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Condiciones, CStr(targetRow.Cells(0).Value), CStr(targetRow.Cells(1).Value), CStr(targetRow.Cells(2).Value), CBool(targetRow.Cells(3).Value), CBool(targetRow.Cells(4).Value), CBool(targetRow.Cells(5).Value), CStr(targetRow.Cells(9).Value), CStr(targetRow.Cells(12).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(11).Value), targetRow.Cells(0).Tag)
+            clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Condiciones, CStr(targetRow.Cells(COLS_EDIT.ID).Value), CStr(targetRow.Cells(COLS_EDIT.NAME).Value), CStr(targetRow.Cells(COLS_EDIT.DESC).Value), CBool(targetRow.Cells(COLS_EDIT.STATUS).Value), CBool(targetRow.Cells(COLS_EDIT.ISVA).Value), CBool(targetRow.Cells(COLS_EDIT.EVAC).Value), CStr(targetRow.Cells(COLS_EDIT.PRIO).Value), CStr(targetRow.Cells(COLS_EDIT.OVERRIDE).Value), CStr(targetRow.Cells(COLS_EDIT.STACK).Value), CStr(targetRow.Cells(COLS_EDIT.TIMEOUT).Value), targetRow.Cells(COLS_EDIT.ID).Tag)
         End If
 
     End Sub
@@ -1342,12 +1341,12 @@ Public Class clsFormEventList : Implements IDisposable
             If frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count = 1 Then
                 Dim targetRow As DataGridViewRow = frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(0)
 
-                clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Acciones, CStr(targetRow.Cells(0).Value), CStr(targetRow.Cells(2).Value), CStr(targetRow.Cells(3).Value), CBool(targetRow.Cells(4).Value), CBool(targetRow.Cells(5).Value), CBool(targetRow.Cells(6).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(13).Value), CStr(targetRow.Cells(11).Value), CStr(targetRow.Cells(12).Value), targetRow.Cells(0).Tag)
+                clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Acciones, CStr(targetRow.Cells(COLS.ID).Value), CStr(targetRow.Cells(COLS.NAME).Value), CStr(targetRow.Cells(COLS.DESC).Value), CBool(targetRow.Cells(COLS.STATUS).Value), CBool(targetRow.Cells(COLS.ISVA).Value), CBool(targetRow.Cells(COLS.EVAC).Value), CStr(targetRow.Cells(COLS.PRIO).Value), CStr(targetRow.Cells(COLS.OVERRIDE).Value), CStr(targetRow.Cells(COLS.STACK).Value), CStr(targetRow.Cells(COLS.TIMEOUT).Value), targetRow.Cells(COLS.ID).Tag)
             End If
         ElseIf CType(sender, ToolStripButton).Equals(btnEditNewEventActions) Then
             Dim targetRow As DataGridViewRow = frmEventEditDatagrid.dgvShowInfo.Rows(0)
 
-            clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Acciones, CStr(targetRow.Cells(0).Value), CStr(targetRow.Cells(1).Value), CStr(targetRow.Cells(2).Value), CBool(targetRow.Cells(3).Value), CBool(targetRow.Cells(4).Value), CBool(targetRow.Cells(5).Value), CStr(targetRow.Cells(9).Value), CStr(targetRow.Cells(12).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(11).Value), targetRow.Cells(0).Tag)
+            clsNEOcGUI.raiseEventEditStart(My.Resources.StringResources.Acciones, CStr(targetRow.Cells(COLS_EDIT.ID).Value), CStr(targetRow.Cells(COLS_EDIT.NAME).Value), CStr(targetRow.Cells(COLS_EDIT.DESC).Value), CBool(targetRow.Cells(COLS_EDIT.STATUS).Value), CBool(targetRow.Cells(COLS_EDIT.ISVA).Value), CBool(targetRow.Cells(COLS_EDIT.EVAC).Value), CStr(targetRow.Cells(COLS_EDIT.PRIO).Value), CStr(targetRow.Cells(COLS_EDIT.OVERRIDE).Value), CStr(targetRow.Cells(COLS_EDIT.STACK).Value), CStr(targetRow.Cells(COLS_EDIT.TIMEOUT).Value), targetRow.Cells(COLS_EDIT.ID).Tag)
 
 
         End If
@@ -1365,7 +1364,7 @@ Public Class clsFormEventList : Implements IDisposable
             ' Collects the ids of every selected row so they can be deleted in one request.
             Dim evIds(0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)) As String
             For idx As Integer = 0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)
-                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(0).Value)
+                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(COLS.ID).Value)
             Next
             clsNEOcGUI.raiseDeleteEvent(evIds)
             ' Clearing the selection and current cell afterwards disables the single-row buttons
@@ -1386,7 +1385,7 @@ Public Class clsFormEventList : Implements IDisposable
         If frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count >= 1 Then
             Dim evIds(0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)) As String
             For idx As Integer = 0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)
-                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(0).Value)
+                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(COLS.ID).Value)
             Next
             clsNEOcGUI.raiseEnableEvents(evIds, True)
         End If
@@ -1403,7 +1402,7 @@ Public Class clsFormEventList : Implements IDisposable
         If frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count >= 1 Then
             Dim evIds(0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)) As String
             For idx As Integer = 0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)
-                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(0).Value)
+                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(COLS.ID).Value)
             Next
             clsNEOcGUI.raiseEnableEvents(evIds, False)
         End If
@@ -1420,7 +1419,7 @@ Public Class clsFormEventList : Implements IDisposable
         If frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count >= 1 Then
             Dim evIds(0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)) As String
             For idx As Integer = 0 To (frmEventStatusListDatagrid.dgvShowInfo.SelectedRows.Count - 1)
-                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(0).Value)
+                evIds(idx) = CStr(frmEventStatusListDatagrid.dgvShowInfo.SelectedRows(idx).Cells(COLS.ID).Value)
             Next
 
             ' Matches on the localised menu text, so the item labels must stay equal to the Si and
@@ -1447,28 +1446,28 @@ Public Class clsFormEventList : Implements IDisposable
                 ' Takes the index of the one selected row now, since sorting or a refresh may have
                 ' moved it. The exactly-one check above keeps it from being -1.
                 _selectedRow = .SelectedRows(0).Index
-                Dim sourceName As String = CStr(.Rows(_selectedRow).Cells(2).Value)
-                Dim maxLength As Integer = CType(.Columns(2), DataGridViewTextBoxColumn).MaxInputLength
+                Dim sourceName As String = CStr(.Rows(_selectedRow).Cells(COLS.NAME).Value)
+                Dim maxLength As Integer = CType(.Columns(COLS.NAME), DataGridViewTextBoxColumn).MaxInputLength
 
 
                 ' The Tag holds the source event object. Copying it is what lets pAddEvent accept
                 ' the duplicated row without the conditions editor being opened first.
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(0).Tag = .Rows(_selectedRow).Cells(0).Tag
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(1).Value = sourceName
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(2).Value = .Rows(_selectedRow).Cells(3).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.ID).Tag = .Rows(_selectedRow).Cells(COLS.ID).Tag
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.NAME).Value = sourceName
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.DESC).Value = .Rows(_selectedRow).Cells(COLS.DESC).Value
                 ' The edit grid has no UID column, so from NAME onwards list cell n+1 feeds edit
                 ' cell n. For example, list PRIO (10) goes to edit PRIO (9) and list OVERRIDE (13)
                 ' goes to edit OVERRIDE (12).
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(4).Value = .Rows(_selectedRow).Cells(5).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(5).Value = .Rows(_selectedRow).Cells(6).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(6).Value = .Rows(_selectedRow).Cells(7).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(7).Value = .Rows(_selectedRow).Cells(8).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(8).Value = .Rows(_selectedRow).Cells(9).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(3).Value = .Rows(_selectedRow).Cells(4).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(9).Value = .Rows(_selectedRow).Cells(10).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(12).Value = .Rows(_selectedRow).Cells(13).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(10).Value = .Rows(_selectedRow).Cells(11).Value
-                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(11).Value = .Rows(_selectedRow).Cells(12).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.ISVA).Value = .Rows(_selectedRow).Cells(COLS.ISVA).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.EVAC).Value = .Rows(_selectedRow).Cells(COLS.EVAC).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.CIN).Value = .Rows(_selectedRow).Cells(COLS.CIN).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.COUT).Value = .Rows(_selectedRow).Cells(COLS.COUT).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.ACTIONS).Value = .Rows(_selectedRow).Cells(COLS.ACTIONS).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.STATUS).Value = .Rows(_selectedRow).Cells(COLS.STATUS).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.PRIO).Value = .Rows(_selectedRow).Cells(COLS.PRIO).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.OVERRIDE).Value = .Rows(_selectedRow).Cells(COLS.OVERRIDE).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.STACK).Value = .Rows(_selectedRow).Cells(COLS.STACK).Value
+                frmEventEditDatagrid.dgvShowInfo.Rows(0).Cells(COLS_EDIT.TIMEOUT).Value = .Rows(_selectedRow).Cells(COLS.TIMEOUT).Value
                 ' The flash runs on its own thread, so the click returns without waiting for it.
                 Dim myThread As New System.Threading.Thread(AddressOf pRowBlink)
                 myThread.Start()
@@ -1590,19 +1589,19 @@ Public Class clsFormEventList : Implements IDisposable
                                 ' Toggling VA on an existing event always resends it with
                                 ' evacuation off, so an event cannot stay evacuation once VA is
                                 ' cleared.
-                                clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(0).Value), targetRow.Cells(2).Value, targetRow.Cells(3).Value, CBool(targetRow.Cells(4).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(13).Value), CBool(targetRow.Cells(11).Value), CStr(targetRow.Cells(12).Value), CBool(targetRow.Cells(5).Value), False, targetRow.Cells(0).Tag)
+                                clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(COLS.ID).Value), targetRow.Cells(COLS.NAME).Value, targetRow.Cells(COLS.DESC).Value, CBool(targetRow.Cells(COLS.STATUS).Value), CStr(targetRow.Cells(COLS.PRIO).Value), CStr(targetRow.Cells(COLS.OVERRIDE).Value), CBool(targetRow.Cells(COLS.STACK).Value), CStr(targetRow.Cells(COLS.TIMEOUT).Value), CBool(targetRow.Cells(COLS.ISVA).Value), False, targetRow.Cells(COLS.ID).Tag)
                             ElseIf e.ColumnIndex = COLS.EVAC Then
                                 ' Checking evacuation forces VA on as well. Unchecking keeps the
                                 ' current VA value and clears evacuation.
                                 If CBool(targetRow.Cells.Item(COLS.EVAC).Value) Then
-                                    clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(0).Value), targetRow.Cells(2).Value, targetRow.Cells(3).Value, CBool(targetRow.Cells(4).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(13).Value), CBool(targetRow.Cells(11).Value), CStr(targetRow.Cells(12).Value), True, True, targetRow.Cells(0).Tag)
+                                    clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(COLS.ID).Value), targetRow.Cells(COLS.NAME).Value, targetRow.Cells(COLS.DESC).Value, CBool(targetRow.Cells(COLS.STATUS).Value), CStr(targetRow.Cells(COLS.PRIO).Value), CStr(targetRow.Cells(COLS.OVERRIDE).Value), CBool(targetRow.Cells(COLS.STACK).Value), CStr(targetRow.Cells(COLS.TIMEOUT).Value), True, True, targetRow.Cells(COLS.ID).Tag)
                                 Else
-                                    clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(0).Value), targetRow.Cells(2).Value, targetRow.Cells(3).Value, CBool(targetRow.Cells(4).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(13).Value), CBool(targetRow.Cells(11).Value), CStr(targetRow.Cells(12).Value), CBool(targetRow.Cells(5).Value), False, targetRow.Cells(0).Tag)
+                                    clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(COLS.ID).Value), targetRow.Cells(COLS.NAME).Value, targetRow.Cells(COLS.DESC).Value, CBool(targetRow.Cells(COLS.STATUS).Value), CStr(targetRow.Cells(COLS.PRIO).Value), CStr(targetRow.Cells(COLS.OVERRIDE).Value), CBool(targetRow.Cells(COLS.STACK).Value), CStr(targetRow.Cells(COLS.TIMEOUT).Value), CBool(targetRow.Cells(COLS.ISVA).Value), False, targetRow.Cells(COLS.ID).Tag)
                                 End If
                             Else
                                 ' Any other edited column resends the whole row with its current
                                 ' values, not just the changed cell.
-                                clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(0).Value), targetRow.Cells(2).Value, targetRow.Cells(3).Value, CBool(targetRow.Cells(4).Value), CStr(targetRow.Cells(10).Value), CStr(targetRow.Cells(13).Value), CBool(targetRow.Cells(11).Value), CStr(targetRow.Cells(12).Value), CBool(targetRow.Cells(5).Value), CBool(targetRow.Cells(6).Value), targetRow.Cells(0).Tag)
+                                clsNEOcGUI.raiseAddEvent(CStr(targetRow.Cells(COLS.ID).Value), targetRow.Cells(COLS.NAME).Value, targetRow.Cells(COLS.DESC).Value, CBool(targetRow.Cells(COLS.STATUS).Value), CStr(targetRow.Cells(COLS.PRIO).Value), CStr(targetRow.Cells(COLS.OVERRIDE).Value), CBool(targetRow.Cells(COLS.STACK).Value), CStr(targetRow.Cells(COLS.TIMEOUT).Value), CBool(targetRow.Cells(COLS.ISVA).Value), CBool(targetRow.Cells(COLS.EVAC).Value), targetRow.Cells(COLS.ID).Tag)
 
                             End If
                         End If
