@@ -437,7 +437,7 @@ Public Class clsFormConditionList
                         ' Collection.Contains looks the id up by key. The cell goes through CInt
                         ' before ToString, so a key written as "5" matches a cell holding "05" or
                         ' 5.
-                        If Not coIdCol.Contains(CInt(oDgvRow.Cells(0).Value).ToString) Then
+                        If Not coIdCol.Contains(CInt(oDgvRow.Cells(COLS.ID).Value).ToString) Then
                             frmConditionListDatagrid.dgvShowInfo.Rows.Remove(oDgvRow)
                         End If
                     Next
@@ -458,7 +458,7 @@ Public Class clsFormConditionList
             Me._sortingColumn = Me.frmConditionListDatagrid.dgvShowInfo.SortedColumn
             Me._sortDirection = Me.frmConditionListDatagrid.dgvShowInfo.SortOrder
             If Me._sortingColumn Is Nothing Then
-                Me._sortingColumn = frmConditionListDatagrid.dgvShowInfo.Columns(0)
+                Me._sortingColumn = frmConditionListDatagrid.dgvShowInfo.Columns(COLS.ID)
             End If
 
             If Me._sortDirection = Windows.Forms.SortOrder.None Then

@@ -481,7 +481,7 @@ Public Class clsFormEqEditor
         Dim isNewRow As Boolean = True
 
         For Each entry As DataGridViewRow In _frmEqBands.dgvShowInfo.Rows
-            If entry.Cells(0).Value = id Then
+            If entry.Cells(COLS_EQ.Id).Value = id Then
                 row = entry
                 isNewRow = False
                 Exit For

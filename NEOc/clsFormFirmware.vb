@@ -897,7 +897,7 @@ Public Class clsFormFirmware
                                                                  '' usamos la clave del equipo cómo identificado único, en el caso de no disponer de clave buscaremos equipos por IP,se actualizará la clave del equipo encontrado.
 
                                                                  '' se buscan equipos con el mismo DevId
-                                                                 If row.Cells(1).Value = discoveredDevice.key And discoveredDevice.key <> String.Empty Then
+                                                                 If row.Cells(COL_KEY).Value = discoveredDevice.key And discoveredDevice.key <> String.Empty Then
 
                                                                      fbFirstRowFound = True
 
@@ -1253,7 +1253,7 @@ Public Class clsFormFirmware
                     Next
 
                     '' obtenemos el tipo de dispositivo de fw seleccionado
-                    fwTargetCode = foGetFirmwareTypeFromDeviceType(_frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(0).Value)
+                    fwTargetCode = foGetFirmwareTypeFromDeviceType(_frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_TYPE).Value)
 
                     '' si el tipo de fw a enviar es de un master y se está tratando de cancelar
                     If fwTargetCode = FirmwareDevices.NeoMasterDevice And fwAction = FirmwareAction.Cancel Then
@@ -1361,13 +1361,13 @@ Public Class clsFormFirmware
             If _frmLiveDevices.dgvShowInfo.SelectedRows.Count > 1 Then
 
 
-                deviceKey = foGetFirmwareTypeFromDeviceType(_frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(0).Value)
+                deviceKey = foGetFirmwareTypeFromDeviceType(_frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_TYPE).Value)
 
                 ' Compares rows 1 to Count - 1 against row 0. With Count 3, the loop checks
                 ' indices 1 and 2.
                 For i As Integer = 2 To _frmLiveDevices.dgvShowInfo.SelectedRows.Count
 
-                    If deviceKey <> foGetFirmwareTypeFromDeviceType(_frmLiveDevices.dgvShowInfo.SelectedRows(i - 1).Cells(0).Value) Then
+                    If deviceKey <> foGetFirmwareTypeFromDeviceType(_frmLiveDevices.dgvShowInfo.SelectedRows(i - 1).Cells(COL_TYPE).Value) Then
 
                         fbCompatible = False
 

@@ -274,7 +274,7 @@ Public Class clsFormNEOadvanced
                         ' The collection is looked up by key. The ID goes through CInt first, so a
                         ' cell holding "07" matches the key "7". A non-numeric ID cell makes CInt
                         ' throw.
-                        If Not idCol.Contains(CInt(frmDatagrid.dgvShowInfo.Rows.Item(i).Cells(0).Value).ToString) Then
+                        If Not idCol.Contains(CInt(frmDatagrid.dgvShowInfo.Rows.Item(i).Cells(COLS.ID).Value).ToString) Then
                             frmDatagrid.dgvShowInfo.Rows.Remove(frmDatagrid.dgvShowInfo.Rows.Item(i))
                         End If
                     Next

@@ -430,9 +430,8 @@ Public Class clsFormNEOserialPorts
         Select Case e.ColumnIndex
 
             Case COLS.VALUE
-                ' Cell 0 is the ID column, so rows are told apart by parameter ID, not by
-                ' displayed name.
-                Select Case Dr.Cells(0).Value
+                ' Rows are told apart by parameter ID, not by displayed name.
+                Select Case Dr.Cells(COLS.ID).Value
                     Case SERIAL_PORT_PARAMS.SERIAL_PORT_PA_BAUDRATE,
                     SERIAL_PORT_PARAMS.SERIAL_PORT_PA_PARITY,
                     SERIAL_PORT_PARAMS.SERIAL_PORT_PA_STOP_BITS,
@@ -467,8 +466,8 @@ Public Class clsFormNEOserialPorts
         If e.Column.Index = COLS.ID Then
 
             ' IDs are compared as integers, so 10 sorts after 9 rather than before 2.
-            Dim id1 As Integer = CInt(frmDatagrid.dgvShowInfo.Item(0, e.RowIndex1).Value)
-            Dim id2 As Integer = CInt(frmDatagrid.dgvShowInfo.Item(0, e.RowIndex2).Value)
+            Dim id1 As Integer = CInt(frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex1).Value)
+            Dim id2 As Integer = CInt(frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex2).Value)
 
             If id1 > id2 Then
                 e.SortResult = 1

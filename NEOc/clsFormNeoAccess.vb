@@ -146,7 +146,7 @@ Public Class clsFormNeoAccess
                         If frmNeoAccessDatagrid.dgvShowInfo.Rows(i).Index > 0 Then
                             ' The id goes through CInt and back to text, so a cell holding "007"
                             ' is looked up as key "7".
-                            If Not idCol.Contains(CInt(frmNeoAccessDatagrid.dgvShowInfo.Rows(i).Cells(0).Value).ToString) Then
+                            If Not idCol.Contains(CInt(frmNeoAccessDatagrid.dgvShowInfo.Rows(i).Cells(COL_ID).Value).ToString) Then
                                 frmNeoAccessDatagrid.dgvShowInfo.Rows.Remove(frmNeoAccessDatagrid.dgvShowInfo.Rows(i))
                             End If
                         End If
@@ -280,7 +280,7 @@ Public Class clsFormNeoAccess
     Private Sub pAddRowAdd()
         Dim rowAdd = New DataGridViewRow()
         rowAdd.CreateCells(frmNeoAccessDatagrid.dgvShowInfo)
-        rowAdd.Cells(0).Value = ""
+        rowAdd.Cells(COL_ID).Value = ""
         rowAdd.DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
         frmNeoAccessDatagrid.dgvShowInfo.Rows.Add(rowAdd)
         frmNeoAccessDatagrid.rowAddPresent = True
@@ -321,7 +321,7 @@ Public Class clsFormNeoAccess
         ' Ids compare as integers, so 9 sorts before 10 instead of after it as text would. Every
         ' id cell must hold numeric text for CInt.
         If e.Column.Index = 0 Then
-            Dim r1 As Integer = CInt(frmNeoAccessDatagrid.dgvShowInfo(0, e.RowIndex1).Value), r2 As Integer = CInt(frmNeoAccessDatagrid.dgvShowInfo(0, e.RowIndex2).Value)
+            Dim r1 As Integer = CInt(frmNeoAccessDatagrid.dgvShowInfo(COL_ID, e.RowIndex1).Value), r2 As Integer = CInt(frmNeoAccessDatagrid.dgvShowInfo(COL_ID, e.RowIndex2).Value)
             If r1 > r2 Then
                 e.SortResult = 1
             ElseIf r2 > r1 Then

@@ -231,7 +231,7 @@ Public Class clsFormPttConfig
     Private Sub pAddRowAdd()
         Dim drw As New DataGridViewRow
         drw.CreateCells(frmDatagrid.dgvShowInfo)
-        drw.Cells(0).Value = ""
+        drw.Cells(COL_ID).Value = ""
         drw.DefaultCellStyle.BackColor = clsNEOcGUI.cBACKCOLOR_DGV_ROW_ADD
         frmDatagrid.dgvShowInfo.Rows.Add(drw)
         frmDatagrid.rowAddPresent = True

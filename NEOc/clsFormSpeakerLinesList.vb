@@ -327,7 +327,7 @@ Public Class clsFormSpeakerLinesList
                             row = .Rows(i)
                             ' Goes through CInt so the lookup key is the plain integer text, for
                             ' example "007" is looked up as "7".
-                            If Not idCol.Contains(CInt(row.Cells(0).Value).ToString()) Then
+                            If Not idCol.Contains(CInt(row.Cells(COLS.ID).Value).ToString()) Then
                                 .Rows.Remove(row)
                             End If
                         Next i
@@ -363,7 +363,7 @@ Public Class clsFormSpeakerLinesList
 
         ' Scan the list to see if the ID is already in.
         For Each row In frmSpeakerLinesDatagrid.dgvShowInfo.Rows
-            If row.Cells(0).Value = id Then
+            If row.Cells(COLS.ID).Value = id Then
                 newRow = False
                 Exit For
             End If
@@ -471,7 +471,7 @@ Public Class clsFormSpeakerLinesList
     Public Sub pUpdateLineStatusAndImpMeas(id As String, zMeasEnabled As Boolean, imp As String, impDev As String, lineStatus As String, colorStatus As System.Drawing.Color)
 
         For Each row As DataGridViewRow In frmSpeakerLinesDatagrid.dgvShowInfo.Rows
-            If row.Cells(0).Value = id Then
+            If row.Cells(COLS.ID).Value = id Then
                 ' The id is in the list. Update
                 If imp <> String.Empty Then
                     row.Cells(COLS.IMP).Value = imp
@@ -614,7 +614,7 @@ Public Class clsFormSpeakerLinesList
         Dim r As DataGridViewRow = frmSpeakerLinesDatagrid.dgvShowInfo.Rows(e.RowIndex)
 
         If r.Cells(e.ColumnIndex).GetType Is GetType(DataGridViewCheckBoxCell) Then
-            If r.Cells(0).Value IsNot Nothing Then
+            If r.Cells(COLS.ID).Value IsNot Nothing Then
                 If Not _needDataRefresh Then
                     frmSpeakerLinesDatagrid.dgvShowInfo.BeginEdit(False)
                 End If
@@ -733,7 +733,7 @@ Public Class clsFormSpeakerLinesList
                 Dim lineVect(-1) As String
                 For i As Integer = 0 To .SelectedRows.Count - 1
                     ReDim Preserve lineVect(i)
-                    lineVect(i) = .SelectedRows(i).Cells(0).Value
+                    lineVect(i) = .SelectedRows(i).Cells(COLS.ID).Value
                 Next 'of each selected row
 
                 clsNEOcGUI.raiseCalibrateSpeakerLinesImpedance(_showDeviceKey, lineVect)

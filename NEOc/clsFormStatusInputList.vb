@@ -408,7 +408,7 @@ Public Class clsFormStatusInputList : Implements IDisposable
                             If rowHdrIndex > 0 Then
                                 ' The ID is converted to Integer and back before the lookup, so an
                                 ' ID of "07" matches key "7". A non-numeric ID makes CInt throw.
-                                If idCol.Contains(CInt(.Rows(rowIndex).Cells(0).Value).ToString) = False Then
+                                If idCol.Contains(CInt(.Rows(rowIndex).Cells(COLS.ID).Value).ToString) = False Then
                                     .Rows.Remove(.Rows(rowIndex))
                                 End If
                             End If
@@ -510,15 +510,15 @@ Public Class clsFormStatusInputList : Implements IDisposable
         Dim iRow As DataGridViewRow = Nothing
         Dim agregar As Boolean = True
         For Each iRow In frmStatusInputsListDatagrid.dgvShowInfo.Rows
-            If iRow.Cells(0).Value = id Then : agregar = False : Exit For : End If
+            If iRow.Cells(COLS.ID).Value = id Then : agregar = False : Exit For : End If
         Next
         If agregar = True Then
             iRow = New System.Windows.Forms.DataGridViewRow
             iRow.CreateCells(frmStatusInputsListDatagrid.dgvShowInfo)
             ' Cells 4 to 6 are the ENABLE, SUPERVISION and NCMODE checkboxes.
-            CType(iRow.Cells(4), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            CType(iRow.Cells(5), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
-            CType(iRow.Cells(6), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            CType(iRow.Cells(COLS.ENABLE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            CType(iRow.Cells(COLS.SUPERVISION), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
+            CType(iRow.Cells(COLS.NCMODE), DataGridViewCheckBoxCell).FlatStyle = CHECKBOX_CELL_FLATSTYLE
 
         End If
         With iRow
@@ -566,7 +566,7 @@ Public Class clsFormStatusInputList : Implements IDisposable
     ''' </summary>
     Public Sub pSetEciStatus(id As String, status As String)
         For Each iRow As DataGridViewRow In frmStatusInputsListDatagrid.dgvShowInfo.Rows
-            If iRow.Cells(0).Value = id Then
+            If iRow.Cells(COLS.ID).Value = id Then
                 iRow.Cells(COLS.STATE).Value = status
                 Return
             End If
@@ -720,7 +720,7 @@ Public Class clsFormStatusInputList : Implements IDisposable
             Dim row As DataGridViewRow = .Rows(e.RowIndex)
 
             If (row.Cells(e.ColumnIndex).GetType() Is GetType(DataGridViewCheckBoxCell)) Then
-                If Not (row.Cells(0).Value Is Nothing) Then
+                If Not (row.Cells(COLS.ID).Value Is Nothing) Then
                     If _needDataRefresh = False Then .BeginEdit(False)
                 End If
             End If

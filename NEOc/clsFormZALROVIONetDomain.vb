@@ -566,7 +566,7 @@ Public Class clsFormZALROVIONetDomain
             'Field sort?
             Me._sortDirection = CType(Me.frmDomainDevicesDatagrid.dgvShowInfo.SortOrder, ComponentModel.ListSortDirection)
             'Default sort
-            If Me._sortingColumn Is Nothing Then Me._sortingColumn = Me.frmDomainDevicesDatagrid.dgvShowInfo.Columns(0)
+            If Me._sortingColumn Is Nothing Then Me._sortingColumn = Me.frmDomainDevicesDatagrid.dgvShowInfo.Columns(COLS_DEVICES.DEVICE_ID)
             If Me._sortDirection = SortOrder.None Then Me._sortDirection = ComponentModel.ListSortDirection.Descending
             Try
                 ' Only a stored 2 sorts descending. A stored 0 is replaced by 1 above, and 1 sorts

@@ -459,7 +459,7 @@ Public Class clsFormZalrovioMicsList
                         ' idCol must be keyed by the ID text, because Collection.Contains
                         ' tests keys, not items. CInt normalises the cell first, so "07" is
                         ' looked up as "7". A non-numeric ID cell makes CInt throw.
-                        If idCol.Contains(CInt(Me.frmListDatagrid.dgvShowInfo.Rows().Item(tmpIndex).Cells(0).Value).ToString()) = False Then
+                        If idCol.Contains(CInt(Me.frmListDatagrid.dgvShowInfo.Rows().Item(tmpIndex).Cells(COLS.ID).Value).ToString()) = False Then
                             Me.frmListDatagrid.dgvShowInfo.Rows.Remove(Me.frmListDatagrid.dgvShowInfo.Rows().Item(tmpIndex))
                         End If
                     Next
@@ -524,7 +524,7 @@ Public Class clsFormZalrovioMicsList
         For Each dgvRow As DataGridViewRow In Me.frmListDatagrid.dgvShowInfo.Rows
             ' Finds an existing row by the ID in the first cell. When IDs repeat, only the
             ' first match is updated. With no match, a new row is built and added at the end.
-            If dgvRow.Cells(0).Value = id Then
+            If dgvRow.Cells(COLS.ID).Value = id Then
                 dgvMicRow = dgvRow
                 isNew = False
                 Exit For

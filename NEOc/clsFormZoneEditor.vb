@@ -267,7 +267,7 @@ Public Class clsFormZoneEditor
                 ' Runs backwards because deselecting a row removes it from SelectedRows and shifts
                 ' the later indexes.
                 For j As Integer = _frmSystemItems.dgvShowInfo.SelectedRows.Count - 1 To 0 Step -1
-                    If _frmZoneItems.dgvShowInfo(0, i).Value = _frmSystemItems.dgvShowInfo.SelectedRows(j).Cells(0).Value Then
+                    If _frmZoneItems.dgvShowInfo(COLS.ID, i).Value = _frmSystemItems.dgvShowInfo.SelectedRows(j).Cells(COLS.ID).Value Then
                         _frmSystemItems.dgvShowInfo.SelectedRows(j).Selected = False
                     End If
                 Next
@@ -284,7 +284,7 @@ Public Class clsFormZoneEditor
             Next
 
             ' Keeps the zone grid ordered by ID after new rows are appended at the end.
-            _frmZoneItems.dgvShowInfo.Sort(_frmZoneItems.dgvShowInfo.Columns(0), ComponentModel.ListSortDirection.Ascending)
+            _frmZoneItems.dgvShowInfo.Sort(_frmZoneItems.dgvShowInfo.Columns(COLS.ID), ComponentModel.ListSortDirection.Ascending)
         End If
     End Sub
     Private Sub pButtonRemove()
@@ -303,7 +303,7 @@ Public Class clsFormZoneEditor
         For i As Integer = 0 To zoneItems.Length - 1
             ' Reads the IDs in the grid's current row order, including any sort the user applied
             ' by clicking a header.
-            zoneItems(i) = _frmZoneItems.dgvShowInfo.Rows(i).Cells(0).Value
+            zoneItems(i) = _frmZoneItems.dgvShowInfo.Rows(i).Cells(COLS.ID).Value
         Next
         Select Case _type
             Case My.Resources.StringResources.Canales

@@ -369,7 +369,7 @@ Public Class clsFormZoneGroupEditor
         _dgZoneList.frmZoneListDatagrid.dgvShowInfo.ReadOnly = True
         _dgZoneList.frmZoneListDatagrid.dgvShowInfo.MultiSelect = True
         ' Column 0 holds the zone id, and pButtonSelectZones reads it from there.
-        _dgZoneList.frmZoneListDatagrid.dgvShowInfo.Columns(0).HeaderText = My.Resources.StringResources.GruposIdDeZonas
+        _dgZoneList.frmZoneListDatagrid.dgvShowInfo.Columns(clsFormZoneList.COLS.ID).HeaderText = My.Resources.StringResources.GruposIdDeZonas
         _frmZoneGroupsEditor.SplitContainer2.Panel1.Controls.Add(_dgZoneList.frmZoneListDatagrid)
         _dgZoneList.frmZoneListDatagrid.Dock = DockStyle.Fill
         _dgZoneList.frmZoneListDatagrid.tsToolBar.Items.Clear()
@@ -593,7 +593,7 @@ Public Class clsFormZoneGroupEditor
     Private Sub pUpdateRowEditControls(ByRef row As DataGridViewRow, Optional col As Integer = -1)
         If (col = -1 Or col = 1) Then
             Dim c As Byte = COLS.ITEM_ID_LIST
-            Select Case row.Cells(1).Value
+            Select Case row.Cells(COLS.TYPE).Value
                 Case My.Resources.StringResources.GruposTodasLasZonas, My.Resources.StringResources.GruposTodosLosGrupos
                     row.Cells(c).ReadOnly = True
                     row.Cells(c).Style.ForeColor = Color.Transparent
@@ -632,7 +632,7 @@ Public Class clsFormZoneGroupEditor
         If (nSelZones > 0) Then
 
             For i = 0 To nSelZones - 1
-                newZones(i) = CType(_dgZoneList.frmZoneListDatagrid.dgvShowInfo.SelectedRows(i).Cells(0).Value, Byte)
+                newZones(i) = CType(_dgZoneList.frmZoneListDatagrid.dgvShowInfo.SelectedRows(i).Cells(clsFormZoneList.COLS.ID).Value, Byte)
             Next
         End If
         ' Sort comes before Distinct because Distinct keeps first occurrences in their order, so
@@ -660,7 +660,7 @@ Public Class clsFormZoneGroupEditor
         If (nSelGroups > 0) Then
 
             For i = 0 To nSelGroups - 1
-                newGroups(i) = CType(_dgGroupsList.frmDatagrid.dgvShowInfo.SelectedRows(i).Cells(0).Value, Byte)
+                newGroups(i) = CType(_dgGroupsList.frmDatagrid.dgvShowInfo.SelectedRows(i).Cells(COLS.ID).Value, Byte)
             Next
         End If
         Array.Sort(newGroups)
