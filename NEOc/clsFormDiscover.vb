@@ -153,7 +153,7 @@ Public Class clsFormDiscover
 
             ' Type (hidden)
             .Columns.Add(COL_TYPE, String.Empty)
-            .Columns(0).Visible = False
+            .Columns(COL_TYPE).Visible = False
 
             ' Key (hidden)
             .Columns.Add(COL_KEY, String.Empty)
@@ -221,7 +221,7 @@ Public Class clsFormDiscover
 
             ' Type (hidden)
             .Columns.Add(COL_TYPE, String.Empty)
-            .Columns(0).Visible = False
+            .Columns(COL_TYPE).Visible = False
 
             ' Key (hidden)
             .Columns.Add(COL_KEY, String.Empty)
@@ -932,7 +932,7 @@ Public Class clsFormDiscover
                                                              For Each row As DataGridViewRow In _frmLiveDevices.dgvShowInfo.Rows
 
                                                                  ' check if device already exists in the devices collection
-                                                                 If row.Cells(1).Value = discoveredDevice.key And discoveredDevice.key <> String.Empty Then
+                                                                 If row.Cells(COL_KEY).Value = discoveredDevice.key And discoveredDevice.key <> String.Empty Then
 
                                                                      ' Matched by key. The IP cell Tag is a sticky flag:
                                                                      ' once any reply arrives with ldadisc True it stays
@@ -1157,7 +1157,7 @@ Public Class clsFormDiscover
                                                                      End If
 
                                                                      ' set row values
-                                                                     .Cells(0).Value = discoveredDevice.type
+                                                                     .Cells(COL_TYPE).Value = discoveredDevice.type
                                                                      .Cells(COL_KEY).Value = discoveredDevice.key
                                                                      If discoveredDevice.key <> String.Empty Then
                                                                          ' Only keyed rows get a COL_KEY tag; keyless rows
@@ -1278,9 +1278,9 @@ Public Class clsFormDiscover
                 ' example, with 3 rows, removing index 2 leaves indexes 0 and 1 where they
                 ' were.
                 For i As Integer = (totRows - 1) To 0 Step -1
-                    ' Cell 1 is COL_KEY. The surviving keys decide below whether equipment
-                    ' updates an existing row or is appended.
-                    deleteRow = _frmProjectDevices.dgvShowInfo.Rows(i).Cells(1).Value
+                    ' The surviving keys decide below whether equipment updates an existing
+                    ' row or is appended.
+                    deleteRow = _frmProjectDevices.dgvShowInfo.Rows(i).Cells(COL_KEY).Value
                     ' if desn't exists any more -> then remove it from the datagrid
                     If General.Sistema Is Nothing OrElse General.Sistema.fbFreeKey(deleteRow) Then
                         ' previously not required -> to save checkings
@@ -1379,7 +1379,7 @@ Public Class clsFormDiscover
                         ' Exit For leaves pos at the matching row. The key is present because
                         ' projectDevices holds only keys read from this grid.
                         For pos = 0 To _frmProjectDevices.dgvShowInfo.RowCount - 1
-                            If _frmProjectDevices.dgvShowInfo.Rows(pos).Cells(1).Value = eq.Key Then Exit For
+                            If _frmProjectDevices.dgvShowInfo.Rows(pos).Cells(COL_KEY).Value = eq.Key Then Exit For
                         Next
 
                         ' update each row
@@ -1429,7 +1429,7 @@ Public Class clsFormDiscover
                 updateD = dd
 
                 For Each row As DataGridViewRow In _frmProjectDevices.dgvShowInfo.Rows
-                    If row.Index <> -1 AndAlso row.Cells(1).Value = updateD.key Then
+                    If row.Index <> -1 AndAlso row.Cells(COL_KEY).Value = updateD.key Then
                         sysDev = General.Sistema.getEquipment(updateD.key)
                         ' Live columns are filled only when connected is True, the equipment
                         ' is linked and its model code matches the reply. Any other case
@@ -1440,11 +1440,11 @@ Public Class clsFormDiscover
                                 row.Cells(COL_LASTSEEN).Value = Now.ToString(DateFormat & " HH:mm:ss", currentCulture)
                                 ' Literal indexes 7, 8 and 9 are COL_IP, COL_MAC and COL_FW,
                                 ' and must follow any change to the COL_ constants.
-                                row.Cells(8).Value = updateD.mac
-                                row.Cells(9).Value = updateD.versionFW
+                                row.Cells(COL_MAC).Value = updateD.mac
+                                row.Cells(COL_FW).Value = updateD.versionFW
                                 row.Cells(COL_SN).Value = updateD.serial
                                 ' Same sticky ldadisc flag as in the live grid.
-                                row.Cells(7).Tag = row.Cells(7).Tag Or updateD.ldadisc
+                                row.Cells(COL_IP).Tag = row.Cells(COL_IP).Tag Or updateD.ldadisc
                                 For Each cell As DataGridViewCell In row.Cells
                                     cell.Style.ForeColor = cBACKCOLOR_DGV_ROW_DISCOVER_LINKED_DEVICE
                                 Next
@@ -1453,8 +1453,8 @@ Public Class clsFormDiscover
                             End Try
                         Else
                             row.Cells(COL_LASTSEEN).Value = ""
-                            row.Cells(8).Value = ""
-                            row.Cells(9).Value = ""
+                            row.Cells(COL_MAC).Value = ""
+                            row.Cells(COL_FW).Value = ""
                             row.Cells(COL_SN).Value = ""
                             ' change device color row depending on disconnection status
                             For Each cell As DataGridViewCell In row.Cells
@@ -1531,33 +1531,33 @@ Public Class clsFormDiscover
         If _frmProjectDevices.dgvShowInfo.SelectedRows.Count > 0 And _frmLiveDevices.dgvShowInfo.SelectedRows.Count > 0 Then
 
             ' avoid device change when live and vinculated device type are different (mark as alert to the user)
-            If _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(5).Value = _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(5).Value Then
+            If _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_MODEL).Value = _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_MODEL).Value Then
 
-                If _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value <> _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value OrElse _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(7).Value <> _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(7).Value Then
-                    If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value <> String.Empty Then
+                If _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value <> _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value OrElse _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_IP).Value <> _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_IP).Value Then
+                    If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value <> String.Empty Then
 
                         ' create dev info
                         Dim info As New clsDiscover.sDISCOVERED_DEVICE
 
                         ' device info type
                         With _frmLiveDevices.dgvShowInfo.SelectedRows(0)
-                            info.type = .Cells(0).Value
-                            info.model = .Cells(5).Value
-                            info.ip = .Cells(7).Value
+                            info.type = .Cells(COL_TYPE).Value
+                            info.model = .Cells(COL_MODEL).Value
+                            info.ip = .Cells(COL_IP).Value
                             If info.ip.IndexOf("@") >= 0 Then
                                 info.ip = info.ip.Split("@")(0)
                             End If
-                            info.mac = .Cells(8).Value
-                            info.versionFW = .Cells(9).Value
-                            info.serial = .Cells(10).Value
-                            info.key = .Cells(1).Value
-                            info.description = .Cells(6).Value
-                            info.ACSIdir = .Cells(2).Value
-                            info.ACSIprio = .Cells(3).Value
+                            info.mac = .Cells(COL_MAC).Value
+                            info.versionFW = .Cells(COL_FW).Value
+                            info.serial = .Cells(COL_SN).Value
+                            info.key = .Cells(COL_KEY).Value
+                            info.description = .Cells(COL_DESC).Value
+                            info.ACSIdir = .Cells(COL_ACSIDIR).Value
+                            info.ACSIprio = .Cells(COL_ACSIPRIO).Value
                         End With
 
                         ' raise connect event
-                        Call raiseConnectLiveEquipment(info, _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value)
+                        Call raiseConnectLiveEquipment(info, _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value)
 
                     End If
 
@@ -1578,7 +1578,7 @@ Public Class clsFormDiscover
         If _frmProjectDevices.dgvShowInfo.SelectedRows.Count > 0 Then
             ' Detach needs only a project selection; pCheckAssignButtons decides when the
             ' button is enabled.
-            Call raiseDisconnectLiveEquipment(_frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value)
+            Call raiseDisconnectLiveEquipment(_frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value)
         End If
 
     End Sub
@@ -1597,19 +1597,19 @@ Public Class clsFormDiscover
             With _frmLiveDevices.dgvShowInfo
 
                 ' type
-                discoveredItem.type = .SelectedRows(0).Cells(0).Value
-                discoveredItem.model = fsGetInnerModelNamesFromScreenModelNames(.SelectedRows(0).Cells(5).Value)
-                discoveredItem.ip = .SelectedRows(0).Cells(7).Value
+                discoveredItem.type = .SelectedRows(0).Cells(COL_TYPE).Value
+                discoveredItem.model = fsGetInnerModelNamesFromScreenModelNames(.SelectedRows(0).Cells(COL_MODEL).Value)
+                discoveredItem.ip = .SelectedRows(0).Cells(COL_IP).Value
                 If discoveredItem.ip.IndexOf("@") >= 0 Then
                     discoveredItem.ip = discoveredItem.ip.Split("@")(0)
                 End If
-                discoveredItem.mac = .SelectedRows(0).Cells(8).Value
-                discoveredItem.versionFW = .SelectedRows(0).Cells(9).Value
-                discoveredItem.serial = .SelectedRows(0).Cells(10).Value
-                discoveredItem.key = .SelectedRows(0).Cells(1).Value
-                discoveredItem.description = .SelectedRows(0).Cells(6).Value
-                discoveredItem.ACSIdir = .SelectedRows(0).Cells(2).Value
-                discoveredItem.ACSIprio = .SelectedRows(0).Cells(3).Value
+                discoveredItem.mac = .SelectedRows(0).Cells(COL_MAC).Value
+                discoveredItem.versionFW = .SelectedRows(0).Cells(COL_FW).Value
+                discoveredItem.serial = .SelectedRows(0).Cells(COL_SN).Value
+                discoveredItem.key = .SelectedRows(0).Cells(COL_KEY).Value
+                discoveredItem.description = .SelectedRows(0).Cells(COL_DESC).Value
+                discoveredItem.ACSIdir = .SelectedRows(0).Cells(COL_ACSIDIR).Value
+                discoveredItem.ACSIprio = .SelectedRows(0).Cells(COL_ACSIPRIO).Value
 
             End With
 
@@ -1630,14 +1630,14 @@ Public Class clsFormDiscover
             With _frmProjectDevices.dgvShowInfo
 
                 ' identify device type to delete vap mic, MicMPS102Plus or vcc NEOs.
-                If .SelectedRows(0).Cells(0).Value = "vapdemic" OrElse
-                    .SelectedRows(0).Cells(0).Value = "vapmic" OrElse
-                    .SelectedRows(0).Cells(0).Value = "mpsmic" OrElse
-                    .SelectedRows(0).Cells(0).Value = "mpsmicplus" OrElse
-                    .SelectedRows(0).Cells(0).Value = "nexoacsi" Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "vapdemic" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "vapmic" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "mpsmic" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "mpsmicplus" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "nexoacsi" Then
 
                     ' if using micDevices.
-                    Dim selectedRowsInfo As String = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(7).Value
+                    Dim selectedRowsInfo As String = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_IP).Value
 
                     ' if vapmic and mpsmic but not VAP1DE.
                     If selectedRowsInfo.IndexOf("@") >= 0 Then
@@ -1653,7 +1653,7 @@ Public Class clsFormDiscover
                 Else
 
                     ' raise event delete selected by user.
-                    Call raiseRemoveEquipment(.SelectedRows(0).Cells(1).Value)
+                    Call raiseRemoveEquipment(.SelectedRows(0).Cells(COL_KEY).Value)
 
                 End If
 
@@ -1677,14 +1677,14 @@ Public Class clsFormDiscover
             With _frmLiveDevices.dgvShowInfo
 
                 ' validate first
-                If .SelectedRows(0).Cells(0).Value = "neomaster" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neoextension" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neomasterplus" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neoextensionplus" OrElse
-                    (.SelectedRows(0).Cells(5).Tag IsNot Nothing AndAlso .SelectedRows(0).Cells(5).Tag = 2) Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus" OrElse
+                    (.SelectedRows(0).Cells(COL_MODEL).Tag IsNot Nothing AndAlso .SelectedRows(0).Cells(COL_MODEL).Tag = 2) Then
 
                     ' send identify event
-                    Call raiseIdentifyDevice(.SelectedRows(0).Cells(8).Value, .SelectedRows(0).Cells(7).Value)
+                    Call raiseIdentifyDevice(.SelectedRows(0).Cells(COL_MAC).Value, .SelectedRows(0).Cells(COL_IP).Value)
 
                 End If
 
@@ -1714,13 +1714,13 @@ Public Class clsFormDiscover
             With _frmLiveDevices.dgvShowInfo
 
                 ' validate first
-                If .SelectedRows(0).Cells(0).Value = "neomaster" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neoextension" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neomasterplus" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neoextensionplus" Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus" Then
 
                     ' send IP change event
-                    Call raiseChangeDeviceIP(.SelectedRows(0).Cells(8).Value, .SelectedRows(0).Cells(7).Value, tbxChangeIP.Text)
+                    Call raiseChangeDeviceIP(.SelectedRows(0).Cells(COL_MAC).Value, .SelectedRows(0).Cells(COL_IP).Value, tbxChangeIP.Text)
 
                 End If
 
@@ -1741,13 +1741,13 @@ Public Class clsFormDiscover
             With _frmLiveDevices.dgvShowInfo
 
                 ' validate first
-                If .SelectedRows(0).Cells(0).Value = "neomaster" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neoextension" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neomasterplus" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neoextensionplus" Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus" Then
 
                     ' send factory reset event
-                    Call raiseDiscoverFactoryReset(.SelectedRows(0).Cells(8).Value, .SelectedRows(0).Cells(7).Value)
+                    Call raiseDiscoverFactoryReset(.SelectedRows(0).Cells(COL_MAC).Value, .SelectedRows(0).Cells(COL_IP).Value)
 
                 End If
 
@@ -1764,11 +1764,11 @@ Public Class clsFormDiscover
             With _frmLiveDevices.dgvShowInfo
 
                 ' validate first
-                If .SelectedRows(0).Cells(0).Value = "neoextension" OrElse
-                    .SelectedRows(0).Cells(0).Value = "neoextensionplus" Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension" OrElse
+                    .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus" Then
 
                     ' Only the IP cell is passed to identify the extension.
-                    Call raiseUnlinkExtension(.SelectedRows(0).Cells(7).Value)
+                    Call raiseUnlinkExtension(.SelectedRows(0).Cells(COL_IP).Value)
 
                 End If
 
@@ -1967,9 +1967,9 @@ Public Class clsFormDiscover
                 Dim isMasterOrExtension As Boolean = True
 
                 ' check for known equipment
-                If (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neomaster") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neoextension") OrElse
-                    (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neomasterplus") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neoextensionplus") OrElse
-                    (.SelectedRows(0).Cells(5).Tag IsNot Nothing AndAlso .SelectedRows(0).Cells(5).Tag = 2) Then
+                If (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension") OrElse
+                    (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus") OrElse
+                    (.SelectedRows(0).Cells(COL_MODEL).Tag IsNot Nothing AndAlso .SelectedRows(0).Cells(COL_MODEL).Tag = 2) Then
                     ' Same rule as mnuIdentifyMouseClick: NEO types, or an ZALROVIO version tag of
                     ' 2.
                     btnIdentify.Enabled = True
@@ -1978,7 +1978,7 @@ Public Class clsFormDiscover
                     btnIdentify.Enabled = False
                 End If
 
-                If (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neomaster") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neoextension") Then
+                If (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension") Then
                     ' Factory reset is enabled only for non-Plus masters and extensions, and
                     ' only with DEV_Conf permission.
                     btnFactoryReset.Enabled = currentProfile.fbGetPermission(clsUserProfile.appPermissions.DEV_Conf)
@@ -1986,7 +1986,7 @@ Public Class clsFormDiscover
                     btnFactoryReset.Enabled = False
                 End If
 
-                If .SelectedRows(0).Cells(0).Value = "neomaster" OrElse .SelectedRows(0).Cells(0).Value = "neomasterplus" Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster" OrElse .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus" Then
                     ' Import is enabled for masters, Plus or not, matching the type check in
                     ' hBtnImportSystemMouseClick.
                     btnImportSystem.Enabled = True
@@ -1994,7 +1994,7 @@ Public Class clsFormDiscover
                     btnImportSystem.Enabled = False
                 End If
 
-                If .SelectedRows(0).Cells(0).Value = "neoextension" OrElse .SelectedRows(0).Cells(0).Value = "neoextensionplus" Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension" OrElse .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus" Then
                     ' Unlink is enabled for extensions here and forced off below when DEV_Conf
                     ' is missing.
                     btnUnlink.Enabled = True
@@ -2008,10 +2008,10 @@ Public Class clsFormDiscover
                     ' setup change IP buttons
                     If isMasterOrExtension Then
 
-                        If .SelectedRows(0).Cells(0).Value = "neomaster" OrElse
-                            .SelectedRows(0).Cells(0).Value = "neoextension" OrElse
-                            .SelectedRows(0).Cells(0).Value = "neomasterplus" OrElse
-                            .SelectedRows(0).Cells(0).Value = "neoextensionplus" Then
+                        If .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster" OrElse
+                            .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension" OrElse
+                            .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus" OrElse
+                            .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus" Then
                             ' Enabling the box first lets tbxChangeIPTextChange paint it by
                             ' validity instead of the disabled colour. The next line then sets
                             ' btnChangeIP to True.
@@ -2033,9 +2033,9 @@ Public Class clsFormDiscover
                     End If
 
                     ' setup add device button
-                    If (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neomaster") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neomasterplus") OrElse
-                        (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neoextension") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(0).Value = "neoextensionplus") OrElse
-                        .SelectedRows(0).Cells(5).Tag IsNot Nothing Then
+                    If (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus") OrElse
+                        (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neoextension") OrElse (isMasterOrExtension AndAlso .SelectedRows(0).Cells(COL_TYPE).Value = "neoextensionplus") OrElse
+                        .SelectedRows(0).Cells(COL_MODEL).Tag IsNot Nothing Then
                         ' Add is allowed for NEO types and for any row that carries a model
                         ' tag.
                         btnAddDiscovered.Enabled = True
@@ -2166,21 +2166,21 @@ Public Class clsFormDiscover
         If _frmLiveDevices.dgvShowInfo.SelectedRows.Count = 1 And _frmProjectDevices.dgvShowInfo.SelectedRows.Count = 1 Then
 
             ' do not allow to assign if selected devices (both) are VCC or VCC NEOs 
-            If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(5).Value <> STR_SCREEN_SYS_MIC_E And
-            _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(5).Value <> STR_SCREEN_SYS_MIC_PA And
-            _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(5).Value <> STR_SCREEN_SYS_VCC Then
+            If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_MODEL).Value <> STR_SCREEN_SYS_MIC_E And
+            _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_MODEL).Value <> STR_SCREEN_SYS_MIC_PA And
+            _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_MODEL).Value <> STR_SCREEN_SYS_VCC Then
 
                 ' avoid device change when live and vinculated device type are different (mark as alert to the user)
-                If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(5).Value = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(5).Value Then
+                If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_MODEL).Value = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_MODEL).Value Then
 
-                    If fvCheckNeoDescriptions(_frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(6).Value, _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(6).Value) Then
+                    If fvCheckNeoDescriptions(_frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_DESC).Value, _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_DESC).Value) Then
 
                         ' Keyless live rows can never be attached or detached.
-                        If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value <> String.Empty Then
+                        If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value <> String.Empty Then
 
                             ' if key and IP is the same and key is linked -> then is assigned --> set
-                            If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(1).Value AndAlso
-                         _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(7).Value = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(7).Value Then
+                            If _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_KEY).Value AndAlso
+                         _frmLiveDevices.dgvShowInfo.SelectedRows(0).Cells(COL_IP).Value = _frmProjectDevices.dgvShowInfo.SelectedRows(0).Cells(COL_IP).Value Then
 
                                 ' activate revert button
                                 activateDetachBtn = True
@@ -2258,22 +2258,22 @@ Public Class clsFormDiscover
             ' insert device based on selected live devices datagrid item
             With _frmLiveDevices.dgvShowInfo
 
-                If .SelectedRows(0).Cells(0).Value = "neomaster" OrElse .SelectedRows(0).Cells(0).Value = "neomasterplus" Then
+                If .SelectedRows(0).Cells(COL_TYPE).Value = "neomaster" OrElse .SelectedRows(0).Cells(COL_TYPE).Value = "neomasterplus" Then
 
                     ' type
-                    discoveredItem.type = .SelectedRows(0).Cells(0).Value
-                    discoveredItem.model = fsGetInnerModelNamesFromScreenModelNames(.SelectedRows(0).Cells(5).Value)
-                    discoveredItem.ip = .SelectedRows(0).Cells(7).Value
+                    discoveredItem.type = .SelectedRows(0).Cells(COL_TYPE).Value
+                    discoveredItem.model = fsGetInnerModelNamesFromScreenModelNames(.SelectedRows(0).Cells(COL_MODEL).Value)
+                    discoveredItem.ip = .SelectedRows(0).Cells(COL_IP).Value
                     If discoveredItem.ip.IndexOf("@") >= 0 Then
                         discoveredItem.ip = discoveredItem.ip.Split("@")(0)
                     End If
-                    discoveredItem.mac = .SelectedRows(0).Cells(8).Value
-                    discoveredItem.versionFW = .SelectedRows(0).Cells(9).Value
-                    discoveredItem.serial = .SelectedRows(0).Cells(10).Value
-                    discoveredItem.key = .SelectedRows(0).Cells(1).Value
-                    discoveredItem.description = .SelectedRows(0).Cells(6).Value
-                    discoveredItem.ACSIdir = .SelectedRows(0).Cells(2).Value
-                    discoveredItem.ACSIprio = .SelectedRows(0).Cells(3).Value
+                    discoveredItem.mac = .SelectedRows(0).Cells(COL_MAC).Value
+                    discoveredItem.versionFW = .SelectedRows(0).Cells(COL_FW).Value
+                    discoveredItem.serial = .SelectedRows(0).Cells(COL_SN).Value
+                    discoveredItem.key = .SelectedRows(0).Cells(COL_KEY).Value
+                    discoveredItem.description = .SelectedRows(0).Cells(COL_DESC).Value
+                    discoveredItem.ACSIdir = .SelectedRows(0).Cells(COL_ACSIDIR).Value
+                    discoveredItem.ACSIprio = .SelectedRows(0).Cells(COL_ACSIPRIO).Value
 
                     ' raise event
                     Call raiseImportSystemFromDevice(discoveredItem)
