@@ -57,9 +57,8 @@ Public Class clsFormZoneList
 
     ''' <summary>
     ''' Column indexes of the main grid. They must match the order in which the constructor adds the
-    ''' columns, because cells are reached both through this enum and through bare numbers such as
-    ''' Cells(13). Inserting or moving a column shifts every index after it, and both kinds of
-    ''' access would then point at the wrong cell.
+    ''' columns, because cells are reached through this enum. Inserting or moving a column shifts
+    ''' every index after it, and the enum would then point at the wrong cell.
     ''' </summary>
     Friend Enum COLS
             ID = 0
@@ -1117,7 +1116,7 @@ Public Class clsFormZoneList
             If Not frmZoneListDatagrid.dgvShowInfo.IsCurrentCellInEditMode Then
                 _sortingColumn = frmZoneListDatagrid.dgvShowInfo.SortedColumn
                 _sortDirection = frmZoneListDatagrid.dgvShowInfo.SortOrder
-                If _sortingColumn Is Nothing Then _sortingColumn = frmZoneListDatagrid.dgvShowInfo.Columns(0)
+                If _sortingColumn Is Nothing Then _sortingColumn = frmZoneListDatagrid.dgvShowInfo.Columns(COLS.ID)
                 ' SortOrder.None occurs when no column has been sorted yet.
                 If _sortDirection = SortOrder.None Then _sortDirection = SortOrder.Ascending
                 Dim dir As ListSortDirection
@@ -1140,7 +1139,7 @@ Public Class clsFormZoneList
             If Not frmAudioMsgBackup.dgvShowInfo.IsCurrentCellInEditMode Then
                 _sortingColumnMsgBkp = frmAudioMsgBackup.dgvShowInfo.SortedColumn
                 _sortDirectionMsgBkp = frmAudioMsgBackup.dgvShowInfo.SortOrder
-                If _sortingColumnMsgBkp Is Nothing Then _sortingColumnMsgBkp = frmAudioMsgBackup.dgvShowInfo.Columns(0)
+                If _sortingColumnMsgBkp Is Nothing Then _sortingColumnMsgBkp = frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.ID)
                 If _sortDirectionMsgBkp = SortOrder.None Then _sortDirectionMsgBkp = SortOrder.Ascending
                 Dim dir As ListSortDirection
                 If _sortDirectionMsgBkp = SortOrder.Descending Then
@@ -1251,7 +1250,7 @@ Public Class clsFormZoneList
         ' unique within the grid.
         For Each r As DataGridViewRow In frmZoneListDatagrid.dgvShowInfo.Rows
 
-            If r.Cells(0).Value = strID Then
+            If r.Cells(COLS.ID).Value = strID Then
                 dgvRow = r
                 addNewRow = False
                 If isCellEditing And frmZoneListDatagrid.dgvShowInfo.CurrentCell IsNot Nothing Then
@@ -1272,97 +1271,97 @@ Public Class clsFormZoneList
             ' only when the row is created. A row that already exists keeps the range it was made
             ' with, even after pShowList fetches new limits. Such a row is only rebuilt when the
             ' item type changes and the list is cleared.
-            CType(dgvRow.Cells(13), NumericUpDownCell).pSetParams(_minGain, _maxGain, 0, 1, 0,
+            CType(dgvRow.Cells(COLS.GAIN), NumericUpDownCell).pSetParams(_minGain, _maxGain, 0, 1, 0,
                                                                 My.Resources.StringResources.DecibeliosAbr)
 
-            CType(dgvRow.Cells(12), NumericUpDownCell).pSetParams(_minGain, _maxGain, 0, 1, 0,
+            CType(dgvRow.Cells(COLS.GAIN_OUTPUT), NumericUpDownCell).pSetParams(_minGain, _maxGain, 0, 1, 0,
                                                                 My.Resources.StringResources.DecibeliosAbr)
 
-            CType(dgvRow.Cells(16), NumericUpDownCell).pSetParams(_minGain, _maxGain, 0, 1, 0,
+            CType(dgvRow.Cells(COLS.GAIN_VA), NumericUpDownCell).pSetParams(_minGain, _maxGain, 0, 1, 0,
                                                                 My.Resources.StringResources.DecibeliosAbr)
         End If
 
         With dgvRow
 
-            .Cells(0).Value = strID
+            .Cells(COLS.ID).Value = strID
 
             If isEM Then
-                .Cells(1).Value = "EVAC"
+                .Cells(COLS.VA).Value = "EVAC"
             ElseIf isAL Then
-                .Cells(1).Value = "ALERT"
+                .Cells(COLS.VA).Value = "ALERT"
             Else
-                .Cells(1).Value = String.Empty
+                .Cells(COLS.VA).Value = String.Empty
             End If
-            .Cells(2).Value = device ' Dispositivo
-            .Cells(3).Value = type ' Tipo
-            .Cells(4).Value = name ' Nombre
-            .Cells(5).Value = description ' Descripcion
-            .Cells(6).Value = zone ' Zona
-            .Cells(7).Value = numChs ' Canales de salida de amplificacion asociados
-            .Cells(8).Value = disarm ' Salida de zona desarmada
-            .Cells(9).Value = status ' Estado de la zona
-            .Cells(10).Value = gainZone  ' Volumen Zona
-            .Cells(11).Value = muteZone ' Mute Zona
-            .Cells(12).Value = gainOutput ' Volumen Salida
-            .Cells(13).Value = gain ' Volumen General -----------------------------
-            .Cells(15).Value = useGainVA ' Usar gain VA
+            .Cells(COLS.DEVICE).Value = device ' Dispositivo
+            .Cells(COLS.TYPE).Value = type ' Tipo
+            .Cells(COLS.NAME).Value = name ' Nombre
+            .Cells(COLS.DESC).Value = description ' Descripcion
+            .Cells(COLS.ZONE).Value = zone ' Zona
+            .Cells(COLS.NUM_CHS).Value = numChs ' Canales de salida de amplificacion asociados
+            .Cells(COLS.DIS).Value = disarm ' Salida de zona desarmada
+            .Cells(COLS.STATUS).Value = status ' Estado de la zona
+            .Cells(COLS.GAIN_ZONE).Value = gainZone  ' Volumen Zona
+            .Cells(COLS.MUTE_ZONE).Value = muteZone ' Mute Zona
+            .Cells(COLS.GAIN_OUTPUT).Value = gainOutput ' Volumen Salida
+            .Cells(COLS.GAIN).Value = gain ' Volumen General -----------------------------
+            .Cells(COLS.USE_GAIN_VA).Value = useGainVA ' Usar gain VA
             ' The VA gain cell is blanked while the override is not in use, so a value is only
             ' shown when it applies.
             If useGainVA Then
-                .Cells(16).Value = gainVA ' Volumen VA override
+                .Cells(COLS.GAIN_VA).Value = gainVA ' Volumen VA override
             Else
-                .Cells(16).Value = String.Empty ' Volumen VA override readonly
+                .Cells(COLS.GAIN_VA).Value = String.Empty ' Volumen VA override readonly
             End If
             ' The level cell is only filled when empty, so a reading written by pUpdateItemLevel
             ' is not wiped by the next list refresh.
-            If .Cells(17).Value Is Nothing Then .Cells(17).Value = String.Empty
-            .Cells(14).Value = mute ' Mute
-            .Cells(18).Value = lse ' LSE
-            .Cells(19).Value = loud ' Loudness
-            .Cells(20).Value = eq ' Ecualizador
-            .Cells(21).Value = ampSup ' Supervision de amplificadores
-            .Cells(26).Value = override ' Override
-            .Cells(27).Value = source ' Fuente
+            If .Cells(COLS.LEVEL).Value Is Nothing Then .Cells(COLS.LEVEL).Value = String.Empty
+            .Cells(COLS.MUTE).Value = mute ' Mute
+            .Cells(COLS.LSE).Value = lse ' LSE
+            .Cells(COLS.LOUD).Value = loud ' Loudness
+            .Cells(COLS.EQ).Value = eq ' Ecualizador
+            .Cells(COLS.ENABLE_AMP_CH_SUP).Value = ampSup ' Supervision de amplificadores
+            .Cells(COLS.OVERRIDE).Value = override ' Override
+            .Cells(COLS.SOURCE).Value = source ' Fuente
 
             ' Spare channel, filter and spare-active cells are only written in the output channel
             ' view. In other views these columns are hidden and keep whatever they held before.
             If _isChOut Then
-                .Cells(23).Value = isSpareCh ' Salida de canal de reserva
+                .Cells(COLS.IS_SPARE_CH).Value = isSpareCh ' Salida de canal de reserva
 
                 ' Celda de filtro
                 If Sistema.WorkMode = Sys.WorkingMode.Online Then
                     If flt Then
-                        .Cells(22).Value = My.Resources.StringResources.FLT
+                        .Cells(COLS.FLT_STATUS).Value = My.Resources.StringResources.FLT
                     Else
-                        .Cells(22).Value = My.Resources.StringResources.Ok
+                        .Cells(COLS.FLT_STATUS).Value = My.Resources.StringResources.Ok
                     End If
                 Else
                     ' Outside master work mode the filter state is left blank.
-                    .Cells(22).Value = String.Empty
+                    .Cells(COLS.FLT_STATUS).Value = String.Empty
                 End If
 
-                .Cells(25).Value = spareActive ' Canal de reserva activo
+                .Cells(COLS.SPARE_ACTIVE).Value = spareActive ' Canal de reserva activo
 
                 ' Canal de reserva
                 If isSpareCh Then
                     ' A spare channel cannot itself have a spare, so its selection is blanked.
-                    .Cells(24).Value = ""
+                    .Cells(COLS.SPARE_CH).Value = ""
                 Else
-                    .Cells(24).Value = spare_ch
+                    .Cells(COLS.SPARE_CH).Value = spare_ch
                 End If
             End If
 
             ' Any unit already in the text is stripped before one is appended, so "120 KB" and
             ' "120" both become "120 KB", while an empty size gives just " KB". The SIZE sort
             ' handler relies on this "number KB" shape.
-            .Cells(28).Value = size.Replace(My.Resources.StringResources.KB, String.Empty).Trim & " " & My.Resources.StringResources.KB ' Tamaño
-            .Cells(29).Value = duration ' Duracion
-            .Cells(30).Value = sRate ' Frecuencia de muestreo
+            .Cells(COLS.SIZE).Value = size.Replace(My.Resources.StringResources.KB, String.Empty).Trim & " " & My.Resources.StringResources.KB ' Tamaño
+            .Cells(COLS.DURATION).Value = duration ' Duracion
+            .Cells(COLS.SRATE).Value = sRate ' Frecuencia de muestreo
 
             ' Activar o desactivar supervision EQ, Loud y LSE si se trata de una zona conectada por VRoute (isZoneChIn)
-            .Cells(18).Tag = Not isZoneChIn ' LSE
-            .Cells(19).Tag = Not isZoneChIn ' Loudness
-            .Cells(20).Tag = Not isZoneChIn ' Eq
+            .Cells(COLS.LSE).Tag = Not isZoneChIn ' LSE
+            .Cells(COLS.LOUD).Tag = Not isZoneChIn ' Loudness
+            .Cells(COLS.EQ).Tag = Not isZoneChIn ' Eq
 
             ' Estilos de fila
             If disable Then
@@ -1437,9 +1436,9 @@ Public Class clsFormZoneList
                 End If
 
                 If extOff Then
-                    .Cells(21).ReadOnly = True
-                    .Cells(23).ReadOnly = True
-                    .Cells(24).ReadOnly = True
+                    .Cells(COLS.ENABLE_AMP_CH_SUP).ReadOnly = True
+                    .Cells(COLS.IS_SPARE_CH).ReadOnly = True
+                    .Cells(COLS.SPARE_CH).ReadOnly = True
                 End If
 
             End If
@@ -1505,7 +1504,7 @@ Public Class clsFormZoneList
 
         For Each r As DataGridViewRow In frmAudioMsgBackup.dgvShowInfo.Rows
 
-            If r.Cells(0).Value = strID Then
+            If r.Cells(COLS_MSGS.ID).Value = strID Then
                 dgvRow = r
                 addNewRow = False
                 If isCellEditing And frmAudioMsgBackup.dgvShowInfo.CurrentCell IsNot Nothing Then
@@ -1525,20 +1524,20 @@ Public Class clsFormZoneList
 
         With dgvRow
 
-            .Cells(0).Value = strID
+            .Cells(COLS_MSGS.ID).Value = strID
             If isEM Then
-                .Cells(1).Value = "EVAC"
+                .Cells(COLS_MSGS.VA).Value = "EVAC"
             ElseIf isAL Then
-                .Cells(1).Value = "ALERT"
+                .Cells(COLS_MSGS.VA).Value = "ALERT"
             Else
-                .Cells(1).Value = String.Empty
+                .Cells(COLS_MSGS.VA).Value = String.Empty
             End If
-            .Cells(2).Value = [name] ' Nombre
-            .Cells(3).Value = description ' Descripcion
-            .Cells(4).Value = size.Replace(My.Resources.StringResources.KB, String.Empty).Trim & " " &
+            .Cells(COLS_MSGS.NAME).Value = [name] ' Nombre
+            .Cells(COLS_MSGS.DESC).Value = description ' Descripcion
+            .Cells(COLS_MSGS.SIZE).Value = size.Replace(My.Resources.StringResources.KB, String.Empty).Trim & " " &
                                    My.Resources.StringResources.KB ' Tamaño
-            .Cells(5).Value = duration ' Duracion
-            .Cells(6).Value = sRate ' Frecuencia de muestreo
+            .Cells(COLS_MSGS.DURATION).Value = duration ' Duracion
+            .Cells(COLS_MSGS.SRATE).Value = sRate ' Frecuencia de muestreo
 
             If .ReadOnly Then .ReadOnly = False
 
@@ -1573,8 +1572,8 @@ Public Class clsFormZoneList
 
                 If Not level = String.Empty Then level = level & " " & My.Resources.StringResources.DecibeliosAbr
 
-                If r.Cells(17).Value <> level Then
-                    r.Cells(17).Value = level
+                If r.Cells(COLS.LEVEL).Value <> level Then
+                    r.Cells(COLS.LEVEL).Value = level
                 End If
 
                 Exit Sub
@@ -1589,8 +1588,8 @@ Public Class clsFormZoneList
     ''' </summary>
     Public Sub pUpdateZonesStatus(ByVal id As String, ByVal status As String)
         For Each r As DataGridViewRow In frmZoneListDatagrid.dgvShowInfo.Rows
-            If _isZoneConfig AndAlso r.Cells(0).Value = id Then
-                r.Cells(9).Value = status
+            If _isZoneConfig AndAlso r.Cells(COLS.ID).Value = id Then
+                r.Cells(COLS.STATUS).Value = status
 
                 If status = My.Resources.StringResources.Emergencia Then
                     r.DefaultCellStyle.ForeColor = Color.Red
@@ -1638,11 +1637,11 @@ Public Class clsFormZoneList
             ' Message names and descriptions are limited to 31 characters. Other item types allow
             ' 32 for the name and 64 for the description.
             If _itemType = ItemTypeToShow.Message Then
-                CType(.Columns(4), DataGridViewTextBoxColumn).MaxInputLength = 31
-                CType(.Columns(5), DataGridViewTextBoxColumn).MaxInputLength = 31
+                CType(.Columns(COLS.NAME), DataGridViewTextBoxColumn).MaxInputLength = 31
+                CType(.Columns(COLS.DESC), DataGridViewTextBoxColumn).MaxInputLength = 31
             Else
-                CType(.Columns(4), DataGridViewTextBoxColumn).MaxInputLength = 32
-                CType(.Columns(5), DataGridViewTextBoxColumn).MaxInputLength = 64
+                CType(.Columns(COLS.NAME), DataGridViewTextBoxColumn).MaxInputLength = 32
+                CType(.Columns(COLS.DESC), DataGridViewTextBoxColumn).MaxInputLength = 64
             End If
 
             frmZoneListDatagrid.pnlBottomBarMain.Hide()
@@ -1789,15 +1788,15 @@ Public Class clsFormZoneList
             ' The backup grid follows only the configuration mode, and its toolbar is always
             ' enabled.
             frmAudioMsgBackup.tsToolBar.Enabled = True
-            frmAudioMsgBackup.dgvShowInfo.Columns(0).ReadOnly = True
-            frmAudioMsgBackup.dgvShowInfo.Columns(1).ReadOnly = True
-            frmAudioMsgBackup.dgvShowInfo.Columns(2).ReadOnly = Not _isMessageConfig
-            frmAudioMsgBackup.dgvShowInfo.Columns(3).ReadOnly = Not _isMessageConfig
-            frmAudioMsgBackup.dgvShowInfo.Columns(4).ReadOnly = True
-            frmAudioMsgBackup.dgvShowInfo.Columns(6).ReadOnly = True
-            frmAudioMsgBackup.dgvShowInfo.Columns(5).ReadOnly = True
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.ID).ReadOnly = True
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.VA).ReadOnly = True
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.NAME).ReadOnly = Not _isMessageConfig
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.DESC).ReadOnly = Not _isMessageConfig
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.SIZE).ReadOnly = True
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.SRATE).ReadOnly = True
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.DURATION).ReadOnly = True
             ' The description column of the backup grid is hidden.
-            frmAudioMsgBackup.dgvShowInfo.Columns(3).Visible = False ' El campo de descripcion se oculta
+            frmAudioMsgBackup.dgvShowInfo.Columns(COLS_MSGS.DESC).Visible = False ' El campo de descripcion se oculta
 
 
             ' Columnas de solo lectura
@@ -2025,7 +2024,7 @@ Public Class clsFormZoneList
     ''' </summary>
     Public Sub pUpdateEditRowZone(ByVal zn As Object)
         With frmZoneListDatagrid.dgvShowInfo
-            If Not .ReadOnly Then .Item(0, 0).Tag = zn
+            If Not .ReadOnly Then .Item(COLS.ID, 0).Tag = zn
         End With
     End Sub
 
@@ -2178,7 +2177,7 @@ Public Class clsFormZoneList
         ' while a refresh is pending.
         With frmZoneListDatagrid.dgvShowInfo.Rows(e.RowIndex)
             If .Cells(e.ColumnIndex).GetType Is GetType(DataGridViewCheckBoxCell) _
-               AndAlso Not .Cells(0).Value Is Nothing AndAlso Not _needDataRefresh Then
+               AndAlso Not .Cells(COLS.ID).Value Is Nothing AndAlso Not _needDataRefresh Then
 
                 frmZoneListDatagrid.dgvShowInfo.BeginEdit(False)
 
@@ -2237,7 +2236,7 @@ Public Class clsFormZoneList
 
             CType(frmZoneListDatagrid.dgvShowInfo(e.ColumnIndex, e.RowIndex),
                   clsCustomComboBoxDGVCell).Items =
-                fsGetSpareChannels(frmZoneListDatagrid.dgvShowInfo(0, e.RowIndex).Value)
+                fsGetSpareChannels(frmZoneListDatagrid.dgvShowInfo(COLS.ID, e.RowIndex).Value)
 
         ElseIf _isZoneConfig And e.ColumnIndex = COLS.NUM_CHS Then
 
@@ -2278,7 +2277,7 @@ Public Class clsFormZoneList
 
                 ' A cleared source is not sent. The cell goes back to its previous value instead.
                 If currentCellVal IsNot Nothing Then
-                    clsNEOcGUI.raiseZoneEditRouting(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.SOURCE).Value)
+                    clsNEOcGUI.raiseZoneEditRouting(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.SOURCE).Value)
                 Else
                     dgvRow.Cells(e.ColumnIndex).Value = _oldCellVal
                 End If
@@ -2298,22 +2297,22 @@ Public Class clsFormZoneList
 
             ElseIf _isZoneConfig And e.ColumnIndex = COLS.GAIN Then
 
-                clsNEOcGUI.raiseZoneEditVolume(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.GAIN).Value)
+                clsNEOcGUI.raiseZoneEditVolume(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.GAIN).Value)
 
             ElseIf _isZoneConfig And e.ColumnIndex = COLS.GAIN_VA Then
 
                 ' A VA gain change also sends the use flag, and a use-flag change further down
                 ' also sends the gain. Either way the receiver always gets both values together.
-                clsNEOcGUI.raiseZoneEditVolumeVA(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
+                clsNEOcGUI.raiseZoneEditVolumeVA(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
                                                  dgvRow.Cells(COLS.GAIN_VA).Value)
 
             ElseIf _isZoneConfig And e.ColumnIndex = COLS.DIS Then
 
-                clsNEOcGUI.raiseZoneEditDisarm(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.DIS).Value)
+                clsNEOcGUI.raiseZoneEditDisarm(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.DIS).Value)
 
             ElseIf _isZoneConfig And e.ColumnIndex = COLS.MUTE Then
 
-                clsNEOcGUI.raiseZoneEditMute(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.MUTE).Value)
+                clsNEOcGUI.raiseZoneEditMute(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.MUTE).Value)
 
             ElseIf _isAudioSource And (e.ColumnIndex = COLS.NAME Or
                                        e.ColumnIndex = COLS.DESC) Then
@@ -2323,46 +2322,46 @@ Public Class clsFormZoneList
 
             ElseIf _isAudioSource And e.ColumnIndex = COLS.GAIN Then
 
-                clsNEOcGUI.raiseAudioSourceEditVolume(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.GAIN).Value)
+                clsNEOcGUI.raiseAudioSourceEditVolume(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.GAIN).Value)
 
             ElseIf _isAudioSource And e.ColumnIndex = COLS.MUTE Then
 
-                clsNEOcGUI.raiseAudioSourceEditMute(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.MUTE).Value)
+                clsNEOcGUI.raiseAudioSourceEditMute(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.MUTE).Value)
 
 
             ElseIf (_isChIn Or _isChOut) And e.ColumnIndex = COLS.GAIN Then
 
-                clsNEOcGUI.raiseChEditVolume(dgvRow.Cells(0).Value, _itemType, dgvRow.Cells(COLS.GAIN).Value)
+                clsNEOcGUI.raiseChEditVolume(dgvRow.Cells(COLS.ID).Value, _itemType, dgvRow.Cells(COLS.GAIN).Value)
 
 
             ElseIf _isChOut And e.ColumnIndex = COLS.GAIN_OUTPUT Then
 
-                clsNEOcGUI.raiseChEditOutputVolume(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.GAIN_OUTPUT).Value)
+                clsNEOcGUI.raiseChEditOutputVolume(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.GAIN_OUTPUT).Value)
 
             ElseIf _isChIn And e.ColumnIndex = COLS.GAIN_VA Then
 
-                clsNEOcGUI.raiseChEditVolumeVA(dgvRow.Cells(0).Value, _itemType, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
+                clsNEOcGUI.raiseChEditVolumeVA(dgvRow.Cells(COLS.ID).Value, _itemType, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
                                                dgvRow.Cells(COLS.GAIN_VA).Value)
 
             ElseIf (_isChIn Or _isChOut) And e.ColumnIndex = COLS.MUTE Then
 
-                clsNEOcGUI.raiseChEditMute(dgvRow.Cells(0).Value, _itemType, dgvRow.Cells(COLS.MUTE).Value)
+                clsNEOcGUI.raiseChEditMute(dgvRow.Cells(COLS.ID).Value, _itemType, dgvRow.Cells(COLS.MUTE).Value)
 
             ElseIf _isChIn And e.ColumnIndex = COLS.LSE Then
 
-                clsNEOcGUI.raiseChInEditLSE(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.LSE).Value)
+                clsNEOcGUI.raiseChInEditLSE(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.LSE).Value)
 
             ElseIf _isChOut And e.ColumnIndex = COLS.LOUD Then
 
-                clsNEOcGUI.raiseChOutEditLoudness(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.LOUD).Value)
+                clsNEOcGUI.raiseChOutEditLoudness(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.LOUD).Value)
 
             ElseIf (_isChIn Or _isChOut) And e.ColumnIndex = COLS.EQ Then
 
-                clsNEOcGUI.raiseChEditEq(dgvRow.Cells(0).Value, _itemType, dgvRow.Cells(COLS.EQ).Value)
+                clsNEOcGUI.raiseChEditEq(dgvRow.Cells(COLS.ID).Value, _itemType, dgvRow.Cells(COLS.EQ).Value)
 
             ElseIf _isChOut And e.ColumnIndex = COLS.SPARE_CH Then
 
-                clsNEOcGUI.raiseChOutEditSpareChannel(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.SPARE_CH).Value,
+                clsNEOcGUI.raiseChOutEditSpareChannel(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.SPARE_CH).Value,
                                                      _showItemKey)
 
             ElseIf _isChOut And e.ColumnIndex = COLS.IS_SPARE_CH Then
@@ -2376,22 +2375,22 @@ Public Class clsFormZoneList
                     dgvRow.Cells(COLS.SPARE_CH).Value = ""
                 End If
 
-                clsNEOcGUI.raiseChOutEditSetAsSpareChannel(dgvRow.Cells(0).Value,
+                clsNEOcGUI.raiseChOutEditSetAsSpareChannel(dgvRow.Cells(COLS.ID).Value,
                                                            dgvRow.Cells(COLS.IS_SPARE_CH).Value, _showItemKey)
             ElseIf (_isMessage) And (e.ColumnIndex = COLS.NAME Or e.ColumnIndex = COLS.DESC) Then
 
                 ' Message edits in the main grid go to the main controller. The backup grid has
                 ' its own handler.
-                clsNEOcGUI.raiseAudioMsgSetInfo(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, dgvRow.Cells(0).Value,
+                clsNEOcGUI.raiseAudioMsgSetInfo(Sys.SYSCTRL_TARGET.MAIN_CONTROLLER, dgvRow.Cells(COLS.ID).Value,
                                                 dgvRow.Cells(COLS.NAME).Value, dgvRow.Cells(COLS.DESC).Value)
 
             ElseIf _isZoneConfig And e.ColumnIndex = COLS.USE_GAIN_VA Then
 
-                clsNEOcGUI.raiseZoneEditVolumeVA(dgvRow.Cells(0).Value, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
+                clsNEOcGUI.raiseZoneEditVolumeVA(dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
                                                  dgvRow.Cells(COLS.GAIN_VA).Value)
             ElseIf _isChIn And e.ColumnIndex = COLS.USE_GAIN_VA Then
 
-                clsNEOcGUI.raiseChEditVolumeVA(dgvRow.Cells(0).Value, _itemType, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
+                clsNEOcGUI.raiseChEditVolumeVA(dgvRow.Cells(COLS.ID).Value, _itemType, dgvRow.Cells(COLS.USE_GAIN_VA).Value,
                                                  dgvRow.Cells(COLS.GAIN_VA).Value)
             ElseIf _isChOut And e.ColumnIndex = COLS.ENABLE_AMP_CH_SUP Then
                 clsNEOcGUI.raiseChOutEnableAmpChSup(_showItemKey, dgvRow.Cells(COLS.ID).Value, dgvRow.Cells(COLS.ENABLE_AMP_CH_SUP).Value)
@@ -2705,15 +2704,15 @@ Public Class clsFormZoneList
                 ' The EVAC or ALERT tag may sit in the ID column or in the VA column. A message
                 ' tagged this way cannot be set again as that type, and it cannot be deleted on
                 ' its own.
-                If frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(0).Value = "EVAC" _
-                    Or frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(1).Value = "EVAC" Then
+                If frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(COLS.ID).Value = "EVAC" _
+                    Or frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(COLS.VA).Value = "EVAC" Then
                     btnSetAsEVAC.Enabled = False
                     enableDeleteSelMsg = False
                 Else
                     btnSetAsEVAC.Enabled = True
                 End If
-                If frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(0).Value = "ALERT" _
-                    Or frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(1).Value = "ALERT" Then
+                If frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(COLS.ID).Value = "ALERT" _
+                    Or frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(COLS.VA).Value = "ALERT" Then
                     btnSetAsALERT.Enabled = False
                     enableDeleteSelMsg = False
                 Else
@@ -2736,7 +2735,7 @@ Public Class clsFormZoneList
             If frmZoneListDatagrid.dgvShowInfo.SelectedRows.Count = 1 Then
                 ddbMute.Enabled = True
                 If _isChIn Then
-                    Dim ch As String = frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(0).Value
+                    Dim ch As String = frmZoneListDatagrid.dgvShowInfo.SelectedRows(0).Cells(COLS.ID).Value
                     If IsNumeric(ch) Then
                         ' Only input channels numbered up to 8 have an editable equaliser. For
                         ' example, "0009" parses to 9 and disables the button, while non-numeric
@@ -2781,15 +2780,15 @@ Public Class clsFormZoneList
             btnAddMessagesBackup.Enabled = True
             If frmAudioMsgBackup.dgvShowInfo.SelectedRows.Count = 1 Then
                 btnDeleteSelectedMessageBackup.Enabled = True
-                If frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(0).Value = "EVAC" _
-                    Or frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(1).Value = "EVAC" Then
+                If frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(COLS_MSGS.ID).Value = "EVAC" _
+                    Or frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(COLS_MSGS.VA).Value = "EVAC" Then
                     btnSetAsEVACBackup.Enabled = False
                     enableDeleteSelMsg = False
                 Else
                     btnSetAsEVACBackup.Enabled = True
                 End If
-                If frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(0).Value = "ALERT" _
-                    Or frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(1).Value = "ALERT" Then
+                If frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(COLS_MSGS.ID).Value = "ALERT" _
+                    Or frmAudioMsgBackup.dgvShowInfo.SelectedRows(0).Cells(COLS_MSGS.VA).Value = "ALERT" Then
                     btnSetAsALERTBackup.Enabled = False
                     enableDeleteSelMsg = False
                 Else
@@ -2826,7 +2825,7 @@ Public Class clsFormZoneList
             Dim IDs As String() = New String(-1) {}
             ReDim IDs(frmZoneListDatagrid.dgvShowInfo.SelectedRows.Count - 1)
             For i = 0 To IDs.Length - 1
-                IDs(i) = frmZoneListDatagrid.dgvShowInfo.SelectedRows(i).Cells(0).Value
+                IDs(i) = frmZoneListDatagrid.dgvShowInfo.SelectedRows(i).Cells(COLS.ID).Value
             Next
             ' The clicked item's text is sent as the source name for every selected row.
             clsNEOcGUI.raiseMultiZoneEditRouting(IDs, e.ClickedItem.Text)
@@ -2842,7 +2841,7 @@ Public Class clsFormZoneList
             If e.ClickedItem.Text = My.Resources.StringResources._On Then mute = True
             Dim IDs As String() = New String(frmZoneListDatagrid.dgvShowInfo.SelectedRows.Count - 1) {}
             For i = 0 To frmZoneListDatagrid.dgvShowInfo.SelectedRows.Count - 1
-                IDs(i) = frmZoneListDatagrid.dgvShowInfo.SelectedRows(i).Cells(0).Value
+                IDs(i) = frmZoneListDatagrid.dgvShowInfo.SelectedRows(i).Cells(COLS.ID).Value
             Next
 
             Select Case _itemType
@@ -2915,7 +2914,7 @@ fin:
 
         If _isZoneConfig Then
             With frmZoneListDatagrid.dgvShowInfo
-                If .SelectedRows.Count = 1 Then pOpenZoneEditor(.SelectedRows(0).Cells(0).Value,
+                If .SelectedRows.Count = 1 Then pOpenZoneEditor(.SelectedRows(0).Cells(COLS.ID).Value,
                         My.Resources.StringResources.Canales)
             End With
         End If
@@ -2928,7 +2927,7 @@ fin:
 
         If _isZoneConfig Then
             With frmZoneListDatagrid.dgvShowInfo
-                If .SelectedRows.Count = 1 Then pOpenZoneEditor(.SelectedRows(0).Cells(0).Value,
+                If .SelectedRows.Count = 1 Then pOpenZoneEditor(.SelectedRows(0).Cells(COLS.ID).Value,
                         My.Resources.StringResources.Override)
             End With
         End If
@@ -3129,7 +3128,7 @@ fin:
 
         If _isChIn Or _isChOut Then
             With frmZoneListDatagrid.dgvShowInfo
-                If .SelectedRows.Count = 1 Then pOpenEqEditor(.SelectedRows(0).Cells(0).Value, _itemType)
+                If .SelectedRows.Count = 1 Then pOpenEqEditor(.SelectedRows(0).Cells(COLS.ID).Value, _itemType)
             End With
         End If
 
