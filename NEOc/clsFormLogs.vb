@@ -8,8 +8,7 @@ Public Class clsFormLogs
 #Region "Constantes"
 
     ''' <summary>
-    ''' Column positions in the records grid; pAddLogEntry and setLogPAcolumns use the same numbers
-    ''' as literals.
+    ''' Column positions in the records grid.
     ''' </summary>
     Private Const COL_ID1 As Integer = 0
     Private Const COL_DEV1 As Integer = 1
@@ -251,16 +250,16 @@ Public Class clsFormLogs
             .CreateCells(Me._frmLogs.dgvShowInfo)
             ' The index is padded to four digits, e.g. 7 becomes "0007". mnuLoadMouseClick and
             ' pSortCompare turn this text back into a number.
-            .Cells(0).Value = logE.index.ToString("0000")
-            .Cells(1).Value = mdlOEM.fsGetScreenModelNamesFromInnerModelNames(logE.device.ToString)
-            .Cells(2).Value = logE.text
-            .Cells(3).Value = logE.code.ToString()
-            .Cells(4).Value = logE.netAddress.ToString()
+            .Cells(COL_ID1).Value = logE.index.ToString("0000")
+            .Cells(COL_DEV1).Value = mdlOEM.fsGetScreenModelNamesFromInnerModelNames(logE.device.ToString)
+            .Cells(COL_DESC1).Value = logE.text
+            .Cells(COL_INPUT).Value = logE.code.ToString()
+            .Cells(COL_IP1).Value = logE.netAddress.ToString()
             ' A record with no date (zero ticks) shows an empty cell instead of the minimum date.
             If (logE.fecha.Ticks > 0) Then
-                .Cells(5).Value = logE.fecha.ToString(DateFormat & " - HH:mm:ss", currentCulture)
+                .Cells(COL_DATE1).Value = logE.fecha.ToString(DateFormat & " - HH:mm:ss", currentCulture)
             Else
-                .Cells(5).Value = String.Empty
+                .Cells(COL_DATE1).Value = String.Empty
             End If
 
         End With
@@ -289,7 +288,7 @@ Public Class clsFormLogs
         For Each logE As LOG.LogRecord In logEs
             pAddLogEntry(logE)
         Next
-        _frmLogs.dgvShowInfo.Sort(_frmLogs.dgvShowInfo.Columns(0), ListSortDirection.Descending)
+        _frmLogs.dgvShowInfo.Sort(_frmLogs.dgvShowInfo.Columns(COL_ID1), ListSortDirection.Descending)
         Me.pUpdateLogTitle(_logType, , _device)
     End Sub
 
@@ -304,7 +303,7 @@ Public Class clsFormLogs
                 pAddLogEntry(logE)
             Next
             ' Descending on the index column puts the highest index at the top.
-            _frmLogs.dgvShowInfo.Sort(_frmLogs.dgvShowInfo.Columns(0), ListSortDirection.Descending)
+            _frmLogs.dgvShowInfo.Sort(_frmLogs.dgvShowInfo.Columns(COL_ID1), ListSortDirection.Descending)
             Me.pUpdateLogTitle(_logType, , _device, ip)
         Catch ex As Exception
             Throw
@@ -447,7 +446,7 @@ Public Class clsFormLogs
             Me._frmLogs.dgvShowInfoRowsClear()
             ' The first cell holds the id padded by pAddLogFileEntry, e.g. "0003", which CInt
             ' reads back as 3.
-            Dim id = CInt(Me._frmLogInFiles.dgvShowInfo.SelectedRows(0).Cells(0).Value)
+            Dim id = CInt(Me._frmLogInFiles.dgvShowInfo.SelectedRows(0).Cells(COL_ID2).Value)
             For Each LOGFile As LOG.JsonLogFile In listLogFiles
                 If LOGFile.id = id Then
                     Me._frmLogs.dgvShowInfoRowsClear()
@@ -460,7 +459,7 @@ Public Class clsFormLogs
                     For Each logE As LOG.LogRecord In LOGFile.data
                         pAddLogEntry(logE)
                     Next
-                    _frmLogs.dgvShowInfo.Sort(_frmLogs.dgvShowInfo.Columns(0), ListSortDirection.Descending)
+                    _frmLogs.dgvShowInfo.Sort(_frmLogs.dgvShowInfo.Columns(COL_ID1), ListSortDirection.Descending)
                     Me.pUpdateLogTitle(LOGFile.logType, LOGFile.description, LOGFile.device, LOGFile.netAddress)
                 End If
             Next
@@ -470,13 +469,13 @@ Public Class clsFormLogs
     Private Sub setLogPAcolumns(ByVal isPa As Boolean)
         With _frmLogs.dgvShowInfo
             If isPa Then
-                .Columns(3).Visible = False
-                .Columns(4).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
-                .Columns(2).Width = 350
+                .Columns(COL_INPUT).Visible = False
+                .Columns(COL_IP1).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+                .Columns(COL_DESC1).Width = 350
             Else
-                .Columns(3).Visible = True
-                .Columns(4).AutoSizeMode = DataGridViewAutoSizeColumnMode.None
-                .Columns(2).Width = 300
+                .Columns(COL_INPUT).Visible = True
+                .Columns(COL_IP1).AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+                .Columns(COL_DESC1).Width = 300
             End If
         End With
     End Sub
@@ -491,11 +490,11 @@ Public Class clsFormLogs
     Private Sub pSortCompare(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewSortCompareEventArgs)
 
         ' Try to sort based on the cells in the ID column.
-        If e.Column.Index = 0 _
-            AndAlso (IsNumeric(_frmLogs.dgvShowInfo(0, e.RowIndex1).Value) _
-            And IsNumeric(_frmLogs.dgvShowInfo(0, e.RowIndex2).Value)) Then
-            Dim value1 As Integer = CInt(_frmLogs.dgvShowInfo(0, e.RowIndex1).Value)
-            Dim value2 As Integer = CInt(_frmLogs.dgvShowInfo(0, e.RowIndex2).Value)
+        If e.Column.Index = COL_ID1 _
+            AndAlso (IsNumeric(_frmLogs.dgvShowInfo(COL_ID1, e.RowIndex1).Value) _
+            And IsNumeric(_frmLogs.dgvShowInfo(COL_ID1, e.RowIndex2).Value)) Then
+            Dim value1 As Integer = CInt(_frmLogs.dgvShowInfo(COL_ID1, e.RowIndex1).Value)
+            Dim value2 As Integer = CInt(_frmLogs.dgvShowInfo(COL_ID1, e.RowIndex2).Value)
 
             If value1 > value2 Then
                 e.SortResult = 1

@@ -419,7 +419,7 @@ Public Class clsFormLogsList
         ' The header row raises this event with RowIndex -1, so that case is ignored. Only the
         ' duration column enters edit mode on double-click.
         If e.RowIndex <> -1 Then
-            If e.ColumnIndex = 4 Then
+            If e.ColumnIndex = COL_DURATION Then
                 sender.BeginEdit(True)
             End If
         End If
@@ -428,11 +428,11 @@ Public Class clsFormLogsList
         ' Every edit outside the duration column is cancelled, which keeps the grid's other cells
         ' unchanged even though the grid allows editing. The previous value is saved so
         ' pCellEndEdit can restore it.
-        If e.ColumnIndex <> 4 Then e.Cancel = True : Exit Sub
+        If e.ColumnIndex <> COL_DURATION Then e.Cancel = True : Exit Sub
         _oldCellVal = Me.frmLogsListDatagrid.dgvShowInfo.Item(e.ColumnIndex, e.RowIndex).Value
     End Sub
     Private Sub pCellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
-        If e.ColumnIndex = 4 Then
+        If e.ColumnIndex = COL_DURATION Then
             Dim row As DataGridViewRow = Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex)
             Dim v = row.Cells(e.ColumnIndex).Value
             Dim n As Integer = 0
@@ -463,27 +463,27 @@ Public Class clsFormLogsList
     ''' </summary>
     Private Sub DataGridView1_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles frmLogsListDatagrid.evDgvShowInfoCellClick
         Dim row As DataGridViewRow = Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex)
-        If e.ColumnIndex = 5 Then
-            If row.Cells(5).Value = My.Resources.StringResources.Ver Then
+        If e.ColumnIndex = COL_ACTION Then
+            If row.Cells(COL_ACTION).Value = My.Resources.StringResources.Ver Then
                 ' The log type is recovered by comparing the displayed type text, upper-cased,
                 ' with the localized resource names. A row whose type matches none of them does
                 ' nothing.
-                If String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Emergencia.ToUpper) Then
+                If String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_TYPE).Value.ToString.ToUpper, My.Resources.StringResources.Emergencia.ToUpper) Then
                     ' The duration cell text is converted to the day count, e.g. "0" gives 0 and
                     ' "14" gives 14.
-                    pOpenLogViewer(LOG.LogType.LOG_TYPE_EMG, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
-                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Fallo.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.LOG_TYPE_FLT, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
-                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Desarmado.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.LOG_TYPE_DIS, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
-                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Megafonia.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.LOG_TYPE_PA, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
-                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Dispositivo.ToUpper) Then
-                    pOpenLogViewer(LOG.LogType.LOG_TYPE_ERR, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(4).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_EMG, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DURATION).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DEVICE).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_ACTION).Tag)
+                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_TYPE).Value.ToString.ToUpper, My.Resources.StringResources.Fallo.ToUpper) Then
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_FLT, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DURATION).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DEVICE).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_ACTION).Tag)
+                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_TYPE).Value.ToString.ToUpper, My.Resources.StringResources.Desarmado.ToUpper) Then
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_DIS, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DURATION).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DEVICE).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_ACTION).Tag)
+                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_TYPE).Value.ToString.ToUpper, My.Resources.StringResources.Megafonia.ToUpper) Then
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_PA, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DURATION).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DEVICE).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_ACTION).Tag)
+                ElseIf String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_TYPE).Value.ToString.ToUpper, My.Resources.StringResources.Dispositivo.ToUpper) Then
+                    pOpenLogViewer(LOG.LogType.LOG_TYPE_ERR, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DURATION).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DEVICE).Value, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_ACTION).Tag)
                 End If
-            ElseIf row.Cells(5).Value = My.Resources.StringResources.Descargar Then
-                If String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(3).Value.ToString.ToUpper, My.Resources.StringResources.Dispositivo.ToUpper) Then
-                    Call clsNEOcGUI.raiseRequestLogNumDays(0, LOG.LogType.LOG_TYPE_ERR, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(1).Value, True, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(5).Tag)
+            ElseIf row.Cells(COL_ACTION).Value = My.Resources.StringResources.Descargar Then
+                If String.Equals(Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_TYPE).Value.ToString.ToUpper, My.Resources.StringResources.Dispositivo.ToUpper) Then
+                    Call clsNEOcGUI.raiseRequestLogNumDays(0, LOG.LogType.LOG_TYPE_ERR, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_DEVICE).Value, True, Me.frmLogsListDatagrid.dgvShowInfo.Rows(e.RowIndex).Cells(COL_ACTION).Tag)
                 End If
             End If
         End If
