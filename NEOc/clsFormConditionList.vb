@@ -895,7 +895,7 @@ Public Class clsFormConditionList
             ' The ID column is compared as integers so that 2, 9, 10 sort in that order. As text,
             ' 10 would sort before 2 and 9. The other list columns keep the grid's default
             ' comparison.
-            If (e.Column.Index = 0) Then
+            If (e.Column.Index = COLS.ID) Then
                 Dim id1 As Integer = sender(COLS.ID, e.RowIndex1).Value
                 Dim id2 As Integer = sender(COLS.ID, e.RowIndex2).Value
                 If (id1 > id2) Then

@@ -465,7 +465,7 @@ Public Class clsFormGpioList
                 If frmGpioListDatagrid.dgvShowInfo.SortOrder = SortOrder.Descending Then e.SortResult = -e.SortResult
             End If
             e.Handled = True
-        ElseIf e.Column.Index = 0 Then
+        ElseIf e.Column.Index = COL_ID Then
 
             ' Identifiers compare as integers, so 9 sorts before 10, where text order would put
             ' "10" first. Other columns fall back to the grid's default comparison.

@@ -320,7 +320,7 @@ Public Class clsFormNeoAccess
 
         ' Ids compare as integers, so 9 sorts before 10 instead of after it as text would. Every
         ' id cell must hold numeric text for CInt.
-        If e.Column.Index = 0 Then
+        If e.Column.Index = COL_ID Then
             Dim r1 As Integer = CInt(frmNeoAccessDatagrid.dgvShowInfo(COL_ID, e.RowIndex1).Value), r2 As Integer = CInt(frmNeoAccessDatagrid.dgvShowInfo(COL_ID, e.RowIndex2).Value)
             If r1 > r2 Then
                 e.SortResult = 1

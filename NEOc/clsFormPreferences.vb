@@ -876,17 +876,17 @@ Public Class clsFormPreferences
 
         If tableSelector = My.Resources.StringResources.Idioma Then
             If Me._dgvBottom.dgvShowInfo.SelectedRows.Count = 1 Then
-                Me._dgvTop.dgvShowInfo.Rows(0).Cells(0).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(0).Value
-                Me._dgvTop.dgvShowInfo.Rows(0).Cells(1).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(1).Value
+                Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_ID).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_ID).Value
+                Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_DESC).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_DESC).Value
                 ' The language is set by its description text, not by its ID.
-                clsNEOcGUI.raisePrefsSetLanguage(Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(1).Value)
+                clsNEOcGUI.raisePrefsSetLanguage(Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_DESC).Value)
             End If
         ElseIf tableSelector = My.Resources.StringResources.FechaYHora Then
             If Me._dgvBottom.dgvShowInfo.SelectedRows.Count = 1 Then
-                Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_ID).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(0).Value
+                Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_ID).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_ID).Value
                 ' In the date view, the bottom grid holds the format in column 1, while the top
                 ' grid shows it in column 2. Column 1 of the top row belongs to the clock.
-                Me._dgvTop.dgvShowInfo.Rows(0).Cells(2).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_DESC).Value
+                Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_DATE).Value = Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_DESC).Value
                 clsNEOcGUI.raisePrefsSetDateFormat(Me._dgvBottom.dgvShowInfo.SelectedRows(0).Cells(COL_DESC).Value)
 
             End If
@@ -1026,7 +1026,7 @@ Public Class clsFormPreferences
                                              _contra2)
             End If
         ElseIf _tableSelector = My.Resources.StringResources.InformaciónDeContacto Then
-            If Not (Me._dgvTop.dgvShowInfo.Rows(0).Cells(0).Value Is Nothing) Then
+            If Not (Me._dgvTop.dgvShowInfo.Rows(0).Cells(COL_ID).Value Is Nothing) Then
                 clsNEOcGUI.raisePrefsEditContactInfo(_selectedEditName,
                                                      Me._dgvTop.dgvShowInfo.Item(COL_NAME, 0).Value,
                                                      Me._dgvTop.dgvShowInfo.Item(COL_COMP, 0).Value,
@@ -1106,7 +1106,7 @@ Public Class clsFormPreferences
                     ' are checked again against the same limits in pMenuSave.
                     pass2Textbox.MaxLength = MAX_LEN_PASSWORD
                 End If
-            ElseIf colIndex = 1 Then
+            ElseIf colIndex = COL_NAME Then
                 ' FRN-17 USER
 
                 ' Limita el total de caracteres del Username a MAX_LEN_USERNAME (máximo de caracteres del VarChar).

@@ -762,7 +762,7 @@ Public Class clsFormStatusInputList : Implements IDisposable
         If (e.RowIndex1 = 0) Or (e.RowIndex2 = 0) Then : e.Handled = True : Exit Sub : End If
         ' IDs are compared as integers, so "10" sorts after "9". Other columns use the default
         ' comparison.
-        If e.Column.Index = 0 Then
+        If e.Column.Index = COLS.ID Then
             Dim rowid1 As Integer = CInt(frmStatusInputsListDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex1).Value)
             Dim rowid2 As Integer = CInt(frmStatusInputsListDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex2).Value)
             If rowid1 > rowid2 Then

@@ -535,21 +535,20 @@ Public Class clsFormTriggerList : Implements IDisposable
         frmTriggerListDatagrid.dgvShowInfo.ReadOnly = Not _isConfig
         If _isConfig Then
             ' In config mode the grid becomes editable, so each column's editability is set
-            ' explicitly. Only name, description and the three arguments (2, 3, 5, 6, 7) stay
-            ' editable. ID, code, type and the four checkboxes (0, 1, 4, 8 to 11) stay read-only.
-            ' The numbers follow COLS.
-            frmTriggerListDatagrid.dgvShowInfo.Columns(9).ReadOnly = True
-            frmTriggerListDatagrid.dgvShowInfo.Columns(5).ReadOnly = False
-            frmTriggerListDatagrid.dgvShowInfo.Columns(6).ReadOnly = False
-            frmTriggerListDatagrid.dgvShowInfo.Columns(7).ReadOnly = False
-            frmTriggerListDatagrid.dgvShowInfo.Columns(1).ReadOnly = True
-            frmTriggerListDatagrid.dgvShowInfo.Columns(3).ReadOnly = False
-            frmTriggerListDatagrid.dgvShowInfo.Columns(0).ReadOnly = True
-            frmTriggerListDatagrid.dgvShowInfo.Columns(8).ReadOnly = True
-            frmTriggerListDatagrid.dgvShowInfo.Columns(2).ReadOnly = False
-            frmTriggerListDatagrid.dgvShowInfo.Columns(11).ReadOnly = True
-            frmTriggerListDatagrid.dgvShowInfo.Columns(4).ReadOnly = True
-            frmTriggerListDatagrid.dgvShowInfo.Columns(10).ReadOnly = True
+            ' explicitly. Only name, description and the three arguments stay editable. ID,
+            ' code, type and the four checkboxes stay read-only.
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.ACTIVE).ReadOnly = True
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.ARG1).ReadOnly = False
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.ARG2).ReadOnly = False
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.ARG3).ReadOnly = False
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.CODE).ReadOnly = True
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.DESC).ReadOnly = False
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.ID).ReadOnly = True
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.INUSE).ReadOnly = True
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.NAME).ReadOnly = False
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.PA).ReadOnly = True
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.TYPE).ReadOnly = True
+            frmTriggerListDatagrid.dgvShowInfo.Columns(COLS.VA).ReadOnly = True
         End If
         pNeedDataRefresh()
         pRaiseStartTriggerManagement(isVA)
@@ -1650,8 +1649,7 @@ Public Class clsFormTriggerList : Implements IDisposable
     End Sub
 
     ''' <summary>
-    ''' Must follow the order in which the list grid's columns are added in New. pRequestTriggerList
-    ''' also addresses columns 0 to 11 by number.
+    ''' Must follow the order in which the list grid's columns are added in New.
     ''' </summary>
     Public Enum COLS As Integer
         ID = 0

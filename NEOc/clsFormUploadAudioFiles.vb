@@ -385,7 +385,7 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
             ' A row is keyed by both the queue id in the first cell's Tag and the controller in
             ' the second cell's Tag, so one id can appear twice, once per controller. An empty uid
             ' never matches, so entries with no queue id always get a new row.
-            If uid <> String.Empty AndAlso rowItem.Cells(0).Tag = uid AndAlso rowItem.Cells(1).Tag = target Then
+            If uid <> String.Empty AndAlso rowItem.Cells(COLS.UID).Tag = uid AndAlso rowItem.Cells(COLS.TARGET).Tag = target Then
                 dgvRowToChange = rowItem
                 bAddToDgv = False
                 Exit For
@@ -394,17 +394,17 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
 
         If bAddToDgv = True Then
             dgvRowToChange = New DataGridViewRow
-            ' The values must follow the COLS order, because later code reads cells 0, 1 and 6 by
-            ' position as UID, TARGET and STATUS.
+            ' The values must follow the COLS order, because later code reads the cells by their
+            ' COLS position.
             dgvRowToChange.CreateCells(_frmUploadFileList.dgvShowInfo, queueOrder, targetString, fileName, filePath, filesize, name, status)
-            dgvRowToChange.Cells(0).Tag = uid
-            dgvRowToChange.Cells(1).Tag = target
+            dgvRowToChange.Cells(COLS.UID).Tag = uid
+            dgvRowToChange.Cells(COLS.TARGET).Tag = target
 
         Else
             ' An existing row only has its queue position and status refreshed. File name, path,
             ' size and device name keep the values from when the row was first added.
-            dgvRowToChange.Cells(0).Value = queueOrder
-            dgvRowToChange.Cells(6).Value = status
+            dgvRowToChange.Cells(COLS.UID).Value = queueOrder
+            dgvRowToChange.Cells(COLS.STATUS).Value = status
         End If
 
         dgvRowToChange.DefaultCellStyle.ForeColor = c
@@ -415,7 +415,7 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
         If _viewFilter <> My.Resources.StringResources.Todos Then
             ' The filter is a prefix match on the status text, so a status that carries extra text
             ' after the filter word still counts as a match.
-            dgvRowToChange.Visible = dgvRowToChange.Cells(6).Value.ToString.StartsWith(_viewFilter)
+            dgvRowToChange.Visible = dgvRowToChange.Cells(COLS.STATUS).Value.ToString.StartsWith(_viewFilter)
             ' A row that the filter hides is also deselected. Abort, retry and clear work on
             ' SelectedRows, so they never act on rows the operator cannot see.
             If dgvRowToChange.Selected = True Then _
@@ -442,12 +442,12 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
 
             ' Only rows for the given controller are reconciled. Rows with an empty uid exist only
             ' in this window, so a controller refresh keeps them.
-            If dgvRow.Cells(1).Tag <> target Then
+            If dgvRow.Cells(COLS.TARGET).Tag <> target Then
                 Continue For
-            ElseIf dgvRow.Cells(0).Tag = String.Empty Then
+            ElseIf dgvRow.Cells(COLS.UID).Tag = String.Empty Then
                 Continue For
 
-            ElseIf coIdCol.Contains(CType(dgvRow.Cells(0).Tag, Integer).ToString) Then
+            ElseIf coIdCol.Contains(CType(dgvRow.Cells(COLS.UID).Tag, Integer).ToString) Then
                 Continue For
             End If
 
@@ -489,9 +489,9 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
         For i As Integer = 0 To _frmUploadFileList.dgvShowInfo.SelectedRows.Count - 1
             ' A single matching row is enough to enable a button. A mixed selection can enable
             ' both Abort and Retry.
-            If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value = My.Resources.StringResources.EnEspera Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value.ToString.StartsWith(My.Resources.StringResources.Enviando) Then
+            If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value = My.Resources.StringResources.EnEspera Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value.ToString.StartsWith(My.Resources.StringResources.Enviando) Then
                 bAbort = True
-            ElseIf _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value = My.Resources.StringResources.Abortado Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value.ToString.StartsWith(My.Resources.StringResources.NoEnviado) Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value = My.Resources.StringResources.ErrorDesconocido Then
+            ElseIf _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value = My.Resources.StringResources.Abortado Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value.ToString.StartsWith(My.Resources.StringResources.NoEnviado) Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value = My.Resources.StringResources.ErrorDesconocido Then
                 bRetry = True
             End If
         Next
@@ -540,16 +540,16 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
 
                 ' Only rows that are waiting or being sent can be aborted. Other selected rows are
                 ' skipped without notice.
-                If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value = My.Resources.StringResources.EnEspera Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value.ToString.StartsWith(My.Resources.StringResources.Enviando) Then
+                If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value = My.Resources.StringResources.EnEspera Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value.ToString.StartsWith(My.Resources.StringResources.Enviando) Then
 
-                    If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(0).Tag <> String.Empty Then
+                    If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.UID).Tag <> String.Empty Then
 
                         ' Both arrays grow by one slot together, so aUIDs(n) and aTargets(n)
                         ' always describe the same row.
                         ReDim Preserve aUIDs(aUIDs.Length)
                         ReDim Preserve aTargets(aTargets.Length)
-                        aUIDs(aUIDs.Length - 1) = _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(0).Tag
-                        aTargets(aTargets.Length - 1) = DirectCast(_frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(1).Tag, Sys.SYSCTRL_TARGET)
+                        aUIDs(aUIDs.Length - 1) = _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.UID).Tag
+                        aTargets(aTargets.Length - 1) = DirectCast(_frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.TARGET).Tag, Sys.SYSCTRL_TARGET)
                     End If
                 End If
             Next
@@ -574,14 +574,14 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
 
                 ' Only rows that were aborted, were not sent, or failed with an unknown error can
                 ' be retried. This is the same set of statuses that enables the Retry button.
-                If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value = My.Resources.StringResources.Abortado Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value.ToString.StartsWith(My.Resources.StringResources.NoEnviado) Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(6).Value = My.Resources.StringResources.ErrorDesconocido Then
+                If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value = My.Resources.StringResources.Abortado Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value.ToString.StartsWith(My.Resources.StringResources.NoEnviado) Or _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.STATUS).Value = My.Resources.StringResources.ErrorDesconocido Then
 
-                    If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(0).Tag <> String.Empty Then
+                    If _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.UID).Tag <> String.Empty Then
 
                         ReDim Preserve aUIDs(aUIDs.Length)
                         ReDim Preserve aTargets(aTargets.Length)
-                        aUIDs(aUIDs.Length - 1) = _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(0).Tag
-                        aTargets(aUIDs.Length - 1) = DirectCast(_frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(1).Tag, Sys.SYSCTRL_TARGET)
+                        aUIDs(aUIDs.Length - 1) = _frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.UID).Tag
+                        aTargets(aUIDs.Length - 1) = DirectCast(_frmUploadFileList.dgvShowInfo.SelectedRows(i).Cells(COLS.TARGET).Tag, Sys.SYSCTRL_TARGET)
 
                     End If
                 End If
@@ -615,8 +615,8 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
                 ' Only rows with an empty uid are removed here. They were never queued on a
                 ' controller, so they are removed from the grid directly and not through a queue
                 ' request.
-                If _frmUploadFileList.dgvShowInfo.Rows(i).Cells(0).Tag = String.Empty AndAlso
-                _frmUploadFileList.dgvShowInfo.Rows(i).Cells(6).Value.ToString.StartsWith(My.Resources.StringResources.NoValido) Then
+                If _frmUploadFileList.dgvShowInfo.Rows(i).Cells(COLS.UID).Tag = String.Empty AndAlso
+                _frmUploadFileList.dgvShowInfo.Rows(i).Cells(COLS.STATUS).Value.ToString.StartsWith(My.Resources.StringResources.NoValido) Then
 
                     _frmUploadFileList.dgvShowInfo.Rows.RemoveAt(i)
                     Continue For
@@ -643,8 +643,8 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
 
                 ' Rows that are not sent but carry a queue id are left alone. Those are removed
                 ' through the controller queue.
-                If _frmUploadFileList.dgvShowInfo.Rows(i).Cells(0).Tag = String.Empty AndAlso
-                _frmUploadFileList.dgvShowInfo.Rows(i).Cells(6).Value.ToString.StartsWith(My.Resources.StringResources.NoEnviado) Then
+                If _frmUploadFileList.dgvShowInfo.Rows(i).Cells(COLS.UID).Tag = String.Empty AndAlso
+                _frmUploadFileList.dgvShowInfo.Rows(i).Cells(COLS.STATUS).Value.ToString.StartsWith(My.Resources.StringResources.NoEnviado) Then
 
                     _frmUploadFileList.dgvShowInfo.Rows.RemoveAt(i)
                     Continue For
@@ -723,11 +723,11 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
                 ' rows with an empty uid, so the collected set is not affected.
                 For Each row As DataGridViewRow In _frmUploadFileList.dgvShowInfo.SelectedRows
 
-                    If row.Cells(0).Tag <> String.Empty Then
+                    If row.Cells(COLS.UID).Tag <> String.Empty Then
                         ReDim Preserve aUIDs(aUIDs.Length)
                         ReDim Preserve aTargets(aTargets.Length)
-                        aUIDs(aUIDs.Length - 1) = row.Cells(0).Tag
-                        aTargets(aUIDs.Length - 1) = DirectCast(row.Cells(1).Tag, Sys.SYSCTRL_TARGET)
+                        aUIDs(aUIDs.Length - 1) = row.Cells(COLS.UID).Tag
+                        aTargets(aUIDs.Length - 1) = DirectCast(row.Cells(COLS.TARGET).Tag, Sys.SYSCTRL_TARGET)
                     End If
                 Next
 
@@ -772,7 +772,7 @@ Public Class clsFormUploadAudioFiles : Implements IDisposable
             If _viewFilter = My.Resources.StringResources.Todos Then
                 rowItem.Visible = True
             Else
-                rowItem.Visible = rowItem.Cells(6).Value.ToString.StartsWith(_viewFilter)
+                rowItem.Visible = rowItem.Cells(COLS.STATUS).Value.ToString.StartsWith(_viewFilter)
                 If rowItem.Selected = True Then _
                     rowItem.Selected = rowItem.Visible
             End If

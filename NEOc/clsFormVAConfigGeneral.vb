@@ -348,7 +348,7 @@ Public Class clsFormVAConfigGeneral
         ' The ID column holds strings, so IDs are compared as integers. For example "10" against
         ' "9" gives 1, whereas text order would put "10" first. Other columns are left to the
         ' default comparison.
-        If e.Column.Index = 0 Then
+        If e.Column.Index = COLS.ID Then
             id1 = CInt(Me.frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex1).Value)
             id2 = CInt(Me.frmDatagrid.dgvShowInfo.Item(COLS.ID, e.RowIndex2).Value)
             If (id1 > id2) Then
