@@ -437,7 +437,7 @@ Partial Public Class clsFormActionList
     Public Sub pDataRefreshed(acIdCol As Collection)
         frmActionsPanel.SuspendLayout()
 
-        ' TDM-2331: If there is any pending refresh it has been done previously
+        ' If there is any pending refresh it has been done previously
         If _needDataRefresh = True Then
             ' Cleared first, so a second call without a new request does nothing.
             _needDataRefresh = False
@@ -464,7 +464,7 @@ Partial Public Class clsFormActionList
                 pClearList()
             End If
 
-            ' TDM-2331: Sort datagrid
+            ' Sort datagrid
             pDoSort()
         End If
 
@@ -559,7 +559,7 @@ Partial Public Class clsFormActionList
                                    validForVA As Boolean,
                                    validForPA As Boolean)
 
-        ' TDM-2343: Check if new entries were added and return an unique result
+        ' Check if new entries were added and return an unique result
         Dim row As DataGridViewRow = Nothing
         Dim newEntry As Boolean = True
         Dim posTofill As Integer = 0
@@ -607,7 +607,7 @@ Partial Public Class clsFormActionList
             .Cells(COLS.VA).Value = validForVA
             .Cells(COLS.PA).Value = validForPA
 
-            ' TDM-2495: Enable/disable the edit button of the text boxes.
+            ' Enable/disable the edit button of the text boxes.
             Select Case type
                 Case My.Resources.StringResources.Comando
 
@@ -875,7 +875,7 @@ Partial Public Class clsFormActionList
             actionId = row.Cells(COLS.ID).Value
         End If
 
-        ' TDM-2432: place action specific editor on the argument
+        ' Place action specific editor on the argument
         ' DEF COMANDOS 1.Operaciones, 2.No operaciones
         ' 1.Operaciones 1.Subytipo, 2.Comando
         ' Subytipo 1.UDP, 2.RS485
@@ -972,7 +972,6 @@ Partial Public Class clsFormActionList
                             btnEditSelectedAction.Enabled = False
                         End If
 
-                        'TDM-2580
                         If actionId = clsNEOcGUI.cID_NEW_ACTION Then
                             clsNEOcGUI.raiseEditActionApply(actionId, row.Cells(colType).Value, row.Cells(colSType).Value, row.Cells(colArg).Tag, DirectCast(row.Cells(colArg).Value, String).Split(":"))
                         End If
@@ -1069,7 +1068,6 @@ Partial Public Class clsFormActionList
                         btnEditSelectedAction.Enabled = True
                     End If
 
-                    'TDM-2580
                     If actionId = clsNEOcGUI.cID_NEW_ACTION Then
                         clsNEOcGUI.raiseEditActionApply(actionId, row.Cells(colType).Value, row.Cells(colSType).Value, row.Cells(colArg).Tag, Nothing)
                     End If
@@ -1087,7 +1085,6 @@ Partial Public Class clsFormActionList
                         btnEditSelectedAction.Enabled = True
                     End If
 
-                    'TDM-2580
                     If actionId = clsNEOcGUI.cID_NEW_ACTION Then
                         clsNEOcGUI.raiseEditActionApply(actionId, row.Cells(colType).Value, row.Cells(colSType).Value, row.Cells(colArg).Tag, Nothing)
                     End If
@@ -1105,7 +1102,6 @@ Partial Public Class clsFormActionList
                         btnEditSelectedAction.Enabled = False
                     End If
 
-                    'TDM-2580
                     If actionId = clsNEOcGUI.cID_NEW_ACTION Then
                         clsNEOcGUI.raiseEditActionApply(actionId, row.Cells(colType).Value, row.Cells(colSType).Value, row.Cells(colArg).Tag, Nothing)
                     End If
@@ -1183,7 +1179,7 @@ Partial Public Class clsFormActionList
             colArg = COLS.ARGUMENT
         End If
 
-        ' TDM-2432: place action specific editor on the argument
+        ' Place action specific editor on the argument
         Select Case row.Cells(colType).Value
             Case My.Resources.StringResources.NivelDeVolumen
                 ' The subtype of NivelDeVolumen, CambioDeVolumen, Mute and Comando can be changed
@@ -1278,7 +1274,7 @@ Partial Public Class clsFormActionList
     ''' Sleep.
     ''' </summary>
     Private Sub pRowBlink()
-        ' TDM-3512: Blink method
+        ' Blink method
         Try
             frmActionEditDatagrid.dgvShowInfo.Rows(0).DefaultCellStyle.BackColor = DirectCast(clsNEOcGUI.cBACKCOLOR_DGV_ROW_SELECTED, Color)
             frmActionEditDatagrid.dgvShowInfo.Refresh()
@@ -1496,7 +1492,7 @@ Partial Public Class clsFormActionList
     ''' through the matching edit button.
     ''' </summary>
     Private Sub pCellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs)
-        ' TDM-2724 Replace time cell argument on calender cell if delay
+        ' Replace time cell argument on calender cell if delay
 
         If DirectCast(sender, clsDoubleBufferedDatagrid).Equals(Me.frmActionEditDatagrid.dgvShowInfo) Then
 
@@ -1545,7 +1541,7 @@ Partial Public Class clsFormActionList
     ''' px and TYPE gets 65 px.
     ''' </summary>
     Private Sub pSetDefaultColumnWidth(sender As Object, e As DataGridViewCellMouseEventArgs)
-        ' TDM-2449: Set default column with
+        ' Set default column with
         sender.Columns(e.ColumnIndex).Width = Me.frmActionListDatagrid.dgvShowInfo.Columns(e.ColumnIndex).FillWeight
     End Sub
 
@@ -1568,7 +1564,7 @@ Partial Public Class clsFormActionList
 
         selectionChangedByCode = True
 
-        ' TDM-2449: Avoid selection on the add row while pAddRowAdd is executed and show colors
+        ' Avoid selection on the add row while pAddRowAdd is executed and show colors
         Me.frmActionListDatagrid.dgvShowInfo.EndEdit()
 
         ' With several rows selected, _selectedRow keeps its last value.

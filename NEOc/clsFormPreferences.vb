@@ -979,7 +979,6 @@ Public Class clsFormPreferences
 
             ' 2.) INVALID AT-SIGN: Show warning.
             If (strUntrimmedUserName.Contains("@")) Then
-                ' FRN-17 USER
                 ' If the User name contains a '@' character then it automatically is considered as a valid 'email'.
                 clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.PrefsUsuarioNombreArroba,
                                       STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
@@ -1096,7 +1095,6 @@ Public Class clsFormPreferences
             ' Only the top grid raises this event, so CurrentCell belongs to it.
             Dim colIndex As Integer = Me._dgvTop.dgvShowInfo.CurrentCell.ColumnIndex
             If colIndex = COL_PASS1 Or colIndex = COL_PASS2 Then
-                ' FRN-16 USER
 
                 ' Limita el máximo de asteriscos a MAX_LEN_PASSWORD.
                 Dim pass2Textbox As TextBox = CType(e.Control, TextBox)
@@ -1107,7 +1105,6 @@ Public Class clsFormPreferences
                     pass2Textbox.MaxLength = MAX_LEN_PASSWORD
                 End If
             ElseIf colIndex = COL_NAME Then
-                ' FRN-17 USER
 
                 ' Limita el total de caracteres del Username a MAX_LEN_USERNAME (máximo de caracteres del VarChar).
                 Dim pass2Textbox As TextBox = CType(e.Control, TextBox)
