@@ -78,18 +78,18 @@ Module mdlTreeViewSystemDrawNode
             '   setup brushes
             '------------------------------------------------------------------------------
 
-            Dim sbkB As Brush = New SolidBrush(e.Node.TreeView.BackColor)
-            Dim sbSelB As Brush = New SolidBrush(Color.FromArgb(215, 215, 255))
+            Dim backgroundBrush As Brush = New SolidBrush(e.Node.TreeView.BackColor)
+            Dim selectedBrush As Brush = New SolidBrush(Color.FromArgb(215, 215, 255))
 
             '------------------------------------------------------------------------------
             '   draw the background if selected.
             '------------------------------------------------------------------------------
             If e.Node.IsSelected Then
-                e.Graphics.FillRectangle(sbSelB, e.Bounds)
+                e.Graphics.FillRectangle(selectedBrush, e.Bounds)
             Else
                 ' The background is always filled, which also erases an earlier selection
                 ' highlight.
-                e.Graphics.FillRectangle(sbkB, e.Bounds)
+                e.Graphics.FillRectangle(backgroundBrush, e.Bounds)
             End If
 
             Dim iconPoint As Point
@@ -243,9 +243,9 @@ Module mdlTreeViewSystemDrawNode
             '------------------------------------------------------------------------------
             '   dispose tmp objects
             '------------------------------------------------------------------------------
-            sbkB.Dispose()
+            backgroundBrush.Dispose()
             ' The brushes are created on every draw call and released here.
-            sbSelB.Dispose()
+            selectedBrush.Dispose()
 
         End If
 
