@@ -45,17 +45,17 @@ Module mdlTreeViewPropsDrawNode
             Dim iconPosition As Point = New Point(e.Node.Bounds.Left - 50, e.Node.Bounds.Top + 2)
             Dim iconSize As Size = New Size(New Point(21, 21))
             Dim iconRectangle As Rectangle = New Rectangle(iconPosition, iconSize)
-            Dim World As Image
-            World = Nothing
+            Dim nodeIcon As Image
+            nodeIcon = Nothing
             Dim string1 As String = e.Node.Tag.ToString
             Select Case string1
                 Case "V"
-                    World = My.Resources.viewIcon
+                    nodeIcon = My.Resources.viewIcon
                 Case "C"
-                    World = My.Resources.PreferencesIcon
+                    nodeIcon = My.Resources.PreferencesIcon
             End Select
-            If World IsNot Nothing Then
-                e.Graphics.DrawImage(World, iconRectangle)
+            If nodeIcon IsNot Nothing Then
+                e.Graphics.DrawImage(nodeIcon, iconRectangle)
             End If
             Dim treeviewNodeFont As Font = e.Node.NodeFont
             If treeviewNodeFont Is Nothing Then
