@@ -47,8 +47,7 @@ Module mdlTreeViewPropsDrawNode
             Dim iconRectangle As Rectangle = New Rectangle(iconPosition, iconSize)
             Dim nodeIcon As Image
             nodeIcon = Nothing
-            Dim string1 As String = e.Node.Tag.ToString
-            Select Case string1
+            Select Case e.Node.Tag.ToString
                 Case "V"
                     nodeIcon = My.Resources.viewIcon
                 Case "C"
