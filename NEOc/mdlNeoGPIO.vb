@@ -70,7 +70,7 @@ Module mdlNeoGpio
                     End If
                     If neo IsNot Nothing AndAlso neo.DLLReference.NeoConfig.ioPins.gpio IsNot Nothing Then
                         With neo.DLLReference.NeoConfig.ioPins
-                            For j As Integer = 0 To CType(.gpio.Length() - 1, Integer)
+                            For j As Integer = 0 To .gpio.Length() - 1
                                 Dim pinNum As String
                                 Dim pinId As String
                                 Dim funcionTxt As String = String.Empty
