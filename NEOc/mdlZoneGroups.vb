@@ -24,13 +24,13 @@ Module mdlZoneGroups
         If lRet("state") = API_RESULT.OK Then
             Dim myNeo As NEO
             myNeo = General.Sistema.getEquipmentNEO
-            Dim er As String = String.Empty
+            Dim errTxt As String = String.Empty
             Dim grpIds() As UInt16 = {}
-            Dim t1, t2 As Int16
-            If fbCheckErrorsInZoneGroups(zoneGroups, er, grpIds, t1, t2) Then
+            Dim cfgSize, totalSize As Int16
+            If fbCheckErrorsInZoneGroups(zoneGroups, errTxt, grpIds, cfgSize, totalSize) Then
                 ' The editor's error marks are cleared before sending, so they stay cleared even
                 ' if the device then rejects the configuration.
-                clsNEOcGUI.frmMain.viewProps.viewZoneGroupList.frmZoneGroupsEditor.pClearZoneGroupsErrors(t1, t2)
+                clsNEOcGUI.frmMain.viewProps.viewZoneGroupList.frmZoneGroupsEditor.pClearZoneGroupsErrors(cfgSize, totalSize)
                 If Not justCheck Then
                     lRet = myNeo.DLLReference.foSetGroupsConfig(zoneGroups)
                     ' The device reports success as state 1. Only then is the editor closed and
@@ -43,7 +43,7 @@ Module mdlZoneGroups
                     End If
                 End If
             Else
-                clsNEOcGUI.frmMain.viewProps.viewZoneGroupList.frmZoneGroupsEditor.pNotifyZoneGroupsErrors(er, grpIds, t1, t2)
+                clsNEOcGUI.frmMain.viewProps.viewZoneGroupList.frmZoneGroupsEditor.pNotifyZoneGroupsErrors(errTxt, grpIds, cfgSize, totalSize)
                 If Not justCheck Then clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorGruposConfiguraciónNoValida, mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning)
             End If
         Else
