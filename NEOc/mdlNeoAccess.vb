@@ -119,33 +119,33 @@ Module mdlNeoAccess
                             neoDevice = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).DLLReference
                         End If
                         Dim curConf As MELDAREL.Device.NEO240EN.sNEO240EN_NEO_CONFIG = neoDevice.NeoConfig
-                        Dim byt1, byt2 As String
-                        byt1 = String.Empty
-                        byt2 = String.Empty
+                        Dim accessText, pinText As String
+                        accessText = String.Empty
+                        pinText = String.Empty
                         'Nivel 2
                         If curConf.deviceInfo.passL2Enable Then
-                            byt1 = My.Resources.StringResources.Pin
+                            accessText = My.Resources.StringResources.Pin
                             ' The stored PIN may be padded with NUL characters. Trim(Chr(0))
                             ' strips them from both ends, e.g. "1234" followed by four NULs is
                             ' shown as "1234".
-                            byt2 = curConf.deviceInfo.passL2.Trim(Chr(0))
+                            pinText = curConf.deviceInfo.passL2.Trim(Chr(0))
                         Else
-                            byt1 = My.Resources.StringResources.Confirmar
-                            byt2 = String.Empty
+                            accessText = My.Resources.StringResources.Confirmar
+                            pinText = String.Empty
                         End If
                         ' Both levels are always added, level 2 first and then level 3. Their keys
                         ' are also collected for pDataRefreshed.
-                        clsNEOcGUI.frmMain.viewProps.viewNeoAccess.pAddNeoAccessEntry("0002", My.Resources.StringResources.NivelDeAcceso & " 2", byt1, byt2)
+                        clsNEOcGUI.frmMain.viewProps.viewNeoAccess.pAddNeoAccessEntry("0002", My.Resources.StringResources.NivelDeAcceso & " 2", accessText, pinText)
                         myColectionData.Add("2", "2")
                         'Nivel 3
                         If curConf.deviceInfo.passL3Enable Then
-                            byt1 = My.Resources.StringResources.Pin
-                            byt2 = curConf.deviceInfo.passL3.Trim(Chr(0))
+                            accessText = My.Resources.StringResources.Pin
+                            pinText = curConf.deviceInfo.passL3.Trim(Chr(0))
                         Else
-                            byt1 = My.Resources.StringResources.Confirmar
-                            byt2 = String.Empty
+                            accessText = My.Resources.StringResources.Confirmar
+                            pinText = String.Empty
                         End If
-                        clsNEOcGUI.frmMain.viewProps.viewNeoAccess.pAddNeoAccessEntry("0003", My.Resources.StringResources.NivelDeAcceso & " 3", byt1, byt2)
+                        clsNEOcGUI.frmMain.viewProps.viewNeoAccess.pAddNeoAccessEntry("0003", My.Resources.StringResources.NivelDeAcceso & " 3", accessText, pinText)
                         myColectionData.Add("3", "3")
                         curConf = Nothing
                         clsNEOcGUI.frmMain.viewProps.viewNeoAccess.pDataRefreshed(myColectionData)
