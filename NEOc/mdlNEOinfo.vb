@@ -291,9 +291,9 @@ Module mdlNEOinfo
             If Not master Is Nothing Then
                 Dim colMaster As New Collection
                 With master
-                    Dim ct As Integer
-                    ' ct stays 0 when the cloud link is off, so the port column shows "0".
-                    If cloudConnActive Then L4ToGrpcBridge.GetUdpDataStreamLocalPort(.IP, 60000, ct)
+                    Dim localPort As Integer
+                    ' localPort stays 0 when the cloud link is off, so the port column shows "0".
+                    If cloudConnActive Then L4ToGrpcBridge.GetUdpDataStreamLocalPort(.IP, 60000, localPort)
 
                     clsNEOcGUI.frmMain.viewProps.viewNeoInfo.pAddNeoInfoEntry(.Key,
                                                                    .Id.ToString("D4"),
@@ -308,7 +308,7 @@ Module mdlNEOinfo
                                                                    String.Empty,
                                                                    .Gateway,
                                                                    "1-8 (8)",
-                                                                   ct.ToString)
+                                                                   localPort.ToString)
                     colMaster.Add(master.Id.ToString, master.Id.ToString)
                 End With
 
