@@ -98,10 +98,10 @@ Partial Module mdlPrintProject
 
         saveDialog = New SaveFileDialog
 
-        Dim avaliable As Microsoft.VisualBasic.Collection = fcCheckNeoMasterAvailable()
+        Dim available As Microsoft.VisualBasic.Collection = fcCheckNeoMasterAvailable()
 
         ' On failure, the availability result is shown as the error and nothing is generated.
-        If avaliable("state") = API_RESULT.OK Then
+        If available("state") = API_RESULT.OK Then
 
             neoEquipment = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             neoEquipment.DLLReference.AudioRecordsActivateSubscription(60)
@@ -132,7 +132,7 @@ Partial Module mdlPrintProject
             End If
         Else
 
-            pShowErrorDialog(avaliable, "")
+            pShowErrorDialog(available, "")
 
         End If
 
