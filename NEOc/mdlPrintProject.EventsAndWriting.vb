@@ -539,35 +539,35 @@ Partial Module mdlPrintProject
 
         Dim Table As PdfPTable
         Dim columnCount As Integer = 0
-        Dim invAsunto As Boolean = False
-        Dim convertFromMultiline As Boolean = False
+        Dim invalidTable As Boolean = False
+        Dim noTitle As Boolean = False
         Dim titlePara As New Paragraph
 
         '
         '   Check params
         '
         If colSizes Is Nothing Then
-            invAsunto = True
+            invalidTable = True
         End If
 
         If colTitles Is Nothing Then
-            invAsunto = True
+            invalidTable = True
         End If
 
         If rows Is Nothing Then
-            invAsunto = True
+            invalidTable = True
         End If
 
         If colSizes.Length = 0 Then
-            invAsunto = True
+            invalidTable = True
         End If
 
         If colTitles.Length = 0 Then
-            invAsunto = True
+            invalidTable = True
         End If
 
         If rows.Length = 0 Then
-            invAsunto = True
+            invalidTable = True
         End If
 
         ' The column count comes from colSizes. colTitles and every row must have the same length,
@@ -575,15 +575,15 @@ Partial Module mdlPrintProject
         columnCount = colSizes.Length
 
         If colTitles.Length <> columnCount Then
-            invAsunto = True
+            invalidTable = True
         End If
 
         For ii As Integer = 0 To rows.Length - 1
             If rows(ii) Is Nothing Then
-                invAsunto = True
+                invalidTable = True
             End If
             If rows(ii).Length <> columnCount Then
-                invAsunto = True
+                invalidTable = True
             End If
         Next
 
@@ -602,15 +602,15 @@ Partial Module mdlPrintProject
             Else
                 ' Without a title, spaceBefore is applied to the table itself further down. When a
                 ' title is printed, spaceBefore is not applied at all.
-                convertFromMultiline = True
+                noTitle = True
             End If
         Else
-            convertFromMultiline = True
+            noTitle = True
         End If
 
         ' The title has already been written at this point. An invalid table still shows its
         ' title, followed by the NA line and one line break.
-        If invAsunto Then
+        If invalidTable Then
             titlePara.SpacingBefore = spaceBefore
             titlePara.SpacingAfter = spaceAfter
             titlePara.Font = smallFontNormalBlack
@@ -753,7 +753,7 @@ Partial Module mdlPrintProject
 
         Next
 
-        If convertFromMultiline Then Table.SpacingBefore = spaceBefore
+        If noTitle Then Table.SpacingBefore = spaceBefore
         Table.SpacingAfter = spaceAfter
 
         pdfFile.Add(Table)
