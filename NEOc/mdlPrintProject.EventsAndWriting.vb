@@ -17,7 +17,7 @@ Partial Module mdlPrintProject
         Dim colTitles As String() = {}
         Dim rows As String()() = New String(-1)() {}
         Dim cnt As New Generic.List(Of String)
-        Dim aux As String = String.Empty
+        Dim titlePrefix As String = String.Empty
         Dim eventExists As Boolean = False
 
         Dim Table As PdfPTable
@@ -62,10 +62,10 @@ Partial Module mdlPrintProject
 
                     If e.vaEvent Then
                         cnt.Add(My.Resources.StringResources.Si)
-                        aux = My.Resources.StringResources.VA & " - "
+                        titlePrefix = My.Resources.StringResources.VA & " - "
                     Else
                         cnt.Add(My.Resources.StringResources.No)
-                        aux = String.Empty
+                        titlePrefix = String.Empty
                     End If
 
                     If e.evacSequence Then
@@ -92,8 +92,8 @@ Partial Module mdlPrintProject
                     ' table.
                     rows(0) = cnt.ToArray
 
-                    ' VA events get "VA - " in front of the title; otherwise aux is empty.
-                    pWriteTable(aux & My.Resources.StringResources.Evento & " " & e.id.ToString("0000") & " - " & e.name, 75, colSizes, colTitles, rows, 0, 0, True, False)
+                    ' VA events get "VA - " in front of the title; otherwise titlePrefix is empty.
+                    pWriteTable(titlePrefix & My.Resources.StringResources.Evento & " " & e.id.ToString("0000") & " - " & e.name, 75, colSizes, colTitles, rows, 0, 0, True, False)
 
                 Else
                     colSizes = {50, 100, 150, 150}
