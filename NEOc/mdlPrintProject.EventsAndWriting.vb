@@ -47,8 +47,6 @@ Partial Module mdlPrintProject
 
                 If isVA Then
                     colSizes = {50, 50, 50, 50, 100, 100, 100}
-                    With colSizes
-                    End With
 
                     colTitles = {My.Resources.StringResources.Id, My.Resources.StringResources.VA, My.Resources.StringResources.Evac, My.Resources.StringResources.Uid, My.Resources.StringResources.Nombre, My.Resources.StringResources.Descripcion, My.Resources.StringResources.Estado}
 
@@ -97,8 +95,6 @@ Partial Module mdlPrintProject
 
                 Else
                     colSizes = {50, 100, 150, 150}
-                    With colSizes
-                    End With
 
                     colTitles = {My.Resources.StringResources.Id, My.Resources.StringResources.Nombre, My.Resources.StringResources.Descripcion, My.Resources.StringResources.Estado}
 
@@ -122,8 +118,6 @@ Partial Module mdlPrintProject
                 End If
 
                 colSizes = {100, 100, 100, 100}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.Prioridad, My.Resources.StringResources.Apilable, My.Resources.StringResources.Override, My.Resources.StringResources.Timeout}
 
@@ -152,8 +146,6 @@ Partial Module mdlPrintProject
                 pWriteTable(String.Empty, 75, colSizes, colTitles, rows, 0, 0, True, False, False)
 
                 colSizes = {100, 150, 150}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.UltimaEjecucion, My.Resources.StringResources.Condicion, My.Resources.StringResources.Acciones}
 
@@ -226,8 +218,6 @@ Partial Module mdlPrintProject
                 triggerExists = True
 
                 colSizes = {50, 50, 150, 150, 50, 50}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.Id, My.Resources.StringResources.Codigo, My.Resources.StringResources.Nombre, My.Resources.StringResources.Descripcion, My.Resources.StringResources.EnUso, My.Resources.StringResources.Activo}
 
@@ -257,8 +247,6 @@ Partial Module mdlPrintProject
                 pWriteTable(My.Resources.StringResources.Disparador & " " & t.id.ToString("0000") & " - " & t.name, 60, colSizes, colTitles, rows, 0, 0, True, False)
 
                 colSizes = {650}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.Argumento}
 
@@ -302,8 +290,6 @@ Partial Module mdlPrintProject
                 conditExists = True
 
                 colSizes = {50, 150, 150, 50, 50}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.Id, My.Resources.StringResources.Nombre, My.Resources.StringResources.Descripcion, My.Resources.StringResources.EnUso, My.Resources.StringResources.Activo}
 
@@ -332,8 +318,6 @@ Partial Module mdlPrintProject
                 pWriteTable(My.Resources.StringResources.Condicion & " " & c.id.ToString("0000") & " - " & c.name, 60, colSizes, colTitles, rows, 0, 0, True, False)
 
                 colSizes = {650}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.Argumento}
 
@@ -376,8 +360,6 @@ Partial Module mdlPrintProject
                 actionsExist = True
 
                 colSizes = {50, 150, 150, 50}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.Id, My.Resources.StringResources.Nombre, My.Resources.StringResources.Descripcion, My.Resources.StringResources.EnUso}
 
@@ -395,8 +377,6 @@ Partial Module mdlPrintProject
                 pWriteTable(My.Resources.StringResources.Accion & " " & c.id.ToString("0000") & " - " & c.name, 50, colSizes, colTitles, rows, 0, 0, True, False)
 
                 colSizes = {650}
-                With colSizes
-                End With
 
                 colTitles = {My.Resources.StringResources.Argumento}
 
