@@ -457,8 +457,7 @@ Partial Module mdlPrintProject
         Dim pp_add As New Paragraph
 
         pp_add.Font = fnt
-        ' In iTextSharp's Element constants, 1 is centred alignment.
-        pp_add.Alignment = 1
+        pp_add.Alignment = Element.ALIGN_CENTER
         pp_add.SpacingAfter = spaceAfter
         pp_add.SpacingBefore = spaceBefore
         pp_add.Add(New Chunk(txt, fnt))
@@ -574,7 +573,7 @@ Partial Module mdlPrintProject
             '  Output the title, with own font
             If Not title = String.Empty Then
                 titlePara.Font = smallFontBoldBlack
-                titlePara.Alignment = 1
+                titlePara.Alignment = Element.ALIGN_CENTER
                 titlePara.SpacingAfter = 5
                 titlePara.Add(New Chunk(title, titlePara.Font))
                 pdfFile.Add(titlePara)
@@ -610,10 +609,9 @@ Partial Module mdlPrintProject
         Table.DefaultCell.PaddingLeft = 5
         Table.DefaultCell.PaddingRight = 5
         Table.DefaultCell.BorderWidth = 0
-        Table.DefaultCell.HorizontalAlignment = 0
+        Table.DefaultCell.HorizontalAlignment = Element.ALIGN_LEFT
         Table.DefaultCell.BackgroundColor = BaseColor.BLACK
-        ' In iTextSharp's Element constants, 0 is left alignment and 5 is vertical middle.
-        Table.DefaultCell.VerticalAlignment = 5
+        Table.DefaultCell.VerticalAlignment = Element.ALIGN_MIDDLE
         Table.SetWidths(colSizes)
 
         '
