@@ -22,7 +22,7 @@ Partial Module mdlPrintProject
 
         Dim neoMaster As NEO = Nothing
 
-        Dim flag As Boolean = False
+        Dim anyListed As Boolean = False
 
         Dim intCols As Integer() = {}
         Dim colNames As String() = {}
@@ -103,7 +103,7 @@ Partial Module mdlPrintProject
             'MICROFONOS
             pWriteText(My.Resources.Fuentes.ToUpper + " - " + My.Resources.MicrofonosPA + ": ", smallFontBoldBlack, 2)
             pWriteCrLf(1)
-            flag = False
+            anyListed = False
 
             ' The microphone lists read the ZALROVIO device table without consulting the state check.
             ' An equipment entry is matched to ZALROVIO devices by address, and every device with that
@@ -137,7 +137,7 @@ Partial Module mdlPrintProject
                         ' unit's ZALROVIO entry.
                         If neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).addr = dir Then
 
-                            flag = True
+                            anyListed = True
 
                             intCols = {
                                 75,
@@ -212,13 +212,13 @@ Partial Module mdlPrintProject
                             ' index lies beyond btnAssignation still gets a row, with its own
                             ' number in the zone/group id column.
                             For btn = 0 To 63
-                                Dim flag2 As Boolean = False
+                                Dim unassigned As Boolean = False
                                 rowLst.Add((btn + 1).ToString)
                                 If btn < neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).btnAssignation.Length Then
-                                    ' An assignment of 0 sets flag2, and that button is not added
+                                    ' An assignment of 0 sets unassigned, and that button is not added
                                     ' to the table.
                                     If neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).btnAssignation(btn) = 0 Then
-                                        flag2 = True
+                                        unassigned = True
                                     End If
                                     rowLst.Add(neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).btnAssignation(btn).ToString)
                                 Else
@@ -231,7 +231,7 @@ Partial Module mdlPrintProject
                                     rowLst.Add(My.Resources.Zona)
                                 End If
 
-                                If flag2 = False Then
+                                If unassigned = False Then
                                     ReDim Preserve cellVals(rowCount)
                                     cellVals(rowCount) = rowLst.ToArray
                                     rowLst.Clear()
@@ -256,10 +256,10 @@ Partial Module mdlPrintProject
                 End If
             Next
 
-            ' flag is set only when some microphone matched an ZALROVIO entry. A project whose
+            ' anyListed is set only when some microphone matched an ZALROVIO entry. A project whose
             ' microphones all have unmatched addresses therefore still gets the "no microphones"
             ' text.
-            If flag = False Then
+            If anyListed = False Then
                 pWriteText(My.Resources.NoHayMicrofonosPA, smallFontNormalBlack, 3)
                 pWriteCrLf(1)
                 pWriteCrLf(1)
@@ -269,7 +269,7 @@ Partial Module mdlPrintProject
             'MICROFONOS VA
             pWriteText(My.Resources.Fuentes.ToUpper + " - " + My.Resources.MicrofonosVA + ": ", smallFontBoldBlack, 2)
             pWriteCrLf(1)
-            flag = False
+            anyListed = False
 
             For Each ne As IEquipment In General.Sistema.Equipment
 
@@ -296,7 +296,7 @@ Partial Module mdlPrintProject
 
                         If neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).addr = dir Then
 
-                            flag = True
+                            anyListed = True
 
                             intCols = {
                                 75,
@@ -365,12 +365,12 @@ Partial Module mdlPrintProject
                             ' As with paging microphones, the scan covers 64 buttons, and a zero
                             ' assignment keeps the button out of the table.
                             For btn = 0 To 63
-                                Dim flag2 As Boolean = False
+                                Dim unassigned As Boolean = False
                                 rowLst.Add((btn + 1).ToString)
 
                                 If btn < neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).btnAssignation.Length Then
                                     If neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).btnAssignation(btn) = 0 Then
-                                        flag2 = True
+                                        unassigned = True
                                     End If
                                     rowLst.Add(neoMaster.DLLReference.NeoConfig.zalrovio.devicesV2(i).btnAssignation(btn).ToString)
                                 Else
@@ -383,7 +383,7 @@ Partial Module mdlPrintProject
                                     rowLst.Add(My.Resources.Zona)
                                 End If
 
-                                If flag2 = False Then
+                                If unassigned = False Then
                                     ReDim Preserve cellVals(rowCount)
                                     cellVals(rowCount) = rowLst.ToArray
                                     rowLst.Clear()
@@ -408,8 +408,8 @@ Partial Module mdlPrintProject
                 End If
             Next
 
-            ' flag is set only when an emergency microphone matched an ZALROVIO entry by address.
-            If flag = False Then
+            ' anyListed is set only when an emergency microphone matched an ZALROVIO entry by address.
+            If anyListed = False Then
                 pWriteText(My.Resources.NoHayMicrofonosEmergencia, smallFontNormalBlack, 3)
                 pWriteCrLf(1)
                 pWriteCrLf(1)
@@ -444,12 +444,12 @@ Partial Module mdlPrintProject
                     rowCount = 0
                     cellVals = {}
                     rowLst.Clear()
-                    flag = False
+                    anyListed = False
 
-                    ' flag records whether the array had any entries, so a present but empty list
+                    ' anyListed records whether the array had any entries, so a present but empty list
                     ' prints the same text as a missing one.
                     For Each ar In neoMaster.DLLReference.NeoConfig.audioRecords
-                        flag = True
+                        anyListed = True
                         rowLst.Add(ar.id)
 
                         ' Alert is checked first, so a record flagged both as alert and as
@@ -480,7 +480,7 @@ Partial Module mdlPrintProject
                         rowLst.Clear()
                     Next
 
-                    If flag = True Then
+                    If anyListed = True Then
                         pWriteTable("", 65, intCols, colNames, cellVals, 0, 5, False, True, True)
                     Else
                         pWriteText(My.Resources.NoHayMensajes, smallFontNormalBlack, 3)
