@@ -149,7 +149,6 @@ Partial Module mdlPrintProject
                                 100
                             }
 
-                            colNames = New String(intCols.Length - 1) {}
                             colNames = {
                                 My.Resources.ACSIdirprio,
                                 My.Resources.ModeloDeEquipo,
@@ -196,7 +195,6 @@ Partial Module mdlPrintProject
                                 200
                             }
 
-                            colNames = New String(intCols.Length - 1) {}
 
                             colNames = {
                                 My.Resources.ACSIidBoton,
@@ -307,7 +305,6 @@ Partial Module mdlPrintProject
                                 100
                             }
 
-                            colNames = New String(intCols.Length - 1) {}
                             colNames = {
                                 My.Resources.ACSIdirprio,
                                 My.Resources.ModeloDeEquipo,
@@ -350,7 +347,6 @@ Partial Module mdlPrintProject
                                 200
                             }
 
-                            colNames = New String(intCols.Length - 1) {}
 
                             colNames = {
                                 My.Resources.ACSIidBoton,
@@ -432,7 +428,6 @@ Partial Module mdlPrintProject
                         60
                     }
 
-                    colNames = New String(intCols.Length - 1) {}
                     colNames = {
                         My.Resources.Id,
                         My.Resources.VA,
@@ -516,7 +511,6 @@ Partial Module mdlPrintProject
                         150
                     }
 
-                colNames = New String(intCols.Length - 1) {}
                 colNames = {
                         My.Resources.Id,
                         My.Resources.Tipo,
@@ -604,7 +598,6 @@ Partial Module mdlPrintProject
                         100
                     }
 
-                    colNames = New String(intCols.Length - 1) {}
                     colNames = {
                         My.Resources.Id,
                         My.Resources.Nombre,
@@ -716,7 +709,6 @@ Partial Module mdlPrintProject
                         200
                     }
 
-                    colNames = New String(intCols.Length - 1) {}
                     colNames = {
                         My.Resources.GruposIdDeGrupo,
                         My.Resources.Tipo,
