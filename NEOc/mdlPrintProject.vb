@@ -17,9 +17,7 @@ Partial Module mdlPrintProject
     Private Sub pWriteEquipmentReport()
 
         'Declaraciones
-        Dim tmpNEO, tmpNEOext As NEO
-        Dim tmpEthCurIpStr, tmpEthCurMaskStr, tmpEthCurGwStr, tmpAppVerStr, tmpSoVerStr As String
-        Dim tmpPinnedFirmware, tmpPinnedHardware As String
+        Dim tmpNEO As NEO
         Dim exit_flag As Boolean
         Dim deviceFound As Boolean
         ' width, COL_NAMES, body, iRow and arraySub are shared by every table. Each section resets
@@ -29,8 +27,6 @@ Partial Module mdlPrintProject
         Dim body()() As String = {}
         Dim arraySub As New List(Of String)
         Dim iRow As Integer = 0
-        Dim str As String
-        Dim tmpStr As String
 
         '--------------------------------------------------------------------------------------------------
         'equipos del sistema
@@ -188,7 +184,7 @@ Partial Module mdlPrintProject
             '************************************************************************************************
             If (General.Sistema.isNeoPlusProject) Then
                 iRow = 0
-                Dim convertCfgStr, convInActiveNeoMasterIPStr, convInActiveNeoBackupIPStr As String
+                Dim convertCfgStr As String
                 body = {}
                 arraySub.Clear()
                 width = {100, 200}
@@ -274,8 +270,6 @@ Partial Module mdlPrintProject
             COL_NAMES = {My.Resources.StringResources.Id, My.Resources.StringResources.Tipo, My.Resources.StringResources.Nombre, My.Resources.StringResources.Descripcion, My.Resources.StringResources.Volumen, My.Resources.StringResources.VolumenVA, My.Resources.StringResources.Mute, My.Resources.StringResources.LSE, My.Resources.StringResources.Eq}
 
             If Not (tmpNEO.DLLReference.NeoConfig.zm.sources Is Nothing) Then
-                Dim tmpSourceId As Byte
-                Dim tmpSourceEnabled As Boolean
 
                 'render max number of allowed sources
                 ReDim body(tmpNEO.DLLReference.NeoConfig.zm.sources.Length - 1)
@@ -372,7 +366,7 @@ Partial Module mdlPrintProject
             If Not (tmpNEO.DLLReference.NeoConfig.zm.sources Is Nothing) Then
                 width = {25, 100, 50, 50, 50}
                 COL_NAMES = {String.Empty, My.Resources.StringResources.EqFilter, My.Resources.StringResources.Freq, My.Resources.StringResources.Q, My.Resources.StringResources.Gain}
-                Dim bandId, arrayId As Integer
+                Dim bandId As Integer
                 Dim filterStr As String
                 Dim filterIsNone As Boolean
 
@@ -529,7 +523,7 @@ Partial Module mdlPrintProject
                         ' outProc is 0-based and output ids are 1-based, so output 1 reads
                         ' outProc(0).
                         Dim tmpLocalOutput As MELDAREL.Device.NEO240EN.sNEO240EN_OUT_CHANNEL_CONFIG = tmpNEO.DLLReference.NeoConfig.adau.outProc(tmpOutput.id - 1)
-                        Dim bandId, arrayId As Integer
+                        Dim bandId As Integer
                         Dim filterStr As String
                         Dim filterIsNone, filterIIR As Boolean
                         For bandId = 0 To 6
@@ -611,7 +605,7 @@ Partial Module mdlPrintProject
             If (tmpNEO.IsNeoPlus) Then
                 ' NEO+ controllers list AES67 inputs. The Else branch lists CobraNet inputs with a
                 ' shorter column set.
-                Dim streamId, stream_name, stream_ch As String
+                Dim streamId, stream_name As String
                 Dim stream_payload_type As UInt16
                 Dim streamDetailStr As String
 
@@ -1772,8 +1766,6 @@ Partial Module mdlPrintProject
         '******************************************************************************************
         If (exit_flag) Then
             Dim tmpNEOextension As NEOExtension = Nothing
-            Dim tmpExtOutnput, out_index As Integer  'out_index = physical output index
-            Dim extensionStr As String
 
             For i_extension As Integer = 0 To tmpNEO.DLLReference.NeoConfig.flexnetSlaves.Length - 1
 
@@ -1964,7 +1956,7 @@ Partial Module mdlPrintProject
                             ReDim body(6)
 
                             Dim tmpLocalOutput As MELDAREL.Device.NEO240EN.sNEO240EN_OUT_CHANNEL_CONFIG = tmpNEOextension.DLLReference.NeoConfig.adau.outProc(tmpOutput.localId - 1)
-                            Dim bandId, arrayId As Integer
+                            Dim bandId As Integer
                             Dim filterStr As String
                             Dim filterIsNone, filterIIR As Boolean
                             For bandId = 0 To 6
@@ -2500,7 +2492,6 @@ Partial Module mdlPrintProject
                 COL_NAMES = {My.Resources.StringResources.Id, My.Resources.StringResources.Volumen, My.Resources.StringResources.PrioMuteOverride, My.Resources.StringResources.PrioVolOverride, My.Resources.StringResources.PrioVolOffset}
                 iRow = 0
 
-                Dim tmpOutput As MELDAREL.Device.NEO240EN.sNEO240EN_OUT_CHANNEL_do_prio_conf
                 If Not (tmpNEOextension.DLLReference.NeoConfig.zm_ex.outputs Is Nothing) Then
 
                     ReDim body(tmpNEOextension.DLLReference.NeoConfig.zm_ex.outputs.Length - 1)
