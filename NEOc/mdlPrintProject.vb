@@ -18,7 +18,7 @@ Partial Module mdlPrintProject
 
         'Declaraciones
         Dim tmpNEO As NEO
-        Dim exit_flag As Boolean
+        Dim hasExtensions As Boolean
         Dim deviceFound As Boolean
         ' width, COL_NAMES, body, iRow and arraySub are shared by every table. Each section resets
         ' them before filling, and width and COL_NAMES must have one entry per cell of each row.
@@ -1703,15 +1703,15 @@ Partial Module mdlPrintProject
         iRow = 0
         body = {}
         arraySub.Clear()
-        exit_flag = False
+        hasExtensions = False
 
         'fill first column extensiones
         If (tmpNEO IsNot Nothing) AndAlso Not (tmpNEO.DLLReference.NeoConfig.flexnetSlaves Is Nothing) Then
-            ' exit_flag turns True only when the controller exists and lists at least one slave.
+            ' hasExtensions turns True only when the controller exists and lists at least one slave.
             ' It gates this table, all per-extension sections and the no-extensions message, so
             ' tmpNEO is never Nothing inside those blocks.
             If (tmpNEO.DLLReference.NeoConfig.flexnetSlaves.Length > 0) Then
-                exit_flag = True
+                hasExtensions = True
                 ReDim body(tmpNEO.DLLReference.NeoConfig.flexnetSlaves.Length - 1)
                 Dim tmpExtension As NEOExtension = Nothing
                 For i As Integer = 0 To tmpNEO.DLLReference.NeoConfig.flexnetSlaves.Length - 1
@@ -1756,7 +1756,7 @@ Partial Module mdlPrintProject
 
         ' With no controller or no slaves, the Else branch below prints the no-extensions text
         ' instead.
-        If (exit_flag) Then
+        If (hasExtensions) Then
             pWriteTable(String.Empty, 100, width, COL_NAMES, body, 0, 5, False, True, True)
         End If
 
@@ -1764,7 +1764,7 @@ Partial Module mdlPrintProject
         '******************************************************************************************
         'flexnets audio para el caso de neoplus
         '******************************************************************************************
-        If (exit_flag) Then
+        If (hasExtensions) Then
             Dim tmpNEOextension As NEOExtension = Nothing
 
             For i_extension As Integer = 0 To tmpNEO.DLLReference.NeoConfig.flexnetSlaves.Length - 1
