@@ -1883,7 +1883,7 @@ ErrExit:
                                 outChStart = CType(currentEquipObj, NEOExtension).FirstOutputChannelId - 1
                                 outChEnd = outChStart + CType(currentEquipObj, NEOExtension).OutputCount - 1
                                 tmpNeoList.Add(currentEquipObj.FlexnetId, currentEquipObj.Key)
-                                For ii As Object = currentEquipObj.FirstOutputChannelId To currentEquipObj.FirstOutputChannelId + currentEquipObj.OutputCount - 1
+                                For ii As Integer = currentEquipObj.FirstOutputChannelId To currentEquipObj.FirstOutputChannelId + currentEquipObj.OutputCount - 1
                                     tmpOutCh.Add(ii, currentEquipObj.Key)
                                 Next
                             ElseIf currentEquipObj.GetType = GetType(NEO) Then
