@@ -1090,16 +1090,16 @@ ErrExit:
             Dim refreshAll As Boolean = False
             Dim equipEx As NEOExtension = Nothing
             Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
-            Dim ok_ As UInt16 = 0
-            ok_ = CUShort(chId)
+            Dim chNum As UInt16 = 0
+            chNum = CUShort(chId)
             If devkey = String.Empty Then
                 ' Without a device key, a global channel above the master's OutputCount is
                 ' searched in the flexnet slave ranges. firstOutputId 9 with 16 outputs covers
                 ' channels 9 to 24.
-                If ok_ > equip.OutputCount Then
+                If chNum > equip.OutputCount Then
                     With equip.DLLReference.NeoConfig
                         For i As Integer = 0 To .flexnetSlaves.Length - 1
-                            If ok_ >= .flexnetSlaves(i).firstOutputId And ok_ <= ((.flexnetSlaves(i).firstOutputId + .flexnetSlaves(i).outputsCount) - 1) Then
+                            If chNum >= .flexnetSlaves(i).firstOutputId And chNum <= ((.flexnetSlaves(i).firstOutputId + .flexnetSlaves(i).outputsCount) - 1) Then
                                 equipEx = Sistema.getEquipmentNEOextensionByFlexnetId(.flexnetSlaves(i).id)
                                 Exit For
                             End If
@@ -1130,23 +1130,23 @@ ErrExit:
                 End If
                 If zoneId = 0 Then
                     If equipEx Is Nothing Then
-                        res = equip.DLLReference.foSetOutputAsBackup(ok_)
+                        res = equip.DLLReference.foSetOutputAsBackup(chNum)
                     Else
                         ' Extensions take local channel numbers. Global 30 on an extension
                         ' starting at 25 is local 6.
-                        Dim ok2_ As UInt16 = CUShort(ok_ - equipEx.FirstOutputChannelId + 1)
-                        res = equipEx.DLLReference.foSetOutputAsBackup(ok2_)
+                        Dim localChNum As UInt16 = CUShort(chNum - equipEx.FirstOutputChannelId + 1)
+                        res = equipEx.DLLReference.foSetOutputAsBackup(localChNum)
                         ' In PRG the master's configuration is updated with the global id too, so
                         ' both configurations agree.
-                        If Sistema.WorkMode = Sys.WorkingMode.Offline Then equip.DLLReference.foSetOutputAsBackup(ok_)
+                        If Sistema.WorkMode = Sys.WorkingMode.Offline Then equip.DLLReference.foSetOutputAsBackup(chNum)
                     End If
                 End If
             Else
                 If equipEx Is Nothing Then
-                    res = equip.DLLReference.foSetClearBackupChannel(ok_, False)
+                    res = equip.DLLReference.foSetClearBackupChannel(chNum, False)
                 Else
-                    res = equipEx.DLLReference.foSetClearBackupChannel(CUShort(ok_ - equipEx.FirstOutputChannelId + 1), False)
-                    If Sistema.WorkMode = Sys.WorkingMode.Offline Then equip.DLLReference.foSetClearBackupChannel(ok_, False)
+                    res = equipEx.DLLReference.foSetClearBackupChannel(CUShort(chNum - equipEx.FirstOutputChannelId + 1), False)
+                    If Sistema.WorkMode = Sys.WorkingMode.Offline Then equip.DLLReference.foSetClearBackupChannel(chNum, False)
                 End If
             End If
             If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or Sistema.WorkMode = Sys.WorkingMode.Offline Or refreshAll Then
@@ -1160,22 +1160,22 @@ ErrExit:
         Dim res As Collection = fcCheckNeoMasterAvailable()
 
         If res("state") = mdlMain.API_RESULT.OK Then
-            Dim bkp_ As UInt16 = 0
-            Dim ok_ As UInt16 = 0
+            Dim spareChNum As UInt16 = 0
+            Dim chNum As UInt16 = 0
 
-            ok_ = CUShort(chId)
+            chNum = CUShort(chId)
             ' The spare entry is StringResources.Canal, a space and the number. After the prefix
             ' is removed, CUShort still accepts the leading space.
-            If spareChId <> StringResources.Ninguno Then bkp_ = CUShort(spareChId.Replace(StringResources.Canal, ""))
+            If spareChId <> StringResources.Ninguno Then spareChNum = CUShort(spareChId.Replace(StringResources.Canal, ""))
             Dim equip As NEO = Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER)
             Dim equipEx As NEOExtension = Nothing
             Dim chOffset As UInt16 = 0
             Dim loopEnd As UInt16 = 0
             If devkey = String.Empty Then
-                If ok_ > equip.OutputCount Then
+                If chNum > equip.OutputCount Then
                     With equip.DLLReference.NeoConfig
                         For i As Integer = 0 To .flexnetSlaves.Length - 1
-                            If ok_ >= .flexnetSlaves(i).firstOutputId And ok_ <= ((.flexnetSlaves(i).firstOutputId + .flexnetSlaves(i).outputsCount) - 1) Then
+                            If chNum >= .flexnetSlaves(i).firstOutputId And chNum <= ((.flexnetSlaves(i).firstOutputId + .flexnetSlaves(i).outputsCount) - 1) Then
                                 equipEx = Sistema.getEquipmentNEOextensionByFlexnetId(.flexnetSlaves(i).id)
                                 Exit For
                             End If
@@ -1195,33 +1195,33 @@ ErrExit:
                 loopEnd = CUShort(equipEx.OutputCount)
                 ' On an extension, both the channel and its spare are turned into local numbers
                 ' before sending.
-                ok_ = CUShort(ok_ - chOffset + 1)
-                If bkp_ > 0 Then bkp_ = CUShort(bkp_ - chOffset + 1)
+                chNum = CUShort(chNum - chOffset + 1)
+                If spareChNum > 0 Then spareChNum = CUShort(spareChNum - chOffset + 1)
             End If
             ' A spare number of 0 clears the link. The result is not checked, and the list is
             ' always reloaded.
-            If bkp_ = 0 Then
+            If spareChNum = 0 Then
                 If equipEx Is Nothing Then
-                    equip.DLLReference.foSetBackupChannel(ok_, bkp_, True)
+                    equip.DLLReference.foSetBackupChannel(chNum, spareChNum, True)
                     clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                 Else
-                    equipEx.DLLReference.foSetBackupChannel(ok_, bkp_, True)
+                    equipEx.DLLReference.foSetBackupChannel(chNum, spareChNum, True)
                     clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                 End If
             Else
                 If equipEx Is Nothing Then
                     ' A spare that still belongs to a zone is refused, with its four-digit zone id
                     ' in the message.
-                    If equip.DLLReference.NeoConfig.zm.outputs(CInt(bkp_) - 1).zone Then
-                        foShowOkDialog(StringResources.ErrorCanalReservaOcupado & (" " & equip.DLLReference.NeoConfig.zm.outputs(CInt(bkp_) - 1).zone.ToString("0000")), mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
+                    If equip.DLLReference.NeoConfig.zm.outputs(CInt(spareChNum) - 1).zone Then
+                        foShowOkDialog(StringResources.ErrorCanalReservaOcupado & (" " & equip.DLLReference.NeoConfig.zm.outputs(CInt(spareChNum) - 1).zone.ToString("0000")), mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
                         clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                         Exit Sub
                     Else
                         ' The candidate is first marked as a spare. The link is made only if that
                         ' step returns OK.
-                        res = equip.DLLReference.foSetOutputAsBackup(bkp_)
+                        res = equip.DLLReference.foSetOutputAsBackup(spareChNum)
                         If res("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
-                            res = equip.DLLReference.foSetBackupChannel(ok_, bkp_, True)
+                            res = equip.DLLReference.foSetBackupChannel(chNum, spareChNum, True)
                             If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                             End If
@@ -1233,14 +1233,14 @@ ErrExit:
                     End If
                 Else
                     ' Extensions keep their zone map in zm_ex, with zone_id instead of zone.
-                    If equipEx.DLLReference.NeoConfig.zm_ex.outputs(CInt(bkp_) - 1).zone_id Then
-                        foShowOkDialog(StringResources.ErrorCanalReservaOcupado & (" " & equipEx.DLLReference.NeoConfig.zm_ex.outputs(CInt(bkp_) - 1).zone_id.ToString("0000")), mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
+                    If equipEx.DLLReference.NeoConfig.zm_ex.outputs(CInt(spareChNum) - 1).zone_id Then
+                        foShowOkDialog(StringResources.ErrorCanalReservaOcupado & (" " & equipEx.DLLReference.NeoConfig.zm_ex.outputs(CInt(spareChNum) - 1).zone_id.ToString("0000")), mdlOEM.STR_APP_NAME, clsFrmDialog.Image.Warning, "", False)
                         clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                         Exit Sub
                     Else
-                        res = equipEx.DLLReference.foSetOutputAsBackup(bkp_)
+                        res = equipEx.DLLReference.foSetOutputAsBackup(spareChNum)
                         If res("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
-                            res = equipEx.DLLReference.foSetBackupChannel(ok_, bkp_, True)
+                            res = equipEx.DLLReference.foSetBackupChannel(chNum, spareChNum, True)
                             If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pNeedDataRefresh()
                             End If
@@ -1304,7 +1304,7 @@ ErrExit:
     Friend Sub hGui_RequestAvailableSpareChannels(ByVal chId As String, ByVal devKey As String, ByRef spareChannels As Collection)
         On Error Resume Next
 
-        Dim ok_ As UInt16 = 0
+        Dim chNum As UInt16 = 0
         If spareChannels Is Nothing Then
             spareChannels = New Collection
         Else
@@ -1322,12 +1322,12 @@ ErrExit:
             If chId = String.Empty Then Exit Sub
             If Not IsNumeric(chId) Then Exit Sub
 
-            ok_ = CUShort(chId)
+            chNum = CUShort(chId)
             If devKey = String.Empty Then
-                If ok_ > neoMain.OutputCount Then
+                If chNum > neoMain.OutputCount Then
                     With neoMain.DLLReference.NeoConfig
                         For i As Integer = 0 To .flexnetSlaves.Length - 1
-                            If ok_ >= .flexnetSlaves(i).firstOutputId And ok_ <= ((.flexnetSlaves(i).firstOutputId + .flexnetSlaves(i).outputsCount) - 1) Then
+                            If chNum >= .flexnetSlaves(i).firstOutputId And chNum <= ((.flexnetSlaves(i).firstOutputId + .flexnetSlaves(i).outputsCount) - 1) Then
                                 neoEx = Sistema.getEquipmentNEOextensionByFlexnetId(.flexnetSlaves(i).id)
                                 Exit For
                             End If
