@@ -1677,10 +1677,10 @@ ErrExit:
 
                     ElseIf clsNEOcGUI.frmMain.viewProps.viewZoneList.fbIsMessageList AndAlso sysReady Then
                         Dim recSizeTotal As Integer = 0
-                        Dim rt As String = String.Empty
-                        Dim rs As String = String.Empty
-                        Dim rd As String = String.Empty
-                        Dim rr As String = String.Empty
+                        Dim recSize As String = String.Empty
+                        Dim recDuration As String = String.Empty
+                        Dim recSampleRate As String = String.Empty
+                        Dim recName As String = String.Empty
                         If Not (neoMain Is Nothing) Then
                             If Not (neoMain.DLLReference.NeoConfig.audioRecords Is Nothing) Then
                                 For Each Rec In neoMain.DLLReference.NeoConfig.audioRecords
@@ -1693,16 +1693,16 @@ ErrExit:
                                     End If
                                     description = String.Empty
                                     If Sistema.WorkMode = Sys.WorkingMode.Online Then
-                                        rr = Rec.name
+                                        recName = Rec.name
                                         description = Rec.desc
                                         ' Sizes are shown as size / 1024 rounded to a whole
                                         ' number. 2048000 gives 2000, and CUInt rounds halves to
                                         ' even.
-                                        rt = CUInt(Rec.size / 1024).ToString
-                                        rs = String.Format("{0:00}:{1:00}", Rec.min, Rec.sec)
+                                        recSize = CUInt(Rec.size / 1024).ToString
+                                        recDuration = String.Format("{0:00}:{1:00}", Rec.min, Rec.sec)
                                         ' Only a literal "000" is replaced. 48000 becomes "48", a
                                         ' space and KilohercioAbr, while 44100 stays "44100".
-                                        rd = Rec.sampleRate.ToString.Replace("000", " " & StringResources.KilohercioAbr)
+                                        recSampleRate = Rec.sampleRate.ToString.Replace("000", " " & StringResources.KilohercioAbr)
                                     Else
                                         ' Outside RUN only the "AL" and "EM" records are listed,
                                         ' and all other records are skipped before they count
@@ -1710,10 +1710,10 @@ ErrExit:
                                         If recId <> "AL" And recId <> "EM" Then Continue For
                                     End If
                                     recSizeTotal += CInt(Rec.size / 1024)
-                                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pAddZoneListEntry(recId, String.Empty, rr, description, String.Empty, False, String.Empty, String.Empty, String.Empty, String.Empty,
+                                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pAddZoneListEntry(recId, String.Empty, recName, description, String.Empty, False, String.Empty, String.Empty, String.Empty, String.Empty,
                                                                               String.Empty, False, String.Empty, False, False, String.Empty, False, False, False, False,
-                                                                              String.Empty, String.Empty, rt, rs, False, False, String.Empty, String.Empty, String.Empty,
-                                                                              rd, Rec.isEvacFile, Rec.isAlertFile, False, False, False, False)
+                                                                              String.Empty, String.Empty, recSize, recDuration, False, False, String.Empty, String.Empty, String.Empty,
+                                                                              recSampleRate, Rec.isEvacFile, Rec.isAlertFile, False, False, False, False)
                                     ' pDataRefreshed looks numeric ids up unpadded ("1" for "01").
                                     items.Add(recId, If(IsNumeric(recId), CInt(recId).ToString, recId))
                                 Next
@@ -1733,11 +1733,11 @@ ErrExit:
                                     End If
                                     description = String.Empty
                                     If Sistema.WorkMode = Sys.WorkingMode.Online Then
-                                        rr = Rec.name
+                                        recName = Rec.name
                                         description = Rec.desc
-                                        rt = CUInt(Rec.size / 1024).ToString
-                                        rs = String.Format("{0:00}:{1:00}", Rec.min, Rec.sec)
-                                        rd = Rec.sampleRate.ToString.Replace("000", " " & StringResources.KilohercioAbr)
+                                        recSize = CUInt(Rec.size / 1024).ToString
+                                        recDuration = String.Format("{0:00}:{1:00}", Rec.min, Rec.sec)
+                                        recSampleRate = Rec.sampleRate.ToString.Replace("000", " " & StringResources.KilohercioAbr)
                                     Else
                                         If recId <> "AL" And recId <> "EM" Then Continue For
                                     End If
@@ -1745,7 +1745,7 @@ ErrExit:
 
                                     ' Extension records go to the backup message list and to
                                     ' itemsZone, which is reported under the BACKUP_CONTROLLER target.
-                                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pAddMsgBackupListEntry(recId, rr, description, rt, rs, rd, Rec.isEvacFile, Rec.isAlertFile)
+                                    clsNEOcGUI.frmMain.viewProps.viewZoneList.pAddMsgBackupListEntry(recId, recName, description, recSize, recDuration, recSampleRate, Rec.isEvacFile, Rec.isAlertFile)
                                     itemsZone.Add(recId, If(IsNumeric(recId), CInt(recId).ToString, recId))
                                 Next
                                 clsNEOcGUI.frmMain.viewProps.viewZoneList.pShowMessageStorageValues(1996800, recSizeTotal, Sys.SYSCTRL_TARGET.BACKUP_CONTROLLER)
