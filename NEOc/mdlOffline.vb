@@ -362,33 +362,33 @@ Module mdlOffline
         ElseIf devCount > 1 AndAlso eq.GetType() Is GetType(NEOExtension) Then
           Dim neoBackup As NEOExtension = CType(eq, NEOExtension)
           neoBackup.DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
-          Dim c As Byte = 0
-          Dim err As Boolean = False
+          Dim waitCount As Byte = 0
+          Dim timedOut As Boolean = False
           If neoBackup.DLLReference.Connected Then
             ' The reset is sent only once the extension reports a firmware version. The wait
             ' allows about 3 seconds, and the reset is skipped if no version arrives.
-            While neoBackup.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not err
-              If c < 3 Then
+            While neoBackup.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not timedOut
+              If waitCount < 3 Then
                 System.Threading.Thread.Sleep(1000)
-                c += 1
+                waitCount += 1
               Else
-                err = True
+                timedOut = True
               End If
             End While
           End If
-          If neoBackup.DLLReference.Connected And Not err Then
+          If neoBackup.DLLReference.Connected And Not timedOut Then
             Call neoBackup.DLLReference.foSetFactoryReset(True)
           End If
-          c = 0
-          err = False
+          waitCount = 0
+          timedOut = False
           ' This second wait stops as soon as the device is connected or reports a version, and
           ' never runs longer than about 3 seconds.
-          While Not neoBackup.DLLReference.Connected And neoBackup.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not err
-            If c < 3 Then
+          While Not neoBackup.DLLReference.Connected And neoBackup.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not timedOut
+            If waitCount < 3 Then
               System.Threading.Thread.Sleep(1000)
-              c += 1
+              waitCount += 1
             Else
-              err = True
+              timedOut = True
             End If
           End While
           Call neoBackup.DLLReference.pSetOffline(False)
