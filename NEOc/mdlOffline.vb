@@ -348,26 +348,26 @@ Module mdlOffline
     Try
       For Each eq As IEquipment In General.Sistema.Equipment
         If eq.GetType Is GetType(NEO) Then
-          Dim neoMain As NEO = CType(eq, NEO)
-          neoMain.DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
+          Dim neoCtrl As NEO = CType(eq, NEO)
+          neoCtrl.DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
           ' Nothing is reset while an emergency is active. The 5-second pause in Finally is
           ' skipped as well.
-          If neoMain.DLLReference.NeoConfig.systemStatus.EMG_Active Then
+          If neoCtrl.DLLReference.NeoConfig.systemStatus.EMG_Active Then
             emgFlag = True
             Exit For
           Else
-            neoMain.DLLReference.foSetFactoryReset(True)
-            neoMain.DLLReference.pSetOffline(False)
+            neoCtrl.DLLReference.foSetFactoryReset(True)
+            neoCtrl.DLLReference.pSetOffline(False)
           End If
         ElseIf devCount > 1 AndAlso eq.GetType() Is GetType(NEOExtension) Then
-          Dim neoBackup As NEOExtension = CType(eq, NEOExtension)
-          neoBackup.DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
+          Dim neoExt As NEOExtension = CType(eq, NEOExtension)
+          neoExt.DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
           Dim waitCount As Byte = 0
           Dim timedOut As Boolean = False
-          If neoBackup.DLLReference.Connected Then
+          If neoExt.DLLReference.Connected Then
             ' The reset is sent only once the extension reports a firmware version. The wait
             ' allows about 3 seconds, and the reset is skipped if no version arrives.
-            While neoBackup.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not timedOut
+            While neoExt.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not timedOut
               If waitCount < 3 Then
                 System.Threading.Thread.Sleep(1000)
                 waitCount += 1
@@ -376,14 +376,14 @@ Module mdlOffline
               End If
             End While
           End If
-          If neoBackup.DLLReference.Connected And Not timedOut Then
-            Call neoBackup.DLLReference.foSetFactoryReset(True)
+          If neoExt.DLLReference.Connected And Not timedOut Then
+            Call neoExt.DLLReference.foSetFactoryReset(True)
           End If
           waitCount = 0
           timedOut = False
           ' This second wait stops as soon as the device is connected or reports a version, and
           ' never runs longer than about 3 seconds.
-          While Not neoBackup.DLLReference.Connected And neoBackup.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not timedOut
+          While Not neoExt.DLLReference.Connected And neoExt.DLLReference.NeoConfig.deviceInfo.etxFwVer = 0 And Not timedOut
             If waitCount < 3 Then
               System.Threading.Thread.Sleep(1000)
               waitCount += 1
@@ -391,7 +391,7 @@ Module mdlOffline
               timedOut = True
             End If
           End While
-          Call neoBackup.DLLReference.pSetOffline(False)
+          Call neoExt.DLLReference.pSetOffline(False)
         End If
 
       Next
@@ -413,11 +413,11 @@ Module mdlOffline
     Try
       For Each eq As IEquipment In General.Sistema.Equipment
         If eq.GetType Is GetType(NEO) Then
-          Dim neoMain As NEO = CType(eq, NEO)
-          If neoMain.DLLReference.Connected Then neoMain.DLLReference.foSetSoftwareReset()
+          Dim neoCtrl As NEO = CType(eq, NEO)
+          If neoCtrl.DLLReference.Connected Then neoCtrl.DLLReference.foSetSoftwareReset()
         ElseIf eq.GetType() Is GetType(NEOExtension) Then
-          Dim neoBackup As NEOExtension = CType(eq, NEOExtension)
-          If neoBackup.DLLReference.Connected Then neoBackup.DLLReference.foSetSoftwareReset()
+          Dim neoExt As NEOExtension = CType(eq, NEOExtension)
+          If neoExt.DLLReference.Connected Then neoExt.DLLReference.foSetSoftwareReset()
         End If
       Next
     Catch ex As Exception
