@@ -435,8 +435,8 @@ Module mdlOffline
   ''' </summary>
   Friend Sub pSetSystemWorkingMode(linked As Boolean, Optional update As Boolean = False, Optional showDialogs As Boolean = True)
     Dim doUpdate As Boolean = True
-    Dim devices As IEquipment
-    Dim voidThread As Thread = Nothing
+    Dim device As IEquipment
+    Dim resetThread As Thread = Nothing
     Dim exportSystemConfig As Boolean = True
     If Not General.Sistema Is Nothing Then
       Dim main As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
@@ -589,9 +589,9 @@ Module mdlOffline
                 ' This also visits the backup entry, so it is the same list that the export loop
                 ' walks.
                 For i As Integer = 1 To systemUpdatingStatus.devCount - 1
-                  devices = General.Sistema.getEquipment(systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
-                  If Not devices Is Nothing Then
-                    deviceObj = devices
+                  device = General.Sistema.getEquipment(systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
+                  If Not device Is Nothing Then
+                    deviceObj = device
                     If (Not deviceObj.DLLReference.Connected) AndAlso (Not devicesDisconnected.Contains("[" + deviceObj.IP + "]")) Then
                       devicesDisconnected.Add("[" + deviceObj.IP + "]")
                     End If
@@ -662,12 +662,12 @@ Module mdlOffline
                 Call clsNEOcGUI.pShowSyncDialog(My.Resources.StringResources.ResetDeFrabrica, My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).IP)
                 ' The reset runs on a worker thread while this thread pumps messages, so the sync
                 ' dialog keeps repainting. devCount is passed as the thread argument.
-                voidThread = New Thread(New ParameterizedThreadStart(AddressOf pSetDevicesFactoryReset))
-                voidThread.Start(systemUpdatingStatus.devCount)
-                While voidThread.IsAlive
+                resetThread = New Thread(New ParameterizedThreadStart(AddressOf pSetDevicesFactoryReset))
+                resetThread.Start(systemUpdatingStatus.devCount)
+                While resetThread.IsAlive
                   Windows.Forms.Application.DoEvents()
                 End While
-                voidThread = Nothing
+                resetThread = Nothing
                 clsNEOcGUI.pHideSyncDialog()
               End If
 
@@ -783,16 +783,16 @@ Module mdlOffline
                     For i As Integer = 1 To systemUpdatingStatus.devCount - 1
                       ' Devices that succeeded on an earlier pass are skipped on retry.
                       If systemUpdatingStatus.aDevicesUpdatingStatus(i).status <> eUpdatingStatus.updatingOk Then
-                        devices = General.Sistema.getEquipment(systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
-                        If devices Is Nothing Then
+                        device = General.Sistema.getEquipment(systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
+                        If device Is Nothing Then
                           ' This fallback finds a device whose key was already renamed with the
                           ' "REPLACEME" prefix on an earlier pass of the retry loop. That happens
                           ' when the upload finished but its update log held failed items.
-                          devices = General.Sistema.getEquipment("REPLACEME" + systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
+                          device = General.Sistema.getEquipment("REPLACEME" + systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
                         End If
-                        If Not devices Is Nothing Then
-                          If devices.GetType Is GetType(NEOExtension) OrElse devices.GetType Is GetType(NEO) Then
-                            dev = devices
+                        If Not device Is Nothing Then
+                          If device.GetType Is GetType(NEOExtension) OrElse device.GetType Is GetType(NEO) Then
+                            dev = device
                             If update Then
                               Dim trys As Byte = 0
                               Dim reconnectionFailed As Boolean = False
@@ -830,8 +830,8 @@ Module mdlOffline
                                 Else
                                   systemUpdatingStatus.aDevicesUpdatingStatus(i).result = dev.DLLReference.foSetExtensionMasterLink(main.IP)
                                 End If
-                                Call pRemoveUpdatingHandlers(devices.Key)
-                                Call pAddUpdatingHandlers(devices.Key)
+                                Call pRemoveUpdatingHandlers(device.Key)
+                                Call pAddUpdatingHandlers(device.Key)
                               End If
                             Else
                               systemUpdatingStatus.aDevicesUpdatingStatus(i).result = New Collection
@@ -849,7 +849,7 @@ Module mdlOffline
                               If systemUpdatingStatus.aDevicesUpdatingStatus(i).result("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.ok Then
 
                                 If update Then
-                                  systemUpdatingStatus.currentUpdatingDeviceKey = devices.Key
+                                  systemUpdatingStatus.currentUpdatingDeviceKey = device.Key
                                   systemUpdatingStatus.currentUpdatingDeviceIndex = i
                                   systemUpdatingStatus.aDevicesUpdatingStatus(i).status = eUpdatingStatus.updating
                                   tmrUpdating = New Windows.Forms.Timer
@@ -938,12 +938,12 @@ Module mdlOffline
 
                     'Online mode
                     For i As Integer = 1 To systemUpdatingStatus.devCount - 1
-                      devices = General.Sistema.getEquipment(systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
-                      If Not devices Is Nothing Then
-                        If devices.GetType Is GetType(NEOExtension) Then
-                          CType(devices, NEOExtension).DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
-                        ElseIf devices.GetType Is GetType(NEO) Then
-                          CType(devices, NEO).DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
+                      device = General.Sistema.getEquipment(systemUpdatingStatus.aDevicesUpdatingStatus(i).key)
+                      If Not device Is Nothing Then
+                        If device.GetType Is GetType(NEOExtension) Then
+                          CType(device, NEOExtension).DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
+                        ElseIf device.GetType Is GetType(NEO) Then
+                          CType(device, NEO).DLLReference.pSetOnline(False, 0, 0, ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN)
                         End If
                       End If
                     Next
@@ -1001,12 +1001,12 @@ Module mdlOffline
                 ' The final software reset is skipped after a cancel or any emergency.
                 If (Not systemUpdatingStatus.cancelled) And (Not systemUpdatingStatus.emgOn) And systemUpdatingStatus.aDevicesUpdatingStatus(0).status <> eUpdatingStatus.updatingEMG Then
                   Call clsNEOcGUI.pShowSyncDialog(My.Resources.StringResources.ReiniciarEquipos, My.Resources.StringResources.ExportandoSistemaHacia & " " & General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.ACTIVE_CONTROLLER).IP)
-                  voidThread = New Thread(AddressOf pSetDevicesSoftwareReset)
-                  voidThread.Start()
-                  While voidThread.IsAlive
+                  resetThread = New Thread(AddressOf pSetDevicesSoftwareReset)
+                  resetThread.Start()
+                  While resetThread.IsAlive
                     Windows.Forms.Application.DoEvents()
                   End While
-                  voidThread = Nothing
+                  resetThread = Nothing
                   clsNEOcGUI.pHideSyncDialog()
                 End If
                 ' Going online restarts data retrieval. Otherwise every controller and extension
