@@ -40,7 +40,7 @@ Module mdlUserManagement
             'create the section if first time
             CreateUsersConfigSection()
             Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-            Dim usersSection As Object = CType(config.GetSection(usersConfigSectionName), clsUserConfig)
+            Dim usersSection As clsUserConfig = CType(config.GetSection(usersConfigSectionName), clsUserConfig)
             ' DPAPI protection exists only on Windows; elsewhere saving a protected section drops the file's sections.
             If Not usersSection.SectionInformation.IsProtected AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then
                 usersSection.SectionInformation.ProtectSection("DataProtectionConfigurationProvider")
