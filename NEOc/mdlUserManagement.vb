@@ -102,11 +102,11 @@ Module mdlUserManagement
         '############################################################
         ' creates the hashed password from the given salt and password
         '############################################################
-        Dim PWD2 As String = userSalt + Trim(userPassword)
+        Dim saltedPassword As String = userSalt + Trim(userPassword)
         Dim encoder As New System.Text.UnicodeEncoding
-        Dim PWD2Bytes() As Byte = encoder.GetBytes(PWD2)
+        Dim saltedPasswordBytes() As Byte = encoder.GetBytes(saltedPassword)
         Dim sha1Algorithm As New SHA1CryptoServiceProvider
-        Dim PWD2Hashed As String = Convert.ToBase64String(sha1Algorithm.ComputeHash(PWD2Bytes))
+        Dim PWD2Hashed As String = Convert.ToBase64String(sha1Algorithm.ComputeHash(saltedPasswordBytes))
         Return PWD2Hashed
     End Function
 
