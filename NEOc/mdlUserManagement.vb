@@ -106,8 +106,7 @@ Module mdlUserManagement
         Dim encoder As New System.Text.UnicodeEncoding
         Dim saltedPasswordBytes() As Byte = encoder.GetBytes(saltedPassword)
         Dim sha1Algorithm As New SHA1CryptoServiceProvider
-        Dim PWD2Hashed As String = Convert.ToBase64String(sha1Algorithm.ComputeHash(saltedPasswordBytes))
-        Return PWD2Hashed
+        Return Convert.ToBase64String(sha1Algorithm.ComputeHash(saltedPasswordBytes))
     End Function
 
     Public Function appUserGetProfile(ByVal userName As String) As clsUserProfile.appUserProfiles
