@@ -60,10 +60,10 @@ Module mdlUserManagement
         ' Section of the configuration file or is the Administrator
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
         If (ConfigurationManager.AppSettings("adnm") = userName) Then
             Return True
-        ElseIf userSectionGroup.Users(userName) IsNot Nothing Then
+        ElseIf usersSection.Users(userName) IsNot Nothing Then
             Return True
         Else
             Return False
@@ -75,9 +75,9 @@ Module mdlUserManagement
         ' get the password stored for this user from the user section
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
-        If userSectionGroup.Users(userName) IsNot Nothing Then
-            Return userSectionGroup.Users(userName).Password
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If usersSection.Users(userName) IsNot Nothing Then
+            Return usersSection.Users(userName).Password
         Else
             Return Nothing
         End If
@@ -88,11 +88,11 @@ Module mdlUserManagement
         ' get the salt value stored for this user from the user section
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
         If (Trim(userName).ToLower() = ConfigurationManager.AppSettings("adnm")) Then
             Return ConfigurationManager.AppSettings("adslt")
-        ElseIf userSectionGroup.Users(userName) IsNot Nothing Then
-            Return userSectionGroup.Users(userName).Salt
+        ElseIf usersSection.Users(userName) IsNot Nothing Then
+            Return usersSection.Users(userName).Salt
         Else
             Return ""
         End If
@@ -114,9 +114,9 @@ Module mdlUserManagement
         ' returns the profile of the user 
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
-        If userSectionGroup.Users(userName) IsNot Nothing Then
-            Return userSectionGroup.Users(userName).Profile
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If usersSection.Users(userName) IsNot Nothing Then
+            Return usersSection.Users(userName).Profile
         Else
             Return clsUserProfile.appUserProfiles.ManufacturerProfile
         End If
@@ -127,8 +127,8 @@ Module mdlUserManagement
         ' Deletes the User from user Settings Section 
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
-        userSectionGroup.Users.Remove(userName)
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        usersSection.Users.Remove(userName)
         config.Save(ConfigurationSaveMode.Full)     ' Mono writes a removal alone only with Full
     End Sub
 
@@ -137,9 +137,9 @@ Module mdlUserManagement
         ' add a new user to the user Settings Section 
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
         Dim newUser As New clsUserObject(userName, userPass, userProfile)
-        userSectionGroup.Users.Add(newUser)
+        usersSection.Users.Add(newUser)
         config.Save(ConfigurationSaveMode.Modified)
     End Sub
 
@@ -149,15 +149,15 @@ Module mdlUserManagement
         '############################################################
         If (oldUserName = newUserName) Then Exit Sub
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
-        If userSectionGroup.Users(oldUserName) IsNot Nothing Then
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If usersSection.Users(oldUserName) IsNot Nothing Then
             Dim newUser As New clsUserObject
             newUser.Name = newUserName
-            newUser.Password = userSectionGroup.Users(oldUserName).Password
-            newUser.Salt = userSectionGroup.Users(oldUserName).Salt
-            newUser.Profile = userSectionGroup.Users(oldUserName).Profile
-            userSectionGroup.Users.Remove(oldUserName)
-            userSectionGroup.Users.Add(newUser)
+            newUser.Password = usersSection.Users(oldUserName).Password
+            newUser.Salt = usersSection.Users(oldUserName).Salt
+            newUser.Profile = usersSection.Users(oldUserName).Profile
+            usersSection.Users.Remove(oldUserName)
+            usersSection.Users.Add(newUser)
             config.Save(ConfigurationSaveMode.Modified)
         End If
     End Sub
@@ -167,9 +167,9 @@ Module mdlUserManagement
         ' edit the userPass of a Users Setting
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
-        If userSectionGroup.Users(userName) IsNot Nothing AndAlso userSectionGroup.Users(userName).Password <> newUserPass Then
-            userSectionGroup.Users(userName).Password = newUserPass
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If usersSection.Users(userName) IsNot Nothing AndAlso usersSection.Users(userName).Password <> newUserPass Then
+            usersSection.Users(userName).Password = newUserPass
             config.Save(ConfigurationSaveMode.Modified)
         End If
     End Sub
@@ -179,9 +179,9 @@ Module mdlUserManagement
         ' edit the user profile
         '############################################################
         Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim userSectionGroup As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
-        If userSectionGroup.Users(userName) IsNot Nothing AndAlso userSectionGroup.Users(userName).Profile <> newUserProfile Then
-            userSectionGroup.Users(userName).Profile = newUserProfile
+        Dim usersSection As clsUserConfig = TryCast(config.GetSection(usersConfigSectionName), clsUserConfig)
+        If usersSection.Users(userName) IsNot Nothing AndAlso usersSection.Users(userName).Profile <> newUserProfile Then
+            usersSection.Users(userName).Profile = newUserProfile
             config.Save(ConfigurationSaveMode.Modified)
         End If
     End Sub
