@@ -43,7 +43,7 @@ Module mdlNEOinfo
             res = neo_dev.foSetPlace(place, False)
 
             'Refrescar la vista
-            If res("state") <> 1 Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or General.Sistema.WorkMode = Sys.WorkingMode.Offline Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoInfo.pNeedDataRefresh()
             End If
 
@@ -97,7 +97,7 @@ Module mdlNEOinfo
             res = neo_dev.foSetUnlinkFlexnetDevice(ids)
         End If
 
-        If Not res Is Nothing AndAlso res("state") = 1 Then
+        If Not res Is Nothing AndAlso res("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
             'Dejar de monitorizar la extensión por la nube
             If cloudConnActive Then
                 ' This runs before removeEquipmentByFlexnetId, while the extensions are still in
@@ -170,7 +170,7 @@ Module mdlNEOinfo
             res = neo_dev.foSetLaunchFlexnetDiscover(startIP, endIP)
         End If
 
-        If res("state") = 1 Then
+        If res("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
             'Refrescar la vista
             clsNEOcGUI.frmMain.viewProps.viewNeoInfo.pNeedDataRefresh()
             pSys2GUIviews()

@@ -101,13 +101,13 @@ Module mdlNeoFlexNet
                         ElseIf eq_primary.GetType() = GetType(NEOExtension) Then
                             error_state = CType(eq_primary, NEOExtension).DLLReference.foSetVLAN(vlan_d, vlan_a, True)
                         End If
-                        If error_state.Contains("state") AndAlso error_state("state") <> 1 Then Exit For
+                        If error_state.Contains("state") AndAlso error_state("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then Exit For
                     Next
                 End If
             End If
             clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
             pShowErrorDialog(error_state, "")
-            If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = 1 Then
+            If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pCloseVlanEditor()
             End If
         End If
@@ -133,7 +133,7 @@ Module mdlNeoFlexNet
         End If
         If DLLref IsNot Nothing Then
             error_state = DLLref.foSetFlexnetSubnetBroadcastEnable(val)
-            If error_state("state") = 1 Then
+            If error_state("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
             End If
             pShowErrorDialog(error_state, "")
@@ -165,7 +165,7 @@ Module mdlNeoFlexNet
                 enable = False
             End If
             error_state = DLLref.foSetEnablePortXAudioOnEMG(enable, False)
-            If error_state("state") = 1 Then
+            If error_state("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
             End If
             pShowErrorDialog(error_state, "")
@@ -197,7 +197,7 @@ Module mdlNeoFlexNet
                 enable = False
             End If
             error_state = DLLref.foSetEnablePortXDataOnEMG(enable, False)
-            If error_state("state") = 1 Then
+            If error_state("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
             End If
             pShowErrorDialog(error_state, "")
@@ -283,7 +283,7 @@ Module mdlNeoFlexNet
             End If
 
             If valid Then error_state = DLLref.foSetMasterBackupModeConfig(enable, masterIp, backupIp)
-            If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = 1 Then
+            If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                 CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pCloseMasterBackupEditor()
 
                 'Checking if neo plus have changed or have to be created

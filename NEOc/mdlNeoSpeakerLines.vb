@@ -56,7 +56,7 @@ Module mdlNeoSpeakerLines
 
             ' A failed write, or Offline mode, marks the list for reload so the row is rebuilt from
             ' the stored configuration on the next timer tick.
-            If res("state") <> 1 Or _
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or _
                 Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
@@ -107,7 +107,7 @@ Module mdlNeoSpeakerLines
             End Select
 
 
-            If res("state") <> 1 Or _
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or _
                 Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
@@ -168,7 +168,7 @@ Module mdlNeoSpeakerLines
                     res.Add("state", "3")
             End Select
 
-            If res("state") <> 1 Or _
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or _
                 Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
@@ -215,7 +215,7 @@ Module mdlNeoSpeakerLines
             ' call.
             res = refDev.foSetLineProtectEnable(val, lineNumber)
 
-            If res("state") <> 1 Or _
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or _
                 Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()
@@ -307,7 +307,7 @@ Module mdlNeoSpeakerLines
                                               refDev.NeoConfig.ampSupervisionConfig.zHWMax, _
                                               lowerZtol, _
                                               upperZtol)
-            If res("state") <> 1 Or _
+            If res("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Or _
                 Sistema.WorkMode = Sys.WorkingMode.Offline Then
 
                 frmMain.viewProps.viewSpeakerLinesList.pNeedDataRefresh()

@@ -60,7 +60,7 @@ Module mdlNeoStatusInputs
             ' The list is rebuilt from NeoConfig when the command returns a state other than 1, or
             ' when the system is offline. An online call returning state 1 leaves the list as it
             ' is. The result is passed to pShowErrorDialog either way.
-            If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+            If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                 frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
             End If
 
@@ -142,7 +142,7 @@ Module mdlNeoStatusInputs
 
             ' Same refresh rule as in hGui_StatusInputEnable: a rebuild on any state other than 1,
             ' or when offline.
-            If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+            If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                 frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
             End If
 
@@ -193,7 +193,7 @@ Module mdlNeoStatusInputs
             End Select
 
             ' Same refresh rule as in hGui_StatusInputEnable.
-            If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+            If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                 frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
             End If
 
@@ -266,7 +266,7 @@ Module mdlNeoStatusInputs
             ' otherwise there is no refresh and no dialog.
             If neoDll.NeoConfig.eci.generalEciEntryPoint <> x Then
                 result = neoDll.foSetGeneralECIEntryPoint(x, False)
-                If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+                If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                     frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
                 End If
                 pShowErrorDialog(result, "")
@@ -302,7 +302,7 @@ Module mdlNeoStatusInputs
             ' Nothing is sent, refreshed or shown when the value already matches NeoConfig.
             If neoDll.NeoConfig.eci.enableAutoReset <> val Then
                 result = neoDll.foSetECIAutoResetEnable(val)
-                If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+                If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                     frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
                 End If
                 pShowErrorDialog(result, "")
@@ -338,7 +338,7 @@ Module mdlNeoStatusInputs
             ' Nothing is sent, refreshed or shown when the value already matches NeoConfig.
             If neoDll.NeoConfig.eci.avoidVaMsgCutMode <> val Then
                 result = neoDll.foSetECIAvoidVaMessagesCut(val)
-                If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+                If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                     frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
                 End If
                 pShowErrorDialog(result, "")
@@ -389,7 +389,7 @@ Module mdlNeoStatusInputs
             ' stored configuration, and it always carries both values.
             If (neoDll.NeoConfig.eci.statusOutFLTDISMode <> flt) Or (neoDll.NeoConfig.eci.statusOutNormallyClosed <> nc) Then
                 Dim result As Collection = neoDll.foSetStatusOutMode(nc, flt)
-                If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+                If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                     frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
                 End If
                 pShowErrorDialog(result, "")
@@ -424,7 +424,7 @@ Module mdlNeoStatusInputs
             ' Nothing is sent, refreshed or shown when the value already matches NeoConfig.
             If (neoDll.NeoConfig.recOutActiveHigh <> val) Then
                 Dim result As Collection = neoDll.foSetRecOutActiveHigh(val)
-                If (result.Item("state") <> 1) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
+                If (result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK) Or (General.Sistema.WorkMode = Sys.WorkingMode.offline) Then
                     frmMain.viewProps.viewStatusInputList.pNeedDataRefresh()
                 End If
                 pShowErrorDialog(result, "")

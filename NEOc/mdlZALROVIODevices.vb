@@ -49,7 +49,7 @@ Module mdlZalrovioDevices
 
                 ' A failed write returns before the editor is closed, so the user's edits stay on
                 ' screen.
-                If result.Item("state") <> 1 Then
+                If result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
 
                     pShowErrorDialog(result, "")
 
@@ -113,7 +113,7 @@ Module mdlZalrovioDevices
 
                     ' On failure nothing local changes: the editor stays open and the equipment
                     ' list is untouched.
-                    If result.Item("state") <> 1 Then
+                    If result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
 
                         pShowErrorDialog(result, "")
 
@@ -254,7 +254,7 @@ Module mdlZalrovioDevices
                                 result = neo.DLLReference.foSetZALROVIONetConfig(netCfg)
                             End With
 
-                            If result.Item("state") <> 1 Then
+                            If result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
                                 pShowErrorDialog(result, "")
                             Else
                                 frmMain.viewProps.viewNeoPlusZALROVIONetDomain.pNeedDataRefresh()
@@ -414,7 +414,7 @@ Module mdlZalrovioDevices
 
                             ' If the device rejects the add, the equipment and its address mapping
                             ' are removed again, so the list doesn't show a mic the device lacks.
-                            If result.Item("state") <> 1 Then
+                            If result.Item("state") <> MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
 
                                 Sistema.removeEquipment(zalrovioClave)
                                 neo.RemoveACSIdeviceByKey(zalrovioClave)

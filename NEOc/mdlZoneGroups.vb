@@ -35,7 +35,7 @@ Module mdlZoneGroups
                     lRet = myNeo.DLLReference.foSetGroupsConfig(zoneGroups)
                     ' The device reports success as state 1. Only then is the editor closed and
                     ' the list marked for reload.
-                    If lRet("state") <> 1 Then
+                    If lRet("state") <> NEO_RESULT.OK Then
                         pShowErrorDialog(lRet)
                     Else
                         clsNEOcGUI.frmMain.viewProps.viewZoneGroupList.pCloseZoneGroupsEditor()
