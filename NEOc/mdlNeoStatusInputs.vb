@@ -478,9 +478,9 @@ Module mdlNeoStatusInputs
                     If Not neoDll Is Nothing Then
                         Dim status As String = String.Empty
                         Dim id As String = String.Empty
-                        Dim field4 As String = String.Empty
+                        Dim faultText As String = String.Empty
                         Dim field5 As String = String.Empty
-                        Dim field6 As String = String.Empty
+                        Dim valueText As String = String.Empty
                         Dim line As Integer = 1
                         ' A pending neoUpdateOther only marks the list as needing data and clears
                         ' the flag. The rebuild itself happens on a later tick, while the live
@@ -539,21 +539,21 @@ Module mdlNeoStatusInputs
                                 ' the device is online; offline, both columns stay empty.
                                 If neoDll.Online Then
                                     status = fsGetCieLineText(neoDll.NeoConfig.eci.RST_status)
-                                    field4 = fsGetCieFaultText(neoDll.NeoConfig.eci.RST_status)
+                                    faultText = fsGetCieFaultText(neoDll.NeoConfig.eci.RST_status)
                                 Else
                                     status = String.Empty
-                                    field4 = String.Empty
+                                    faultText = String.Empty
                                 End If
                                 ' The ON/OFF value column is filled only in Online work mode; in
                                 ' any other mode it is left empty.
                                 If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                     If neoDll.NeoConfig.eci.RST_value Then
-                                        field6 = My.Resources.StringResources._On.ToUpper
+                                        valueText = My.Resources.StringResources._On.ToUpper
                                     Else
-                                        field6 = My.Resources.StringResources.Off
+                                        valueText = My.Resources.StringResources.Off
                                     End If
                                 Else
-                                    field6 = String.Empty
+                                    valueText = String.Empty
                                 End If
                                 ' Row keys are the four-digit line number: 0001 reset, 0002
                                 ' emergency, then one per zone, then AC, battery, DC and internal
@@ -561,7 +561,7 @@ Module mdlNeoStatusInputs
                                 ' power rows 0007 to 0010. The live update at the end of this
                                 ' routine addresses the same keys, so this order must stay in step
                                 ' with it.
-                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, field4, neoDll.NeoConfig.eci.generalEnable, neoDll.NeoConfig.eci.generalFltEnable, neoDll.NeoConfig.eci.generalNCMode, field6)
+                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, faultText, neoDll.NeoConfig.eci.generalEnable, neoDll.NeoConfig.eci.generalFltEnable, neoDll.NeoConfig.eci.generalNCMode, valueText)
 
                                 ' close gathers the unpadded line number ("1", "2", ...) of every
                                 ' row written in this pass and is handed to pDataRefreshed at the
@@ -573,24 +573,24 @@ Module mdlNeoStatusInputs
                                 id = My.Resources.StringResources.Emergencia.ToUpper
                                 If neoDll.Online Then
                                     status = fsGetCieLineText(neoDll.NeoConfig.eci.EMG_status)
-                                    field4 = fsGetCieFaultText(neoDll.NeoConfig.eci.EMG_status)
+                                    faultText = fsGetCieFaultText(neoDll.NeoConfig.eci.EMG_status)
                                 Else
                                     status = String.Empty
-                                    field4 = String.Empty
+                                    faultText = String.Empty
                                 End If
                                 If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                     If neoDll.NeoConfig.eci.EMG_value Then
-                                        field6 = My.Resources.StringResources._On.ToUpper
+                                        valueText = My.Resources.StringResources._On.ToUpper
                                     Else
-                                        field6 = My.Resources.StringResources.Off
+                                        valueText = My.Resources.StringResources.Off
                                     End If
                                 Else
-                                    field6 = String.Empty
+                                    valueText = String.Empty
                                 End If
                                 ' Emergency shows the same generalEnable, generalFltEnable and
                                 ' generalNCMode flags as reset. Both rows are backed by one set of
                                 ' general settings, so changing either row changes both.
-                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, field4, neoDll.NeoConfig.eci.generalEnable, neoDll.NeoConfig.eci.generalFltEnable, neoDll.NeoConfig.eci.generalNCMode, field6)
+                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, faultText, neoDll.NeoConfig.eci.generalEnable, neoDll.NeoConfig.eci.generalFltEnable, neoDll.NeoConfig.eci.generalNCMode, valueText)
 
                                 Call close.Add(line.ToString, line.ToString, Nothing, Nothing)
 
@@ -602,21 +602,21 @@ Module mdlNeoStatusInputs
                                         ' Zones are numbered from 1 while the Zx arrays are
                                         ' zero-based, so zone z reads element z - 1.
                                         status = fsGetCieLineText(neoDll.NeoConfig.eci.Zx_status(z - 1))
-                                        field4 = fsGetCieFaultText(neoDll.NeoConfig.eci.Zx_status(z - 1))
+                                        faultText = fsGetCieFaultText(neoDll.NeoConfig.eci.Zx_status(z - 1))
                                     Else
                                         status = String.Empty
-                                        field4 = String.Empty
+                                        faultText = String.Empty
                                     End If
                                     If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                         If neoDll.NeoConfig.eci.Zx_values(z - 1) Then
-                                            field6 = My.Resources.StringResources._On.ToUpper
+                                            valueText = My.Resources.StringResources._On.ToUpper
                                         Else
-                                            field6 = My.Resources.StringResources.Off
+                                            valueText = My.Resources.StringResources.Off
                                         End If
                                     Else
-                                        field6 = String.Empty
+                                        valueText = String.Empty
                                     End If
-                                    Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, field4, neoDll.NeoConfig.eci.zonalEnable(z - 1), neoDll.NeoConfig.eci.zonalFltEnable(z - 1), neoDll.NeoConfig.eci.zonalNCMode(z - 1), field6)
+                                    Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, faultText, neoDll.NeoConfig.eci.zonalEnable(z - 1), neoDll.NeoConfig.eci.zonalFltEnable(z - 1), neoDll.NeoConfig.eci.zonalNCMode(z - 1), valueText)
 
                                     ' One key is added per zone, so after the loop close holds 2 +
                                     ' outCount entries, before the four power rows.
@@ -629,19 +629,19 @@ Module mdlNeoStatusInputs
                                 If neoDll.Online Then
                                     If neoDll.NeoConfig.powerConfig.main_error Then
                                         status = My.Resources.StringResources.Fallo
-                                        field4 = My.Resources.StringResources.Fallo
+                                        faultText = My.Resources.StringResources.Fallo
                                     Else
                                         status = My.Resources.StringResources.Ok
-                                        field4 = String.Empty
+                                        faultText = String.Empty
                                     End If
                                 Else
                                     status = String.Empty
-                                    field4 = String.Empty
+                                    faultText = String.Empty
                                 End If
                                 ' Power rows have no enable or NC setting. False is passed for
                                 ' those columns, the supervision flag fills the fault detection
                                 ' column, and the value column stays empty.
-                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, field4, False, neoDll.NeoConfig.powerConfig.main_supervision, False, String.Empty)
+                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, faultText, False, neoDll.NeoConfig.powerConfig.main_supervision, False, String.Empty)
 
                                 Call close.Add(line.ToString, line.ToString, Nothing, Nothing)
 
@@ -651,16 +651,16 @@ Module mdlNeoStatusInputs
                                 If neoDll.Online Then
                                     If neoDll.NeoConfig.powerConfig.batt_error Then
                                         status = My.Resources.StringResources.Fallo
-                                        field4 = My.Resources.StringResources.Fallo
+                                        faultText = My.Resources.StringResources.Fallo
                                     Else
                                         status = My.Resources.StringResources.Ok
-                                        field4 = String.Empty
+                                        faultText = String.Empty
                                     End If
                                 Else
                                     status = String.Empty
-                                    field4 = String.Empty
+                                    faultText = String.Empty
                                 End If
-                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, field4, False, neoDll.NeoConfig.powerConfig.batt_supervision, False, String.Empty)
+                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, faultText, False, neoDll.NeoConfig.powerConfig.batt_supervision, False, String.Empty)
 
                                 Call close.Add(line.ToString, line.ToString, Nothing, Nothing)
 
@@ -670,16 +670,16 @@ Module mdlNeoStatusInputs
                                 If neoDll.Online Then
                                     If neoDll.NeoConfig.powerConfig.chg_error Then
                                         status = My.Resources.StringResources.Fallo
-                                        field4 = My.Resources.StringResources.Fallo
+                                        faultText = My.Resources.StringResources.Fallo
                                     Else
                                         status = My.Resources.StringResources.Ok
-                                        field4 = String.Empty
+                                        faultText = String.Empty
                                     End If
                                 Else
                                     status = String.Empty
-                                    field4 = String.Empty
+                                    faultText = String.Empty
                                 End If
-                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, field4, False, neoDll.NeoConfig.powerConfig.chg_supervision, False, String.Empty)
+                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, faultText, False, neoDll.NeoConfig.powerConfig.chg_supervision, False, String.Empty)
 
                                 Call close.Add(line.ToString, line.ToString, Nothing, Nothing)
 
@@ -689,34 +689,34 @@ Module mdlNeoStatusInputs
                                 ' Status and fault start empty and stay empty unless the device is
                                 ' online and internal AC/DC monitoring is enabled.
                                 status = String.Empty
-                                field4 = String.Empty
+                                faultText = String.Empty
                                 If neoDll.Online Then
                                     If neoDll.NeoConfig.powerConfig.internalAcDcIMonitor Then
                                         ' Either input being in error makes the row Fallo; the
                                         ' checks below only choose the detail text.
                                         If (neoDll.NeoConfig.powerConfig.ac_pwr_input_error) OrElse (neoDll.NeoConfig.powerConfig.dc_pwr_input_error) Then 'At least one main power input is in error state...
                                             status = My.Resources.StringResources.Fallo
-                                            ' field4 tells apart both inputs failing, only AC
+                                            ' faultText tells apart both inputs failing, only AC
                                             ' failing and only DC failing; status is Fallo in all
                                             ' three cases.
                                             If (neoDll.NeoConfig.powerConfig.ac_pwr_input_error) AndAlso (neoDll.NeoConfig.powerConfig.dc_pwr_input_error) Then
-                                                field4 = My.Resources.StringResources.InternalAcDcPowerErrorACDC
+                                                faultText = My.Resources.StringResources.InternalAcDcPowerErrorACDC
                                             ElseIf (neoDll.NeoConfig.powerConfig.ac_pwr_input_error) Then
-                                                field4 = My.Resources.StringResources.InternalAcDcPowerErrorAC
+                                                faultText = My.Resources.StringResources.InternalAcDcPowerErrorAC
                                             ElseIf (neoDll.NeoConfig.powerConfig.dc_pwr_input_error) Then
-                                                field4 = My.Resources.StringResources.InternalAcDcPowerErrorDC
+                                                faultText = My.Resources.StringResources.InternalAcDcPowerErrorDC
                                             End If
                                         Else
                                             status = My.Resources.StringResources.Ok
-                                            field4 = String.Empty
+                                            faultText = String.Empty
                                         End If
                                     Else
                                         status = String.Empty
-                                        field4 = String.Empty
+                                        faultText = String.Empty
                                     End If
                                 End If
 
-                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, field4, False, neoDll.NeoConfig.powerConfig.internalAcDcIMonitor, False, String.Empty)
+                                Call frmMain.viewProps.viewStatusInputList.pAddStatusInputListEntry(line.ToString("0000"), id, status, faultText, False, neoDll.NeoConfig.powerConfig.internalAcDcIMonitor, False, String.Empty)
 
                                 Call close.Add(line.ToString, line.ToString, Nothing, Nothing)
 
@@ -738,37 +738,37 @@ Module mdlNeoStatusInputs
                         ' touched here.
                         If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                             If neoDll.NeoConfig.eci.RST_value Then
-                                field6 = My.Resources.StringResources._On.ToUpper
+                                valueText = My.Resources.StringResources._On.ToUpper
                             Else
-                                field6 = My.Resources.StringResources.Off
+                                valueText = My.Resources.StringResources.Off
                             End If
                         Else
-                            field6 = String.Empty
+                            valueText = String.Empty
                         End If
-                        Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), field6)
+                        Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), valueText)
                         line += 1
                         If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                             If neoDll.NeoConfig.eci.EMG_value Then
-                                field6 = My.Resources.StringResources._On.ToUpper
+                                valueText = My.Resources.StringResources._On.ToUpper
                             Else
-                                field6 = My.Resources.StringResources.Off
+                                valueText = My.Resources.StringResources.Off
                             End If
                         Else
-                            field6 = String.Empty
+                            valueText = String.Empty
                         End If
-                        Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), field6)
+                        Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), valueText)
                         For z As Integer = 1 To outCount
                             line += 1
                             If General.Sistema.WorkMode = Sys.WorkingMode.Online Then
                                 If neoDll.NeoConfig.eci.Zx_values(z - 1) Then
-                                    field6 = My.Resources.StringResources._On.ToUpper
+                                    valueText = My.Resources.StringResources._On.ToUpper
                                 Else
-                                    field6 = My.Resources.StringResources.Off
+                                    valueText = My.Resources.StringResources.Off
                                 End If
                             Else
-                                field6 = String.Empty
+                                valueText = String.Empty
                             End If
-                            Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), field6)
+                            Call frmMain.viewProps.viewStatusInputList.pSetEciStatus(line.ToString("0000"), valueText)
                         Next
 
                     End If
