@@ -479,7 +479,6 @@ Module mdlNeoStatusInputs
                         Dim status As String = String.Empty
                         Dim id As String = String.Empty
                         Dim faultText As String = String.Empty
-                        Dim field5 As String = String.Empty
                         Dim valueText As String = String.Empty
                         Dim line As Integer = 1
                         ' A pending neoUpdateOther only marks the list as needing data and clears
