@@ -14,7 +14,7 @@ Module mdlNeoFlexNet
     Friend Sub hGui_NeoVLANEditValues(ByVal datos As String, ByVal audio As String, Optional ByVal onDevice As Boolean = False)
         Dim vlan_datos_old As UShort
         Dim error_state As New Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         Dim onIpChange As Boolean = False
@@ -108,7 +108,7 @@ Module mdlNeoFlexNet
             clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
             pShowErrorDialog(error_state, "")
             If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
-                CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pCloseVlanEditor()
+                clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pCloseVlanEditor()
             End If
         End If
     End Sub
@@ -120,7 +120,7 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoEnableSubnetBroadcastMode(ByVal val As Boolean)
         Dim error_state As Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
@@ -146,7 +146,7 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoEnablePortXAudioOnEMGEdit(ByVal val As String)
         Dim error_state As Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
@@ -178,7 +178,7 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoEnablePortXDataOnEMGEdit(ByVal val As String)
         Dim error_state As Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
+        Dim whichDevice As String = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
@@ -213,7 +213,7 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoPlusMasterBackupEditValues(ByVal enable As Boolean, ByVal masterIp As String, ByVal backupIp As String)
         Dim error_state As New Collection
-        Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fsWhichDevice()
+        Dim whichDevice As String = clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.fsWhichDevice()
         Dim eq As IEquipment = Nothing
         Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
         Dim neoplusCount As Integer = 0
@@ -284,7 +284,7 @@ Module mdlNeoFlexNet
 
             If valid Then error_state = DLLref.foSetMasterBackupModeConfig(enable, masterIp, backupIp)
             If error_state IsNot Nothing AndAlso error_state.Contains("state") AndAlso error_state("state") = MELDAREL.Device.NEO240EN.NEO_RESULT.OK Then
-                CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pCloseMasterBackupEditor()
+                clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pCloseMasterBackupEditor()
 
                 'Checking if neo plus have changed or have to be created
                 Dim neoPlus1 As NEO = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
@@ -340,7 +340,7 @@ Module mdlNeoFlexNet
     ''' <remarks></remarks>
     Friend Sub hGui_NeoFlexNetStopRefresh()
         ' The FlexNet and master/backup pages share this timer; the page shown next is already visible.
-        If CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fbIsVisible() OrElse CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fbIsVisible() Then Return
+        If clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fbIsVisible() OrElse clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.fbIsVisible() Then Return
         tmrNEOFlexNetDataRetrieval.Stop()
     End Sub
 
@@ -354,8 +354,8 @@ Module mdlNeoFlexNet
             Exit Sub
         End If
         If fcCheckNeoMasterAvailable()("state") = API_RESULT.OK Then
-            If clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet IsNot Nothing AndAlso CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fbIsVisible() Then
-                Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fsWhichDevice()
+            If clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet IsNot Nothing AndAlso clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fbIsVisible() Then
+                Dim whichDevice As String = clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fsWhichDevice()
                 Dim eq As IEquipment = Nothing
                 Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
                 If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
@@ -370,7 +370,7 @@ Module mdlNeoFlexNet
                     If neoUpdateOther Then
                         clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pNeedDataRefresh()
                         neoUpdateOther = False
-                    ElseIf CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).fbNeedDataRefresh() Then
+                    ElseIf clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.fbNeedDataRefresh() Then
                         Dim setup_data As New Collection
                         Dim entry_nr As Byte = 1
                         Dim val As String = String.Empty
@@ -379,19 +379,19 @@ Module mdlNeoFlexNet
                             entry_nr = 1
                             'Entry with VLAN datos
                             val = .vlan_datos.ToString()
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANdatos, val)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANdatos, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
                             'Entry with VLAN audio
                             entry_nr = 2
                             val = .vlan_audio.ToString()
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANaudio, val)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.VLANaudio, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
                         End With
                         'Getting broadcast info
                         If TypeOf (eq) Is NEO Then
                             entry_nr = 3
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet, clsFormNeoFlexNet).pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.HabilitarModoBroadcastSubred, DLLref.NeoConfig.deviceInfo.enableFlexnetSubnetBroadcast)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pAddNeoFlexNetConfigEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.HabilitarModoBroadcastSubred, DLLref.NeoConfig.deviceInfo.enableFlexnetSubnetBroadcast)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
                         End If
                         clsNEOcGUI.frmMain.viewProps.viewNeoFlexNet.pDataRefreshed(setup_data)
@@ -401,8 +401,8 @@ Module mdlNeoFlexNet
                 End If
             End If
             'CHECK Master backup config view is visible
-            If clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup IsNot Nothing AndAlso CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fbIsVisible() Then
-                Dim whichDevice As String = CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fsWhichDevice()
+            If clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup IsNot Nothing AndAlso clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.fbIsVisible() Then
+                Dim whichDevice As String = clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.fsWhichDevice()
                 Dim eq As IEquipment = Nothing
                 Dim DLLref As MELDAREL.Device.NEO240EN = Nothing
                 If whichDevice IsNot Nothing AndAlso whichDevice <> String.Empty Then
@@ -415,7 +415,7 @@ Module mdlNeoFlexNet
                     If neoUpdateOther Then
                         clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pNeedDataRefresh()
                         neoUpdateOther = False
-                    ElseIf CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).fbNeedDataRefresh() Then
+                    ElseIf clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.fbNeedDataRefresh() Then
                         Dim setup_data As New Collection
                         Dim entry_nr As Byte = 1
                         Dim val As String = String.Empty
@@ -439,24 +439,24 @@ Module mdlNeoFlexNet
                             Else
                                 val = String.Empty
                             End If
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupEstado, val)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupEstado, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
                             entry_nr = entry_nr + 1
                             val = mdlGeneralGUI.fsBool2YesNo(.enable)
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupHabilitado, val)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupHabilitado, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
 
                             entry_nr = entry_nr + 1
                             val = String.Join(".", .MainMasterIP)
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupMasterIp, val)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupMasterIp, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
 
                             entry_nr = entry_nr + 1
                             val = String.Join(".", .BackupMasterIP)
-                            CType(clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup, clsFormMasterBackup).pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupBackupIp, val)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoPlusMasterBackup.pAddMasterBackupEntry(String.Format("{0:00}", entry_nr), My.Resources.StringResources.NeoPlusMasterBackupBackupIp, val)
                             setup_data.Add(entry_nr.ToString(), entry_nr.ToString())
 
                         End With
