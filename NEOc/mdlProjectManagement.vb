@@ -307,18 +307,18 @@ Module mdlProjectManagement
 					neo.DLLReference.pSetDefaultOfflineValues(False, False, True, 140)
 
 					' In cloud mode each controller gets a relay UDP stream keyed by its IP and
-					' port 60000. idx receives the local port, and an existing stream is reused.
+					' port 60000. localPort receives it, and an existing stream is reused.
 					' The driver then connects to that port on loopback instead of the device IP.
 					If cloudConnActive Then
-						Dim idx As Integer = -1
-						If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(neo.IP, 60000, idx) Then
-							L4ToGrpcBridge.AddUdpDataStream(neo.IP, 60000, idx)
+						Dim localPort As Integer = -1
+						If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(neo.IP, 60000, localPort) Then
+							L4ToGrpcBridge.AddUdpDataStream(neo.IP, 60000, localPort)
 						End If
 						neo.ECloudEnabled = True
-						neo.ECloudPort = idx
+						neo.ECloudPort = localPort
 						neo.ECloudAddress = "127.0.0.1"
 						Dim id As String = fsGetAppNameAndVersion(False)
-						neo.DLLReference.foConnect("127.0.0.1", idx, False, id)
+						neo.DLLReference.foConnect("127.0.0.1", localPort, False, id)
 					Else
 						'connect neo
 						neo.DLLReference.foConnect(neo.IP, 60000, False, fsGetAppNameAndVersion(False))
@@ -342,15 +342,15 @@ Module mdlProjectManagement
 						neo.DLLReference.pSetDefaultOfflineValues(False, False, True, 140)
 
 						If cloudConnActive Then
-							Dim idx As Integer = -1
-							If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(neo.IP, 60000, idx) Then
-								L4ToGrpcBridge.AddUdpDataStream(neo.IP, 60000, idx)
+							Dim localPort As Integer = -1
+							If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(neo.IP, 60000, localPort) Then
+								L4ToGrpcBridge.AddUdpDataStream(neo.IP, 60000, localPort)
 							End If
 							neo.ECloudEnabled = True
-							neo.ECloudPort = idx
+							neo.ECloudPort = localPort
 							neo.ECloudAddress = "127.0.0.1"
 							Dim id As String = fsGetAppNameAndVersion(False)
-							neo.DLLReference.foConnect("127.0.0.1", idx, False, id)
+							neo.DLLReference.foConnect("127.0.0.1", localPort, False, id)
 						Else
 							'connect neo
 							neo.DLLReference.foConnect(neo.IP, 60000, False, fsGetAppNameAndVersion(False))
@@ -375,15 +375,15 @@ Module mdlProjectManagement
 
 							tmp.DLLReference.foSetTimeAutoUpdateEnable(TimeAutoUpdate)
 							If cloudConnActive Then
-								Dim idx As Integer = -1
-								If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(tmp.IP, 60000, idx) Then
-									L4ToGrpcBridge.AddUdpDataStream(tmp.IP, 60000, idx)
+								Dim localPort As Integer = -1
+								If Not L4ToGrpcBridge.GetUdpDataStreamLocalPort(tmp.IP, 60000, localPort) Then
+									L4ToGrpcBridge.AddUdpDataStream(tmp.IP, 60000, localPort)
 								End If
 								tmp.ECloudEnabled = True
-								tmp.ECloudPort = idx
+								tmp.ECloudPort = localPort
 								tmp.ECloudAddress = "127.0.0.1"
 								Dim id As String = fsGetAppNameAndVersion(False)
-								tmp.DLLReference.foConnect("127.0.0.1", idx, False, id)
+								tmp.DLLReference.foConnect("127.0.0.1", localPort, False, id)
 							Else
 								'connect neo
 								tmp.DLLReference.foConnect(tmp.IP, 60000, False, fsGetAppNameAndVersion(False))
