@@ -317,8 +317,7 @@ Module mdlProjectManagement
 						neo.ECloudEnabled = True
 						neo.ECloudPort = localPort
 						neo.ECloudAddress = "127.0.0.1"
-						Dim id As String = fsGetAppNameAndVersion(False)
-						neo.DLLReference.foConnect("127.0.0.1", localPort, False, id)
+						neo.DLLReference.foConnect("127.0.0.1", localPort, False, fsGetAppNameAndVersion(False))
 					Else
 						'connect neo
 						neo.DLLReference.foConnect(neo.IP, 60000, False, fsGetAppNameAndVersion(False))
@@ -349,8 +348,7 @@ Module mdlProjectManagement
 							neo.ECloudEnabled = True
 							neo.ECloudPort = localPort
 							neo.ECloudAddress = "127.0.0.1"
-							Dim id As String = fsGetAppNameAndVersion(False)
-							neo.DLLReference.foConnect("127.0.0.1", localPort, False, id)
+							neo.DLLReference.foConnect("127.0.0.1", localPort, False, fsGetAppNameAndVersion(False))
 						Else
 							'connect neo
 							neo.DLLReference.foConnect(neo.IP, 60000, False, fsGetAppNameAndVersion(False))
@@ -382,8 +380,7 @@ Module mdlProjectManagement
 								tmp.ECloudEnabled = True
 								tmp.ECloudPort = localPort
 								tmp.ECloudAddress = "127.0.0.1"
-								Dim id As String = fsGetAppNameAndVersion(False)
-								tmp.DLLReference.foConnect("127.0.0.1", localPort, False, id)
+								tmp.DLLReference.foConnect("127.0.0.1", localPort, False, fsGetAppNameAndVersion(False))
 							Else
 								'connect neo
 								tmp.DLLReference.foConnect(tmp.IP, 60000, False, fsGetAppNameAndVersion(False))
