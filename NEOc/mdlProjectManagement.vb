@@ -546,7 +546,7 @@ Module mdlProjectManagement
 	End Function
     Private Function fGuiSaveProjectAux() As Boolean
 
-		Dim sucess As Boolean = True
+		Dim success As Boolean = True
 
 		' A temporary project has no file yet, so saving it goes through Save As.
 		If Not appModel.fbIsProjectTemp Then
@@ -563,18 +563,18 @@ Module mdlProjectManagement
 			' the save and returns False.
 			If currentMode = Sys.WorkingMode.Online AndAlso Not General.Sistema.SysStatus.SysCtrlOnDate Then
 				If foShowYesNoDialog(My.Resources.StringResources.AvisoDesenlazarDatosNoSincronizado, STR_APP_NAME, clsFrmDialog.Image.Warning, "", False, False, "", False) = DialogResult.No Then
-					sucess = False
+					success = False
 				End If
 			End If
-			If sucess Then
+			If success Then
 				' Online mode is dropped for the save and restored right after it.
 				If currentMode = Sys.WorkingMode.Online Then pSetSystemWorkingMode(False, False, False)
-				sucess = appModel.fbSave()
+				success = appModel.fbSave()
 				If currentMode = Sys.WorkingMode.Online Then pSetSystemWorkingMode(True, False, False)
-                If sucess Then pAddRecentPrj(appModel.fsGetFilenamePath)
+                If success Then pAddRecentPrj(appModel.fsGetFilenamePath)
             End If
 			pHideSyncDialog()
-			Return sucess
+			Return success
 		Else
 			Return fGuiSaveAsProjectAux()
 		End If
