@@ -109,7 +109,7 @@ Module mdlZalrovioDevices
 
                 If cont Then
 
-                    result = neo.DLLReference.foSetNewZalrovio2Config(CType(neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode, MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES), zalrovioPnp, zalrovioMics)
+                    result = neo.DLLReference.foSetNewZalrovio2Config(neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode, zalrovioPnp, zalrovioMics)
 
                     ' On failure nothing local changes: the editor stays open and the equipment
                     ' list is untouched.
