@@ -26,7 +26,7 @@ Module mdlZalrovioDevices
 
         Dim result As Collection = fcCheckNeoMasterAvailable()
 
-        Dim cont As Boolean = True
+        Dim proceed As Boolean = True
 
         If result.Item("state") = API_RESULT.OK Then
 
@@ -81,20 +81,20 @@ Module mdlZalrovioDevices
                     (Sistema.WorkMode = Sys.WorkingMode.Online AndAlso
                     neo.DLLReference.NeoConfig.zalrovio.busRuntimeMode = MELDAREL.Device.NEO240EN.ZALROVIO_BUS_MODES.AMCP_1) Then
 
-                    Dim v1count As Boolean = False
+                    Dim overV1Limit As Boolean = False
 
                     For v1dev = 0 To zalrovioMics.Length - 1
 
                         If (Sistema.isNeoPlusProject AndAlso zalrovioMics(v1dev).installed AndAlso zalrovioMics(v1dev).addr > 8) OrElse
                             (Not Sistema.isNeoPlusProject AndAlso zalrovioMics(v1dev).addr > 8) Then
-                            v1count = True
+                            overV1Limit = True
                             Exit For
                         End If
 
                     Next
 
                     ' AndAlso keeps the dialog from showing when no address is above 8.
-                    If v1count AndAlso clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.AvisoACSImodoV1maximoExcedido,
+                    If overV1Limit AndAlso clsNEOcGUI.foShowYesNoDialog(My.Resources.StringResources.AvisoACSImodoV1maximoExcedido,
                                                                     STR_APP_NAME,
                                                                     clsFrmDialog.Image.Warning,
                                                                     "",
@@ -102,12 +102,12 @@ Module mdlZalrovioDevices
                                                                     False,
                                                                     "",
                                                                     False) = System.Windows.Forms.DialogResult.No Then
-                        cont = False
+                        proceed = False
                     End If
 
                 End If
 
-                If cont Then
+                If proceed Then
 
                     result = neo.DLLReference.foSetNewZalrovio2Config(neo.DLLReference.NeoConfig.zalrovio.busConfiguredMode, zalrovioPnp, zalrovioMics)
 
