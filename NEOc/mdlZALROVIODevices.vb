@@ -762,8 +762,8 @@ Module mdlZalrovioDevices
 
                                 ' The selected mic's key. A key that is not one of the ZALROVIO models
                                 ' gives no button rows.
-                                Dim sSelectedSN As String = frmMain.viewProps.viewZalrovioMicsList.fsWhichMic
-                                Dim eq As IEquipment = Sistema.getEquipment(sSelectedSN)
+                                Dim selectedMicKey As String = frmMain.viewProps.viewZalrovioMicsList.fsWhichMic
+                                Dim eq As IEquipment = Sistema.getEquipment(selectedMicKey)
 
                                 If eq IsNot Nothing Then
 
@@ -788,19 +788,19 @@ Module mdlZalrovioDevices
 
                                         ' Uses the first table entry with the mic's address; if
                                         ' there is none, no button rows are added.
-                                        Dim DevidButtons As Integer = -1
+                                        Dim deviceIdx As Integer = -1
                                         For x As Integer = 0 To neo.DLLReference.NeoConfig.zalrovio.devicesV2.Length - 1
                                             If neo.DLLReference.NeoConfig.zalrovio.devicesV2(x).addr = ACSIdir Then
-                                                DevidButtons = x
+                                                deviceIdx = x
                                                 Exit For
                                             End If
                                         Next
 
-                                        If DevidButtons >= 0 Then
+                                        If deviceIdx >= 0 Then
                                             Dim zalrovioItem As String = String.Empty
                                             Dim zalrovioNextItem As String = String.Empty
 
-                                            Dim num As Integer = neo.DLLReference.NeoConfig.zalrovio.devicesV2(DevidButtons).btnAssignation.Length
+                                            Dim num As Integer = neo.DLLReference.NeoConfig.zalrovio.devicesV2(deviceIdx).btnAssignation.Length
                                             ' Always 64 rows. Past the end of btnAssignation, the
                                             ' assignment column shows the row's own number, so
                                             ' with 16 entries row 17 shows "17".
@@ -808,7 +808,7 @@ Module mdlZalrovioDevices
 
                                                 If i < num Then
 
-                                                    zalrovioNextItem = neo.DLLReference.NeoConfig.zalrovio.devicesV2(DevidButtons).btnAssignation(i).ToString()
+                                                    zalrovioNextItem = neo.DLLReference.NeoConfig.zalrovio.devicesV2(deviceIdx).btnAssignation(i).ToString()
 
                                                 Else
                                                     zalrovioNextItem = (i + 1).ToString()
@@ -836,8 +836,8 @@ Module mdlZalrovioDevices
                                                                                                         0,
                                                                                                         False, 'busy (parpadea en rojo),
                                                                                                         False, 'ptt (parpadea en rojo),
-                                                                                                        Not neo.DLLReference.NeoConfig.zalrovio.devicesV2(DevidButtons).btnInGroupMode(i), 'standAloneMode
-                                                                                                        neo.DLLReference.NeoConfig.zalrovio.devicesV2(DevidButtons).btnInGroupMode(i), 'prioriy
+                                                                                                        Not neo.DLLReference.NeoConfig.zalrovio.devicesV2(deviceIdx).btnInGroupMode(i), 'standAloneMode
+                                                                                                        neo.DLLReference.NeoConfig.zalrovio.devicesV2(deviceIdx).btnInGroupMode(i), 'prioriy
                                                                                                         False,
                                                                                                         ""
                                                                             )
