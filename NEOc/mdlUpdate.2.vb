@@ -122,14 +122,14 @@ Friend Module mdlUpdate
 
     End Sub
 
-    Private Function fbNewVersion(ByVal v As String) As Boolean
+    Private Function fbNewVersion(ByVal onlineVersion As String) As Boolean
 
         Dim newV As New Boolean
         newV = False
 
         Try
 
-            Dim vString1() As String = v.Split(".")
+            Dim vString1() As String = onlineVersion.Split(".")
             Dim vString2() As String = Application.ProductVersion.Split(".")
 
             ' Parts are compared as numbers, not text, so "10" beats "9".

@@ -115,20 +115,20 @@ Module mdlUpdate
         End Try
     End Sub
 
-    Private Function fbNewVersion(ByVal v As String) As Boolean
+    Private Function fbNewVersion(ByVal onlineVersion As String) As Boolean
         Dim ret As Boolean = False
 
         Try
-            Dim actualVerArr() As String = v.Split(".")
+            Dim onlineVerArr() As String = onlineVersion.Split(".")
             Dim ourVerArr() As String = System.Windows.Forms.Application.ProductVersion.Split(".")
 
-            If actualVerArr.Length = 4 Then
-                For i As Integer = 0 To actualVerArr.Length - 1
-                    If (CInt(actualVerArr(i)) > CInt(ourVerArr(i))) Then
+            If onlineVerArr.Length = 4 Then
+                For i As Integer = 0 To onlineVerArr.Length - 1
+                    If (CInt(onlineVerArr(i)) > CInt(ourVerArr(i))) Then
                         ret = True
                         Exit For
                     End If
-                    If (CInt(ourVerArr(i)) > CInt(actualVerArr(i))) Then
+                    If (CInt(ourVerArr(i)) > CInt(onlineVerArr(i))) Then
                         ret = False
                         Exit For
                     End If
