@@ -6,7 +6,7 @@ Module mdlPresets
     ''' Loads a stored preset on the target unit after the operator confirms. Master availability
     ''' and online mode are checked before the dialog is shown.
     ''' </summary>
-    Friend Sub hGui_PresetsLoadPreset(ByVal id As SByte, Optional ByVal target As Sys.SYSCTRL_TARGET = 0)
+    Friend Sub hGui_PresetsLoadPreset(ByVal id As SByte, Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
 
         Dim dicErr As Collection = fcCheckNeoMasterAvailable()
         If dicErr("state") <> API_RESULT.OK Then Exit Sub
@@ -36,7 +36,7 @@ Module mdlPresets
 
     End Sub
 
-    Friend Sub hGui_PresetsDeletePreset(ByVal id As SByte, Optional ByVal target As Sys.SYSCTRL_TARGET = 0)
+    Friend Sub hGui_PresetsDeletePreset(ByVal id As SByte, Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
 
         Dim dicErr As Collection = fcCheckNeoMasterAvailable()
         If dicErr("state") <> API_RESULT.OK Then Exit Sub
@@ -76,7 +76,7 @@ Module mdlPresets
     ''' Stores the current configuration as a new preset. Name and description pass through
     ''' fsValidateStringForNEO before they are sent.
     ''' </summary>
-    Friend Sub hGui_PresetsSaveCurrentPreset(ByVal name As String, ByVal desc As String, Optional ByVal target As Sys.SYSCTRL_TARGET = 0)
+    Friend Sub hGui_PresetsSaveCurrentPreset(ByVal name As String, ByVal desc As String, Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
 
         Dim dicErr As Collection = fcCheckNeoMasterAvailable()
         If dicErr("state") <> API_RESULT.OK Then Exit Sub
@@ -110,7 +110,7 @@ Module mdlPresets
     ''' <summary>
     ''' Same as saving, but the existing id is passed so that slot is written instead of a new one.
     ''' </summary>
-    Friend Sub hGui_PresetsReplacePreset(ByVal id As SByte, ByVal name As String, ByVal desc As String, Optional ByVal target As Sys.SYSCTRL_TARGET = 0)
+    Friend Sub hGui_PresetsReplacePreset(ByVal id As SByte, ByVal name As String, ByVal desc As String, Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
 
         Dim dicErr As Collection = fcCheckNeoMasterAvailable()
         If dicErr("state") <> API_RESULT.OK Then Exit Sub
@@ -145,7 +145,7 @@ Module mdlPresets
     ''' Exports one preset to a file. It needs a system, an installed and linked unit and online
     ''' mode, in that order.
     ''' </summary>
-    Friend Sub hGui_PresetsExportPresetToFile(ByVal id As SByte, Optional ByVal target As Sys.SYSCTRL_TARGET = 0)
+    Friend Sub hGui_PresetsExportPresetToFile(ByVal id As SByte, Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
         ' Get the system and equipment.
         If Not General.Sistema Is Nothing Then
             Dim neo As NEO = General.Sistema.getEquipmentNEO(target)
@@ -288,7 +288,7 @@ Module mdlPresets
     ''' Sends a preset file chosen by the operator to the SD of the target unit, with the same
     ''' checks as the export, and then asks for the preset list again.
     ''' </summary>
-    Friend Sub hGui_PresetsImportPresetFromFile(Optional ByVal target As Sys.SYSCTRL_TARGET = 0)
+    Friend Sub hGui_PresetsImportPresetFromFile(Optional ByVal target As Sys.SYSCTRL_TARGET = Sys.SYSCTRL_TARGET.MAIN_CONTROLLER)
         If General.Sistema Is Nothing Then
             clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.NoHaySistema, STR_APP_NAME, clsFrmDialog.Image.Warning)
             Exit Sub
