@@ -30,7 +30,7 @@ Module mdlNeoAdvanced
     ''' Holds the last factory-reset Ethernet choice shown in the view. It starts at the "Si"
     ''' resource text.
     ''' </summary>
-    Private lastResetDefaulEthConfig As String = My.Resources.ResetearConfiguracionEthernetSi
+    Private lastResetDefaultEthConfig As String = My.Resources.ResetearConfiguracionEthernetSi
     ''' <summary>
     ''' This is one value for the whole module, not one per unit. Every NEO shown in the view
     ''' displays it, and it starts at 24 kHz.
@@ -195,9 +195,9 @@ Module mdlNeoAdvanced
                                     ' hGui_NeoAdvancedDoAction, which reads the choice from its
                                     ' param argument.
                                     If value = My.Resources.ResetearConfiguracionEthernetNo Then
-                                        lastResetDefaulEthConfig = My.Resources.ResetearConfiguracionEthernetNo
+                                        lastResetDefaultEthConfig = My.Resources.ResetearConfiguracionEthernetNo
                                     Else
-                                        lastResetDefaulEthConfig = My.Resources.ResetearConfiguracionEthernetSi
+                                        lastResetDefaultEthConfig = My.Resources.ResetearConfiguracionEthernetSi
                                     End If
                                 ' Only the module-level rate changes here. No device call is made,
                                 ' and the next refresh reads the value back from
@@ -452,7 +452,7 @@ Module mdlNeoAdvanced
 
                                         frmMain.viewProps.viewNeoAdvanced.pAddNeoInfoEntry(ADVANCED_PARAMS.FACTORY_RESET, _
                                                                                             My.Resources.CargarConfiguracionDeFabrica, _
-                                                                                            lastResetDefaulEthConfig, _
+                                                                                            lastResetDefaultEthConfig, _
                                                                                             My.Resources.Ejecutar)
                                         ' Each id is added once per refresh, because
                                         ' Collection.Add throws on a duplicate key. pDataRefreshed

@@ -33,7 +33,7 @@ Module mdlNeoAdvanced
     ''' Keeps the Ethernet choice shown in the factory-reset row across refreshes. It starts as the
     ''' "Yes" text.
     ''' </summary>
-    Private lastResetDefaulEthConfig As String = My.Resources.StringResources.ResetearConfiguracionEthernetSi
+    Private lastResetDefaultEthConfig As String = My.Resources.StringResources.ResetearConfiguracionEthernetSi
 
     Friend Sub hGui_NeoAdvancedDoAction(id As String, param As String, action As String, devKey As String)
         Dim col As Collection
@@ -200,9 +200,9 @@ Module mdlNeoAdvanced
                                         ' Any value other than the exact "No" text is stored as
                                         ' "Yes".
                                         If value = My.Resources.StringResources.ResetearConfiguracionEthernetNo Then
-                                            lastResetDefaulEthConfig = My.Resources.StringResources.ResetearConfiguracionEthernetNo
+                                            lastResetDefaultEthConfig = My.Resources.StringResources.ResetearConfiguracionEthernetNo
                                         Else
-                                            lastResetDefaulEthConfig = My.Resources.StringResources.ResetearConfiguracionEthernetSi
+                                            lastResetDefaultEthConfig = My.Resources.StringResources.ResetearConfiguracionEthernetSi
                                         End If
 
                                     ' Any value other than the 24 kHz text is a 48 kHz request.
@@ -491,7 +491,7 @@ Module mdlNeoAdvanced
                             End If
 
                             ' Factory-reset
-                            clsNEOcGUI.frmMain.viewProps.viewNeoAdvanced.pAddNeoInfoEntry(ADVANCED_PARAMS.FACTORY_RESET, My.Resources.StringResources.CargarConfiguracionDeFabrica, lastResetDefaulEthConfig, My.Resources.StringResources.Ejecutar)
+                            clsNEOcGUI.frmMain.viewProps.viewNeoAdvanced.pAddNeoInfoEntry(ADVANCED_PARAMS.FACTORY_RESET, My.Resources.StringResources.CargarConfiguracionDeFabrica, lastResetDefaultEthConfig, My.Resources.StringResources.Ejecutar)
                             ' Collection.Add rejects a duplicate key, so each id may be added only
                             ' once per pass. The Collection is created new on every pass.
                             params.Add(ADVANCED_PARAMS.FACTORY_RESET, ADVANCED_PARAMS.FACTORY_RESET)
