@@ -1103,22 +1103,22 @@ Exit_point:
                     ' The GoTo skips the percentage formatting.
                     If zNominal = 0 Then zSenseDev = " " : GoTo Skip_fsZMeasResult
 
-                    Dim Dato As Double = 100 * (zSense_mean - zNominal) / zNominal
+                    Dim deviationPct As Double = 100 * (zSense_mean - zNominal) / zNominal
 
-                    If Dato >= 0 Then
+                    If deviationPct >= 0 Then
 
                         ' Rounds the deviation away from zero to a whole percent. Convert.ToInt32
                         ' rounds to nearest, so one is added when the rounded value fell short.
                         ' Example: nominal 100, mean 112.3 gives 12.3, ToInt32 gives 12, so the
                         ' result is "+13%". A mean of 112.6 gives 13 directly.
-                        If Dato > Convert.ToInt32(Dato) Then Dato = Convert.ToInt32(Dato) + 1
-                        zSenseDev = "+" & Convert.ToInt32(Dato).ToString & "%"
+                        If deviationPct > Convert.ToInt32(deviationPct) Then deviationPct = Convert.ToInt32(deviationPct) + 1
+                        zSenseDev = "+" & Convert.ToInt32(deviationPct).ToString & "%"
                     Else
 
                         ' This is the mirror case for negative deviations. Example: a mean of 87.7
                         ' against 100 gives -12.3, ToInt32 gives -12, so the result is "-13%".
-                        If Dato < Convert.ToInt32(Dato) Then Dato = Convert.ToInt32(Dato) - 1
-                        zSenseDev = Convert.ToInt32(Dato).ToString & "%"
+                        If deviationPct < Convert.ToInt32(deviationPct) Then deviationPct = Convert.ToInt32(deviationPct) - 1
+                        zSenseDev = Convert.ToInt32(deviationPct).ToString & "%"
                     End If
                 Else
 
