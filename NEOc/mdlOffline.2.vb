@@ -1591,7 +1591,7 @@ Module mdlOffline
                     AddHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesConnectionLost, AddressOf hUpdatingConnectionLost
                     AddHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
                     AddHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-                    AddHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+                    AddHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
                     AddHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
                     AddHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesFirmwareErrorFlexnet, AddressOf hUpdatingFirmwareErrorFlexnet
 
@@ -1604,7 +1604,7 @@ Module mdlOffline
                     AddHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesConnectionLost, AddressOf hUpdatingConnectionLost
                     AddHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
                     AddHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-                    AddHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+                    AddHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
                     AddHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
 
             End Select
@@ -1630,7 +1630,7 @@ Module mdlOffline
                     RemoveHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesConnectionLost, AddressOf hUpdatingConnectionLost
                     RemoveHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
                     RemoveHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-                    RemoveHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+                    RemoveHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
                     RemoveHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
                     RemoveHandler DirectCast(eq, NEO).DLLReference.evUploadOfflineValuesFirmwareErrorFlexnet, AddressOf hUpdatingFirmwareErrorFlexnet
 
@@ -1643,7 +1643,7 @@ Module mdlOffline
                     RemoveHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesConnectionLost, AddressOf hUpdatingConnectionLost
                     RemoveHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
                     RemoveHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-                    RemoveHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+                    RemoveHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
                     RemoveHandler DirectCast(eq, NEOExtension).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
 
             End Select
@@ -1705,7 +1705,7 @@ Module mdlOffline
         clsNEOcGUI.frmDialog.Hide()
     End Sub
 
-    Private Sub hUpdatingFirmwareUnkmown()
+    Private Sub hUpdatingFirmwareUnknown()
         systemUpdatingStatus.aDevicesUpdatingStatus(systemUpdatingStatus.currentUpdatingDeviceIndex).status = eUpdatingStatus.firmwareUnknown
         clsNEOcGUI.frmDialog.Hide()
     End Sub

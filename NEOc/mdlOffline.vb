@@ -1436,7 +1436,7 @@ Module mdlOffline
         AddHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesConnectionLost, AddressOf hUpdatingConnectionLost
         AddHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
         AddHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-        AddHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+        AddHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
         AddHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
         AddHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesFirmwareErrorFlexnet, AddressOf hUpdatingFirmwareErrorFlexnet
 
@@ -1449,7 +1449,7 @@ Module mdlOffline
 
         AddHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
         AddHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-        AddHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+        AddHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
         AddHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
       End If
     End If
@@ -1470,7 +1470,7 @@ Module mdlOffline
         RemoveHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesConnectionLost, AddressOf hUpdatingConnectionLost
         RemoveHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
         RemoveHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-        RemoveHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+        RemoveHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
         RemoveHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
         RemoveHandler CType(dev, NEO).DLLReference.evUploadOfflineValuesFirmwareErrorFlexnet, AddressOf hUpdatingFirmwareErrorFlexnet
 
@@ -1482,7 +1482,7 @@ Module mdlOffline
         RemoveHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesConnectionLost, AddressOf hUpdatingConnectionLost
         RemoveHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesOnDateTimeout, AddressOf hUpdatingOnDateTimeout
         RemoveHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesModelMismatch, AddressOf hUpdatingModelMismatch
-        RemoveHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnkmown
+        RemoveHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesFirmwareVersionUnknown, AddressOf hUpdatingFirmwareUnknown
         RemoveHandler CType(dev, NEOExtension).DLLReference.evUploadOfflineValuesEtxFirmwareVersionNoCompatible, AddressOf hUpdatingEtxFirmwareNoCompatible
       End If
     End If
@@ -1520,7 +1520,7 @@ Module mdlOffline
     systemUpdatingStatus.aDevicesUpdatingStatus(systemUpdatingStatus.currentUpdatingDeviceIndex).status = eUpdatingStatus.modelMismatch
     clsNEOcGUI.frmDialog.Hide()
   End Sub
-  Private Sub hUpdatingFirmwareUnkmown()
+  Private Sub hUpdatingFirmwareUnknown()
     systemUpdatingStatus.aDevicesUpdatingStatus(systemUpdatingStatus.currentUpdatingDeviceIndex).status = eUpdatingStatus.firmwareUnknown
     clsNEOcGUI.frmDialog.Hide()
   End Sub
