@@ -452,8 +452,8 @@ Module mdlOffline
               Dim vlan_audio As UInt16 = 1
               Dim dtOfflineConfig As DateTime
               Dim devicesDisconnected As New List(Of String)
-              Dim devicesWrongFirmarwareVersion As New List(Of String)
-              Dim devicesBadFirmarwareVersion As New List(Of String)
+              Dim devicesWrongFirmwareVersion As New List(Of String)
+              Dim devicesBadFirmwareVersion As New List(Of String)
               Dim belowMinEtxFwVersion As New List(Of String)
               Dim versionsEtxFw As New List(Of UInt16)
 
@@ -603,13 +603,13 @@ Module mdlOffline
                     ' Any device whose known firmware differs from the controller's, or any second
                     ' distinct version collected, blocks the link. For example, a controller at
                     ' 304 and an extension at 302 give two versions.
-                    If (etxFwVer > 0 And deviceObj.DLLReference.EtxFwVer > 0 And deviceObj.DLLReference.EtxFwVer <> etxFwVer) AndAlso (Not devicesWrongFirmarwareVersion.Contains(deviceObj.IP)) Then
-                      devicesWrongFirmarwareVersion.Add(deviceObj.IP)
+                    If (etxFwVer > 0 And deviceObj.DLLReference.EtxFwVer > 0 And deviceObj.DLLReference.EtxFwVer <> etxFwVer) AndAlso (Not devicesWrongFirmwareVersion.Contains(deviceObj.IP)) Then
+                      devicesWrongFirmwareVersion.Add(deviceObj.IP)
                     End If
                     ' The second alternative is always False, so only the lower bound applies
                     ' here.
-                    If ((True And deviceObj.DLLReference.EtxFwVer > 0 And deviceObj.DLLReference.EtxFwVer < ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN) Or (False And deviceObj.DLLReference.EtxFwVer >= 0)) AndAlso (Not devicesBadFirmarwareVersion.Contains(deviceObj.IP)) Then
-                      devicesBadFirmarwareVersion.Add(deviceObj.IP)
+                    If ((True And deviceObj.DLLReference.EtxFwVer > 0 And deviceObj.DLLReference.EtxFwVer < ETX_FW_NO_COMPATIBLE_IF_LOWER_THAN) Or (False And deviceObj.DLLReference.EtxFwVer >= 0)) AndAlso (Not devicesBadFirmwareVersion.Contains(deviceObj.IP)) Then
+                      devicesBadFirmwareVersion.Add(deviceObj.IP)
                     End If
                     If deviceObj.DLLReference.EtxFwVer > 0 And (Not versionsEtxFw.Contains(deviceObj.DLLReference.EtxFwVer)) Then
                       versionsEtxFw.Add(deviceObj.DLLReference.EtxFwVer)
@@ -619,12 +619,12 @@ Module mdlOffline
 
               End If
 
-              If connectionOk And devicesBadFirmarwareVersion.Count > 0 Then
+              If connectionOk And devicesBadFirmwareVersion.Count > 0 Then
                 Call clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorVersionesDeFirmwareNoCompatibles, STR_APP_NAME, clsFrmDialog.Image.Warning)
                 connectionOk = False
               End If
 
-              If connectionOk And (devicesWrongFirmarwareVersion.Count > 0 Or versionsEtxFw.Count > 1) Then
+              If connectionOk And (devicesWrongFirmwareVersion.Count > 0 Or versionsEtxFw.Count > 1) Then
                 Call clsNEOcGUI.foShowOkDialog(My.Resources.StringResources.ErrorVersionesDeFirmwareDiferentes, STR_APP_NAME, clsFrmDialog.Image.Warning)
                 connectionOk = False
               End If
