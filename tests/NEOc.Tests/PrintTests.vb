@@ -76,7 +76,7 @@ Public Class PrintTests
             TestApp.Answered()
             mdlPrintProject.hGui_PrintProject(True)
             Assert.Empty(TestApp.Answered())
-            Dim p = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim p = Process.Start(New ProcessStartInfo("pdftotext", "-enc UTF-8 """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8})   ' not the locale's encoding (none under the runner: "Ω" came back as "??")
             Return p.StandardOutput.ReadToEnd()
         Finally
             TestApp.OnWindow = Nothing
