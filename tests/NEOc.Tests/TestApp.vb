@@ -21,7 +21,8 @@ Friend Module TestApp
     ''' <summary>Starts the program once: settings, tables, GUI objects, timers, main window.</summary>
     Friend Sub Start()
         ' xunit gives each test a context of its own: the program's objects (device events) post to the window thread's.
-        If started Then SynchronizationContext.SetSynchronizationContext(uiContext) : Return
+        ' A test may run on another thread than the first: it takes the culture the program gave its window thread.
+        If started Then SynchronizationContext.SetSynchronizationContext(uiContext) : Thread.CurrentThread.CurrentCulture = clsNEOcGUI.currentCulture : Return
         started = True
         mdlMain.pInitApp()
         ' Mono's own windows (file dialogs) now and then fail to paint: the test goes on instead of the
