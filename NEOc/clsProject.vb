@@ -201,6 +201,7 @@ Public Class clsProject
         Try
             _filename = _path & "\" & _name
             _formatter = New BinaryFormatter
+            _formatter.Binder = New clsProjectBinder()
             _stream = New FileStream(_filename, FileMode.Open, FileAccess.Read)
             General.Sistema = CType(_formatter.Deserialize(_stream), Sys)
             General.Sistema.pUpdateSysCtrls()
@@ -519,4 +520,37 @@ Public Class clsProject
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' Limita los tipos que se pueden leer de un archivo de proyecto
+    ''' </summary>
+    Private NotInheritable Class clsProjectBinder
+        Inherits SerializationBinder
+
+        ''' <summary>
+        ''' A project file holds a Sys: the program's and the device library's own types, the
+        ''' Collections (on Windows with the CultureInfo they compare keys in), IP addresses, and
+        ''' primitives, strings, enums and arrays of them; List and Dictionary of these, with the
+        ''' default comparer a Dictionary keeps, are let through too. Any other type throws, and
+        ''' OpenSystem reports PROJECT_OPEN_WRONG_SERIALIZATION.
+        ''' </summary>
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim t As Type = Type.GetType(typeName & ", " & assemblyName, False)
+            If t Is Nothing OrElse Not fbAllowedType(t) Then Throw New SerializationException(typeName)
+            Return t
+        End Function
+
+        Private Shared Function fbAllowedType(ByVal t As Type) As Boolean
+            If t.IsArray Then Return fbAllowedType(t.GetElementType())
+            If Not t.GetGenericArguments().All(AddressOf fbAllowedType) Then Return False
+            Dim def As Type = If(t.IsGenericType, t.GetGenericTypeDefinition(), t)
+            If def Is GetType(List(Of )) OrElse def Is GetType(Dictionary(Of ,)) OrElse def Is GetType(KeyValuePair(Of ,)) Then Return True
+            If def.Assembly Is GetType(Object).Assembly AndAlso def.Namespace = "System.Collections.Generic" AndAlso def.Name Like "*EqualityComparer*" Then Return True
+            If t.IsGenericType Then Return False
+            If t.IsPrimitive OrElse t.IsEnum OrElse t Is GetType(Object) OrElse t Is GetType(String) OrElse t Is GetType(Decimal) OrElse
+               t Is GetType(Date) OrElse t Is GetType(TimeSpan) OrElse t Is GetType(Guid) OrElse t Is GetType(Collection) OrElse t Is GetType(Net.IPAddress) Then Return True
+            If t.Assembly Is GetType(Object).Assembly AndAlso t.Namespace = "System.Globalization" Then Return True
+            Return {"NEOc", "MELDAREL.Device", "MELDAREL.Tools", "LOG"}.Contains(t.Assembly.GetName().Name)
+        End Function
+    End Class
 End Class

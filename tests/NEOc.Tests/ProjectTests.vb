@@ -139,6 +139,26 @@ Public Class ProjectTests
         End Try
     End Sub
 
+    ' A project file holds a Sys: a file with an object of another type is refused as a wrong project
+    ' before that object is read.
+    <Fact>
+    Public Sub AFileWithAnObjectOfAnotherTypeIsRefusedAsAWrongProject()
+        TestApp.Start()
+        Dim p As New clsProject(IO.Path.GetTempPath(), "neoc")
+        Dim file = NewFile()
+        Try
+            Using s = IO.File.Create(file)
+                Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                bf.Serialize(s, New Text.StringBuilder("no es un proyecto"))
+            End Using
+            Assert.Equal(clsProject.PROJECT_OPEN_WRONG_SERIALIZATION, p.fbOpen(file))
+            Assert.False(p.fbIsProjectOpen())
+        Finally
+            p.fbClose()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
     Private Shared Function NewFile() As String
         Return IO.Path.Combine(IO.Path.GetTempPath(), "prj" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".neoc")
     End Function
