@@ -339,6 +339,7 @@ Public Class clsProject
         If _temp Then fbCheckSystemChanged = True : Exit Function
 
         _formatter = New BinaryFormatter
+        _formatter.Binder = New clsProjectBinder() ' el archivo del proyecto, leído como en OpenSystem
         _filename = _path & "\" & _name
         If File.Exists(_filename) Then
             _stream = New FileStream(_filename, FileMode.Open, FileAccess.Read)
