@@ -441,8 +441,9 @@ Partial Public Class clsFrmPropertyViewMain
         If vil = viewItemList.None Then vil = currentViewItemList
 
         On Error Resume Next
-        ' The event edit toolbar is hidden whatever list is named.
-        tsEventEditMode.tsEventsEditMode.Hide()
+        ' The event edit toolbar belongs to the current list. Hiding the previous list, after
+        ' pShowViewItemList has shown the new one, leaves it as that show set it.
+        If vil = currentViewItemList Then tsEventEditMode.tsEventsEditMode.Hide()
         Select Case vil
             Case clsFrmPropertyViewMain.viewItemList.ZALROVIO
                 viewZalrovioMicsList.pHideList()

@@ -135,6 +135,26 @@ Public Class EventTests
     End Sub
 
     <Fact>
+    Public Sub EventEditToolbarIsShownWhenTheEventsPageIsOpenedFromTheGeneralPage()
+        TestApp.Start()
+        NewProject("127.0.16.1")
+        Try
+            clsNEOcGUI.frmMain.SetMainFormView(clsFrmMain.MainFormView.PAVA, False)
+            clsNEOcGUI.frmMain.viewPAVA.pSelectNode(clsNEOcGUI.frmMain.viewPAVA.tvPAVA.Nodes(0))
+            clsNEOcGUI.frmMain.viewProps.viewFilters.pSelectFilter(F.FILTER_VAS_CONFIG_GENERAL)
+            TestApp.Pump(1500)
+            Dim toolbar = clsNEOcGUI.frmMain.viewProps.tsEventEditMode.tsEventsEditMode
+            Assert.False(toolbar.Visible)
+            ' As the page appears, before any timer shows the list again.
+            clsNEOcGUI.frmMain.viewPAVA.pSelectEvents()
+            clsNEOcGUI.frmMain.viewProps.viewFilters.pSelectFilter(F.FILTER_VAS_EVENTS_CONFIG)
+            Assert.True(toolbar.Visible)
+        Finally
+            Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SelectingAnEventRowEnablesItsButtons()
         TestApp.Start()
         NewProject("127.0.16.1")
