@@ -301,8 +301,9 @@ Public Class clsFrmDialog
                 Me.Mebtn2(False, String.Empty, font, DialogResult.None)
                 Me.Mebtn3(True, My.Resources.StringResources.Cancelar, font, DialogResult.Cancel)
                 ' Resets the bar before the dialog appears. pSetProgress also clears the message
-                ' text.
-                Me.pSetProgress(0)
+                ' text, which the bar covers, so the message is shown above the bar instead, until
+                ' the first progress update.
+                Me.pSetProgress(0, txtMessage)
                 pnlProgressBarContainer.Show()
                 lblProgressTextOver.Show()
                 lblProgressTextUnder.Show()

@@ -92,6 +92,37 @@ Public Class LogTests
     End Sub
 
     <Fact>
+    Public Sub LogDownloadProgressDialogShowsItsMessageAsItAppears()
+        TestApp.Start()
+        Dim unit = TestApp.StartUnit("127.0.17.1")
+        Dim above As String = Nothing
+        Dim appears As EventHandler = Sub(sender, e)
+                                          If above Is Nothing AndAlso clsNEOcGUI.frmDialog.Visible AndAlso clsNEOcGUI.frmDialog.pnlProgressBarContainer.Visible Then above = clsNEOcGUI.frmDialog.lblProgressTextOver.Text
+                                      End Sub
+        Try
+            hGui_NewProject()
+            hGui_AddNewEquipment("neomaster", "127.0.17.1", STR_SYS_CTRL_8060, True)
+            Dim neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+            Wait(Function() neo.DLLReference.Connected AndAlso Not clsNEOcGUI.frmDialog.Visible)
+            hGui_ImportSystemFromProject()
+            Wait(Function() neo.DLLReference.OnDate() AndAlso Not clsNEOcGUI.frmDialog.Visible)
+            TestApp.Answered()
+            AddHandler clsNEOcGUI.frmDialog.VisibleChanged, appears
+            View(LOG.LogType.LOG_TYPE_FLT, 0, neo.Key, Sub(f, grid) Return)
+            ' The bar covers the message text: the message is the text above the bar.
+            Assert.Equal(Txt.TiempoTranscurrido & ":", above)
+        Finally
+            RemoveHandler clsNEOcGUI.frmDialog.VisibleChanged, appears
+            TestApp.OnWindow = Nothing
+            TestApp.Pump(1500)   ' the download status timer stops itself on its next tick
+            If General.Sistema IsNot Nothing AndAlso General.Sistema.WorkMode = Sys.WorkingMode.Online Then hGui_UnlinkSystemFromProject()
+            hGui_CloseProject(False)
+            TestApp.Answered()
+            unit.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UserLogOfAUnitIsDecodedFilteredByDaysAndExportedAsTextAndJson()
         Dim unit = TestApp.StartUnit("127.0.17.2")
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "logtest-" & Guid.NewGuid().ToString("N"))
