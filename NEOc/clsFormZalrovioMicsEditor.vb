@@ -1125,6 +1125,8 @@ Public Class clsFormZalrovioMicsEditor
                         zalrovioDevs(index).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA_PLUS
                     Case mdlOEM.STR_SCREEN_SYS_VAP1FES
                         zalrovioDevs(index).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.NEO_VIRTUAL_C2
+                    Case mdlOEM.STR_SCREEN_SYS_NEXO
+                        zalrovioDevs(index).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.NEX0
                     Case Else
                         zalrovioDevs(index).type = MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.NON_DEFINED
                 End Select
@@ -1282,8 +1284,8 @@ Public Class clsFormZalrovioMicsEditor
         pWriteCount(maxZalrovioDevs, totalDevs, _cntPAdevs, _cntVAdevs)
     End Sub
     ''' <summary>
-    ''' Recounts from the grid after an edit. Only installed devices count: PA and PA Plus as PA,
-    ''' and E and the virtual type as VA. On any failure the labels keep their previous text.
+    ''' Recounts from the grid after an edit. Only installed devices count: PA, PA Plus and NEX0 as
+    ''' PA, and E and the virtual type as VA. On any failure the labels keep their previous text.
     ''' </summary>
     Private Sub pUpdateCount()
         Try
@@ -1299,7 +1301,7 @@ Public Class clsFormZalrovioMicsEditor
                     totalDevs += 1
 
                     Select Case mic.type
-                        Case MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA_PLUS
+                        Case MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA_PLUS, MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.NEX0
                             paDevs += 1
                         Case MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_E, MELDAREL.Device.NEO240EN.ZALROVIO_DEVICE_TYPES.NEO_VIRTUAL_C2
                             vaDevs += 1

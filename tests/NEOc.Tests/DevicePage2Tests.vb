@@ -288,6 +288,37 @@ Public Class DevicePage2Tests
         End Try
     End Sub
 
+    ''' <summary>The bus editor opened on the controller's table and applied as it is.</summary>
+    Private Shared Sub ApplyMicsEditor(fill As Action(Of Form))
+        InEditor(Sub() clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.pOpenZalrovioMicsEditor(clsFormZalrovioMicsEditor.ACSINET_ZALROVIO_EDITOR_TAB.ZALROVIO_LOCAL_BUS), fill)
+    End Sub
+
+    <Fact>
+    Public Sub MicsEditorAppliesAnInstalledNex0WithItsType()
+        Try
+            NewSystem()
+            TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)      ' the editor opens editable
+            hGui_Zalrovio2SetConfig({New NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.addr = 3, .type = NEO240EN.ZALROVIO_DEVICE_TYPES.NEX0, .installed = True,
+                                    .description = "Nexo", .btnAssignation = {}, .btnInGroupMode = New Boolean(63) {}}}, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, Nothing)
+            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+            TestApp.Answered()
+            Dim paCount As String = Nothing
+            ApplyMicsEditor(Sub(f)
+                                Dim g = clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.frmZalrovioMicsEditor._dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo
+                                g.CurrentCell = g.Rows(0).Cells(7)      ' the description, typed again
+                                g.BeginEdit(True)
+                                g.EditingControl.Text = "Nexo 3"
+                                g.EndEdit()
+                                paCount = Controls(f).OfType(Of StatusStrip).SelectMany(Function(s) s.Items.Cast(Of ToolStripItem)).First(Function(i) i.Text.StartsWith(Txt.ACSItotalPAdevices)).Text
+                            End Sub)
+            Assert.Equal(Txt.ACSItotalPAdevices & ": 1 / 1", paCount)
+            Assert.Empty(TestApp.Answered())           ' no wrong model refused, no change left to lose
+            Assert.Equal({"Nexo 3", "NEX0"}, Ctrl().DLLReference.NeoConfig.zalrovio.devicesV2.Select(Function(d) {d.description, d.type.ToString()}).Single())
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub NeoInfoToolbarKeepsItsBoxesEachTimeItIsShown()
         Try
