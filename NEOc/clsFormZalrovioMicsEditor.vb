@@ -2187,10 +2187,10 @@ Public Class clsFormZalrovioMicsEditor
                     Dim newMic As MELDAREL.Device.NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO
                     Dim newMics As New List(Of MELDAREL.Device.NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO)
                     For i = 1 To numDevs
-                        ' The copies take the Tag arrays of the selected row by reference, so they
-                        ' hold the same button arrays as that row.
+                        ' Each copy gets its own copy of the selected row's button arrays, so the
+                        ' button edits of one device leave the others alone.
                         newMic = New MELDAREL.Device.NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.supervision = CBool(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(8).Value), .btnAssignation = DirectCast(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(13).Tag, Byte()), .btnInGroupMode = DirectCast(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(4).Tag, Boolean()), .volPA = CSByte(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(9).Value), .volVA = CSByte(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(10).Value), .customPrio = CByte(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(15).Value), .description = CStr(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(7).Value), .addr = CByte(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(1).Value), .installed = CBool(_dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo.SelectedRows(0).Cells(3).Value), .type = CByte(micType)}
-                        newMics.Add(newMic)
+                        newMics.Add(newMic.Clone)
                     Next
                     Dim lstDevs As List(Of MELDAREL.Device.NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO) = _newMics.ToList
                     lstDevs.AddRange(newMics)

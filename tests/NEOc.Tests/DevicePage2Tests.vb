@@ -320,6 +320,33 @@ Public Class DevicePage2Tests
     End Sub
 
     <Fact>
+    Public Sub MicsEditorCopyOfAMicKeepsItsOwnButtonModes()
+        Try
+            NewSystem()
+            TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)
+            hGui_Zalrovio2SetConfig({New NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.addr = 1, .type = NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, .installed = True,
+                                    .description = "", .btnAssignation = {}, .btnInGroupMode = New Boolean(63) {}}}, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, Nothing)
+            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+            ApplyMicsEditor(Sub(f)
+                                Dim g = clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.frmZalrovioMicsEditor._dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo
+                                Dim tool = Function(text As String) Controls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).First(Function(i) i.Text = text)
+                                ClickCell(g, 1, 0)
+                                TestApp.Answer(DialogResult.OK)         ' one copy
+                                tool(Txt.Duplicar).PerformClick()
+                                g.CurrentCell = g.Rows(1).Cells(1)      ' the copy's address, typed: 2
+                                g.BeginEdit(True)
+                                TypeKeys(g.EditingControl, "2")
+                                ClickCell(g, 1, 0)                      ' the mic copied
+                                tool(Txt.ACSIbotonesTodosGrupo).PerformClick()
+                            End Sub)
+            Dim modes = Ctrl().DLLReference.NeoConfig.zalrovio.devicesV2.OrderBy(Function(d) d.addr).Select(Function(d) d.btnInGroupMode.Distinct().Single()).ToArray()
+            Assert.Equal({True, False}, modes)
+        Finally
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NeoInfoToolbarKeepsItsBoxesEachTimeItIsShown()
         Try
             NewSystem()
