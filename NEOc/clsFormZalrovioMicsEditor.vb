@@ -698,8 +698,9 @@ Public Class clsFormZalrovioMicsEditor
         _dgZALROVIONetDomain.frmDomainDevicesDatagrid.tsToolBar.Items.AddRange(New ToolStripItem() {_lblZALROVIONetSenderNumber, _nudZALROVIONetSenderNumber})
 
         ' The list must be filled before the error check, because filling it is what populates
-        ' _addrRep.
-        pUpdateEditorData(zalrovioDevs, zalrovioDirSelected)
+        ' _addrRep. It is filled from the copies in _newMics, so button edits change the caller's
+        ' table only when applied.
+        pUpdateEditorData(_newMics, zalrovioDirSelected)
         pCheckZalrovioDevsErrors()
 
         pUpdateZalrovioNetDomainConfig(_oldZALROVIONetDomain)

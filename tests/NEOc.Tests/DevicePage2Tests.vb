@@ -347,6 +347,33 @@ Public Class DevicePage2Tests
     End Sub
 
     <Fact>
+    Public Sub MicsEditorClosedWithItsChangesLostLeavesTheButtonModesOfTheTable()
+        Dim done As Boolean
+        Try
+            NewSystem()
+            TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)
+            hGui_Zalrovio2SetConfig({New NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.addr = 1, .type = NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, .installed = True,
+                                    .description = "", .btnAssignation = {}, .btnInGroupMode = New Boolean(63) {}}}, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, Nothing)
+            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+            TestApp.Answered()
+            TestApp.OnWindow = Sub(f)
+                                   If done Then Return
+                                   done = True
+                                   ClickCell(clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.frmZalrovioMicsEditor._dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo, 1, 0)
+                                   Controls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).First(Function(i) i.Text = Txt.ACSIbotonesTodosGrupo).PerformClick()
+                                   TestApp.Answer(DialogResult.Yes)      ' close and lose the changes
+                                   f.Close()
+                               End Sub
+            clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.pOpenZalrovioMicsEditor(clsFormZalrovioMicsEditor.ACSINET_ZALROVIO_EDITOR_TAB.ZALROVIO_LOCAL_BUS)
+            Assert.True(Said(Txt.AvisoZalrovioPerderCambios))
+            Assert.Equal({False}, Ctrl().DLLReference.NeoConfig.zalrovio.devicesV2.Single().btnInGroupMode.Distinct())
+        Finally
+            TestApp.OnWindow = Nothing
+            Close(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NeoInfoToolbarKeepsItsBoxesEachTimeItIsShown()
         Try
             NewSystem()
