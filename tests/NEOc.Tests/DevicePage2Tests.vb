@@ -293,14 +293,19 @@ Public Class DevicePage2Tests
         InEditor(Sub() clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.pOpenZalrovioMicsEditor(clsFormZalrovioMicsEditor.ACSINET_ZALROVIO_EDITOR_TAB.ZALROVIO_LOCAL_BUS), fill)
     End Sub
 
+    ''' <summary>A new system whose controller's bus table holds one installed device, on the microphones page.</summary>
+    Private Shared Sub OpenMicsPageWith(addr As Byte, type As NEO240EN.ZALROVIO_DEVICE_TYPES, description As String)
+        NewSystem()
+        TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)      ' the editor opens editable
+        hGui_Zalrovio2SetConfig({New NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.addr = addr, .type = type, .installed = True,
+                                .description = description, .btnAssignation = {}, .btnInGroupMode = New Boolean(63) {}}}, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, Nothing)
+        OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+    End Sub
+
     <Fact>
     Public Sub MicsEditorAppliesAnInstalledNex0WithItsType()
         Try
-            NewSystem()
-            TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)      ' the editor opens editable
-            hGui_Zalrovio2SetConfig({New NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.addr = 3, .type = NEO240EN.ZALROVIO_DEVICE_TYPES.NEX0, .installed = True,
-                                    .description = "Nexo", .btnAssignation = {}, .btnInGroupMode = New Boolean(63) {}}}, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, Nothing)
-            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+            OpenMicsPageWith(3, NEO240EN.ZALROVIO_DEVICE_TYPES.NEX0, "Nexo")
             TestApp.Answered()
             Dim paCount As String = Nothing
             ApplyMicsEditor(Sub(f)
@@ -322,11 +327,7 @@ Public Class DevicePage2Tests
     <Fact>
     Public Sub MicsEditorCopyOfAMicKeepsItsOwnButtonModes()
         Try
-            NewSystem()
-            TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)
-            hGui_Zalrovio2SetConfig({New NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.addr = 1, .type = NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, .installed = True,
-                                    .description = "", .btnAssignation = {}, .btnInGroupMode = New Boolean(63) {}}}, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, Nothing)
-            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+            OpenMicsPageWith(1, NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, "")
             ApplyMicsEditor(Sub(f)
                                 Dim g = clsNEOcGUI.frmMain.viewProps.viewZalrovioMicsList.frmZalrovioMicsEditor._dgZalrovioDevsConfig.frmListDatagrid.dgvShowInfo
                                 Dim tool = Function(text As String) Controls(f).OfType(Of ToolStrip).SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).First(Function(i) i.Text = text)
@@ -350,11 +351,7 @@ Public Class DevicePage2Tests
     Public Sub MicsEditorClosedWithItsChangesLostLeavesTheButtonModesOfTheTable()
         Dim done As Boolean
         Try
-            NewSystem()
-            TestApp.Wait(Function() General.Sistema.SysStatus.SysCtrlActive)
-            hGui_Zalrovio2SetConfig({New NEO240EN.sNEO240EN_ZALROVIO2_DEVICES_TABLE_INFO With {.addr = 1, .type = NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, .installed = True,
-                                    .description = "", .btnAssignation = {}, .btnInGroupMode = New Boolean(63) {}}}, NEO240EN.ZALROVIO_BUS_MODES.AUTO_DETECTION, False, Nothing)
-            OpenPage("DEVacsi", clsFrmPropertyFiltersView.FILTER_DEV_MICS_GENERAL)
+            OpenMicsPageWith(1, NEO240EN.ZALROVIO_DEVICE_TYPES.MICROPHONE_PA, "")
             TestApp.Answered()
             TestApp.OnWindow = Sub(f)
                                    If done Then Return

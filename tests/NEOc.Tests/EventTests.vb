@@ -53,6 +53,14 @@ Public Class EventTests
         End With
     End Function
 
+    ''' <summary>Shows the VA general page of the system's node and lets the timer fill it.</summary>
+    Private Shared Sub GeneralPage()
+        clsNEOcGUI.frmMain.SetMainFormView(clsFrmMain.MainFormView.PAVA, False)
+        clsNEOcGUI.frmMain.viewPAVA.pSelectNode(clsNEOcGUI.frmMain.viewPAVA.tvPAVA.Nodes(0))
+        clsNEOcGUI.frmMain.viewProps.viewFilters.pSelectFilter(F.FILTER_VAS_CONFIG_GENERAL)
+        TestApp.Pump(1500)
+    End Sub
+
     ''' <summary>In edit mode: trigger I1 (any input), condition 1 "I1", actions 1 (volume) and 2 (EMG), enabled event 1 with both.</summary>
     Private Shared Sub AddEvent()
         hGui_EventsAddTrigger("", "t1", "d1", R.NivelEntrada, R.Cualquiera, -10, Nothing)
@@ -139,10 +147,7 @@ Public Class EventTests
         TestApp.Start()
         NewProject("127.0.16.1")
         Try
-            clsNEOcGUI.frmMain.SetMainFormView(clsFrmMain.MainFormView.PAVA, False)
-            clsNEOcGUI.frmMain.viewPAVA.pSelectNode(clsNEOcGUI.frmMain.viewPAVA.tvPAVA.Nodes(0))
-            clsNEOcGUI.frmMain.viewProps.viewFilters.pSelectFilter(F.FILTER_VAS_CONFIG_GENERAL)
-            TestApp.Pump(1500)
+            GeneralPage()
             Dim toolbar = clsNEOcGUI.frmMain.viewProps.tsEventEditMode.tsEventsEditMode
             Assert.False(toolbar.Visible)
             ' As the page appears, before any timer shows the list again.
@@ -365,10 +370,7 @@ Public Class EventTests
         TestApp.Start()
         NewProject("127.0.16.1")
         Try
-            clsNEOcGUI.frmMain.SetMainFormView(clsFrmMain.MainFormView.PAVA, False)
-            clsNEOcGUI.frmMain.viewPAVA.pSelectNode(clsNEOcGUI.frmMain.viewPAVA.tvPAVA.Nodes(0))
-            clsNEOcGUI.frmMain.viewProps.viewFilters.pSelectFilter(F.FILTER_VAS_CONFIG_GENERAL)
-            TestApp.Pump(1500)
+            GeneralPage()
             hGui_VAConfigGeneralChange("0001", True.ToString)
             hGui_VAConfigGeneralChange("0005", R.Habilitar)
             TestApp.Pump(1500)
