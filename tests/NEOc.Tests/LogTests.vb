@@ -19,6 +19,16 @@ Public Class LogTests
         TestApp.OnWindow = Nothing
     End Sub
 
+    ''' <summary>A new project with the unit at 127.0.17.1 as its controller, imported from the unit.</summary>
+    Private Shared Function ImportedController() As NEO
+        hGui_NewProject()
+        hGui_AddNewEquipment("neomaster", "127.0.17.1", STR_SYS_CTRL_8060, True)
+        Dim neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
+        Wait(Function() neo.DLLReference.Connected AndAlso Not clsNEOcGUI.frmDialog.Visible)
+        hGui_ImportSystemFromProject()
+        Return neo
+    End Function
+
     ''' <summary>The viewer's grid of records (6 columns) or of saved files (7).</summary>
     Private Shared Function GridOf(f As Form, columns As Integer) As DataGridView
         Return f.Controls.Find("dgvShowInfo", True).Cast(Of DataGridView).First(Function(g) g.Columns.Count = columns)
@@ -34,11 +44,7 @@ Public Class LogTests
         Dim unit = TestApp.StartUnit("127.0.17.1")
         Dim saved = IO.Path.Combine(mdlProjectManagement.DEFAULT_LOG_FILES_FULLPATH, "logtest-" & Guid.NewGuid().ToString("N"))
         Try
-            hGui_NewProject()
-            hGui_AddNewEquipment("neomaster", "127.0.17.1", STR_SYS_CTRL_8060, True)
-            Dim neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
-            Wait(Function() neo.DLLReference.Connected AndAlso Not clsNEOcGUI.frmDialog.Visible)
-            hGui_ImportSystemFromProject()
+            Dim neo = ImportedController()
             ' Faults the unit logs 5 and 2 days ago and today, each with its own text.
             Dim dll = neo.DLLReference
             For Each d In {5, 2, 0}
@@ -100,11 +106,7 @@ Public Class LogTests
                                           If above Is Nothing AndAlso clsNEOcGUI.frmDialog.Visible AndAlso clsNEOcGUI.frmDialog.pnlProgressBarContainer.Visible Then above = clsNEOcGUI.frmDialog.lblProgressTextOver.Text
                                       End Sub
         Try
-            hGui_NewProject()
-            hGui_AddNewEquipment("neomaster", "127.0.17.1", STR_SYS_CTRL_8060, True)
-            Dim neo = General.Sistema.getEquipmentNEO(Sys.SYSCTRL_SELECTION.MAIN_CONTROLLER)
-            Wait(Function() neo.DLLReference.Connected AndAlso Not clsNEOcGUI.frmDialog.Visible)
-            hGui_ImportSystemFromProject()
+            Dim neo = ImportedController()
             Wait(Function() neo.DLLReference.OnDate() AndAlso Not clsNEOcGUI.frmDialog.Visible)
             TestApp.Answered()
             AddHandler clsNEOcGUI.frmDialog.VisibleChanged, appears
